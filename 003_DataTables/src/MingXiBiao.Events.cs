@@ -1,0 +1,10 @@
+using System.Windows.Forms;
+using Publics;
+using DataTables;
+
+namespace DataTables
+{
+    partial class MingXiBiao : E_dgv
+    {
+    }
+}

@@ -1,0 +1,231 @@
+using System;
+using System.Collections.Generic;
+using System.Windows.Forms;
+using Publics;
+using Earth;
+using System.Text.RegularExpressions;
+
+namespace DataTables
+{
+    public partial class TableSetupForm : Form
+    {
+        private void SaveSettings()
+        {
+            // If the check fails, nothing is saved, but buttonOK_Click still closes the form.
+            if (!StringTable.Check(740))
+            {
+                return;
+            }
+            txtBt.Focus();
+            // Handlers are called directly with null arguments, so they must not use sender or e.
+            OnOptionsChanged(null, null);
+            TableSetup.Kzdj = txtKzdj.Text;
+            TableSetup.Tqd = txtTqd.Text;
+            TableSetup.Mgcs = txtMgcs.Text;
+            TableSetup.Djxs = Convert.ToDouble(txtDjxs.Text);
+            if (xiangmu == null || xiangmu != StringTable.Get(47024))
+            {
+                // The fields are joined with fixed separators and split again by settingsRegex. At
+                // least four parts must come back, or reading strs[3] throws.
+                string[] strs = settingsRegex.Split(string.Concat(new string[]
+                {
+                    txtCddw.Text,
+                    StringTable.Get(47042),
+                    txtJtcdqz.Text,
+                    StringTable.Get(47048),
+                    txtXlcdqz.Text,
+                    StringTable.Get(47054),
+                    txtYj.Text
+                }));
+                TableSetup.Lb_cddw = strs[0];
+                // This branch compares against a different unit string than the else branch.
+                // Either match sets a factor of 10; anything else sets 1.
+                if (TableSetup.Lb_cddw == StringTable.Get(47060))
+                {
+                    TableSetup.Lb_cddwxs = 10;
+                }
+                else
+                {
+                    TableSetup.Lb_cddwxs = 1;
+                }
+                // Convert.ToInt32 throws FormatException on text that is not a whole number, and
+                // the save stops partway through.
+                TableSetup.Lb_jtcdqz = Convert.ToInt32(strs[1]);
+                TableSetup.Lb_xlcdqz = Convert.ToInt32(strs[2]);
+                TableSetup.Lb_yj = strs[3];
+            }
+            else
+            {
+                TableSetup.Lb_cddw = txtCddw.Text;
+                if (TableSetup.Lb_cddw == StringTable.Get(47034))
+                {
+                    TableSetup.Lb_cddwxs = 10;
+                }
+                else
+                {
+                    TableSetup.Lb_cddwxs = 1;
+                }
+                TableSetup.Lb_jtcdqz = Convert.ToInt32(txtJtcdqz.Text);
+                TableSetup.Lb_xlcdqz = Convert.ToInt32(txtXlcdqz.Text);
+                TableSetup.Lb_yj = txtYj.Text;
+            }
+            TableSetup.Gujin = txtGujin.Text;
+            TableSetup.Yanshenlv = txtYanshenlv.Text;
+            TableSetup.Kqyybb = chkKqyybb.Checked;
+            TableSetup.Xszgs = chkXszgs.Checked;
+            TableSetup.Xsxh = chkXsxh.Checked;
+            TableSetup.Xszl = chkXszl.Checked;
+            TableSetup.Xsjtbh = chkXsjtbh.Checked;
+            TableSetup.Myybt = chkMyybt.Checked;
+            TableSetup.Dyfm = chkDyfm.Checked;
+            TableSetup.Dyhzfm = chkDyhzfm.Checked;
+            TableSetup.Dygmz = chkDygmz.Checked;
+            TableSetup.Dycd = chkDycd.Checked;
+            TableSetup.Dyzl = chkDyzl.Checked;
+            TableSetup.Dysj = chkDysj.Checked;
+            TableSetup.Sfhx = chkSfhx.Checked;
+            TableSetup.Spjz = chkSpjz.Checked;
+            TableSetup.Lb_bt = txtBt.Text;
+            TableSetup.Lb_ymsbj = Convert.ToInt32(txtYmsbj.Text);
+            TableSetup.Lb_ymxbj = Convert.ToInt32(txtYmxbj.Text);
+            TableSetup.Lb_ymzbj = Convert.ToInt32(txtYmzbj.Text);
+            TableSetup.Lb_ymybj = Convert.ToInt32(txtYmybj.Text);
+            TableSetup.Fzblgg = chkFzblgg.Checked;
+            TableSetup.Fzblgs = chkFzblgs.Checked;
+            TableSetup.Blfmbz = chkBlfmbz.Checked;
+            TableSetup.Hbxtfd = chkHbxtfd.Checked;
+            TableSetup.Xhmcybz = chkXhmcybz.Checked;
+            TableSetup.Dysjcsj = chkDysjcsj.Checked;
+            TableSetup.Dgjzxzj = Convert.ToInt32(txtDgjzxzj.Text);
+            TableSetup.Dgjzdcd = Convert.ToInt32(txtDgjzdcd.Text);
+            TableSetup.Dgjzxcd = Convert.ToInt32(txtDgjzxcd.Text);
+            TableSetup.Dgjzdgs = Convert.ToInt32(txtDgjzdgs.Text);
+            TableSetup.Xgjzdgs = Convert.ToInt32(txtXgjzdgs.Text);
+            TableSetup.Jtxs = txtJtxs.Text;
+            TableSetup.Gjfhzh = chkGjfhzh.Checked;
+            TableSetup.GjfhzhStr = txtGjfhzh.Text;
+            if (TableSetup.Gjfhzh)
+            {
+                // A value of two characters or fewer switches the option off instead of being
+                // parsed.
+                if (TableSetup.GjfhzhStr.Length <= 2)
+                {
+                    TableSetup.Gjfhzh = false;
+                }
+                else
+                {
+                    string str = StringTable.Get(47068);
+                    // If the pattern does not match, GjfhzhS keeps whatever it held before.
+                    if (Regex.IsMatch(TableSetup.GjfhzhStr, str))
+                    {
+                        Match match = Regex.Match(TableSetup.GjfhzhStr, str);
+                        TableSetup.GjfhzhS[0] = match.Groups[StringTable.Get(47174)].Value;
+                        TableSetup.GjfhzhS[1] = match.Groups[StringTable.Get(47180)].Value;
+                        TableSetup.GjfhzhS[2] = match.Groups[StringTable.Get(47186)].Value;
+                    }
+                }
+            }
+            TableSetup.Dyhfgx = txtDyhfgx.Text;
+            TableSetup.Crjgbjl = chkCrjgbjl.Checked;
+            TableSetup.Arqjwjj = chkArqjwjj.Checked;
+            TableSetup.Ykhfghz = chkYkhfghz.Checked;
+            TableSetup.Lb_lpyj = txtLpyj.Text;
+            TableSetup.Lb_lpys = txtLpys.Text;
+            TableSetup.Lb_lpbj = txtLpbj.Text;
+            TableSetup.Lpxsfgzf = chkLpxsfgzf.Checked;
+            TableSetup.Lpxszl = chkLpxszl.Checked;
+            TableSetup.Hzllbblbz = chkHzllbblbz.Checked;
+            TableSetup.Tjbl2xs = chkTjbl2xs.Checked;
+            TableSetup.Tjstsl = chkTjstsl.Checked;
+            TableSetup.Tjtthst = chkTjtthst.Checked;
+            TableSetup.Szsdklbgb = chkSzsdklbgb.Checked;
+            TableSetup.Xlcdcycts = chkXlcdcycts.Checked;
+            TableSetup.Xczdzj = Convert.ToInt32(txtXczdzj.Text);
+            TableSetup.Ewmnr = txtEwmnr.Text;
+            // settingsLoaded turns true only at the end of the Load handler. A save before that
+            // never touches the grid.
+            if (settingsLoaded)
+            {
+                if (txtLlzl.TextLength > 0)
+                {
+                    TableSetup.Llzl = txtLlzl.Text;
+                    // Llzl is JSON text and is deserialized into a list of string arrays.
+                    // Malformed text throws here.
+                    TableSetup.gangjinzhongliang(serializer.Deserialize<List<string[]>>(TableSetup.Llzl));
+                }
+                ApplyToTable();
+            }
+            // This is derived after ApplyToTable has run: a value of 50 gives 3, and anything else
+            // gives 0.
+            if (TableSetup.Lb_xlcdqz == 50)
+            {
+                TableSetup.Lb_xlcdqztz = 3;
+            }
+            else
+            {
+                TableSetup.Lb_xlcdqztz = 0;
+            }
+            WriteSetupFile(Publics.EssInfo.dqszPath + StringTable.Get(47192));
+        }
+
+        private void ApplyToTable()
+        {
+            detailGrid.Columns[StringTable.Get(47222)].HeaderText = StringTable.Get(47254) + TableSetup.Lb_cddw + StringTable.Get(47266);
+            UpdateLengthUnit(TableSetup.Lb_cddwxs, TableSetup.Lb_jtcdqz, TableSetup.Lb_cddw == StringTable.Get(47272));
+            // Row indexes run from 0 to Count - 2, so the last row is left out of the totals. With
+            // 5 rows, rows 0 to 3 are computed.
+            mingxibiao.Length_WeightCompute(detailGrid, 0, detailGrid.Rows.Count - 2);
+            TableSetup.bool_save = true;
+        }
+
+        /// <summary>
+        /// If the check passes, the form stays uninitialized and settingsLoaded stays false, so
+        /// SaveSettings skips the grid.
+        /// </summary>
+        private void TableSetupForm_Load(object sender, System.EventArgs e)
+        {
+            if (StringTable.Check(744))
+            {
+                return;
+            }
+            InitializeSetup();
+            List<string> strs = new List<string>();
+            strs.Add(StringTable.Get(47282));
+            strs.Add(StringTable.Get(47318));
+            strs.Add(StringTable.Get(47332));
+            strs.Add(StringTable.Get(47350));
+            strs.Add(StringTable.Get(47378));
+            strs.Add(StringTable.Get(47408));
+            strs.Add(StringTable.Get(47440));
+            strs.Add(StringTable.Get(47470));
+            strs.Add(StringTable.Get(47494));
+            strs.Add(StringTable.Get(47518));
+            strs.Add(StringTable.Get(47534));
+            strs.Add(StringTable.Get(47566));
+            strs.Add(StringTable.Get(47592));
+            Publics.GlobalSetup.Lb_lmpl = strs;
+            LoadSettings();
+            OnSelectionChanged(null, null);
+            OnCheckedChanged(null, null);
+            // These flags are set only after all fields are filled in.
+            settingsLoaded = true;
+            formReady = true;
+        }
+
+        private void buttonOK_Click(object sender, System.EventArgs e)
+        {
+            // A unit made of blanks counts as empty. The message is shown, and the form stays open
+            // without saving.
+            bool flag = txtCddw.Text.Trim() != "";
+            if (flag)
+            {
+                SaveSettings();
+                Close();
+            }
+            else
+            {
+                MessageBox.Show(StringTable.Get(47616), StringTable.Get(47646), System.Windows.Forms.MessageBoxButtons.OK, System.Windows.Forms.MessageBoxIcon.Asterisk);
+            }
+        }
+    }
+}

@@ -1,0 +1,7 @@
+using MBTable;
+using Snow;
+using System.Windows.Forms;
+
+namespace Template
+{
+}
