@@ -129,7 +129,7 @@ namespace Earth
         /// <param name="un">要保留在最小位数后面的数量(小数点不算位数)</param>
         /// <returns>单位数字文本字符串</returns>
         [MethodImpl(MethodImplOptions.NoInlining)]
-        public static string ToUnitString(string v, int un)
+        public static string ToUnitString(this string v, int un)
         {
             if (un == 0 || v == "" || v == "0") return v;
             int k = un + 2;

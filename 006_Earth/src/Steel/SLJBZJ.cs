@@ -28,7 +28,7 @@ namespace Earth.Steel
         {
             ushort sl = 0;
             JB jb = 0;
-            ZJ zj = 0;
+            ZJ zj = (ZJ)0;
 
             // Null or empty input returns null and leaves v untouched.
             if (string.IsNullOrEmpty(v))
