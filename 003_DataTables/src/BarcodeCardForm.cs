@@ -4,7 +4,6 @@ using System.Drawing.Printing;
 using System.Windows.Forms;
 using Publics;
 using Ediagram;
-using Ediagram.DrawSet;
 using System.IO;
 using System.Xml.Serialization;
 using System.Drawing.Drawing2D;
@@ -213,7 +212,7 @@ namespace DataTables
             TableSetup.Yctm_btmc = headTitleTb.Text;
             TableSetup.Yctm_bhqz = footTitleTb.Text;
             TableSetup.Yctm_qzbh = barcodeTb.Text;
-            TableSetup.XmlSerialize(Publics.EssInfo.dqszPath + @"\Yctm_xmmc.xml");
+            TableSetup.XmlSerialize(Publics.EssInfo.DqszPath + @"\Yctm_xmmc.xml");
         }
 
         #region//按鼠标滚轮放大缩小控件----------------------------------

@@ -13,8 +13,6 @@ using System.Resources;
 using System.Windows.Forms.Layout;
 using nqpOtXOo470rCyblmb;
 using Earth;
-using Earth.Math;
-using RALTENIA;
 using DataTables;
 using System.Text.RegularExpressions;
 

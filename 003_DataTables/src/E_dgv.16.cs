@@ -7,8 +7,6 @@ using System.Web.UI.WebControls;
 using System.Drawing;
 using System.Windows.Forms;
 
-using PSLib;
-using PDF;
 using System.Xml.Schema;
 
 namespace DataTables
@@ -17,15 +15,10 @@ namespace DataTables
     /// Grid whose hidden last column holds each row's RowProp settings, serialized to bytes, so row
     /// colour, height and merge survive with the data.
     /// </summary>
-    public class E_dgv : DataGridView
+    public partial class E_dgv : DataGridView
     {
 
         
-        public static Boolean bool_up;
-
-        protected RowProp rowProp;
-
-        protected float xtxsbl;
         /// <summary>
         /// Compiles code in memory and runs a public static method with no parameters; name_class
         /// must be the full type name, including namespace. Compile errors come back as text with

@@ -17,7 +17,7 @@ namespace DataTables
     /// inside, so passing the wrong type compiles but throws InvalidCastException when the call
     /// runs.
     /// </summary>
-    public class E_dgv : DataGridView
+    public partial class E_dgv : DataGridView
     {
         internal static object GetControls(object control) => ((Control)control).Controls;
 

@@ -18,18 +18,18 @@ namespace DataTables
         [MethodImpl(MethodImplOptions.NoInlining)]
         public void lbgl()
         {
-            if (EssInfo.sh32 == null || EssInfo.sh32.Length == 0)
+            if (EssInfo.Sh32 == null || EssInfo.Sh32.Length == 0)
                 return;
-            if (EssInfo.dm != "")
+            if (EssInfo.Dm != "")
                 return;
             string code = (string)met.GetMachineCode();
             if (code.Length != 16)
                 return;
             try
             {
-                for (int i = 0; i < EssInfo.sh32.Length; i++)
+                for (int i = 0; i < EssInfo.Sh32.Length; i++)
                 {
-                    if (EssInfo.sh32[i].Length == 32 && code == tran32to16(EssInfo.sh32[i]))
+                    if (EssInfo.Sh32[i].Length == 32 && code == tran32to16(EssInfo.Sh32[i]))
                     {
                         lbcl(code);
                         break;
@@ -47,21 +47,21 @@ namespace DataTables
                 string code = (string)met.GetMachineCode();
                 if (code.Length != 16)
                     return;
-                if (EssInfo.non != "" && met.GetRegState() == 0)
+                if (EssInfo.Non != "" && met.GetRegState() == 0)
                 {
                     lbcl(code);
                     return;
                 }
                 if (EssInfo.equal.Length <= 10)
                 {
-                    if (EssInfo.exeVer.Length <= 6 || EssInfo.dm == "")
+                    if (EssInfo.ExeVersion.Length <= 6 || EssInfo.Dm == "")
                     {
-                        if (EssInfo.sh32.Length > 0 && EssInfo.dm != "")
-                            met.SaveRegCode(EssInfo.dm);
+                        if (EssInfo.Sh32.Length > 0 && EssInfo.Dm != "")
+                            met.SaveRegCode(EssInfo.Dm);
                     }
-                    else if (Application.ProductVersion == EssInfo.exeVer)
+                    else if (Application.ProductVersion == EssInfo.ExeVersion)
                     {
-                        met.SaveRegCode(EssInfo.dm);
+                        met.SaveRegCode(EssInfo.Dm);
                     }
                 }
                 else

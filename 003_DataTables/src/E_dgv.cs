@@ -127,7 +127,7 @@ namespace DataTables
             bool isSiXiang = !goujian.Equals("tbl_PipingMaterialAnalysis");
             if (isSiXiang)
             {
-                xtxsbl = Publics.EssInfo.xtxsbl;
+                xtxsbl = Publics.EssInfo.XtxScale;
             }
             else
             {

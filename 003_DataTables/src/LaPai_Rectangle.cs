@@ -2,7 +2,6 @@ using System;
 using System.Drawing;
 using System.Windows.Forms;
 using System.Runtime.CompilerServices;
-using Ediagram.Base;
 namespace DataTables
 {
     public partial class LaPai_Rectangle : LaPaiMember

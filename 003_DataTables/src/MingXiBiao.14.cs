@@ -8,42 +8,11 @@ using Publics;
 using Ediagram;
 
 
-using BasicTools;
-using Debugs;
-using Vectors;
-using Animations;
-using MItemCompletions;
-using DrawingType;
-using Haikis;
-using DrawBoards;
-using StructCommons;
-using XmlSetup;
-using PowerPanels;
-using StartAbouts;
-using MessageLogs;
-using TableReminds;
-using Settings;
-using UnitSystemSetup;
-using Commons;
-using DrawQuotes;
-using OutFeeds;
 using Cards;
 using Earth;
-using AccountLicense;
-using DrawBranchLines;
-using FormPanels;
-using Entitys;
-using Beautifuls;
-using ConstructivePanels;
-using ShapeLabels;
-using TablePanels;
-using DrawPricePanels;
-using DrawPrices;
-using SysUser;
-using TagCommons;
 namespace DataTables
 {
-    public class MingXiBiao : E_dgv
+    public partial class MingXiBiao : E_dgv
     {
         /// <summary>
         /// 绘图界面的图转明细表

@@ -17,7 +17,7 @@ namespace DataTables
     /// <summary>
     /// 明细表类
     /// </summary>
-    public class MingXiBiao : E_dgv
+    public partial class MingXiBiao : E_dgv
     {
        
         

@@ -11,7 +11,7 @@ namespace DataTables
     /// <summary>
     /// 必要量一覧明細表
     /// </summary>
-    public partial class MingXiBiao : Publics.E_dgv
+    public partial class MingXiBiao : E_dgv
     {
         /// <summary>
         /// 数据表保存

@@ -4,7 +4,6 @@ using System.Text.RegularExpressions;
 using Publics;
 using Earth;
 using Ediagram;
-using DataSetTable;
 using System.Drawing.Imaging;
 
 namespace DataTables

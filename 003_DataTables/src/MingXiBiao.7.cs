@@ -5,7 +5,7 @@ using System.Windows.Forms;
 
 namespace DataTables
 {
-    public class MingXiBiao : E_dgv
+    public partial class MingXiBiao : E_dgv
     {
         #region 第3个
         public bool Number_Weight(DataGridView dgv)

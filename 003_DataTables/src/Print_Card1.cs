@@ -21,7 +21,6 @@ using com.google.zxing;
 
 using com.google.zxing.common;
 
-using com.google.zxing.qrcode;
 
 
 

@@ -3,12 +3,6 @@ namespace DataTables
 	partial class TableSetupForm : global::System.Windows.Forms.Form
 	{
 		[System.Runtime.CompilerServices.MethodImpl(System.Runtime.CompilerServices.MethodImplOptions.NoInlining)]
-		internal static void SuspendControlLayout(object e)
-		{
-			((global::System.Windows.Forms.Control)e).SuspendLayout();
-		}
-
-		[System.Runtime.CompilerServices.MethodImpl(System.Runtime.CompilerServices.MethodImplOptions.NoInlining)]
 		internal static void SetAutoSize(object e, bool f)
 		{
 			((global::System.Windows.Forms.Control)e).AutoSize = f;

@@ -190,7 +190,7 @@ namespace DataTables
         {
             if (comboBox1.Text != "")
             {
-                textBox1.Text = MS.EdiaryBasAnaly(Publics.GlobalSetup.tjbb, comboBox2.Text, comboBox1.Text); //定额价差
+                textBox1.Text = MS.huoqumaogucanshu(Publics.GlobalSetup.tjbb, comboBox2.Text, comboBox1.Text); //定额价差
             }
         }
 
@@ -200,7 +200,7 @@ namespace DataTables
             // empty when it runs.
             if (comboBox2.Text != "")
             {
-                textBox1.Text = MS.EdiaryBasAnaly(Publics.GlobalSetup.tjbb, comboBox2.Text, comboBox1.Text); //定额价差
+                textBox1.Text = MS.huoqumaogucanshu(Publics.GlobalSetup.tjbb, comboBox2.Text, comboBox1.Text); //定额价差
             }
         }
 
