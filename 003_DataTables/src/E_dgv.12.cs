@@ -24,7 +24,7 @@ namespace DataTables
             {
                 // A null root sends the read to the older-version reader below rather than failing
                 // here.
-                System.Xml.XmlElement Root = Root = DB_sqlite.LoadXmlFileData(path);
+                System.Xml.XmlElement Root = Root = XmlToNode(path);
 
                 if (Root != null)
                 {
@@ -33,8 +33,8 @@ namespace DataTables
                         // Nodes with empty text are skipped, so those fields keep the defaults of
                         // a new E_Table.
                         if (xn1.InnerText == "") continue;
-                        if (xn1.Name == "Line_Code") dy.Lb_xlcdqz = xn1.InnerText.ToDouble();
-                        else if (xn1.Name == "DgObj") dy.Table = DataToTable(xn1.InnerText, leixing);
+                        if (xn1.Name == "Line_Code") dy.Lb_xlcdqz = (int)xn1.InnerText.ToDouble();
+                        else if (xn1.Name == "DgObj") dy.Table = JsonToTable(xn1.InnerText, leixing);
                         else if (xn1.Name == "Line_Type") dy.Dengji = xn1.InnerText;
                         else if (xn1.Name == "Line_Depth") dy.Qiangdu = xn1.InnerText;
                         else if (xn1.Name == "CstmDesc") dy.Llzl = xn1.InnerText;
@@ -48,17 +48,17 @@ namespace DataTables
                         else if (xn1.Name == "Text_Coordinate") dy.TX = xn1.InnerText;
                         else if (xn1.Name == "ConductYear") dy.Gujin = xn1.InnerText;
                         else if (xn1.Name == "Extension") dy.Yanshenlv = xn1.InnerText;
-                        else if (xn1.Name == "Shouhang") dy.Shouhang = xn1.InnerText.ToDouble();
+                        else if (xn1.Name == "Shouhang") dy.Shouhang = (int)xn1.InnerText.ToDouble();
                         else if (xn1.Name == "Biaoming") dy.Biaoming = xn1.InnerText;
                         else if (xn1.Name == "PID_TID") TableSetup.PID_TID = xn1.InnerText;
                         else if (xn1.Name == "Lb_cddw") dy.Lb_cddw = xn1.InnerText;
-                        else if (xn1.Name == "Lb_jtcdqz") dy.Lb_jtcdqz = xn1.InnerText.ToDouble();
+                        else if (xn1.Name == "Lb_jtcdqz") dy.Lb_jtcdqz = (int)xn1.InnerText.ToDouble();
                         else if (xn1.Name == "Maogu") dy.Maogu = xn1.InnerText;
                     }
                 }
                 else
                 {
-                    dy = VersionProcess.VersionProcessToTable(path, leixing);
+                    dy = E_Table.Read_E_Table(path, "");
                 }
             }
             catch (Exception ex)

@@ -65,12 +65,12 @@ namespace DataTables
                         // further use.
                         if (p == 1 || p == 11 || p == 12)
                         {
-                            cells[p] = DecodeCellText(cells[p]);
+                            cells[p] = GZipDecompressString(cells[p]);
                         }
                         if (p == 1)
                         {
-                            Ediagram.List_diagram diagram = TextToDiagram(cells[p]);
-                            row[p] = DiagramToData(diagram);
+                            Ediagram.List_diagram diagram = Ediagram.List_diagram.ExRead(cells[p]);
+                            row[p] = Ediagram.List_diagram.ExWrite(diagram);
                         }
                         else if (p == 11)
                         {

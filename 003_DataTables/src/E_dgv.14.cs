@@ -121,11 +121,11 @@ namespace DataTables
             string result;
             if (code == 16)
             {
-                result = FormsAuthentication.HashPasswordForStoringInFile(str, "MD5").ToLower().Substring(8, 16);
+                result = Md5Hex(str).ToLower().Substring(8, 16);
             }
             else if (code == 32)
             {
-                result = FormsAuthentication.HashPasswordForStoringInFile(str, "MD5").ToLower();
+                result = Md5Hex(str).ToLower();
             }
             else
             {

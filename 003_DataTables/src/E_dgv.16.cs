@@ -108,12 +108,12 @@ namespace DataTables
                     continue;
                 }
                 String xuanxiang = (String)this.Rows[row].Cells[Columns.Count-1].Value;
-                rowProp = (RowProp)Class1.BytesToObject((Byte[])this.Rows[row].Cells[Columns.Count - 1].Value); 
+                rowProp = RowProp.Read_RowProp((Byte[])this.Rows[row].Cells[Columns.Count - 1].Value); 
                 if (rowProp.Color != null)
                 this.Rows[row].DefaultCellStyle.BackColor = Color.FromArgb(Convert.ToInt32(rowProp.Color)); 
                 // Height is restored only for rows whose text length is over 20 and whose stored
                 // height is over 29.
-                if (Text_Length(xuanxiang) <= 20 || rowProp.RowH <= 29)
+                if (MyString.Text_Length(xuanxiang) <= 20 || rowProp.RowH <= 29)
                     continue;
                 // The stored height is unscaled and is multiplied back by xtxsbl, rounding up. For
                 // example, 40 * 1.25 gives 50.
@@ -133,7 +133,7 @@ namespace DataTables
                     continue;
                 }
                 String xuanxiang = (String)this.Rows[row].Cells[Columns.Count - 1].Value;
-                rowProp = (RowProp)Class1.BytesToObject((Byte[])this.Rows[row].Cells[Columns.Count - 1].Value);
+                rowProp = RowProp.Read_RowProp((Byte[])this.Rows[row].Cells[Columns.Count - 1].Value);
                 // A colour of "" or one character is skipped, so a cleared colour leaves the
                 // current BackColor as it is.
                 if (rowProp.Color != null && rowProp.Color.Length > 1)
@@ -153,7 +153,7 @@ namespace DataTables
                 {
                     continue;
                 }
-                rowProp = (RowProp)Class1.BytesToObject((Byte[])this.Rows[row].Cells[Columns.Count - 1].Value); 
+                rowProp = RowProp.Read_RowProp((Byte[])this.Rows[row].Cells[Columns.Count - 1].Value); 
                
                 if (rowProp.RowH > 29)
                     this.Rows[row].Height = (int)Math.Ceiling(rowProp.RowH * xtxsbl);
@@ -171,7 +171,7 @@ namespace DataTables
                 {
                     continue;
                 }
-              rowProp = (RowProp)Class1.BytesToObject((Byte[])this.Rows[row].Cells[Columns.Count - 1].Value);
+              rowProp = RowProp.Read_RowProp((Byte[])this.Rows[row].Cells[Columns.Count - 1].Value);
                
                 if (rowProp.RowH > 29)
                     this.Rows[row].Height = (int)Math.Ceiling(rowProp.RowH * xtxsbl);
@@ -192,7 +192,7 @@ namespace DataTables
             }
             else
             {
-                rowProp = (RowProp)Class1.BytesToObject((Byte[])dgv.Rows[row].Cells[Columns.Count - 1].Value);
+                rowProp = RowProp.Read_RowProp((Byte[])dgv.Rows[row].Cells[Columns.Count - 1].Value);
             }
             if (MyString.YES(xm,"【在编人员】") == true)
             {
@@ -226,7 +226,7 @@ namespace DataTables
                 }
             }
 
-            dgv.Rows[row].Cells[dgv.Columns.Count - 1].Value = Class1.ObjectToBytes(rowProp);
+            dgv.Rows[row].Cells[dgv.Columns.Count - 1].Value = RowProp.Write_RowProp(rowProp, "");
         }
     }
 }

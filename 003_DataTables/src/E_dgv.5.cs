@@ -25,7 +25,7 @@ namespace DataTables
             int j;
             // The last history entry is the grid as it stands now, so undo needs at least one
             // older entry to go back to.
-            if (JcclhlF2WJ.Count <= 1)
+            if (recordList.Count <= 1)
             {
                 return;
             }
@@ -36,10 +36,10 @@ namespace DataTables
             }
             // The current state moves onto the redo stack before it leaves the history, so Rework
             // can bring it back.
-            lst = (ArrayList)JcclhlF2WJ[JcclhlF2WJ.Count - 1];
-            kROl00PBaa.Push(lst);
-            JcclhlF2WJ.RemoveAt(JcclhlF2WJ.Count - 1);
-            list = (ArrayList)JcclhlF2WJ[JcclhlF2WJ.Count - 1];
+            lst = (ArrayList)recordList[recordList.Count - 1];
+            recordStack.Push(lst);
+            recordList.RemoveAt(recordList.Count - 1);
+            list = (ArrayList)recordList[recordList.Count - 1];
             DataTableToDataGridView((DataTable)list[0], this);
             if (goujian != "")
             {
@@ -62,14 +62,14 @@ namespace DataTables
             // Any failure while redoing is swallowed, and the grid may then be left cleared.
             try
             {
-                if (kROl00PBaa.Count > 0)
+                if (recordStack.Count > 0)
                 {
                     if (this.Rows.Count > 1)
                     {
                         this.Rows.Clear();
                     }
 
-                    ArrayList lst = (ArrayList)kROl00PBaa.Pop();
+                    ArrayList lst = (ArrayList)recordStack.Pop();
 
                     DataTableToDataGridView((DataTable)lst[0], this);
 
@@ -87,7 +87,7 @@ namespace DataTables
 
                     // The restored state becomes the newest history entry again, so the next Undos
                     // steps back from it.
-                    JcclhlF2WJ.Add(lst);
+                    recordList.Add(lst);
                 }
             }
             catch
@@ -100,8 +100,8 @@ namespace DataTables
         /// </summary>
         public void DeleteTemp()
         {
-            JcclhlF2WJ.Clear();
-            kROl00PBaa.Clear();
+            recordList.Clear();
+            recordStack.Clear();
         }
 
         /// <summary>
@@ -116,14 +116,14 @@ namespace DataTables
                 list = new ArrayList();
                 list.Add(DataGridViewToDataTable(this, ""));
                 list.Add(this.FirstDisplayedScrollingRowIndex);
-                JcclhlF2WJ.Add(list);
+                recordList.Add(list);
                 // A new snapshot makes the redo stack stale, so it is emptied.
-                kROl00PBaa.Clear();
+                recordStack.Clear();
                 // This keeps at most ten snapshots: the eleventh save drops the oldest, and the
                 // count stays at 10.
-                if (JcclhlF2WJ.Count > 10)
+                if (recordList.Count > 10)
                 {
-                    JcclhlF2WJ.RemoveAt(0);
+                    recordList.RemoveAt(0);
                 }
             }
         }

@@ -184,7 +184,7 @@ namespace DataTables
                 int val_int = Convert.ToInt32(match.Groups["number"].Value);
                 string unit_str = match.Groups["unit"].Value;
                 string suffix_str = match.Groups["suffix"].Value;
-                string step_str = (string)InputBox("请输入递增值", "自动填充", "1");
+                string step_str = (string)ShowInputBox("请输入递增值", "自动填充", "1");
 
                 // Only u[0] is the source. Every row from the second selected row to the last is
                 // filled, including unselected rows between them.

@@ -112,8 +112,8 @@ namespace DataTables
         {
             try
             {
-                E_Table dt1 = (E_Table)E_Table.LoadTable(filePath, "");
-                E_Table.SaveTable(filePath, null, dt1, E_Table.GetKey(sh));
+                E_Table dt1 = (E_Table)E_Table.Read_E_Table(filePath, "");
+                E_Table.Save_E_Table(filePath, null, dt1, E_Table.GetKey(sh));
                 File.Delete(filePath.Substring(0, filePath.Length - 4) + qAu11ncqB4T8O9KPkm.Y1F3i8yoos(9876));
                 if (bakPath == "")
                     return;

@@ -82,8 +82,8 @@ namespace DataTables
             this.checkBox1.BringToFront();
             this.checkBox1.Visible = false;
             // The handler is attached after Checked is set to true, so that initial state does not
-            // raise SelectAllClick.
-            this.checkBox1.CheckedChanged += new EventHandler(this.SelectAllClick);
+            // raise checkBox1_Click.
+            this.checkBox1.CheckedChanged += new EventHandler(this.checkBox1_Click);
 
             this.Controls.Add(this.comboBox1);
             this.comboBox1.FormattingEnabled = true;
@@ -91,7 +91,7 @@ namespace DataTables
             this.comboBox1.Name = "";
             comboBox1.Size = new Size(27, 20);
             this.comboBox1.BringToFront();
-            this.comboBox1.SelectedIndexChanged += new System.EventHandler(this.cbxDoublClick);
+            this.comboBox1.SelectedIndexChanged += new System.EventHandler(this.comboBox1_SelectedIndexChanged);
 
             this.Anchor = AnchorStyles.Top | AnchorStyles.Bottom | AnchorStyles.Left | AnchorStyles.Right;
             this.ColumnHeadersHeightSizeMode = DataGridViewColumnHeadersHeightSizeMode.DisableResizing;
@@ -112,9 +112,9 @@ namespace DataTables
             this.DefaultCellStyle = des;
 
             this.RowPostPaint += new DataGridViewRowPostPaintEventHandler(this.RowPostPaintNumber);
-            this.CellMouseDown += new System.Windows.Forms.DataGridViewCellMouseEventHandler(this.onMouseDown);
-            this.CellMouseClick += new System.Windows.Forms.DataGridViewCellMouseEventHandler(this.onCellMouseClick);
-            this.contextMenuStrip1.ItemClicked += new ToolStripItemClickedEventHandler(this.onRightItem);
+            this.CellMouseDown += new System.Windows.Forms.DataGridViewCellMouseEventHandler(this.dataGridView1_CellMouseClick);
+            this.CellMouseClick += new System.Windows.Forms.DataGridViewCellMouseEventHandler(this.E_dgv_ColumnHeaderMouseClick);
+            this.contextMenuStrip1.ItemClicked += new ToolStripItemClickedEventHandler(this.E_dgv_MouseClick);
 
             // The temp-save worker starts as soon as the grid is built, before any columns exist.
             // IsBackground lets the process exit without waiting for it.

@@ -164,7 +164,7 @@ namespace DataTables
                         dgv2[ENameE.重量.Ordinal(), hindex].Value = (Math.Round(weight, 2)).ToString() + "扁";
                         if (xuanxing == "件号")
                         {
-                            dgv2.Rows[hindex].DefaultCellStyle.BackColor = Color.FromArgb(TableSetup.Lb_bjys);
+                            dgv2.Rows[hindex].DefaultCellStyle.BackColor = ColorTranslator.FromHtml(TableSetup.Lb_bjys);
                             shezhihanggeshi(dgv2, hindex, "合计", null, "");
                         }
                     }

@@ -59,7 +59,7 @@ namespace DataTables
                 {
                     // Reached when bc_bf is non-empty or the working folder exists. With an empty
                     // bc_bf, only this save runs and no copy is written.
-                    Publics.E_Table table = SaveTableData(null, dgv, outPath, textBox_ldbh.Text, isAllPath, bc_bf);
+                    E_Table table = SaveTableData(null, dgv, outPath, textBox_ldbh.Text, isAllPath, bc_bf);
                     if (bc_bf != "")
                     {
                         if (bc_bf == "STR_38100")

@@ -697,5 +697,56 @@ namespace DataTables
 		{
 			return Brushes.Black;
 		}
+
+		internal static void SetRowField(object row, object columnName, object value)
+		{
+			((DataRow)row)[(string)columnName] = value;
+		}
+
+		internal static void DeleteDataRow(object row)
+		{
+			((DataRow)row).Delete();
+		}
+
+		internal static object GetDefaultView(object table)
+		{
+			return ((DataTable)table).DefaultView;
+		}
+
+		internal static void SetViewSort(object view, object sort)
+		{
+			((DataView)view).Sort = (string)sort;
+		}
+
+		internal static object ViewToTable(object view)
+		{
+			return ((DataView)view).ToTable();
+		}
+
+		internal static void RemoveDataRowAt(object rows, int index)
+		{
+			((DataRowCollection)rows).RemoveAt(index);
+		}
+
+		/// <summary>
+		/// True when the text carries the tag.
+		/// </summary>
+		internal static bool HasTag(object tag, object text)
+		{
+			return ((string)text).Contains((string)tag);
+		}
+
+		/// <summary>
+		/// The parts of a code such as "A-B-C".
+		/// </summary>
+		internal static object SplitParts(object text)
+		{
+			return Convert.ToString(text).Split('-');
+		}
+
+		internal static object ScaleNumber(object value, int factor)
+		{
+			return Convert.ToDouble(Convert.ToString(value) == "" ? "0" : value) * factor;
+		}
 	}
 }

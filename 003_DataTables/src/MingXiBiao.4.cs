@@ -41,7 +41,7 @@ namespace DataTables
             // by cast.
             if (this[TableSetup.Lb_SPBH, curRow].Value is byte[])
             {
-                rowProp = (RowProp)(byte[])this[TableSetup.Lb_SPBH, curRow].Value;
+                rowProp = RowProp.Read_RowProp((byte[])this[TableSetup.Lb_SPBH, curRow].Value);
             }
             if (rowProp != null && rowProp.Merge)
             {

@@ -111,3 +111,12 @@ namespace DataTables
         }
     }
 }
+
+namespace DataTables
+{
+    public partial class E_Table
+    {
+        // The obfuscator's per-object start-up call in the constructor.
+        static void X8hJMVjlruswFuLFAcb(E_Table table) { }
+    }
+}

@@ -1,0 +1,32 @@
+using System;
+using System.Windows.Forms;
+
+namespace DataTables
+{
+    /// <summary>
+    /// Text tests used by the row-format code of E_dgv.
+    /// </summary>
+    public static class MyString
+    {
+        public static int Text_Length(string text) => text == null ? 0 : text.Length;
+
+        /// <summary>True when text holds mark.</summary>
+        public static bool YES(string text, string mark) => text != null && text.Contains(mark);
+    }
+
+    /// <summary>
+    /// Shared state of the grids: while on_up is set, the sum commands do nothing.
+    /// </summary>
+    public static class Party
+    {
+        public static bool on_up;
+    }
+
+    public static class Mymethod
+    {
+        public static void MessageboxELTAVIA(string text)
+        {
+            MessageBox.Show(text, "", MessageBoxButtons.OK, MessageBoxIcon.Exclamation);
+        }
+    }
+}
