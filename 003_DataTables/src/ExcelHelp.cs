@@ -142,7 +142,7 @@ namespace DataTables
                     cell2.CellStyle.WrapText = true;
                 }
                 //设置每页打印表头
-                hssfworkbook.SetRepeatingRowsAndColumns(i, -1, -1, 2, 2);
+                hssfworkbook.GetSheetAt(i).RepeatingRows = new NPOI.SS.Util.CellRangeAddress(2, 2, -1, -1);
                 int errorCount = 0;
                 int rowIndex = 3;
                 DataTable dt = list_table[i];
@@ -628,7 +628,7 @@ namespace DataTables
                     cell2.CellStyle.WrapText = true;
                 }
                 //设置每页打印表头
-                hssfworkbook.SetRepeatingRowsAndColumns(i, -1, -1, 2, 2);
+                hssfworkbook.GetSheetAt(i).RepeatingRows = new NPOI.SS.Util.CellRangeAddress(2, 2, -1, -1);
                 int rowIndex = 3;
                 DataTable dt = list_table[i];
                 IDrawing drawing = sheet.CreateDrawingPatriarch();
@@ -826,7 +826,7 @@ namespace DataTables
 
             string[] footcol = biaoming.Split('-');
             //设置每页打印表头
-            book.SetRepeatingRowsAndColumns(book.GetSheetIndex(sheet), -1, -1, 2, 2);
+            book.GetSheetAt(book.GetSheetIndex(sheet)).RepeatingRows = new NPOI.SS.Util.CellRangeAddress(2, 2, -1, -1);
 
             int rowIndex = 3;
             IDrawing drawing = sheet.CreateDrawingPatriarch();
@@ -983,7 +983,7 @@ namespace DataTables
             }
 
             //设置每页打印表头
-            book.SetRepeatingRowsAndColumns(0, -1, -1, 2, 2);
+            book.GetSheetAt(0).RepeatingRows = new NPOI.SS.Util.CellRangeAddress(2, 2, -1, -1);
 
             int rowIndex = 0;
             for (int k = 0; k < dt.Rows.Count; k++)
@@ -1132,7 +1132,7 @@ namespace DataTables
             }
 
             //设置每页打印表头
-            hssfworkbook.SetRepeatingRowsAndColumns(0, -1, -1, 2, 2);
+            hssfworkbook.GetSheetAt(0).RepeatingRows = new NPOI.SS.Util.CellRangeAddress(2, 2, -1, -1);
 
             //写内容
             int rowIndex = 0;
@@ -1204,8 +1204,8 @@ namespace DataTables
         {
             #region 标题样式
             FFA_style = (ICellStyle)book.CreateCellStyle(); //创建格式  抬头样式
-            FFA_style.Alignment = HorizontalAlignment.CENTER; //创建居中格式
-            FFA_style.VerticalAlignment = VerticalAlignment.CENTER;
+            FFA_style.Alignment = HorizontalAlignment.Center; //创建居中格式
+            FFA_style.VerticalAlignment = VerticalAlignment.Center;
             IFont titleFont = book.CreateFont();
             titleFont.Boldweight = 32767;
             titleFont.FontHeightInPoints = 20;
@@ -1265,8 +1265,8 @@ namespace DataTables
 
             #region 信息栏样式
             sjStyle = (ICellStyle)book.CreateCellStyle();
-            sjStyle.Alignment = HorizontalAlignment.LEFT;
-            sjStyle.VerticalAlignment = VerticalAlignment.CENTER;
+            sjStyle.Alignment = HorizontalAlignment.Left;
+            sjStyle.VerticalAlignment = VerticalAlignment.Center;
             IFont infoFont = book.CreateFont();
             infoFont.FontHeightInPoints = 12;
             infoFont.FontName = "仿宋_GB2312";
@@ -1277,10 +1277,10 @@ namespace DataTables
             // This style has borders only. Its cell is covered by a picture, so no font or
             // alignment is set.
             cdStyle = (ICellStyle)book.CreateCellStyle(); //创建格式  图片样式
-            cdStyle.BorderBottom = BorderStyle.THIN;
-            cdStyle.BorderLeft = BorderStyle.THIN;
-            cdStyle.BorderRight = BorderStyle.THIN;
-            cdStyle.BorderTop = BorderStyle.THIN;
+            cdStyle.BorderBottom = BorderStyle.Thin;
+            cdStyle.BorderLeft = BorderStyle.Thin;
+            cdStyle.BorderRight = BorderStyle.Thin;
+            cdStyle.BorderTop = BorderStyle.Thin;
             #endregion
 
             #region 小字号样式
@@ -1294,8 +1294,8 @@ namespace DataTables
 
             #region 大字号说明样式
             bigStyle = (ICellStyle)book.CreateCellStyle();
-            bigStyle.Alignment = HorizontalAlignment.LEFT;
-            bigStyle.VerticalAlignment = VerticalAlignment.CENTER;
+            bigStyle.Alignment = HorizontalAlignment.Left;
+            bigStyle.VerticalAlignment = VerticalAlignment.Center;
             IFont bigFont = book.CreateFont();
             bigFont.FontHeightInPoints = 16;
             bigFont.FontName = "仿宋_GB2312";
@@ -1304,8 +1304,8 @@ namespace DataTables
 
             #region 右对齐样式
             rightStyle = (ICellStyle)book.CreateCellStyle();
-            rightStyle.Alignment = HorizontalAlignment.RIGHT;
-            rightStyle.VerticalAlignment = VerticalAlignment.CENTER;
+            rightStyle.Alignment = HorizontalAlignment.Right;
+            rightStyle.VerticalAlignment = VerticalAlignment.Center;
             IFont rightFont = book.CreateFont();
             rightFont.FontHeightInPoints = 12;
             rightFont.FontName = "仿宋_GB2312";
@@ -1329,23 +1329,23 @@ namespace DataTables
         /// </summary>
         private ICellStyle SetBorder(ICellStyle cellStyle)
         {
-            cellStyle.Alignment = HorizontalAlignment.CENTER;
-            cellStyle.VerticalAlignment = VerticalAlignment.CENTER;
+            cellStyle.Alignment = HorizontalAlignment.Center;
+            cellStyle.VerticalAlignment = VerticalAlignment.Center;
             // Mode 1 (the constructor default) gives hair-line borders. Any other value gives thin
             // borders. This only takes effect when styles are built.
             if (borderMode != 1)
             {
-                cellStyle.BorderBottom = BorderStyle.THIN;
-                cellStyle.BorderLeft = BorderStyle.THIN;
-                cellStyle.BorderRight = BorderStyle.THIN;
-                cellStyle.BorderTop = BorderStyle.THIN;
+                cellStyle.BorderBottom = BorderStyle.Thin;
+                cellStyle.BorderLeft = BorderStyle.Thin;
+                cellStyle.BorderRight = BorderStyle.Thin;
+                cellStyle.BorderTop = BorderStyle.Thin;
             }
             else
             {
-                cellStyle.BorderBottom = BorderStyle.HAIR;
-                cellStyle.BorderLeft = BorderStyle.HAIR;
-                cellStyle.BorderRight = BorderStyle.HAIR;
-                cellStyle.BorderTop = BorderStyle.HAIR;
+                cellStyle.BorderBottom = BorderStyle.Hair;
+                cellStyle.BorderLeft = BorderStyle.Hair;
+                cellStyle.BorderRight = BorderStyle.Hair;
+                cellStyle.BorderTop = BorderStyle.Hair;
             }
             return cellStyle;
         }

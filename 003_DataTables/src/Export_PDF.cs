@@ -12,6 +12,16 @@ namespace DataTables
     //导出PDF表格类
     public class Export_PDF
     {
+        /// <summary>The picture as PNG bytes, the form the PDF library takes an image in.</summary>
+        static byte[] PngBytes(System.Drawing.Image image)
+        {
+            using (var ms = new System.IO.MemoryStream())
+            {
+                image.Save(ms, System.Drawing.Imaging.ImageFormat.Png);
+                return ms.ToArray();
+            }
+        }
+
         private MingXiBiao mingXiBiao = new MingXiBiao();//明细表实例
         /// <summary>
         /// These fields are set by each entry call and then read by InsertCover, Pdf_Table and
@@ -275,7 +285,7 @@ namespace DataTables
                 cell.HorizontalAlignment = 1;
                 cell.VerticalAlignment = 5;
                 cell.FixedHeight = 30f;
-                cell.BorderColor = iTextSharp.text.BaseColor.BLUE;
+                cell.BorderColor = new iTextSharp.text.BaseColor(0, 0, 255);
                 table.AddCell(cell);
             }
 
@@ -298,7 +308,7 @@ namespace DataTables
                     cell = new PdfPCell(new Paragraph(textCell, fontText));
                     cell.HorizontalAlignment = 1;
                     cell.VerticalAlignment = 5;
-                    cell.BorderColor = iTextSharp.text.BaseColor.BLUE;
+                    cell.BorderColor = new iTextSharp.text.BaseColor(0, 0, 255);
                     cell.FixedHeight = 30f;
                     table.AddCell(cell);
                 }
@@ -476,7 +486,7 @@ namespace DataTables
                     cell.VerticalAlignment = 4;
                 }
                 cell.FixedHeight = 32f;
-                cell.BorderColor = iTextSharp.text.BaseColor.BLUE;
+                cell.BorderColor = new iTextSharp.text.BaseColor(0, 0, 255);
                 table.AddCell(cell);
             }
 
@@ -525,7 +535,7 @@ namespace DataTables
                     {
                         cell = new PdfPCell(new Paragraph(""));
                         cell.FixedHeight = rowHeight;
-                        cell.BorderColor = iTextSharp.text.BaseColor.BLUE;
+                        cell.BorderColor = new iTextSharp.text.BaseColor(0, 0, 255);
                     }
                     else if (columnName == nqpOtXOo470rCyblmb.qAu11ncqB4T8O9KPkm.Y1F3i8yoos(77762))
                     {
@@ -533,7 +543,7 @@ namespace DataTables
                         if (string.Concat(dgvDetail[nqpOtXOo470rCyblmb.qAu11ncqB4T8O9KPkm.Y1F3i8yoos(77922), j].Value) == "")
                         {
                             cell = new PdfPCell(new Phrase(nqpOtXOo470rCyblmb.qAu11ncqB4T8O9KPkm.Y1F3i8yoos(77982)));
-                            cell.BorderColor = iTextSharp.text.BaseColor.BLUE;
+                            cell.BorderColor = new iTextSharp.text.BaseColor(0, 0, 255);
                         }
                         else
                         {
@@ -550,12 +560,12 @@ namespace DataTables
                             // top goes negative and the drawing is cut at the bitmap edges.
                             int top = (dgvDetail.Rows[j].Height - Math.Max(diagram.diaHeight, TableSetup.Lb_hg)) / 2;
                             diagram.DiagramPaint(graphics, 0, top, true);
-                            iTextSharp.text.Image diagramImage = iTextSharp.text.Image.GetInstance(bitmap, iTextSharp.text.BaseColor.WHITE);
+                            iTextSharp.text.Image diagramImage = iTextSharp.text.Image.GetInstance(PngBytes(bitmap));
                             cell = new PdfPCell(diagramImage, true);
                             cell.Padding = 1f;
                             cell.VerticalAlignment = 1;
                             cell.HorizontalAlignment = 1;
-                            cell.BorderColor = iTextSharp.text.BaseColor.BLUE;
+                            cell.BorderColor = new iTextSharp.text.BaseColor(0, 0, 255);
                             cell.FixedHeight = rowHeight;
                         }
                     }
@@ -591,7 +601,7 @@ namespace DataTables
                         cell.HorizontalAlignment = 1;
                         cell.VerticalAlignment = 5;
                         cell.FixedHeight = rowHeight;
-                        cell.BorderColor = iTextSharp.text.BaseColor.BLUE;
+                        cell.BorderColor = new iTextSharp.text.BaseColor(0, 0, 255);
                     }
                     table.AddCell(cell);
                 }
@@ -700,7 +710,7 @@ namespace DataTables
                         cell.HorizontalAlignment = 1;
                         cell.VerticalAlignment = 5;
                         cell.FixedHeight = 32f;
-                        cell.BorderColor = iTextSharp.text.BaseColor.BLUE;
+                        cell.BorderColor = new iTextSharp.text.BaseColor(0, 0, 255);
                         table.AddCell(cell);
                     }
                 }

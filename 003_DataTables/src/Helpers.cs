@@ -30,3 +30,26 @@ namespace DataTables
         }
     }
 }
+
+namespace DataTables
+{
+    /// <summary>
+    /// The type table ExcelHelp builds once and keeps for every later cell.
+    /// </summary>
+    internal static class h
+    {
+        internal static System.Collections.Generic.Dictionary<string, int> bl;
+    }
+}
+
+namespace DataTables
+{
+    /// <summary>
+    /// Messages of the find-and-replace dialog.
+    /// </summary>
+    internal static class I18N_STRING
+    {
+        internal const string Chazhao = "请输入查找内容！";
+        internal const string Tihuan = "请输入替换内容！";
+    }
+}

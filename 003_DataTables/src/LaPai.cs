@@ -12,6 +12,11 @@ namespace DataTables
 	{
 		public string text;
 
+		public LaPai_String() { }
+
+		/// <summary>Reads the points and the text that follow the type tag.</summary>
+		public LaPai_String(FileStream f) : base(f) { text = f.ReadString(); }
+
 		[System.Runtime.CompilerServices.MethodImpl(System.Runtime.CompilerServices.MethodImplOptions.NoInlining)]
 		public override void Write(FileStream f)
 		{
@@ -111,6 +116,11 @@ namespace DataTables
 	public class LaPai_Image : LaPai_Rectangle
 	{
 		public Image image;
+
+		public LaPai_Image() { }
+
+		/// <summary>Reads the points and the picture that follow the type tag.</summary>
+		public LaPai_Image(FileStream f) : base(f) { image = f.ReadImage(); }
 
 		[System.Runtime.CompilerServices.MethodImpl(System.Runtime.CompilerServices.MethodImplOptions.NoInlining)]
 		public override void Write(FileStream f)

@@ -10,6 +10,10 @@ namespace DataTables
         public LaPai_Line(PointF sp, PointF ep)
             : base(sp, ep)
         { }
+        /// <summary>Reads the two points that follow the type tag.</summary>
+        public LaPai_Line(FileStream f)
+            : base(f.ReadPointF(), f.ReadPointF())
+        { }
         public override void Write(FileStream f)
         {
             // Type tag 1 comes before the two points, and a reader must take them in this order.

@@ -320,6 +320,18 @@ namespace DataTables
             TableSetup.bool_save = true;
         }
 
+        /// <summary>
+        /// Gives an empty grid the template's columns; the widths come from MB_Setup.Lb_lk where
+        /// it holds one.
+        /// </summary>
+        public void NewTable(string[] names, string[] H_text)
+        {
+            int[] widths = new int[names.Length];
+            for (int i = 0; i < names.Length; i++)
+                widths[i] = MB_Setup.Lb_lk != null && i < MB_Setup.Lb_lk.Count ? MB_Setup.Lb_lk[i] : 100;
+            NewTable(names, H_text, widths);
+        }
+
         public Table OpenTable(DataGridView dgv, string path)
         {
             Table newT = new Table();

@@ -120,3 +120,9 @@ namespace DataTables
         static void X8hJMVjlruswFuLFAcb(E_Table table) { }
     }
 }
+
+public partial class model
+{
+    // The obfuscator's per-object start-up call in the constructor.
+    static void NvqBQgVQNQmWwp7A7V2(model m) { }
+}
