@@ -22,14 +22,14 @@ namespace DataTables
 			string[] arr;
 			int k;
 
-			t5H7mnXcicIUO5kHbsk(comboBox1);
+			HideControl(comboBox1);
 			// curRow and curCol are stored before any early return, so they hold the last clicked
 			// cell even when no menu appears.
-			curRow = tEAnUoY42p8PB4UaYWd(e);
-			curCol = p7bkbIYBTTK91bRoZH5(e);
+			curRow = GetMouseRowIndex(e);
+			curCol = GetMouseColumnIndex(e);
 			// For this goujian value the grid ignores every click, including the header toggle and
 			// the menu.
-			if (P7nTHLY9IHnHFMeuRr4(goujian, nqpOtXOo470rCyblmb.qAu11ncqB4T8O9KPkm.Y1F3i8yoos(7294)))
+			if (StringEquals(goujian, nqpOtXOo470rCyblmb.qAu11ncqB4T8O9KPkm.Y1F3i8yoos(7294)))
 			{
 				return;
 			}
@@ -40,11 +40,11 @@ namespace DataTables
 			}
 			// A header click (curRow is -1) on one particular column toggles the whole column.
 			// This runs before the right-button check, so any mouse button triggers it.
-			if (curRow == -1 && P7nTHLY9IHnHFMeuRr4(KKiX0TYnucOZBsGjBJ1(eG5YpMYChIrJ33u6fXC(x07Y2XYsLrRCMEB9m4r(this), curCol)), nqpOtXOo470rCyblmb.qAu11ncqB4T8O9KPkm.Y1F3i8yoos(7308)))
+			if (curRow == -1 && StringEquals(GetHeaderText(GetColumnAt(GetColumns(this), curCol)), nqpOtXOo470rCyblmb.qAu11ncqB4T8O9KPkm.Y1F3i8yoos(7308)))
 			{
 				// The new value is chosen from row 0 alone, so every row ends up with the same
 				// value rather than each cell being inverted on its own.
-				if (!P7nTHLY9IHnHFMeuRr4(K4l5bUYQ6fZ9y6LZD8V(C7DqKQYS4Y7l2TpyPrt(CahOUxYRiVED2Es3y5s(this, curCol, 0))), nqpOtXOo470rCyblmb.qAu11ncqB4T8O9KPkm.Y1F3i8yoos(7336)))
+				if (!StringEquals(ConcatToString(GetCellValue(GetCell(this, curCol, 0))), nqpOtXOo470rCyblmb.qAu11ncqB4T8O9KPkm.Y1F3i8yoos(7336)))
 				{
 					cz = nqpOtXOo470rCyblmb.qAu11ncqB4T8O9KPkm.Y1F3i8yoos(7322);
 				}
@@ -53,38 +53,38 @@ namespace DataTables
 					cz = nqpOtXOo470rCyblmb.qAu11ncqB4T8O9KPkm.Y1F3i8yoos(7350);
 				}
 				// The loop stops at the row count minus one, so the last row is never written.
-				for (i = 0; i < SJ4nHrYljKCnrq40acm(this) - 1; i++)
+				for (i = 0; i < GetRowCount(this) - 1; i++)
 				{
-					aFlJfgYocRdNw6Bbyu6(CahOUxYRiVED2Es3y5s(this, curCol, i), cz);
+					SetCellValue(GetCell(this, curCol, i), cz);
 				}
 				return;
 			}
 			// Only right clicks on a row index of 0 or more go on. Past here, a curCol of -1 means
 			// a row header.
-			if (jpxZ6LYU6Ku8gNPLCNn(e) != MouseButtons.Right || tEAnUoY42p8PB4UaYWd(e) < 0)
+			if (GetMouseButton(e) != MouseButtons.Right || GetMouseRowIndex(e) < 0)
 			{
 				return;
 			}
 
 			// Clearing first keeps items from piling up across clicks. A return after this point
 			// leaves the menu empty.
-			zPlDUKY54Z6EcaphcmQ(TjMSmxYGI1Xp5QcNwk3(contextMenuStrip1));
+			ClearToolStripItems(GetToolStripItems(contextMenuStrip1));
 			// If ary is still null at the end, no menu is shown.
 			ary = null;
 			// Two columns get their own menus, and they are tested before the general cell menu,
 			// so they take priority over it.
-			if (curRow > -1 && curCol > -1 && P7nTHLY9IHnHFMeuRr4(KKiX0TYnucOZBsGjBJ1(eG5YpMYChIrJ33u6fXC(x07Y2XYsLrRCMEB9m4r(this), curCol)), nqpOtXOo470rCyblmb.qAu11ncqB4T8O9KPkm.Y1F3i8yoos(7362)))
+			if (curRow > -1 && curCol > -1 && StringEquals(GetHeaderText(GetColumnAt(GetColumns(this), curCol)), nqpOtXOo470rCyblmb.qAu11ncqB4T8O9KPkm.Y1F3i8yoos(7362)))
 			{
 				arr = new string[]{
 					nqpOtXOo470rCyblmb.qAu11ncqB4T8O9KPkm.Y1F3i8yoos(7376),
 					nqpOtXOo470rCyblmb.qAu11ncqB4T8O9KPkm.Y1F3i8yoos(7388)};
 				ary = arr;
 			}
-			else if (curRow > -1 && curCol > -1 && P7nTHLY9IHnHFMeuRr4(KKiX0TYnucOZBsGjBJ1(eG5YpMYChIrJ33u6fXC(x07Y2XYsLrRCMEB9m4r(this), curCol)), nqpOtXOo470rCyblmb.qAu11ncqB4T8O9KPkm.Y1F3i8yoos(7402)))
+			else if (curRow > -1 && curCol > -1 && StringEquals(GetHeaderText(GetColumnAt(GetColumns(this), curCol)), nqpOtXOo470rCyblmb.qAu11ncqB4T8O9KPkm.Y1F3i8yoos(7402)))
 			{
 				// For goujian values other than the three tested here, ary stays null and no menu
 				// opens.
-				if (P7nTHLY9IHnHFMeuRr4(goujian, nqpOtXOo470rCyblmb.qAu11ncqB4T8O9KPkm.Y1F3i8yoos(7416)))
+				if (StringEquals(goujian, nqpOtXOo470rCyblmb.qAu11ncqB4T8O9KPkm.Y1F3i8yoos(7416)))
 				{
 					arr = new string[]{
 						nqpOtXOo470rCyblmb.qAu11ncqB4T8O9KPkm.Y1F3i8yoos(7422),
@@ -98,7 +98,7 @@ namespace DataTables
 						nqpOtXOo470rCyblmb.qAu11ncqB4T8O9KPkm.Y1F3i8yoos(7512)};
 					ary = arr;
 				}
-				else if (P7nTHLY9IHnHFMeuRr4(goujian, nqpOtXOo470rCyblmb.qAu11ncqB4T8O9KPkm.Y1F3i8yoos(7528)))
+				else if (StringEquals(goujian, nqpOtXOo470rCyblmb.qAu11ncqB4T8O9KPkm.Y1F3i8yoos(7528)))
 				{
 					arr = new string[]{
 						nqpOtXOo470rCyblmb.qAu11ncqB4T8O9KPkm.Y1F3i8yoos(7534),
@@ -112,7 +112,7 @@ namespace DataTables
 						nqpOtXOo470rCyblmb.qAu11ncqB4T8O9KPkm.Y1F3i8yoos(7608)};
 					ary = arr;
 				}
-				else if (P7nTHLY9IHnHFMeuRr4(goujian, nqpOtXOo470rCyblmb.qAu11ncqB4T8O9KPkm.Y1F3i8yoos(7618)))
+				else if (StringEquals(goujian, nqpOtXOo470rCyblmb.qAu11ncqB4T8O9KPkm.Y1F3i8yoos(7618)))
 				{
 					arr = new string[]{
 						nqpOtXOo470rCyblmb.qAu11ncqB4T8O9KPkm.Y1F3i8yoos(7626),
@@ -122,18 +122,18 @@ namespace DataTables
 			}
 			else if (curCol != -1)
 			{
-				if (curRow < SJ4nHrYljKCnrq40acm(this))
+				if (curRow < GetRowCount(this))
 				{
 					// When editing is locked, this project type gets only two entries for any
 					// cell.
-					if (P7nTHLY9IHnHFMeuRr4(goujian, nqpOtXOo470rCyblmb.qAu11ncqB4T8O9KPkm.Y1F3i8yoos(7932)) && TableSetup.bool_lock)
+					if (StringEquals(goujian, nqpOtXOo470rCyblmb.qAu11ncqB4T8O9KPkm.Y1F3i8yoos(7932)) && TableSetup.bool_lock)
 					{
 						arr = new string[]{
 							nqpOtXOo470rCyblmb.qAu11ncqB4T8O9KPkm.Y1F3i8yoos(7942),
 							nqpOtXOo470rCyblmb.qAu11ncqB4T8O9KPkm.Y1F3i8yoos(7954)};
 						ary = arr;
 					}
-					else if (!P7nTHLY9IHnHFMeuRr4(goujian, nqpOtXOo470rCyblmb.qAu11ncqB4T8O9KPkm.Y1F3i8yoos(7966)) && !P7nTHLY9IHnHFMeuRr4(goujian, nqpOtXOo470rCyblmb.qAu11ncqB4T8O9KPkm.Y1F3i8yoos(7976)))
+					else if (!StringEquals(goujian, nqpOtXOo470rCyblmb.qAu11ncqB4T8O9KPkm.Y1F3i8yoos(7966)) && !StringEquals(goujian, nqpOtXOo470rCyblmb.qAu11ncqB4T8O9KPkm.Y1F3i8yoos(7976)))
 					{
 						// The last entry is "" unless goujian also matches one more value.
 						arr = new string[]{
@@ -146,7 +146,7 @@ namespace DataTables
 							nqpOtXOo470rCyblmb.qAu11ncqB4T8O9KPkm.Y1F3i8yoos(8192),
 							nqpOtXOo470rCyblmb.qAu11ncqB4T8O9KPkm.Y1F3i8yoos(8204),
 							nqpOtXOo470rCyblmb.qAu11ncqB4T8O9KPkm.Y1F3i8yoos(8216),
-							P7nTHLY9IHnHFMeuRr4(goujian, nqpOtXOo470rCyblmb.qAu11ncqB4T8O9KPkm.Y1F3i8yoos(8228)) ? nqpOtXOo470rCyblmb.qAu11ncqB4T8O9KPkm.Y1F3i8yoos(8242) : ""};
+							StringEquals(goujian, nqpOtXOo470rCyblmb.qAu11ncqB4T8O9KPkm.Y1F3i8yoos(8228)) ? nqpOtXOo470rCyblmb.qAu11ncqB4T8O9KPkm.Y1F3i8yoos(8242) : ""};
 						ary = arr;
 					}
 					else
@@ -171,7 +171,7 @@ namespace DataTables
 			else
 			{
 				// A locked row header on this project type gets a single entry.
-				if (P7nTHLY9IHnHFMeuRr4(goujian, nqpOtXOo470rCyblmb.qAu11ncqB4T8O9KPkm.Y1F3i8yoos(7642)) && TableSetup.bool_lock)
+				if (StringEquals(goujian, nqpOtXOo470rCyblmb.qAu11ncqB4T8O9KPkm.Y1F3i8yoos(7642)) && TableSetup.bool_lock)
 				{
 					arr = new string[]{
 						nqpOtXOo470rCyblmb.qAu11ncqB4T8O9KPkm.Y1F3i8yoos(7652)};
@@ -182,21 +182,21 @@ namespace DataTables
 					lb = "";
 					dz = "";
 					name = "";
-					if (P7nTHLY9IHnHFMeuRr4(goujian, nqpOtXOo470rCyblmb.qAu11ncqB4T8O9KPkm.Y1F3i8yoos(7660)))
+					if (StringEquals(goujian, nqpOtXOo470rCyblmb.qAu11ncqB4T8O9KPkm.Y1F3i8yoos(7660)))
 					{
 						lb = nqpOtXOo470rCyblmb.qAu11ncqB4T8O9KPkm.Y1F3i8yoos(7670);
 						dz = nqpOtXOo470rCyblmb.qAu11ncqB4T8O9KPkm.Y1F3i8yoos(7684);
 						name = nqpOtXOo470rCyblmb.qAu11ncqB4T8O9KPkm.Y1F3i8yoos(7696);
 					}
-					else if (P7nTHLY9IHnHFMeuRr4(goujian, nqpOtXOo470rCyblmb.qAu11ncqB4T8O9KPkm.Y1F3i8yoos(7710)))
+					else if (StringEquals(goujian, nqpOtXOo470rCyblmb.qAu11ncqB4T8O9KPkm.Y1F3i8yoos(7710)))
 					{
 						lb = nqpOtXOo470rCyblmb.qAu11ncqB4T8O9KPkm.Y1F3i8yoos(7718);
 						name = nqpOtXOo470rCyblmb.qAu11ncqB4T8O9KPkm.Y1F3i8yoos(7732);
 					}
 
-					// The null test must stay first, because && stops before IOlLhxYiCmjtJcHotQE
+					// The null test must stay first, because && stops before GetArrayListCount
 					// is reached with a null copyRow. A non-empty copyRow gives the longer list.
-					if (TableSetup.copyRow != null && IOlLhxYiCmjtJcHotQE(TableSetup.copyRow) != 0)
+					if (TableSetup.copyRow != null && GetArrayListCount(TableSetup.copyRow) != 0)
 					{
 						arr = new string[]{
 							nqpOtXOo470rCyblmb.qAu11ncqB4T8O9KPkm.Y1F3i8yoos(7828),
@@ -241,69 +241,69 @@ namespace DataTables
 			for (k = 0; k < ary1.Length; k++)
 			{
 				str = ary1[k];
-				// Entries for which YrB0s2Y3UjrA9lGpjon gives 1 or less make no item. lb, dz and
+				// Entries for which GetStringLength gives 1 or less make no item. lb, dz and
 				// name stay "" when goujian matches neither value above, and dz is set only in the
 				// first case.
-				if (YrB0s2Y3UjrA9lGpjon(str) <= 1)
+				if (GetStringLength(str) <= 1)
 				{
 					continue;
 				}
 				Item = new ToolStripMenuItem();
 				// Entries matching none of these values get text and no image.
-				if (P7nTHLY9IHnHFMeuRr4(str, nqpOtXOo470rCyblmb.qAu11ncqB4T8O9KPkm.Y1F3i8yoos(8256)))
+				if (StringEquals(str, nqpOtXOo470rCyblmb.qAu11ncqB4T8O9KPkm.Y1F3i8yoos(8256)))
 				{
-					iNZuELYc0cZ0t1KxnpT(Item, v6S2QkYOoHGGp9GINfZ());
+					SetItemImage(Item, GetCopyImage());
 				}
-				else if (P7nTHLY9IHnHFMeuRr4(str, nqpOtXOo470rCyblmb.qAu11ncqB4T8O9KPkm.Y1F3i8yoos(8264)))
+				else if (StringEquals(str, nqpOtXOo470rCyblmb.qAu11ncqB4T8O9KPkm.Y1F3i8yoos(8264)))
 				{
-					iNZuELYc0cZ0t1KxnpT(Item, JrXbWDY6M5dlTxEv02i());
+					SetItemImage(Item, GetCutImage());
 				}
-				else if (P7nTHLY9IHnHFMeuRr4(str, nqpOtXOo470rCyblmb.qAu11ncqB4T8O9KPkm.Y1F3i8yoos(8272)))
+				else if (StringEquals(str, nqpOtXOo470rCyblmb.qAu11ncqB4T8O9KPkm.Y1F3i8yoos(8272)))
 				{
-					iNZuELYc0cZ0t1KxnpT(Item, anIIskYvDVFtGvhXPZO());
+					SetItemImage(Item, GetPasteImage());
 				}
-				else if (P7nTHLY9IHnHFMeuRr4(str, nqpOtXOo470rCyblmb.qAu11ncqB4T8O9KPkm.Y1F3i8yoos(8280)))
+				else if (StringEquals(str, nqpOtXOo470rCyblmb.qAu11ncqB4T8O9KPkm.Y1F3i8yoos(8280)))
 				{
 					// This value and the next one get the same image.
-					iNZuELYc0cZ0t1KxnpT(Item, CoX2K9YkvI4TrJYkJJr());
+					SetItemImage(Item, GetDeleteImage());
 				}
-				else if (P7nTHLY9IHnHFMeuRr4(str, nqpOtXOo470rCyblmb.qAu11ncqB4T8O9KPkm.Y1F3i8yoos(8294)))
+				else if (StringEquals(str, nqpOtXOo470rCyblmb.qAu11ncqB4T8O9KPkm.Y1F3i8yoos(8294)))
 				{
-					iNZuELYc0cZ0t1KxnpT(Item, CoX2K9YkvI4TrJYkJJr());
+					SetItemImage(Item, GetDeleteImage());
 				}
-				else if (P7nTHLY9IHnHFMeuRr4(str, nqpOtXOo470rCyblmb.qAu11ncqB4T8O9KPkm.Y1F3i8yoos(8310)))
+				else if (StringEquals(str, nqpOtXOo470rCyblmb.qAu11ncqB4T8O9KPkm.Y1F3i8yoos(8310)))
 				{
-					iNZuELYc0cZ0t1KxnpT(Item, kTZXXpYPcagettb5aCY());
+					SetItemImage(Item, GetMenuImage1());
 				}
-				else if (P7nTHLY9IHnHFMeuRr4(str, nqpOtXOo470rCyblmb.qAu11ncqB4T8O9KPkm.Y1F3i8yoos(8326)))
+				else if (StringEquals(str, nqpOtXOo470rCyblmb.qAu11ncqB4T8O9KPkm.Y1F3i8yoos(8326)))
 				{
-					iNZuELYc0cZ0t1KxnpT(Item, WomAX8YhlhXOsarTgj9());
+					SetItemImage(Item, GetMenuImage2());
 				}
-				else if (P7nTHLY9IHnHFMeuRr4(str, nqpOtXOo470rCyblmb.qAu11ncqB4T8O9KPkm.Y1F3i8yoos(8338)))
+				else if (StringEquals(str, nqpOtXOo470rCyblmb.qAu11ncqB4T8O9KPkm.Y1F3i8yoos(8338)))
 				{
-					iNZuELYc0cZ0t1KxnpT(Item, hgoHyDYWqTnSWyTPjfI());
+					SetItemImage(Item, GetMenuImage3());
 				}
-				else if (P7nTHLY9IHnHFMeuRr4(str, nqpOtXOo470rCyblmb.qAu11ncqB4T8O9KPkm.Y1F3i8yoos(8346)))
+				else if (StringEquals(str, nqpOtXOo470rCyblmb.qAu11ncqB4T8O9KPkm.Y1F3i8yoos(8346)))
 				{
-					iNZuELYc0cZ0t1KxnpT(Item, oi5oN7YH2pG6h7DX2Pa());
+					SetItemImage(Item, GetMenuImage4());
 				}
-				else if (P7nTHLY9IHnHFMeuRr4(str, nqpOtXOo470rCyblmb.qAu11ncqB4T8O9KPkm.Y1F3i8yoos(8360)))
+				else if (StringEquals(str, nqpOtXOo470rCyblmb.qAu11ncqB4T8O9KPkm.Y1F3i8yoos(8360)))
 				{
-					iNZuELYc0cZ0t1KxnpT(Item, NMs5NtYjk6BEgm5FD1T());
+					SetItemImage(Item, GetMenuImage5());
 				}
-				else if (P7nTHLY9IHnHFMeuRr4(str, nqpOtXOo470rCyblmb.qAu11ncqB4T8O9KPkm.Y1F3i8yoos(8374)))
+				else if (StringEquals(str, nqpOtXOo470rCyblmb.qAu11ncqB4T8O9KPkm.Y1F3i8yoos(8374)))
 				{
-					iNZuELYc0cZ0t1KxnpT(Item, pkJ6p3YMPDl4ue5WPhs());
+					SetItemImage(Item, GetStatisticsImage());
 				}
-				else if (P7nTHLY9IHnHFMeuRr4(str, nqpOtXOo470rCyblmb.qAu11ncqB4T8O9KPkm.Y1F3i8yoos(8386)))
+				else if (StringEquals(str, nqpOtXOo470rCyblmb.qAu11ncqB4T8O9KPkm.Y1F3i8yoos(8386)))
 				{
-					iNZuELYc0cZ0t1KxnpT(Item, av1GrOYb7NA7tBGeAm3());
+					SetItemImage(Item, GetStatisticsImage());
 				}
 				// The entry string becomes the item text.
-				auCU7dYVPfgnvQ2gOWo(Item, str);
-				YHuYB6YL4J7qVkNlMc6(TjMSmxYGI1Xp5QcNwk3(contextMenuStrip1), Item);
+				SetItemText(Item, str);
+				AddToolStripItem(GetToolStripItems(contextMenuStrip1), Item);
 			}
-			dmLFN7YyLCCZAGZ3Pnl(contextMenuStrip1, cGTZ6TYAJwmpvmgSgGi().X, cGTZ6TYAJwmpvmgSgGi().Y);
+			ShowDropDown(contextMenuStrip1, GetMousePosition().X, GetMousePosition().Y);
 		}
 	}
 }
