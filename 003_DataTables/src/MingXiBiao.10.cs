@@ -65,7 +65,7 @@ namespace DataTables
                 // A picture record only places the picture; nothing else in it is used.
                 if (img != null)
                 {
-                    Q6gltA8Ikp(dgv, row, img);
+                    insertPic(dgv, row, img);
                     continue;
                 }
 
@@ -163,7 +163,7 @@ namespace DataTables
                     int countB = TextToInt(partsB[0]);
 
                     if (code != null || (partsC.Length == 1 && countA < 20 && countB < 20
-                        && !rHMcyJTDNhFjDOiWu2a(spec, nqpOtXOo470rCyblmb.qAu11ncqB4T8O9KPkm.Y1F3i8yoos(22066))))
+                        && !TextContains(spec, nqpOtXOo470rCyblmb.qAu11ncqB4T8O9KPkm.Y1F3i8yoos(22066))))
                     {
                         // An explicit code wins; otherwise the key is the two counts formatted and
                         // joined.
@@ -189,7 +189,7 @@ namespace DataTables
                             detail = string.Concat(detail, nqpOtXOo470rCyblmb.qAu11ncqB4T8O9KPkm.Y1F3i8yoos(22102),
                                 string.Join(nqpOtXOo470rCyblmb.qAu11ncqB4T8O9KPkm.Y1F3i8yoos(22108), partsD));
 
-                        result = a4klV6Qoc2(key, detail);
+                        result = ReturnSetting(key, detail);
                         // An empty third element means the lookup found nothing, so one of the
                         // other builders is used.
                         if ((string)result[2] != "")
@@ -199,17 +199,17 @@ namespace DataTables
                     if (!useResult)
                     {
                         if (Publics.GlobalSetup.ygdbwg
-                            && rHMcyJTDNhFjDOiWu2a(spec, nqpOtXOo470rCyblmb.qAu11ncqB4T8O9KPkm.Y1F3i8yoos(22114))
+                            && TextContains(spec, nqpOtXOo470rCyblmb.qAu11ncqB4T8O9KPkm.Y1F3i8yoos(22114))
                             && partsA.Length < 3 && partsB.Length < 3 && partsC.Length == 1)
-                            result = DVLlRaB5FR(partsA, partsB, partsC[0]);
+                            result = chaxunJiantu(partsA, partsB, partsC[0]);
                         else
-                            result = (object[])c7mYIpsa4MItWJ9UU8t(partsA, partsB, partsC, partsD, TableSetup.Hbxtfd, false);
+                            result = (object[])zuheJisuan(partsA, partsB, partsC, partsD, TableSetup.Hbxtfd, false);
                     }
                 }
 
                 dgv[nqpOtXOo470rCyblmb.qAu11ncqB4T8O9KPkm.Y1F3i8yoos(22120), row].Value = result[0];
                 dgv[nqpOtXOo470rCyblmb.qAu11ncqB4T8O9KPkm.Y1F3i8yoos(22138), row].Value = result[1];
-                j2Nl5H4ZMn(dgv, row, title != null ? title : "", spec, name, note);
+                sheetData(dgv, row, title != null ? title : "", spec, name, note);
             }
             #endregion
 
@@ -217,7 +217,7 @@ namespace DataTables
             if (Convert.ToString(dgv[nqpOtXOo470rCyblmb.qAu11ncqB4T8O9KPkm.Y1F3i8yoos(22168), firstRow].Value) == ""
                 && Convert.ToString(dgv[nqpOtXOo470rCyblmb.qAu11ncqB4T8O9KPkm.Y1F3i8yoos(22204), firstRow].Value) != "")
                 firstRow++;
-            enNtvtJbydJXVAoyKjZ(dgv, firstRow);
+            ScrollToRow(dgv, firstRow);
         }
     }
 }

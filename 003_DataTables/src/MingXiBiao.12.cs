@@ -48,7 +48,7 @@ namespace DataTables
 				// throws if it is something else.
 				if (arrL[i] is Bitmap)	//如果是图片
 				{
-					AddImageRow(dgv_gjb, hh, (Bitmap)arrL[i]);
+					insertPic(dgv_gjb, hh, (Bitmap)arrL[i]);
 				}
 				else if (arrL[i] is String)
 				{
@@ -115,7 +115,7 @@ namespace DataTables
 						// row are both under 20.
 						if (vals.Length == 1 && a < 20 && b < 20 && !table_x[3].Contains("noText"))
 						{
-							String txtter = a.ToString(lenFormat) + b.ToString(ri);
+							String txtter = a.ToString(V7MlUxVQJF) + b.ToString(ri);
 							String kkj = "";
 							if (lens[0] != "noLen")
 							{
@@ -137,7 +137,7 @@ namespace DataTables
 							{
 								kkj = kkj + "extSep" + String.Join("extJoin", extras);
 							}
-							objarr = BuildTextValues(txtter, kkj);
+							objarr = ReturnSetting(txtter, kkj);
 							// An empty third element means the text form gave nothing, so the
 							// table form is built instead.
 							if ((String)objarr[2] != "") bool_jt = true;
@@ -152,22 +152,22 @@ namespace DataTables
 							String[] table_kj = (String[])arrL_2[4];
 							if (Publics.GlobalSetup.ygdbwg && table_x[3].Contains("single") && lens.Length < 3 && rows.Length < 3 && vals.Length == 1)
 							{
-								objarr = BuildSingleValues(lens, rows, cells[0]);
+								objarr = chaxunJiantu(lens, rows, cells[0]);
 							}
 							else
 							{
-								objarr = (Object[])BuildTableValues(lens, rows, cells, table_kj, TableSetup.Hbxtfd, false);
+								objarr = (Object[])zuheJisuan(lens, rows, cells, table_kj, TableSetup.Hbxtfd, false);
 							}
 						}
 					}
 					dgv_gjb["colValue", hh].Value = objarr[0];
 					dgv_gjb["colCode", hh].Value = objarr[1];
-					SetRowData(dgv_gjb, hh, table_x[0], table_x[3], table_x[4], table_x[5]);
+					sheetData(dgv_gjb, hh, table_x[0], table_x[3], table_x[4], table_x[5]);
 				}
 				else
 				{
 					table_x = (String[])arrL[i];
-					// An empty code marks a heading row: only the name is written and SetRowData
+					// An empty code marks a heading row: only the name is written and sheetData
 					// is skipped.
 					if (table_x[1] == "")
 					{
@@ -218,7 +218,7 @@ namespace DataTables
 					{
 						try
 						{
-							objarr = BuildCodeValues(table_x[1], table_x[2], table_x[3]);
+							objarr = fenjieCanshu(table_x[1], table_x[2], table_x[3]);
 							dgv_gjb["colCodeValue", hh].Value = objarr[0];
 							dgv_gjb["colCodeText", hh].Value = objarr[1];
 						}
@@ -228,7 +228,7 @@ namespace DataTables
 							continue;
 						}
 					}
-					SetRowData(dgv_gjb, hh, table_x[0], table_x[3], table_x[4], table_x[5]);
+					sheetData(dgv_gjb, hh, table_x[0], table_x[3], table_x[4], table_x[5]);
 				}
 			}
 			// If the first filled row has no colFirst but does have colSecond, the view scrolls

@@ -152,15 +152,15 @@ namespace DataTables
                 // fourth. A flagged pair is tested only when the pair is not marked.
                 markedPair = false;
                 flaggedPair = false;
-                if ((HasTag(thirdTag, ConcatSingle(GetRowField(GetDataRowAt(GetTableRows(sorted), i), nqpOtXOo470rCyblmb.qAu11ncqB4T8O9KPkm.Y1F3i8yoos(26570))))
-                        && HasTag(thirdTag, ConcatSingle(GetRowField(GetDataRowAt(GetTableRows(sorted), i - 1), nqpOtXOo470rCyblmb.qAu11ncqB4T8O9KPkm.Y1F3i8yoos(26588)))))
-                    || (HasTag(fourthTag, ConcatSingle(GetRowField(GetDataRowAt(GetTableRows(sorted), i), nqpOtXOo470rCyblmb.qAu11ncqB4T8O9KPkm.Y1F3i8yoos(26606))))
-                        && HasTag(fourthTag, ConcatSingle(GetRowField(GetDataRowAt(GetTableRows(sorted), i - 1), nqpOtXOo470rCyblmb.qAu11ncqB4T8O9KPkm.Y1F3i8yoos(26624))))))
+                if ((TextContains(thirdTag, ConcatSingle(GetRowField(GetDataRowAt(GetTableRows(sorted), i), nqpOtXOo470rCyblmb.qAu11ncqB4T8O9KPkm.Y1F3i8yoos(26570))))
+                        && TextContains(thirdTag, ConcatSingle(GetRowField(GetDataRowAt(GetTableRows(sorted), i - 1), nqpOtXOo470rCyblmb.qAu11ncqB4T8O9KPkm.Y1F3i8yoos(26588)))))
+                    || (TextContains(fourthTag, ConcatSingle(GetRowField(GetDataRowAt(GetTableRows(sorted), i), nqpOtXOo470rCyblmb.qAu11ncqB4T8O9KPkm.Y1F3i8yoos(26606))))
+                        && TextContains(fourthTag, ConcatSingle(GetRowField(GetDataRowAt(GetTableRows(sorted), i - 1), nqpOtXOo470rCyblmb.qAu11ncqB4T8O9KPkm.Y1F3i8yoos(26624))))))
                 {
                     markedPair = true;
                 }
-                else if (HasTag(secondTag, ConcatSingle(GetRowField(GetDataRowAt(GetTableRows(sorted), i), nqpOtXOo470rCyblmb.qAu11ncqB4T8O9KPkm.Y1F3i8yoos(26642))))
-                    && HasTag(secondTag, ConcatSingle(GetRowField(GetDataRowAt(GetTableRows(sorted), i - 1), nqpOtXOo470rCyblmb.qAu11ncqB4T8O9KPkm.Y1F3i8yoos(26660)))))
+                else if (TextContains(secondTag, ConcatSingle(GetRowField(GetDataRowAt(GetTableRows(sorted), i), nqpOtXOo470rCyblmb.qAu11ncqB4T8O9KPkm.Y1F3i8yoos(26642))))
+                    && TextContains(secondTag, ConcatSingle(GetRowField(GetDataRowAt(GetTableRows(sorted), i - 1), nqpOtXOo470rCyblmb.qAu11ncqB4T8O9KPkm.Y1F3i8yoos(26660)))))
                 {
                     flaggedPair = true;
                 }
@@ -168,8 +168,8 @@ namespace DataTables
                 // Rows that differ in this column can still merge if both carry the first tag or
                 // the pair is marked or flagged.
                 if (!StringsMatch(ConcatSingle(GetRowField(GetDataRowAt(GetTableRows(sorted), i), nqpOtXOo470rCyblmb.qAu11ncqB4T8O9KPkm.Y1F3i8yoos(26678))), ConcatSingle(GetRowField(GetDataRowAt(GetTableRows(sorted), i - 1), nqpOtXOo470rCyblmb.qAu11ncqB4T8O9KPkm.Y1F3i8yoos(26696))))
-                    && !(HasTag(firstTag, ConcatSingle(GetRowField(GetDataRowAt(GetTableRows(sorted), i), nqpOtXOo470rCyblmb.qAu11ncqB4T8O9KPkm.Y1F3i8yoos(26714))))
-                        && HasTag(firstTag, ConcatSingle(GetRowField(GetDataRowAt(GetTableRows(sorted), i - 1), nqpOtXOo470rCyblmb.qAu11ncqB4T8O9KPkm.Y1F3i8yoos(26732)))))
+                    && !(TextContains(firstTag, ConcatSingle(GetRowField(GetDataRowAt(GetTableRows(sorted), i), nqpOtXOo470rCyblmb.qAu11ncqB4T8O9KPkm.Y1F3i8yoos(26714))))
+                        && TextContains(firstTag, ConcatSingle(GetRowField(GetDataRowAt(GetTableRows(sorted), i - 1), nqpOtXOo470rCyblmb.qAu11ncqB4T8O9KPkm.Y1F3i8yoos(26732)))))
                     && !flaggedPair
                     && !markedPair)
                     continue;

@@ -40,7 +40,7 @@ namespace DataTables
              
                if (hasByteRow)
                {
-                  rowProp = (RowProp)RowProp.FromBytes((byte[])source.Rows[i][nqpOtXOo470rCyblmb.qAu11ncqB4T8O9KPkm.Y1F3i8yoos(27280)]);
+                  rowProp = RowProp.Read_RowProp((byte[])source.Rows[i][nqpOtXOo470rCyblmb.qAu11ncqB4T8O9KPkm.Y1F3i8yoos(27280)]);
 
                    // Stored height is scaled and rounded up, e.g. RowH 20 × Lb_hg 1 × xtxsbl 1.25
                    // = 25 pixels.
@@ -148,7 +148,7 @@ namespace DataTables
                }
                else if (xuanxiang.Contains(nqpOtXOo470rCyblmb.qAu11ncqB4T8O9KPkm.Y1F3i8yoos(27530)))
                {
-                   SetTableStyle(ToStyleTable((DataTable)baseDataList[i + 1]), dgv2);
+                   SetTableStyle(PrepareMergeTable((DataTable)baseDataList[i + 1]), dgv2);
                }
            }
            

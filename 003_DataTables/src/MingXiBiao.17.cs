@@ -56,7 +56,7 @@ namespace DataTables
                     {
                         row["Column27730"] = 100000 + count;
                     }
-                    List_diagram pp = GetDiagram(row["Column27826"]);
+                    List_diagram pp = List_diagram.ExRead(row["Column27826"]);
                     bool inRange = false;
                     // The comparison uses <=, so a value equal to Xczdzj counts as in range.
                     if (TextToNum(code.Substring(1)) <= TableSetup.Xczdzj)
@@ -108,7 +108,7 @@ namespace DataTables
                         continue;
                     }
                     List<string> heads = List_diagram.GetAllJtou(pp);
-                    string[] sizes = GetSizes(pp);
+                    string[] sizes = List_diagram.GetAllCdu(pp);
                     // In-range rows stop here and never reach the head or length checks.
                     if (inRange)
                     {

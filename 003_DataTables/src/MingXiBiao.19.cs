@@ -68,7 +68,7 @@ namespace DataTables
                 {
                     dt.Rows[j]["ProjName"] = string.Concat(dt.Rows[j]["ProjName"], dt.Rows[j]["HFYQ"]);
                 }
-                intall = Publics.returnint(Eval(Convert.ToString(dt.Rows[j]["myall"])), -1);
+                intall = returnint(Eval(Convert.ToString(dt.Rows[j]["myall"])), -1);
                 // QDPRes must hold at least one character, or Substring(1) throws.
                 dt.Rows[j]["QDPRes2"] = dt.Rows[j]["QDPRes"].ToString().Substring(1);
                 dt.Rows[j]["rticy6"] = Math.Round(TextToNum(Convert.ToString(dt.Rows[j]["VMea"])) / intall, 1);
@@ -137,7 +137,7 @@ namespace DataTables
                 irow = dgv2.Rows.Count - 2;
                 if (dt3.Rows[j]["SolidProp"] is byte[])
                 {
-                    rowProp = (RowProp)Publics.BytesToObject((byte[])dt3.Rows[j]["SolidProp"]);
+                    rowProp = RowProp.Read_RowProp((byte[])dt3.Rows[j]["SolidProp"]);
                     // The stored row height is never allowed below Lb_hg before scaling.
                     dgv2.Rows[irow].Height = ceiling(Math.Max(rowProp.RowH, TableSetup.Lb_hg) * Publics.EssInfo.XtxScale, 1);
                 }

@@ -98,7 +98,7 @@ namespace DataTables
 
                 rowProp = null;
                 if (this[nqpOtXOo470rCyblmb.qAu11ncqB4T8O9KPkm.Y1F3i8yoos(17216), nLpt].Value is byte[])
-                    rowProp = (RowProp)ByteToObject((byte[])this[nqpOtXOo470rCyblmb.qAu11ncqB4T8O9KPkm.Y1F3i8yoos(17242), nLpt].Value);
+                    rowProp = RowProp.Read_RowProp((byte[])this[nqpOtXOo470rCyblmb.qAu11ncqB4T8O9KPkm.Y1F3i8yoos(17242), nLpt].Value);
                 ch1S8fhFFp = nLpt;
             }
 
@@ -109,12 +109,12 @@ namespace DataTables
                 && yHJSEuLLkL == "")
                 return;
 
-            // Merged rows are drawn by NPY in every column, and default painting is suppressed.
+            // Merged rows are drawn by PaintMergedRow in every column, and default painting is suppressed.
             if (rowProp != null && rowProp.Merge == true
                 && string.Concat(this[nqpOtXOo470rCyblmb.qAu11ncqB4T8O9KPkm.Y1F3i8yoos(17314), nLpt].Value,
                     this[nqpOtXOo470rCyblmb.qAu11ncqB4T8O9KPkm.Y1F3i8yoos(17332), nLpt].Value) == "")
             {
-                NPY(e, nLpt, nCol, yHJSEuLLkL);
+                PaintMergedRow(e, nLpt, nCol, yHJSEuLLkL);
                 e.Handled = true;
                 return;
             }
@@ -148,7 +148,7 @@ namespace DataTables
                 if (this[nqpOtXOo470rCyblmb.qAu11ncqB4T8O9KPkm.Y1F3i8yoos(17360), nLpt].Value is byte[])
                 {
                     List_diagram w;
-                    w = (List_diagram)GetDiagram(this[nqpOtXOo470rCyblmb.qAu11ncqB4T8O9KPkm.Y1F3i8yoos(17390), nLpt].Value);
+                    w = (List_diagram)List_diagram.ExRead(this[nqpOtXOo470rCyblmb.qAu11ncqB4T8O9KPkm.Y1F3i8yoos(17390), nLpt].Value);
                     // Vertical offset centres the diagram. It uses the larger of the diagram
                     // height and TableSetup.Lb_hg.
                     BdLlxRmLDu = (ceiling(Rows[nLpt].Height / Publics.EssInfo.XtxScale, 1)

@@ -161,8 +161,8 @@ namespace DataTables
                 // Yes splits the row, No leaves it and goes on, and Cancel stops the whole pass.
                 if (q == DialogResult.Yes)
                 {
-                    // The loop goes on from the index SplitRow returns, plus one.
-                    e = SplitRow(dgv, e, nqpOtXOo470rCyblmb.qAu11ncqB4T8O9KPkm.Y1F3i8yoos(34118));
+                    // The loop goes on from the index SplitRowsBySize returns, plus one.
+                    e = SplitRowsBySize(dgv, e, nqpOtXOo470rCyblmb.qAu11ncqB4T8O9KPkm.Y1F3i8yoos(34118));
                 }
                 else if (q == DialogResult.Cancel)
                 {
@@ -193,7 +193,7 @@ namespace DataTables
                         continue;
                     if (!deno_sim.Contains(nqpOtXOo470rCyblmb.qAu11ncqB4T8O9KPkm.Y1F3i8yoos(34182)))
                         continue;
-                    r = SplitRow(dgv, r, nqpOtXOo470rCyblmb.qAu11ncqB4T8O9KPkm.Y1F3i8yoos(34188));
+                    r = SplitRowsBySize(dgv, r, nqpOtXOo470rCyblmb.qAu11ncqB4T8O9KPkm.Y1F3i8yoos(34188));
                     c++;
                     // Keeps the progress value within the row count.
                     if (c > dgv.Rows.Count)

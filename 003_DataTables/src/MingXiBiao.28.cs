@@ -66,7 +66,7 @@ namespace DataTables
                     return;
             }
             shanchuhang(dgv6);
-            a73lp87HCo(dgv6, dgv7, jxh_cdqz);
+            DWXZ_GY(dgv6, dgv7, jxh_cdqz);
 
         }
 

@@ -11,17 +11,17 @@ namespace DataTables
         [MethodImpl(MethodImplOptions.NoInlining)]
         private void PaintMergedRow(DataGridViewCellPaintingEventArgs e, int rowIndex, int columnIndex, string text)
         {
-            // Only the column displayed first paints, using the full width qKwlAeOahm, so the
+            // Only the column displayed first paints, using the full width sum_length, so the
             // whole row is drawn once across the other cells.
             if (Columns[columnIndex].DisplayIndex != 0)
             {
                 return;
             }
 
-            Rectangle rig = new Rectangle(e.CellBounds.X, e.CellBounds.Y, qKwlAeOahm, e.CellBounds.Height);
+            Rectangle rig = new Rectangle(e.CellBounds.X, e.CellBounds.Y, sum_length, e.CellBounds.Height);
             // The border is shifted one pixel up and left so it lands on the grid lines of the
             // neighbouring cells.
-            Rectangle rg = new Rectangle(e.CellBounds.X - 1, e.CellBounds.Y - 1, qKwlAeOahm, e.CellBounds.Height);
+            Rectangle rg = new Rectangle(e.CellBounds.X - 1, e.CellBounds.Y - 1, sum_length, e.CellBounds.Height);
             BufferedGraphicsContext currentContext = BufferedGraphicsManager.Current;
             BufferedGraphics myBuffer = currentContext.Allocate(e.Graphics, rig);
             SolidBrush sy = new SolidBrush(e.CellStyle.BackColor);
@@ -54,7 +54,7 @@ namespace DataTables
                     {
                         // The image is centred in the merged width: a 400-wide row and a 100-wide
                         // image give 150 plus the offset.
-                        Y = (qKwlAeOahm - im.Width) / 2 + TextToInt(zy);
+                        Y = (sum_length - im.Width) / 2 + TextToInt(zy);
                     }
                     else if (rowProp.ImageAlign.StartsWith("左对齐"))
                     {
@@ -62,7 +62,7 @@ namespace DataTables
                     }
                     else if (rowProp.ImageAlign.StartsWith("右对齐"))
                     {
-                        Y = qKwlAeOahm - im.Width + (zy != "" ? TextToInt(zy) : -20);
+                        Y = sum_length - im.Width + (zy != "" ? TextToInt(zy) : -20);
                     }
                     myBuffer.Graphics.DrawImage(im, e.CellBounds.X + Y, e.CellBounds.Y + 1, im.Width, im.Height);
                     // The merge flag is written back to the "合并" cell only once, so repeated
@@ -85,7 +85,7 @@ namespace DataTables
                 int X = e.CellBounds.X + 30;
                 if (rowProp.FontAlign == "居中")
                 {
-                    X = qKwlAeOahm / 2 + 40;
+                    X = sum_length / 2 + 40;
                     StringFormat stf = new StringFormat();
                     stf.Alignment = StringAlignment.Center;
                     myBuffer.Graphics.DrawString(text, ff, Brushes.Black, X, CeShiY, stf);
@@ -112,7 +112,7 @@ namespace DataTables
             }
             shezhihanggeshi(this, e.Row.Index, "增高行的高", null, "");
             TableSetup.bool_save = true;
-            FX6SapZsq4.Show("小的每该的行：" + Rows[e.Row.Index].Height, this, vatlz8Fwtt + 10, oBsS72CZpg - 25);
+            tip1.Show("小的每该的行：" + Rows[e.Row.Index].Height, this, vatlz8Fwtt + 10, oBsS72CZpg - 25);
         }
 
         [MethodImpl(MethodImplOptions.NoInlining)]
@@ -125,13 +125,13 @@ namespace DataTables
             }
             // The width is reset before summing so it counts only visible columns. Lb_lk still
             // records hidden columns and must hold at least ColumnCount entries.
-            qKwlAeOahm = 0;
+            sum_length = 0;
             for (int X = 0; X < ColumnCount; X++)
             {
                 Publics.GlobalSetup.CountList[X] = Columns[X].Width;
                 if (Columns[X].Visible)
                 {
-                    qKwlAeOahm += Columns[X].Width;
+                    sum_length += Columns[X].Width;
                 }
             }
             // Above a scale of 1, stored widths are divided back: 150 at 1.5 stores 100.
@@ -142,7 +142,7 @@ namespace DataTables
                     Publics.GlobalSetup.CountList[X] = ceiling(Publics.GlobalSetup.CountList[X] / Publics.EssInfo.XtxScale, 1);
                 }
             }
-            FX6SapZsq4.Show("小的每该的列：" + Columns[e.Column.Index].Width, this, vatlz8Fwtt - 25, oBsS72CZpg - 25);
+            tip1.Show("小的每该的列：" + Columns[e.Column.Index].Width, this, vatlz8Fwtt - 25, oBsS72CZpg - 25);
         }
 
         [MethodImpl(MethodImplOptions.NoInlining)]

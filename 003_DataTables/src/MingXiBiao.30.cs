@@ -101,7 +101,7 @@ namespace DataTables
                 // Without a '/', the second target is 0 and the second pass below is skipped.
                 int mubiaojing = (mubiaojingarray.Length > 1) ? TextToInt(mubiaojingarray[1]) : 0;
                 Comp comp = new Comp();
-                DataTable ycTable = comp.GetTableNextTable(重量, has, "总卷长");
+                DataTable ycTable = comp.LastFunction(重量, has, "总卷长");
 
                 CalculateRemnantWheelMaterials(ycTable, text, qidian, ref scopy, ref dt);
                 if (mubiaojingarray.Length > 1)

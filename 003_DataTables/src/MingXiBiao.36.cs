@@ -729,14 +729,6 @@ namespace DataTables
 		}
 
 		/// <summary>
-		/// True when the text carries the tag.
-		/// </summary>
-		internal static bool HasTag(object tag, object text)
-		{
-			return ((string)text).Contains((string)tag);
-		}
-
-		/// <summary>
 		/// The parts of a code such as "A-B-C".
 		/// </summary>
 		internal static object SplitParts(object text)

@@ -26,8 +26,8 @@ namespace DataTables
             // Re-arms the flag that dgvData_CellEndEdit checks, so the next end of edit is
             // processed.
             E_dgv.bool_up = true;
-            URclXMHBLc.Visible = false;
-            FX6SapZsq4.Hide(this);
+            txt_input.Visible = false;
+            tip1.Hide(this);
             curRow = e.RowIndex;
             curCol = e.ColumnIndex;
             // Header clicks report -1 for the row or column; nothing below may index with them.
@@ -65,26 +65,26 @@ namespace DataTables
                 }
                 iwNlo1ygir = this.GetCellDisplayRectangle(idx, curRow, true).Left;
                 ipMliCWxfg = this.GetCellDisplayRectangle(curCol, curRow, true).Top;
-                URclXMHBLc.Text = str;
-                URclXMHBLc.BackColor = Color.White;
-                URclXMHBLc.Font = new Font(TableSetup.Lb_kai, (float)rowProp.FontSize);
+                txt_input.Text = str;
+                txt_input.BackColor = Color.White;
+                txt_input.Font = new Font(TableSetup.Lb_kai, (float)rowProp.FontSize);
                 bb = rowProp.FontAlign == TableSetup.Lb_MBTJ;
                 if (bb)
                 {
-                    URclXMHBLc.TextAlign = HorizontalAlignment.Left;
+                    txt_input.TextAlign = HorizontalAlignment.Left;
                 }
                 else
                 {
-                    URclXMHBLc.TextAlign = HorizontalAlignment.Center;
+                    txt_input.TextAlign = HorizontalAlignment.Center;
                 }
-                URclXMHBLc.Left = iwNlo1ygir + 30 + ceiling(rowProp.FontSize / 5f + 0.1, 1);
+                txt_input.Left = iwNlo1ygir + 30 + ceiling(rowProp.FontSize / 5f + 0.1, 1);
                 // Centres the text vertically: a row height of 30 and a font size of 12 give (30 -
                 // 12) / 2 - 3 = 6 px below the cell top.
-                URclXMHBLc.Top = ipMliCWxfg + (this.Rows[curRow].Height - rowProp.FontSize) / 2 - 3;
-                URclXMHBLc.Width = qKwlAeOahm - 80;
-                URclXMHBLc.Visible = true;
-                URclXMHBLc.Focus();
-                URclXMHBLc.Select(0, 0);
+                txt_input.Top = ipMliCWxfg + (this.Rows[curRow].Height - rowProp.FontSize) / 2 - 3;
+                txt_input.Width = sum_length - 80;
+                txt_input.Visible = true;
+                txt_input.Focus();
+                txt_input.Select(0, 0);
                 // Remembers which row the overlay belongs to.
                 XOGlddG8R0 = curRow;
                 return;
@@ -99,7 +99,7 @@ namespace DataTables
                 BdLlxRmLDu = (ceiling(this.Rows[curRow].Height / Publics.EssInfo.XtxScale, 1) - Math.Min(tableDiagram.diaHeight, TableSetup.Lb_hg)) / 2;
                 N95lc6BV8g = ceiling((this.Columns["unreadable-3"].Width - 180) / 2, 1);
                 // The click point is shifted by both offsets into diagram coordinates.
-                tableDiagram.Add_edit_row(URclXMHBLc, new Point(e.X - N95lc6BV8g, e.Y - BdLlxRmLDu), iwNlo1ygir + N95lc6BV8g, ipMliCWxfg + BdLlxRmLDu, false);
+                tableDiagram.Add_edit_row(txt_input, new Point(e.X - N95lc6BV8g, e.Y - BdLlxRmLDu), iwNlo1ygir + N95lc6BV8g, ipMliCWxfg + BdLlxRmLDu, false);
                 XOGlddG8R0 = curRow;
             }
         }
@@ -198,8 +198,8 @@ namespace DataTables
         {
             // The overlay is placed at fixed coordinates, so it is hidden when the grid scrolls
             // under it.
-            this.URclXMHBLc.Visible = false;
-            URclXMHBLc.Width = 0;
+            this.txt_input.Visible = false;
+            txt_input.Width = 0;
         }
     }
 }

@@ -90,7 +90,7 @@ namespace DataTables
                         RowProp rp = new RowProp();
                         rp.RowH = picture.Height + 3;
                         rp.Merge = true;
-                        this[CBale.Rowieee, newRow].Value = AttributeString(rp, "");
+                        this[CBale.Rowieee, newRow].Value = RowProp.Write_RowProp(rp, "");
                         // Ctrl+V stores the picture as is, while Ctrl+F stores it after passing
                         // through RePic at the same size.
                         if (f.KeyCode == Keys.V)
@@ -135,9 +135,9 @@ namespace DataTables
                 }
                 if (zoom)
                 {
-                    Ediagram.List_diagram ldiag = (Ediagram.List_diagram)DigitalMs(this[CBale.RowPrice, curRow].Value);
+                    Ediagram.List_diagram ldiag = (Ediagram.List_diagram)List_diagram.ExRead(this[CBale.RowPrice, curRow].Value);
                     ldiag.ChangeFontSize(enlarge, 8f);
-                    this[CBale.RowPrice, curRow].Value = DiagramToBytes(ldiag);
+                    this[CBale.RowPrice, curRow].Value = List_diagram.ExWrite(ldiag);
                     // Row height follows whichever is larger, the diagram height or the text
                     // height.
                     Rows[curRow].Height = ceiling(Math.Max(ldiag.diaHeight, ldiag.textHeight), 1);
@@ -165,7 +165,7 @@ object sender, PreviewKeyDownEventArgs e)
 
             if (e.KeyCode != Keys.Enter)
                 return;
-            URclXMHBLc.Visible = false;
+            txt_input.Visible = false;
             // Cells not holding a byte array take the plain validation path instead of diagram
             // editing.
             bool bo = this[CBale.RowPrice, XOGlddG8R0].Value is byte[];
@@ -176,12 +176,12 @@ object sender, PreviewKeyDownEventArgs e)
             }
             f = duanbuwanzhe(Convert.ToString(this[CBale.Rowsh, XOGlddG8R0].Value), Convert.ToString(this[CBale.Rowtf, XOGlddG8R0].Value));
 
-            Ediagram.List_diagram ldiag = (Ediagram.List_diagram)DigitalMs(this[CBale.RowPrice, XOGlddG8R0].Value);
+            Ediagram.List_diagram ldiag = (Ediagram.List_diagram)List_diagram.ExRead(this[CBale.RowPrice, XOGlddG8R0].Value);
 
             // Integer division, so a width of 400 gives (400 - 180) / 2 = 110.
             N95lc6BV8g = ceiling((Columns[CBale.RowPrice].Width - 180) / 2, 1);
 
-            bool focus = ldiag.EditX(URclXMHBLc, iwNlo1ygir + N95lc6BV8g, ipMliCWxfg + BdLlxRmLDu, false, f) == 1;
+            bool focus = ldiag.EditX(txt_input, iwNlo1ygir + N95lc6BV8g, ipMliCWxfg + BdLlxRmLDu, false, f) == 1;
             if (!focus)
                 return;
 

@@ -37,7 +37,7 @@ namespace DataTables
                 {
                     return;
                 }
-                this[curCol, XOGlddG8R0].Value = URclXMHBLc.Text;
+                this[curCol, XOGlddG8R0].Value = txt_input.Text;
                 // If the next row cannot be selected, the error is ignored.
                 try
                 {
@@ -61,8 +61,8 @@ namespace DataTables
 
             #region 更新文字
 
-            lt = (List_diagram)DeBytes((byte[])this[curCol, XOGlddG8R0].Value);
-            bool up = TxtLt(lt, URclXMHBLc, vv, iwNlo1ygir, ipMliCWxfg); //更新到List_diagram中去
+            lt = (List_diagram)List_diagram.ExRead((byte[])this[curCol, XOGlddG8R0].Value);
+            bool up = TxtLt(lt, txt_input, vv, iwNlo1ygir, ipMliCWxfg); //更新到List_diagram中去
             // When nothing changed, the stored bytes and the weights stay as they are.
             if (!up)
             {
@@ -70,7 +70,7 @@ namespace DataTables
             }
             // The bytes are stored before weights are computed so the computation reads the
             // updated drawing.
-            this[curCol, XOGlddG8R0].Value = EnBytes(lt);
+            this[curCol, XOGlddG8R0].Value = List_diagram.ExWrite(lt);
             Length_WeightCompute(this, XOGlddG8R0, 0);             //计算分量 
 
             #endregion
@@ -90,8 +90,8 @@ namespace DataTables
             {
                 return;
             }
-            var lt = (List_diagram)DeBytes(this[curCol, curRow].Value);
-            UpdateText(lt, URclXMHBLc);
+            var lt = (List_diagram)List_diagram.ExRead(this[curCol, curRow].Value);
+            UpdateText(lt, txt_input);
         }
         #endregion
         #region 调整行高
@@ -104,7 +104,7 @@ namespace DataTables
             {
                 if (this[curCol + 1, i].Value is System.Byte[])
                 {
-                    var lt = (List_diagram)DeBytes(this[curCol + 1, i].Value);
+                    var lt = (List_diagram)List_diagram.ExRead(this[curCol + 1, i].Value);
                     // Rows whose cell holds no drawing bytes keep their height.
                     Rows[i].Height = ceiling((rowH * (lt.diaHeight + lt.textHeight)) * Publics.EssInfo.XtxScale, 1);
                 }
@@ -146,7 +146,7 @@ namespace DataTables
 
                 dgv.Rows[i].Cells[2].Value = string.Join("\r\n", lv);
 
-                var lgt = (List_diagram)DeBytes(dgv.Rows[i].Cells[6].Value);
+                var lgt = (List_diagram)List_diagram.ExRead(dgv.Rows[i].Cells[6].Value);
 
                 // The height grows with the line count: 15 per line, scaled by the drawing's text
                 // and diagram heights and by xtxsbl.

@@ -141,10 +141,10 @@ namespace DataTables
             float num2 = 1f;
             if (str2 == nqpOtXOo470rCyblmb.qAu11ncqB4T8O9KPkm.Y1F3i8yoos(20432))
             {
-                if (this.bool_cljs && this.eq1SjR89Hd)
+                if (this.bool_cljs && this.ia)
                 {
                     // The key must itself parse as a number, or the exception escapes this method.
-                    num = Convert.ToSingle(str3) * TextToNum(Convert.ToString(DEYSLyJsxJ[str3]));
+                    num = Convert.ToSingle(str3) * TextToNum(Convert.ToString(TCD2Map[str3]));
                 }
                 else
                 {
@@ -172,28 +172,28 @@ namespace DataTables
                 }
                 // When both flags are set, values come from this instance's tables; otherwise they
                 // come from TableSetup's tables.
-                if (this.bool_cljs && this.eq1SjR89Hd)
+                if (this.bool_cljs && this.ia)
                 {
                     if (str.Contains(nqpOtXOo470rCyblmb.qAu11ncqB4T8O9KPkm.Y1F3i8yoos(20472)))
                     {
                         // Half the looked-up value times the shape factor. For example, 20 with a
                         // factor of 1.5 gives 15.
-                        float single1 = TextToNum(Convert.ToString(wtDSJbpaM6[str3])) / 2f * num2;
+                        float single1 = TextToNum(Convert.ToString(Ejsons[str3])) / 2f * num2;
                         str = str.Replace(nqpOtXOo470rCyblmb.qAu11ncqB4T8O9KPkm.Y1F3i8yoos(20478), string.Concat(new object[] { nqpOtXOo470rCyblmb.qAu11ncqB4T8O9KPkm.Y1F3i8yoos(20484), str3, nqpOtXOo470rCyblmb.qAu11ncqB4T8O9KPkm.Y1F3i8yoos(20490), single1 }));
                     }
                     if (str.Contains(nqpOtXOo470rCyblmb.qAu11ncqB4T8O9KPkm.Y1F3i8yoos(20496)))
                     {
                         // Only one of these two replacements is applied, even if both markers are
                         // present.
-                        str = str.Replace(nqpOtXOo470rCyblmb.qAu11ncqB4T8O9KPkm.Y1F3i8yoos(20504), str3 + nqpOtXOo470rCyblmb.qAu11ncqB4T8O9KPkm.Y1F3i8yoos(20512) + HIFSlSeJ2A[str3]);
+                        str = str.Replace(nqpOtXOo470rCyblmb.qAu11ncqB4T8O9KPkm.Y1F3i8yoos(20504), str3 + nqpOtXOo470rCyblmb.qAu11ncqB4T8O9KPkm.Y1F3i8yoos(20512) + Hitils[str3]);
                     }
                     else if (str.Contains(nqpOtXOo470rCyblmb.qAu11ncqB4T8O9KPkm.Y1F3i8yoos(20518)))
                     {
-                        str = str.Replace(nqpOtXOo470rCyblmb.qAu11ncqB4T8O9KPkm.Y1F3i8yoos(20526), str3 + nqpOtXOo470rCyblmb.qAu11ncqB4T8O9KPkm.Y1F3i8yoos(20534) + UPWSSTGOp8[str3]);
+                        str = str.Replace(nqpOtXOo470rCyblmb.qAu11ncqB4T8O9KPkm.Y1F3i8yoos(20526), str3 + nqpOtXOo470rCyblmb.qAu11ncqB4T8O9KPkm.Y1F3i8yoos(20534) + TCDMap[str3]);
                     }
                     if (str.Contains(nqpOtXOo470rCyblmb.qAu11ncqB4T8O9KPkm.Y1F3i8yoos(20540)))
                     {
-                        str = str.Replace(nqpOtXOo470rCyblmb.qAu11ncqB4T8O9KPkm.Y1F3i8yoos(20548), str3 + nqpOtXOo470rCyblmb.qAu11ncqB4T8O9KPkm.Y1F3i8yoos(20556) + DEYSLyJsxJ[str3]);
+                        str = str.Replace(nqpOtXOo470rCyblmb.qAu11ncqB4T8O9KPkm.Y1F3i8yoos(20548), str3 + nqpOtXOo470rCyblmb.qAu11ncqB4T8O9KPkm.Y1F3i8yoos(20556) + TCD2Map[str3]);
                     }
                 }
                 else

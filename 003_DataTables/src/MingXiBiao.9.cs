@@ -101,7 +101,7 @@ namespace DataTables
                                     // rows are still processed and the file is still saved.
                                     try
                                     {
-                                        var xxzj = CommonMethod.TextToInt((string)tabletemp.Table.Rows[i][Constants.线芯直径]);
+                                        var xxzj = TextToInt((string)tabletemp.Table.Rows[i][Constants.线芯直径]);
                                         tabletemp.Table.Rows[i][Constants.导体外径] = Length_CalculationNew.WeightCompute(str, (string)tabletemp.Table.Rows[i][Constants.导体计算公式], xxzj);
                                     }
                                     catch (Exception ex)

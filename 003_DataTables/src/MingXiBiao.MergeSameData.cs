@@ -113,7 +113,7 @@ namespace DataTables
         {
 			if (TableSetup.huizongmoshi != "ARROW")
             { 
-				MergeSameData_A(PrepareMergeTable(dt, zaihuizong), dgv2, zaihuizong); 
+				ToStatisticalTable(PrepareMergeTable(dt, zaihuizong), dgv2, zaihuizong); 
 			}
             else
             {

@@ -34,7 +34,7 @@ namespace DataTables
             {
                 try
                 {
-                    table = (E_Table)XmlDeserializeTable(path + "//" + Data.ShuJuFenXiXml, leixing);
+                    table = (E_Table)XmlDeserializeTable(path + "//" + Data.MingXiBiaoXml, leixing);
                 }
                 catch (Exception ex)
                 {
@@ -308,7 +308,7 @@ namespace DataTables
                 return table;
 
             //先写入临时文件,成功后替换原文件
-            if (!GJBA1.XMLFileOperation(filePath + "//temp.xml", dgv, table, ""))
+            if (!E_Table.Save_E_Table(filePath + "//temp.xml", dgv, table, ""))
                 return table;
             // The original is deleted only after the temporary file is written. If that write
             // fails, the existing file stays and nothing is moved. File.Move also refuses an

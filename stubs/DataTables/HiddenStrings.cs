@@ -126,3 +126,12 @@ public partial class model
     // The obfuscator's per-object start-up call in the constructor.
     static void NvqBQgVQNQmWwp7A7V2(model m) { }
 }
+
+namespace DataTables
+{
+    public partial class MingXiBiao
+    {
+        // A hidden string kept in the code as scrambled text and a key: the key comes back as text.
+        string QhOCAPTCiEmjqyKxsqU(string text, int key) { return key.ToString(); }
+    }
+}

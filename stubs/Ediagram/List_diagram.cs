@@ -72,6 +72,9 @@ namespace Ediagram
         /// <summary>The parameters a formula name stands for: {name, shape name, rows}.</summary>
         public object GetListBoxObjectss(string name) => new[] { name, shuoming, Cdu.Count.ToString() };
 
+        /// <summary>The same parameters, by name.</summary>
+        public object this[string name] => GetListBoxObjectss(name);
+
         PointF[] Points(int x, int y)
         {
             var pts = new List<PointF> { new PointF(x + 10, y + 10) };
