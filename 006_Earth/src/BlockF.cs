@@ -1,7 +1,6 @@
 namespace Earth
 {
 	using Earth.Steel;
-	using Snow.__;
 	using System.Text;
 	using System.Collections.Generic;
 	using System.Linq;

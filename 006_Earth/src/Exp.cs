@@ -499,11 +499,15 @@ namespace Earth {
                 return;
             }
 
-            for (var i = values.Count - 2; i >= 0; i--) {
-                values[i] = Reckon(values[i], values[i + 1], opers[i]);
+            // A pending '*' or '/' goes first; '+' and '-' then fold left to right, and a comparison
+            // left at the bottom by an earlier reduction binds loosest.
+            Eval_1(values, opers);
+            var s = opers[0] == '+' || opers[0] == '-' ? 0 : 1;
+            for (var i = s; i < values.Count - 1; i++) {
+                values[i + 1] = Reckon(values[i], values[i + 1], opers[i]);
             }
 
-            var fi = values[0];
+            var fi = s == 0 ? values[values.Count - 1] : Reckon(values[0], values[values.Count - 1], opers[0]);
             values.Clear();
             opers.Clear();
             values.Add(fi);

@@ -56,7 +56,7 @@ namespace Earth {
             if (code >= (int)TypeCode.Boolean && code <= (int)TypeCode.Double) {
                 bf.Append("(\"");
                 bf.Append(key);
-                bf.Append(' ');
+                bf.Append("\" ");
                 bf.Append(code.ToString());
                 bf.Append(' ');
                 bf.Append(Value.ToString());
@@ -64,7 +64,7 @@ namespace Earth {
             } else if ((code == (int)TypeCode.String)) {
                 bf.Append("(\"");
                 bf.Append(key);
-                bf.Append(' ');
+                bf.Append("\" ");
                 bf.Append(code.ToString());
                 InString(code, bf, this.Value);
                 bf.Append(")");
@@ -77,7 +77,7 @@ namespace Earth {
                     if ((code > (int)TypeCode.DBNull && code < (int)TypeCode.Decimal)||code==(int)TypeCode.String) {
                         bf.Append("(\"");
                         bf.Append(key);
-                        bf.Append(' ');
+                        bf.Append("\" ");
                         bf.Append((code + 20).ToString());
 
                         foreach (var v in list) {
@@ -198,11 +198,11 @@ namespace Earth {
             if (typ > 20) { //数组对象
                 var arr = Array.CreateInstance(Types[typ - 20], dt.Count - 2);
                 for (var i = 2; i < dt.Count; i++) {
-                    arr.SetValue(dt[i], i - 2);
+                    arr.SetValue(Convert.ChangeType(dt[i], Types[typ - 20]), i - 2);
                 }
                 m_sett.Add((string)dt[0], new SettingsValue(arr.GetType(), arr));
             } else {
-                m_sett.Add((string)dt[0], new SettingsValue(Types[typ], dt[2]));
+                m_sett.Add((string)dt[0], new SettingsValue(Types[typ], Convert.ChangeType(dt[2], Types[typ])));
             }
         }
         [MethodImpl(MethodImplOptions.NoInlining)]

@@ -2,7 +2,6 @@ namespace Earth.Beam
 {
 	using System;
 	using System.Text.RegularExpressions;
-	using Snow.__;
 	using System.Runtime.CompilerServices;
 
 	public class BeamJin

@@ -3,7 +3,6 @@ namespace Earth.Beam
 	using Earth.Steel;
 	using Microsoft.VisualBasic;
 	using System.Text.RegularExpressions;
-	using Snow.__;
 	using System.Runtime.CompilerServices;
 	using Microsoft.VisualBasic.CompilerServices;
 

@@ -5,7 +5,6 @@ using Microsoft.VisualBasic;
 using Microsoft.VisualBasic.CompilerServices;
 
 using Snow;
-using Snow.Extensions;
 
 using Earth.Steel;
 namespace Earth.Beam
@@ -110,14 +109,14 @@ namespace Earth.Beam
 		/// </summary>
 		[System.Runtime.CompilerServices.MethodImpl(System.Runtime.CompilerServices.MethodImplOptions.NoInlining)]public void Write(Object f)
 		{
-			Interaction.CallByName(f, "Write", CallType.Method, m_width);
-			Interaction.CallByName(f, "Write", CallType.Method, m_heigth);
+			Interaction.CallByName(f, "WriteUInt16", CallType.Method, m_width);
+			Interaction.CallByName(f, "WriteUInt32", CallType.Method, m_heigth);
 		}
 		[System.Runtime.CompilerServices.MethodImpl(System.Runtime.CompilerServices.MethodImplOptions.NoInlining)]public static JieMian Read(Object f)
 		{
 			var t = new JieMian(); 
-			t.m_width = Conversions.ToUShort(Interaction.CallByName(f, "Read", CallType.Get));
-			t.m_heigth = Conversions.ToUInteger(Interaction.CallByName(f, "Read", CallType.Get));
+			t.m_width = Conversions.ToUShort(Interaction.CallByName(f, "ReadUInt16", CallType.Get));
+			t.m_heigth = Conversions.ToUInteger(Interaction.CallByName(f, "ReadUInt32", CallType.Get));
 			return t;
 		}
 	}

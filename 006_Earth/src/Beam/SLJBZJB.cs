@@ -5,7 +5,6 @@ using Microsoft.VisualBasic;
 using Microsoft.VisualBasic.CompilerServices;
 
 using Snow;
-using Snow.Extensions;
 
 using Earth.Steel;
 
@@ -142,15 +141,15 @@ namespace Earth.Beam
 		/// </summary>
 		[System.Runtime.CompilerServices.MethodImpl(System.Runtime.CompilerServices.MethodImplOptions.NoInlining)]public void Write(Object f)
 		{
-			Interaction.CallByName(f, "Write", CallType.Method, m_sl);
-			Interaction.CallByName(f, "Write", CallType.Method, m_jb);
+			Interaction.CallByName(f, "WriteUInt16", CallType.Method, m_sl);
+			Interaction.CallByName(f, "WriteByte", CallType.Method, m_jb);
 			m_zj.Write(f);
 		}
 		[System.Runtime.CompilerServices.MethodImpl(System.Runtime.CompilerServices.MethodImplOptions.NoInlining)]public static SLJBZJB Read(Object f)
 		{
 			var t = new SLJBZJB(); 
-			t.m_sl = Conversions.ToUShort(Interaction.CallByName(f, "Read", CallType.Get));
-			t.m_jb = Conversions.ToByte(Interaction.CallByName(f, "Read", CallType.Get));
+			t.m_sl = Conversions.ToUShort(Interaction.CallByName(f, "ReadUInt16", CallType.Get));
+			t.m_jb = Conversions.ToByte(Interaction.CallByName(f, "ReadByte", CallType.Get));
 			t.m_zj = ZJ.Read(f);
 			return t;
 		}

@@ -4,7 +4,6 @@ using Microsoft.VisualBasic;
 using Microsoft.VisualBasic.CompilerServices;
 
 using Snow;
-using Snow.Extensions;
 
 using Earth.Steel;
 
@@ -102,14 +101,14 @@ namespace Earth.Beam
 		{
 			JB.Write(f);
 			ZJ.Write(f);
-			Interaction.CallByName(f, "Write", CallType.Method, m_jj);
+			Interaction.CallByName(f, "WriteUInt16", CallType.Method, m_jj);
 		}
 		[System.Runtime.CompilerServices.MethodImpl(System.Runtime.CompilerServices.MethodImplOptions.NoInlining)]public static YaoJin Read(Object f)
 		{
 			var t = new YaoJin(); 
 			t.JB = JB.Read(f);
 			t.ZJ = ZJ.Read(f);
-			t.m_jj = Conversions.ToUShort(Interaction.CallByName(f, "Read", CallType.Get));
+			t.m_jj = Conversions.ToUShort(Interaction.CallByName(f, "ReadUInt16", CallType.Get));
 			return t;
 		}
 	}

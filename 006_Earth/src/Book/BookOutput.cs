@@ -153,7 +153,7 @@ namespace Earth.Book
         {
             try
             {
-                NamedPipeClientStream PipeClient = new NamedPipeClientStream("Earth.BarDraw", "Earth.BarDraw.OutData",
+                NamedPipeClientStream PipeClient = new NamedPipeClientStream(System.Configuration.ConfigurationManager.AppSettings["Earth.BarDraw"] ?? ".", "Earth.BarDraw.OutData",
                     PipeDirection.Out, PipeOptions.None, TokenImpersonationLevel.Impersonation);
                 // Waits up to 5 seconds for the server; failure to connect or write is swallowed
                 // and nothing is reported.

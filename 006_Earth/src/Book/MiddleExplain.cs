@@ -3,7 +3,6 @@ namespace Earth.Book
 	using Earth;
 	using Earth.Arith;
 	using Earth.Steel;
-	using Snow.__;
 	using System;
 	using System.Drawing;
 	using System.Security.Permissions;
@@ -38,6 +37,25 @@ namespace Earth.Book
 		public void AddPoint(double x, double y, double t)
 		{
 			this.Points.Add(new MiddleExplain.Point(x, y, t));
+		}
+
+		/// <summary>
+		/// Adds the normalised points (X, Y, B in turn), the lengths and the joints under their
+		/// member names; empty lists are left out.
+		/// </summary>
+		[MethodImpl(MethodImplOptions.NoInlining)]
+		public void GetData(System.Collections.Hashtable n)
+		{
+			this.ZPoint();
+			if (this.Points.Count > 0)
+				n.Add("Points", this.Points.SelectMany(p => new[] { p.PT.X, p.PT.Y, p.B }).ToArray());
+			if (this.Lengths.Count > 0)
+				n.Add("Lengths", this.Lengths.Select(l => l.ToString()).ToArray());
+			if (this.Jtous.Count > 0)
+			{
+				n.Add("Jtous", this.Jtous.ToArray());
+				n.Add("Jlens", this.Jlens.ToArray());
+			}
 		}
 
 		[MethodImpl(MethodImplOptions.NoInlining)]

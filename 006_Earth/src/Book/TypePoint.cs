@@ -1,6 +1,5 @@
 namespace Earth.Book
 {
-	using Snow.__;
 	using System.Runtime.CompilerServices;
 
 	internal class TypePoint

@@ -17,7 +17,7 @@ namespace Earth.Steel
 
             // The lazy first size stops at the first "x"; only a lowercase "x" splits the two
             // sizes, so "20x10" gives 20 and 10 while "20×10" stays one size.
-            string ptn = @"(?<jb>[^\d]*)(?<zj1>.+?)(x(?<zj2>.*))?";
+            string ptn = @"^(?<jb>[^\d]*)(?<zj1>.+?)(x(?<zj2>.*))?$";
             if (Regex.IsMatch(v, ptn))
             {
                 Match m = Regex.Match(v, ptn);
@@ -43,7 +43,7 @@ namespace Earth.Steel
         public static JBZJ2? Extract(ref string v, bool del = false)
         {
             if (string.IsNullOrEmpty(v)) return null;
-            string ptn = @"(?<jb>[^\d]*)(?<zj1>.+?)(x(?<zj2>.*))?";
+            string ptn = @"^(?<jb>[^\d]*)(?<zj1>.+?)(x(?<zj2>.*))?$";
             if (Regex.IsMatch(v, ptn))
             {
                 Match m = Regex.Match(v, ptn);

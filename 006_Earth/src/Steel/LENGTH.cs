@@ -161,8 +161,8 @@ namespace Earth.Steel
         {
             // Both sides are written as Int32, first then second, matching Read; the late call
             // needs f to have a matching Write method.
-            NewLateBinding.LateCall(f, null, "Write", new object[] { LEN1 }, null, null, null, true);
-            NewLateBinding.LateCall(f, null, "Write", new object[] { LEN2 }, null, null, null, true);
+            NewLateBinding.LateCall(f, null, "WriteInt32", new object[] { LEN1 }, null, null, null, true);
+            NewLateBinding.LateCall(f, null, "WriteInt32", new object[] { LEN2 }, null, null, null, true);
         }
         public static LENGTH Read(object f)
         {

@@ -34,7 +34,7 @@ namespace Earth.Steel
             if (string.IsNullOrEmpty(v))
                 return null;
 
-            string pattern = "《2線最長ラ－（m）》";
+            string pattern = @"^(?<S>\d+)(?<JB>[A-Da-d])(?<ZJ>\d+(\.\d+)?)";
             // With del true, the matched text may be removed from v, which is why v is passed by
             // ref.
             GroupCollection gc = Text.GetGroups(ref v, pattern, del);
@@ -42,9 +42,9 @@ namespace Earth.Steel
                 return null;
 
             // Throws if the count text is not a whole number from 0 to 65535.
-            sl = Convert.ToUInt16(gc["《S》"].Value);
-            jb = (JB)gc["《JB》"].Value;
-            zj = (ZJ)gc["《ZJ》"].Value;
+            sl = Convert.ToUInt16(gc["S"].Value);
+            jb = (JB)gc["JB"].Value;
+            zj = (ZJ)gc["ZJ"].Value;
             return new SLJBZJ(sl, jb, zj);
         }
         [MethodImpl(MethodImplOptions.NoInlining)]
@@ -156,7 +156,7 @@ namespace Earth.Steel
         {
             // Writes the count, then the grade, then the diameter; Read takes them back in this
             // same order.
-            NewLateBinding.LateCall(f, null, "《Writeノ", new object[] { m_sl }, null, null, null, true);
+            NewLateBinding.LateCall(f, null, "WriteInt16", new object[] { m_sl }, null, null, null, true);
             m_jb.Write(f);
             m_zj.Write(f);
         }
@@ -166,7 +166,7 @@ namespace Earth.Steel
         {
             // Reads the fields in the order Write puts them; changing either order misreads the
             // stream.
-            ushort sl = Conversions.ToUShort(NewLateBinding.LateGet(f, null, "《ReadInt16ノ}", null, null, null, null));
+            ushort sl = Conversions.ToUShort(NewLateBinding.LateGet(f, null, "ReadInt16", null, null, null, null));
             JB jb = JB.Read(f);
             ZJ zj = ZJ.Read(f);
             return new SLJBZJ(sl, jb, zj);

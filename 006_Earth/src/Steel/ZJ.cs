@@ -98,7 +98,7 @@ namespace Earth.Steel
             int i = V & 0x7F;
             if (i == 0) return "一0";
             if ((V & 0x80) == 0) return i.ToString();
-            return i + "一半";
+            return i + ".5";
         }
 
         [MethodImpl(MethodImplOptions.NoInlining)]
@@ -166,9 +166,7 @@ namespace Earth.Steel
         public static ZJ Read(object f)
         {
             var v = Conversions.ToByte(NewLateBinding.LateGet(f, null, "ReadByte", null, null, null, null));
-            // Goes through the int constructor, which masks to 7 bits, so a half flag saved by
-            // Write is dropped on reload.
-            return new ZJ((int)v);
+            return new ZJ { V = v };
         }
 
         /// <summary>

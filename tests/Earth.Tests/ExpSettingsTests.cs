@@ -1,0 +1,46 @@
+using System.IO;
+using Xunit;
+
+namespace Earth.Tests
+{
+    public class ExpSettingsTests
+    {
+        [Fact]
+        public void EvalHandlesOrderVariablesFunctionsAndBranches()
+        {
+            string err = "";
+            Assert.Equal(2, Exp.Eval("1-2+3", ref err, false));
+            Assert.Equal(5, Exp.Eval("10-2-3", ref err, false));
+            Assert.Equal(-11, Exp.Eval("1+6*-2", ref err, false));
+            Assert.Equal(13, Exp.Eval("a*2+Max(1, b)", ref err, false, "a", 4, "b", 5.0));
+            Assert.Equal(1, Exp.Eval("2+3>4", ref err, false));
+            Assert.Equal(10, Exp.Eval("a>1?10:20", ref err, false, "a", 3));
+            Assert.Equal("", err);
+            Exp.Eval("2+#", ref err, false);
+            Assert.NotEqual("", err);
+        }
+
+        [Fact]
+        public void SettingsReopenWithTypedValues()
+        {
+            string path = Path.GetTempFileName();
+            File.Delete(path);
+            var p = new PropertyValue(path);
+            p.SetValue("n", 5);
+            p.SetValue("d", 2.0);
+            p.SetValue("b", true);
+            p.SetValue("s", "a \"q\"");
+            p.SetValue("a", new[] { 1, 2 });
+            p.Save(3);
+
+            var q = new PropertyValue(path);
+            Assert.Equal(3, q.Version);
+            Assert.Equal(5, q.GetValue<int>("n"));
+            Assert.Equal(2.0, q.GetValue<double>("d"));
+            Assert.True(q.GetValue<bool>("b"));
+            Assert.Equal("a \"q\"", q.GetValue<string>("s"));
+            Assert.Equal(new[] { 1, 2 }, q.GetValue<int[]>("a"));
+            File.Delete(path);
+        }
+    }
+}
