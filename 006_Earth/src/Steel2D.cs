@@ -1244,7 +1244,7 @@ namespace Earth
                 {
                     rs += js[i].LEN / 2;
                 }
-                bok.AddLength(new Steel.LENGTH((int)rs));
+                bok.AddLength((Steel.LENGTH)(int)rs);
             }
             if (GetRHook() != null && GetRHook().Count > 0)
             {
@@ -1285,7 +1285,7 @@ namespace Earth
                 if (lhook == null && rhook == null)
                 {
                     bok.AddBH("7530".Int());
-                    bok.AddLength(length);
+                    bok.AddLength((Steel.LENGTH)length);
                     return true;
                 }
                 else if (lhook != null && rhook == null)

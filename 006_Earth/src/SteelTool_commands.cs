@@ -43,7 +43,7 @@ namespace Earth
         public ushort mLen;
         public uint Position;
         public static byte J_Type = 68;
-        public static Func<Entity, ushort> J_Len = null;
+        public static Func<Entity, ushort> J_Len = en => 0;
 
         [MethodImpl(MethodImplOptions.NoInlining)]
         public JOIN(byte ty, ushort len)

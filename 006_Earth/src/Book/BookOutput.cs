@@ -132,7 +132,7 @@ namespace Earth.Book
         }
 
         [MethodImpl(MethodImplOptions.NoInlining)]
-        public void AddPoint(double x, double y, double t)
+        public void AddPoint(double x, double y, double t = 0)
         {
             TU.Points.AddPoint(x, y, t);
         }
