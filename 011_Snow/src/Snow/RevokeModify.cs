@@ -38,7 +38,7 @@ namespace Snow
             file.Close();
             
             if (file != null) {
-                ((IDisposable)file).Dispose();
+                (file as IDisposable)?.Dispose();
             }
             return dt;
         }
@@ -65,7 +65,7 @@ namespace Snow
             file.Close();
             if (file != null)
             {
-                ((IDisposable)file).Dispose();
+                (file as IDisposable)?.Dispose();
             }
             
         }
@@ -86,7 +86,7 @@ namespace Snow
             entity.CreatedEvent();
             file.Close();
             if (file != null) {
-                ((IDisposable)file).Dispose();
+                (file as IDisposable)?.Dispose();
             }
             return rev;
 

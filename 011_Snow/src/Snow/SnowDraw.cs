@@ -10,7 +10,7 @@ using System.Drawing.Imaging;
 
 namespace Snow
 {
-    public class SnowDraw : UserControl
+    public partial class SnowDraw : UserControl
     {
         public static PropertyGrid propertyGrid = null;
         public double ZoomNum;
@@ -222,6 +222,7 @@ namespace Snow
         }
         public void Commit()
         {
+            Proj();
             SetShowEntityS_Thread_Stop();
             ThreadPool.QueueUserWorkItem(new WaitCallback(this.Commit2));
         }
@@ -926,7 +927,7 @@ namespace Snow
             f.WriteInt32(EntityS.Count);
             mm.WriteTo(f);
             mm.Close();
-            ((IDisposable)mm).Dispose();
+            (mm as IDisposable)?.Dispose();
         }
         /// <summary>
         /// 将数据文件中的内容反序列化为实体对象 

@@ -8,7 +8,6 @@ using System.Collections;
 using System.IO;
 using Microsoft.VisualBasic;
 using Microsoft.VisualBasic.CompilerServices;
-using System.Windows;
 
 
 namespace Snow
@@ -775,6 +774,12 @@ namespace Snow
 
 
 
+    /// <summary>
+    /// The host's command dispatcher: a name and any number of arguments (args is null when the
+    /// caller passes a single null).
+    /// </summary>
+    public delegate object SnowCommand(string name, params object[] args);
+
     [AttributeUsageAttribute(AttributeTargets.Class)]
     public class SnowAttribute : Attribute
     {
@@ -787,7 +792,7 @@ namespace Snow
             IsOutBook = false;
         }
 
-        public static Func<string, object, object> Command = null;
+        public static SnowCommand Command = null;
         public static  Func<string, object[], Entity> CreatorEntity = null;
 
     }

@@ -7,7 +7,7 @@ using System.Text.RegularExpressions;
 
 namespace Snow
 {
-    public class SnowTool
+    public static class SnowTool
     {
         /// <summary>
         /// Builds a copy of the polyline shifted sideways by wide along each segment's Rotate90
@@ -225,7 +225,7 @@ namespace Snow
         /// Returns every signed integer or decimal found in txt, parsed with the invariant culture,
         /// or null when none is found.
         /// </summary>
-        public static double[] ToDoubleArray(string txt)
+        public static double[] ToDoubleArray(this string txt)
         {
             if (string.IsNullOrEmpty(txt))
             {
@@ -269,7 +269,7 @@ namespace Snow
         /// Stable insertion sort done in place. F(a, b) returning true means a must move after b,
         /// and equal items keep their order.
         /// </summary>
-        public static void Sort<T>(IList<T> Ls, Func<T, T, bool> F)
+        public static void Sort<T>(this IList<T> Ls, Func<T, T, bool> F)
         {
             //插入排序 
             for (int i = 0; i < Ls.Count; i++)
