@@ -6,23 +6,24 @@ Imports System.Xml
 Partial Public Class CAD_Text
     Inherits BaseShape
     ''' <summary>
-    ''' Writes only Wsize and Lid, the latter under the attribute name Lib. The XML constructor
-    ''' reads a longer attribute list by position.
+    ''' Writes the text and then, in the order the XML constructor reads them by position, the
+    ''' other 13 values; Lid goes under the attribute name Lib.
     ''' </summary>
     Public ReadOnly Property XMLstring As String
         Get
             Dim ss As String
-            ss = "<Text Wsize = """ & Me.Wsize.ToString & """ Lib=""" & Me.Lid.ToString & """ />"
+            ss = "<Text Text=""" & Security.SecurityElement.Escape(Me.Text) & """ Wsize = """ & Me.Wsize & """ FontSize=""" & Me.FontSize & """ FlipX=""" & Me.FlipX & """ FlipY=""" & Me.FlipY & """ TextAlign=""" & CInt(Me.TextAlign) & """ FontName=""" & Me.FontName & """ Lib=""" & Me.Lid.ToString & """ FontBold=""" & Me.FontBold & """ FontItalic=""" & Me.FontItalic & """ FontUnderline=""" & Me.FontUnderline & """ FontRotateAngle=""" & Me.FontRotateAngle & """ X=""" & Me.StartLocation.X & """ Y=""" & Me.StartLocation.Y & """ />"
             Return ss
         End Get
     End Property
     ''' <summary>
     ''' Attributes are read by index, not by name, so a node must list them in exactly this
-    ''' order from index 1 to 13. Index 0 is not read here.
+    ''' order from index 1 to 13. Index 0 holds the text.
     ''' </summary>
     Sub New(ByVal xml As XmlNode)
         MyBase.New(xml)
         Dim obj As XmlAttributeCollection = xml.Attributes
+        Me.Text = obj(0).Value
         Me.Wsize = CType(obj(1).Value, String)
         Me.FontSize = CSng(obj(2).Value)
         Me.FlipX = CType(obj(3).Value, Boolean)
@@ -217,6 +218,7 @@ Partial Public Class CAD_Text
             colorselect = Color.Black
         End If
         Dim br As Brush = New SolidBrush(colorselect)
+        Me._graphics = g
         If Me.FontBold Then
             If Me.FontItalic Then
                 RaiseEvent FistDrawText(Text, offsetMatrix, CType(Me.StartLocation, PointF), New Font(Me.FontName, Me.FontSize, FontStyle.Bold Or FontStyle.Italic, GraphicsUnit.Point), br)
