@@ -204,59 +204,62 @@ namespace Autodesk.AutoCAD.EditorInput
         public PromptPointResult GetPoint(string message) => GetPoint(new PromptPointOptions(message));
         public PromptPointResult GetPoint(PromptPointOptions o)
         {
-            var s = Host.Input.Next("point", o.Message);
-            if (s == null) return new PromptPointResult(PromptStatus.Cancel, default(Point3d));
-            if (s == "") return new PromptPointResult(PromptStatus.None, default(Point3d));
-            if (!ScriptedInput.TryPoint(s, out var p)) return new PromptPointResult(PromptStatus.Keyword, default(Point3d)) { StringResult = s };
-            return new PromptPointResult(PromptStatus.OK, p);
+            var a = ScriptedInput.Next(o.Message, "point", "string");
+            if (a == null) return new PromptPointResult(PromptStatus.Cancel, default(Point3d));
+            if (a.Keyword == "string") return new PromptPointResult(a.Argument == "" ? PromptStatus.None : PromptStatus.Keyword, default(Point3d)) { StringResult = a.Argument };
+            return new PromptPointResult(PromptStatus.OK, ScriptedInput.Point(a.Argument));
         }
         public PromptResult GetString(string message) => GetString(new PromptStringOptions(message));
         public PromptResult GetString(PromptStringOptions o)
         {
-            var s = Host.Input.Next("string", o.Message);
-            if (s == null) return new PromptResult(PromptStatus.Cancel);
+            var a = ScriptedInput.Next(o.Message, "string");
+            if (a == null) return new PromptResult(PromptStatus.Cancel);
+            var s = o.AllowSpaces ? a.Argument : a.Argument.Split(' ')[0];
             if (s == "" && o.UseDefaultValue) s = o.DefaultValue;
             return new PromptResult(PromptStatus.OK) { StringResult = s };
         }
         public PromptIntegerResult GetInteger(string message) => GetInteger(new PromptIntegerOptions(message));
         public PromptIntegerResult GetInteger(PromptIntegerOptions o)
         {
-            var s = Host.Input.Next("integer", o.Message);
-            if (s == null) return new PromptIntegerResult(PromptStatus.Cancel, 0);
+            var a = ScriptedInput.Next(o.Message, "int", "string");
+            if (a == null) return new PromptIntegerResult(PromptStatus.Cancel, 0);
+            var s = a.Argument.Trim();
             if (s == "") return o.UseDefaultValue ? new PromptIntegerResult(PromptStatus.OK, o.DefaultValue) : new PromptIntegerResult(PromptStatus.None, 0);
             return int.TryParse(s, out int v) ? new PromptIntegerResult(PromptStatus.OK, v) : new PromptIntegerResult(PromptStatus.Keyword, 0) { StringResult = s };
         }
         public PromptDoubleResult GetDouble(PromptDoubleOptions o)
         {
-            var s = Host.Input.Next("real", o.Message);
-            if (s == null) return new PromptDoubleResult(PromptStatus.Cancel, 0);
+            var a = ScriptedInput.Next(o.Message, "int", "string");
+            if (a == null) return new PromptDoubleResult(PromptStatus.Cancel, 0);
+            var s = a.Argument.Trim();
             if (s == "") return o.UseDefaultValue ? new PromptDoubleResult(PromptStatus.OK, o.DefaultValue) : new PromptDoubleResult(PromptStatus.None, 0);
             return double.TryParse(s, System.Globalization.NumberStyles.Float, System.Globalization.CultureInfo.InvariantCulture, out double v) ? new PromptDoubleResult(PromptStatus.OK, v) : new PromptDoubleResult(PromptStatus.Keyword, 0) { StringResult = s };
         }
         public PromptEntityResult GetEntity(string message) => GetEntity(new PromptEntityOptions(message));
-        /// <summary>A pick: a point, the nearest visible entity within the pick box (10 units) is picked.</summary>
+        /// <summary>A pick: the nearest visible entity within the pick box (10 units) of the point, or the entity of that id.</summary>
         public PromptEntityResult GetEntity(PromptEntityOptions o)
         {
-            var s = Host.Input.Next("pick", o.Message);
-            if (s == null) return new PromptEntityResult(PromptStatus.Cancel);
-            if (s == "" || !ScriptedInput.TryPoint(s, out var p)) return new PromptEntityResult(PromptStatus.Error);
-            var e = Pick(p);
+            var a = ScriptedInput.Next(o.Message, "pick");
+            if (a == null) return new PromptEntityResult(PromptStatus.Cancel);
+            var e = Picked(a.Argument);
+            var p = e != null && !a.Argument.Trim().StartsWith("#") ? ScriptedInput.Point(a.Argument) : e != null ? e.Points.First() : default(Point3d);
             if (e == null || (o.Allowed.Count > 0 && !o.Allowed.Any(t => t.IsInstanceOfType(e)))) return new PromptEntityResult(PromptStatus.Error);
             Added(new[] { e.ObjectId });
             return new PromptEntityResult(PromptStatus.OK) { ObjectId = e.ObjectId, PickedPoint = p };
         }
+        internal Entity Picked(string arg) => arg.Trim().StartsWith("#") ? ScriptedInput.ById(Db, arg.Trim()) : ScriptedInput.TryPoint(arg.Trim(), out var p) ? Pick(p) : null;
         internal Entity Pick(Point3d p) =>
             Visible(null).Select(e => new { e, d = ScriptedInput.Distance(e, p) }).Where(x => x.d <= ScriptedInput.PickBox).OrderBy(x => x.d).Select(x => x.e).LastOrDefault();
 
         public PromptSelectionResult GetSelection() => GetSelection(new PromptSelectionOptions(), null);
         public PromptSelectionResult GetSelection(SelectionFilter f) => GetSelection(new PromptSelectionOptions(), f);
         public PromptSelectionResult GetSelection(PromptSelectionOptions o) => GetSelection(o, null);
-        /// <summary>A selection from the script: "window x1,y1 x2,y2", "crossing x1,y1 x2,y2", "all", or picked points "x,y; x,y".</summary>
+        /// <summary>A selection from the script: "window", "crossing", "select" ids, "pick", "all" or "last".</summary>
         public PromptSelectionResult GetSelection(PromptSelectionOptions o, SelectionFilter f)
         {
-            var s = Host.Input.Next("selection", o?.MessageForAdding);
-            if (s == null) return new PromptSelectionResult(PromptStatus.Cancel, null);
-            var ids = ScriptedInput.Select(this, s, f);
+            var a = ScriptedInput.Next(o?.MessageForAdding ?? "Select objects:", "window", "crossing", "select", "pick", "all", "last");
+            if (a == null) return new PromptSelectionResult(PromptStatus.Cancel, null);
+            var ids = ScriptedInput.Select(this, a, f);
             if (ids.Count == 0) return new PromptSelectionResult(PromptStatus.Error, null);
             Added(ids);
             return new PromptSelectionResult(PromptStatus.OK, new SelectionSet(ids));
@@ -323,11 +326,11 @@ namespace Autodesk.AutoCAD.EditorInput
         internal PromptResult Last;
         public PromptPointResult AcquirePoint(JigPromptPointOptions o)
         {
-            var s = Host.Input.Next("jig point", o.Message);
+            var a = ScriptedInput.Next(o.Message, "point", "string");
             PromptPointResult r;
-            if (s == null) r = new PromptPointResult(PromptStatus.Cancel, default(Point3d));
-            else if (ScriptedInput.TryPoint(s, out var p)) r = new PromptPointResult(PromptStatus.OK, p);
-            else r = new PromptPointResult(PromptStatus.Keyword, default(Point3d)) { StringResult = s };
+            if (a == null) r = new PromptPointResult(PromptStatus.Cancel, default(Point3d));
+            else if (a.Keyword == "point") r = new PromptPointResult(PromptStatus.OK, ScriptedInput.Point(a.Argument));
+            else r = new PromptPointResult(PromptStatus.Keyword, default(Point3d)) { StringResult = a.Argument };
             Last = r;
             return r;
         }

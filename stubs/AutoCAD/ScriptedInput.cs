@@ -1,37 +1,35 @@
-// Stand-in of the AutoCAD user at the keyboard and mouse: answers to prompts from a plain text
-// script, one answer a line ("x,y[,z]" a point or a pick, a number, a word; "window x1,y1 x2,y2",
-// "crossing x1,y1 x2,y2", "all", "last" or picks "x,y;x,y" a selection; an empty line is Enter;
-// "cancel" is Esc). Lines starting with '#' are comments. When the script runs out, prompts are cancelled.
+// Stand-in of the AutoCAD user at the keyboard and mouse: the prompts of the .NET API take their
+// answers from the CAD stand-in's script (stubs/CAD, CadCore.CadScript: "point x,y", "int n",
+// "string s", "pick x,y" / "pick #id", "window x1,y1 x2,y2", "select id id", "cancel"), here with
+// ids as the database's handles; selections also take "crossing x1,y1 x2,y2", "all" and "last",
+// a point prompt a "string" keyword, and an integer prompt an empty "string" (Enter).
 using System;
 using System.Collections.Generic;
 using System.Globalization;
-using System.IO;
 using System.Linq;
 using Autodesk.AutoCAD.DatabaseServices;
 using Autodesk.AutoCAD.EditorInput;
 using Autodesk.AutoCAD.Geometry;
+using CadCore;
 
 namespace Autodesk.AutoCAD
 {
-    public class ScriptedInput
+    public static class ScriptedInput
     {
-        readonly LinkedList<string> answers = new LinkedList<string>();
         internal const double PickBox = 10;
-        public ScriptedInput(params string[] lines) { foreach (var l in lines) Add(l); }
-        public static ScriptedInput FromFile(string path) => new ScriptedInput(File.ReadAllLines(path));
-        public bool IsEmpty => answers.Count == 0;
-        public void Add(string line) { if (!line.TrimStart().StartsWith("#")) answers.AddLast(line.Trim()); }
-        internal void Push(IEnumerable<string> first) { foreach (var s in first.Reverse()) answers.AddFirst(s); }
 
-        /// <summary>The next answer; null for a cancel (or no answer left).</summary>
-        internal string Next(string kind, string prompt)
+        /// <summary>The next answer of the given kinds from the CAD script; null for a cancel.</summary>
+        internal static CadAnswer Next(string prompt, params string[] kinds)
         {
-            string s = null;
-            if (answers.Count > 0) { s = answers.First.Value; answers.RemoveFirst(); }
-            if (s != null && s.Equals("cancel", StringComparison.OrdinalIgnoreCase)) s = null;
-            Host.Log("  " + kind + " " + (prompt ?? "").Replace("\n", "").Trim() + " <- " + (s ?? "(cancel)"));
-            return s;
+            var a = CadScript.Current.Next((prompt ?? "").Replace("\n", "").Trim(), kinds);
+            Host.Log("  " + (prompt ?? "").Replace("\n", "").Trim() + " <- " + a.Keyword + " " + a.Argument);
+            return a.Cancelled ? null : a;
         }
+
+        internal static Entity ById(Database db, string arg) =>
+            long.TryParse(arg.TrimStart('#'), NumberStyles.Integer, CultureInfo.InvariantCulture, out long h) ? db.GetObjectId(false, new Handle(h), 0).Obj as Entity : null;
+
+        internal static Point3d Point(string s) { var c = CadPoint.Parse(s.Trim()); return new Point3d(c.X, c.Y, c.Z); }
 
         public static bool TryPoint(string s, out Point3d p)
         {
@@ -80,18 +78,17 @@ namespace Autodesk.AutoCAD
             return c;
         }
 
-        internal static List<ObjectId> Select(Editor ed, string s, SelectionFilter f)
+        internal static List<ObjectId> Select(Editor ed, CadAnswer ans, SelectionFilter f)
         {
-            var w = s.Split(new[] { ' ' }, StringSplitOptions.RemoveEmptyEntries);
-            if (w.Length == 0) return new List<ObjectId>();
-            var kw = w[0].ToLowerInvariant();
-            if ((kw == "window" || kw == "crossing") && w.Length == 3 && TryPoint(w[1], out var a) && TryPoint(w[2], out var b)) return ed.Window(a, b, kw == "crossing", f);
+            var w = ans.Argument.Split(new[] { ' ' }, StringSplitOptions.RemoveEmptyEntries);
+            var kw = ans.Keyword;
+            if ((kw == "window" || kw == "crossing") && w.Length == 2 && TryPoint(w[0], out var a) && TryPoint(w[1], out var b)) return ed.Window(a, b, kw == "crossing", f);
             if (kw == "all") return ed.All(f);
-            if (kw == "last") { var l = ed.All(null).LastOrDefault(); return l.IsNull || (f != null && !f.Matches((Entity)l.GetObject(OpenMode.ForRead))) ? new List<ObjectId>() : new List<ObjectId> { l }; }
-            var ids = new List<ObjectId>();
-            foreach (var pick in s.Split(';'))
-                if (TryPoint(pick.Trim(), out var p) && ed.Pick(p) is Entity e && (f == null || f.Matches(e)) && !ids.Contains(e.ObjectId)) ids.Add(e.ObjectId);
-            return ids;
+            IEnumerable<Entity> found;
+            if (kw == "last") found = ed.All(null).Select(i => (Entity)i.Obj).Reverse().Take(1);
+            else if (kw == "pick") found = new[] { ed.Picked(ans.Argument) };
+            else found = w.Select(x => ById(ed.Document.Database, x));
+            return found.Where(e => e != null && !e.IsErased && (f == null || f.Matches(e))).Select(e => e.ObjectId).Distinct().ToList();
         }
     }
 }

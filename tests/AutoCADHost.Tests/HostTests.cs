@@ -80,13 +80,13 @@ public class HostTests
     {
         Host.New();
         Host.Load(typeof(TestPlugin).Assembly);
-        Host.Input = new ScriptedInput(script);
+        CadCore.CadScript.Current = CadCore.CadScript.Parse(string.Join("\n", script));
     }
 
     [Fact]
     public void CommandDrawsLineWithXDataAndDumpShowsIt()
     {
-        Start("0,0", "1000,0");
+        Start("point 0,0", "point 1000,0");
         Host.Run("_XLINE1 ");
         var dump = Host.Dump();
         Assert.Contains("LINE", dump);
@@ -97,7 +97,7 @@ public class HostTests
     [Fact]
     public void FilteredSelectionKeepsOnlyTaggedEntities()
     {
-        Start("0,0", "1000,0", "0,500", "1000,500", "window -10,-10 2000,2000");
+        Start("point 0,0", "point 1000,0", "point 0,500", "point 1000,500", "window -10,-10 2000,2000");
         Host.Run("XLINE1");
         Host.Document.Database.ModelSpace.AppendEntity(new Line(new Point3d(0, 800, 0), new Point3d(900, 800, 0)));
         Host.Run("XLINE1");
@@ -108,7 +108,7 @@ public class HostTests
     [Fact]
     public void JigDragUsesQueuedPointAndCancelStopsIt()
     {
-        Start("300,400", "cancel");
+        Start("point 300,400", "cancel");
         Host.Run("XJIG");
         Host.Run("XJIG");
         var pls = Host.Document.Database.ModelSpace.Cast<ObjectId>().Select(i => i.GetObject(OpenMode.ForRead)).OfType<Polyline>().ToList();
