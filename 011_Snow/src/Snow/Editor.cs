@@ -12,7 +12,6 @@ namespace Snow
         Normal = OK,
         /// <summary>a typed distance along the direction from the base point</summary>
         Keyword,
-        /// <summary>typed absolute coordinates "x,y"</summary>
         Absolutize,
         Cancel
     }

@@ -96,28 +96,32 @@ namespace Snow
                 docMove(Doc, p);
         }
 
-        public override void LMouseDown(Point pt)
+        /// <summary>The answer also moves the preview there, as the mouse would.</summary>
+        void Answer(Point3d p, PromptStatus s)
         {
-            pr.Value = Doc.FindPoint();
-            Finish(PromptStatus.OK);
+            pr.Value = p;
+            if (entityMove != null && entity != null)
+                entityMove(entity, p);
+            Finish(s);
         }
 
-        /// <summary>"x,y" is an absolute point; a number is a distance from the base point toward the mouse.</summary>
+        public override void LMouseDown(Point pt)
+        {
+            Answer(Doc.FindPoint(), PromptStatus.OK);
+        }
+
+        /// <summary>"x,y" is a point (OK); a number is a distance from the base point toward the mouse (Keyword).</summary>
         public override void InputString(string txt)
         {
             string[] xy = txt.Split(',', '，');
             double x, y;
             if (xy.Length == 2 && double.TryParse(xy[0], NumberStyles.Float, CultureInfo.InvariantCulture, out x)
                 && double.TryParse(xy[1], NumberStyles.Float, CultureInfo.InvariantCulture, out y))
-            {
-                pr.Value = new Point3d(x, y, 0);
-                Finish(PromptStatus.Absolutize);
-            }
+                Answer(new Point3d(x, y, 0), PromptStatus.OK);
             else if (Doc.BeginPoint() != null || hasBase)
             {
                 Point3d b = Doc.BeginPoint() != null ? Doc.BeginPoint().getPoint() : basePoint;
-                pr.Value = b + (Doc.FindPoint() - b).Normal() * SnowTool.Val(txt);
-                Finish(PromptStatus.Keyword);
+                Answer(b + (Doc.FindPoint() - b).Normal() * SnowTool.Val(txt), PromptStatus.Keyword);
             }
         }
     }

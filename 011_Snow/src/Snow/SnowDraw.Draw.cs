@@ -6,6 +6,8 @@ using System.Drawing.Imaging;
 using System.Runtime.CompilerServices;
 using System.Windows.Forms;
 
+[assembly: InternalsVisibleTo("Snow.Tests")]
+
 namespace Snow
 {
     /// <summary>

@@ -222,6 +222,8 @@ namespace Snow
         }
         public void Commit()
         {
+            if (ShowEntityS == null)
+                return;
             Proj();
             SetShowEntityS_Thread_Stop();
             ThreadPool.QueueUserWorkItem(new WaitCallback(this.Commit2));
