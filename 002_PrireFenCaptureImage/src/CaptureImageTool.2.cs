@@ -22,9 +22,9 @@ namespace PrireFen.CaptureImage
                 ControlStyles.UserPaint, true);
 
             //隐藏绘图工具栏、颜色选择和文字录入
-            this.XgMcYP58w2.Visible = false;
-            this.Tj7cZ8hkbi.Visible = false;
-            this.oTmcda4Jvi.Visible = false;
+            this.toolImageView.Visible = false;
+            this.toolColorSelector.Visible = false;
+            this.toolInputBox.Visible = false;
 
             this.DoubleBuffered = true;
             this.ShowInTaskbar = false;
@@ -53,19 +53,19 @@ namespace PrireFen.CaptureImage
             catch { }
             this.Cursor = this.SelectCursor;
 
-            this.mmVceH8VUk.Renderer = new ToolStripRendererEx();
+            this.contextMenuStrip1.Renderer = new ToolStripRendererEx();
 
             //录入文字
-            this.oTmcda4Jvi.TextChanged += new EventHandler(this.TextControl_TextChanged);
+            this.toolInputBox.TextChanged += new EventHandler(this.TextControl_TextChanged);
             //改变图像的颜色
-            this.Tj7cZ8hkbi.ColorChanged += new EventHandler(CurrColor_ColorChanged);
+            this.toolColorSelector.ColorChanged += new EventHandler(CurrColor_ColorChanged);
 
             //绘图的工具栏
-            this.XgMcYP58w2.FinishClick += new EventHandler(FinishOperate);
-            this.XgMcYP58w2.CancelClick += new EventHandler(CancelOperate);
-            this.XgMcYP58w2.CopyClick += new EventHandler(CopyOperate);
-            this.XgMcYP58w2.UndoClick += new EventHandler(UndoOperate);
-            this.XgMcYP58w2.BeforeDrawChanged += new EventHandler(this.DrawPanelControl_BeforeDrawChanged);
+            this.toolImageView.FinishClick += new EventHandler(FinishOperate);
+            this.toolImageView.CancelClick += new EventHandler(CancelOperate);
+            this.toolImageView.CopyClick += new EventHandler(CopyOperate);
+            this.toolImageView.UndoClick += new EventHandler(UndoOperate);
+            this.toolImageView.BeforeDrawChanged += new EventHandler(this.DrawPanelControl_BeforeDrawChanged);
 
             //菜单设置
             this.V9Rc52WHKi.Click += new EventHandler(FinishOperate);
@@ -125,7 +125,7 @@ namespace PrireFen.CaptureImage
         private Rectangle GetCurRectangle(Point addPoint)
         {
             //获取鼠标移动到的点的坐标
-            this.emBcPZxeXS = GetRectangle(this.E94cv4Xbmy.X, this.E94cv4Xbmy.Y, addPoint.X, addPoint.Y);
+            this.emBcPZxeXS = GetRectangle(this.start.X, this.start.Y, addPoint.X, addPoint.Y);
 
             //设置名称选择的面积，坐标选择面积的宽和高
             return NormalRectangle(this.emBcPZxeXS);
@@ -139,7 +139,7 @@ namespace PrireFen.CaptureImage
             Rectangle rb;
 
             //获取当前选择区域
-            rb = GetCurRectangle();
+            rb = GetSelectImageRect();
             //设置当前边框的坐标点方向和位置
             int left = rb.Left, top = rb.Top;
             //获取中心的X，Y
@@ -198,7 +198,7 @@ namespace PrireFen.CaptureImage
             //不在调整点上时，判断是否位于选择区域内
             if (this.RectanglePointArea() == RectPanCornerDirect.None)
             {
-                Rectangle rectSelect = GetCurRectangle();
+                Rectangle rectSelect = GetSelectImageRect();
                 if (rectSelect.Contains(mousePoint))
                 {
                     this.InitSelectRectanglePonit(RectPanCornerDirect.Move);
@@ -252,7 +252,7 @@ namespace PrireFen.CaptureImage
                 case RectPanCornerDirect.Move:
                     // The offset is the change since the previous mouse event, not since the
                     // press. From (100,100) to (105,98) the selection moves by (5,-2).
-                    rect.Offset(curPoint.X - this.E94cv4Xbmy.X, curPoint.Y - this.E94cv4Xbmy.Y);
+                    rect.Offset(curPoint.X - this.start.X, curPoint.Y - this.start.Y);
                     isMove = true;
                     break;
                 //上中，调整上边
@@ -305,7 +305,7 @@ namespace PrireFen.CaptureImage
                 rect.Height = bottom - top;
             }
             //记录本次鼠标位置
-            this.E94cv4Xbmy = curPoint;
+            this.start = curPoint;
             this.emBcPZxeXS = rect;
             //设置选区的区域
             this.UpdateSelectRectangle(this.NormalRectangle(rect));
@@ -343,14 +343,14 @@ namespace PrireFen.CaptureImage
             this.InitSelectRectanglePonit(RectPanCornerDirect.None);
             this.ClearDrawState();
             //正在录入文字时先结束录入
-            if (this.oTmcda4Jvi.Visible)
+            if (this.toolInputBox.Visible)
             {
                 // Any text being typed is ended before the shapes are cleared.
                 this.EndTextInput();
             }
             // The shapes list is cleared as the last data step, so nothing drawn in the old
             // selection survives the reset.
-            this.GetShapes().Clear();
+            this.GetOperationManager().Clear();
             //重绘
             this.Invalidate();
         }

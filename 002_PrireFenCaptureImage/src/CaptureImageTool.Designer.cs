@@ -83,7 +83,7 @@ namespace PrireFen.CaptureImage {
                 return;
             }
 
-            Rectangle textRect = NormalizeRectangle(Rectangle.FromLTRB(start.X, start.Y, end.X, end.Y));
+            Rectangle textRect = NormalRectangle(Rectangle.FromLTRB(start.X, start.Y, end.X, end.Y));
             textRect.Inflate(-1, -1);
 
             toolInputBox.Bounds = textRect;
@@ -112,13 +112,13 @@ namespace PrireFen.CaptureImage {
                     GetOperationManager().AddOperation(
                         DrawToolType.Rectangle,
                         color,
-                        (object)NormalizeRectangle(Rectangle.FromLTRB(start.X, start.Y, point.X, point.Y)));
+                        (object)NormalRectangle(Rectangle.FromLTRB(start.X, start.Y, point.X, point.Y)));
                     break;
                 case DrawStyle.Ellipse:
                     GetOperationManager().AddOperation(
                         DrawToolType.Ellipse,
                         color,
-                        (object)NormalizeRectangle(Rectangle.FromLTRB(start.X, start.Y, point.X, point.Y)));
+                        (object)NormalRectangle(Rectangle.FromLTRB(start.X, start.Y, point.X, point.Y)));
                     break;
                 case DrawStyle.Arrow:
                     Point[] points = new Point[2];
@@ -128,7 +128,7 @@ namespace PrireFen.CaptureImage {
                     break;
                 case DrawStyle.Text:
                     ShowTextBox();
-                    Rectangle textRect = NormalizeRectangle(Rectangle.FromLTRB(start.X, start.Y, point.X, point.Y));
+                    Rectangle textRect = NormalRectangle(Rectangle.FromLTRB(start.X, start.Y, point.X, point.Y));
                     TextSubItem textItem = new TextSubItem(string.Empty, this.Font, textRect);
                     GetOperationManager().AddOperation(DrawToolType.Text, color, textItem);
                     break;

@@ -30,21 +30,21 @@ namespace PrireFen.CaptureImage {
                 // Until an area exists, dragging redefines the selection from the drag start to
                 // the current point.
                 if (!this.VJUwr3oO6S()) {
-                    this.q2ewzOQ7tT(this.ut3wepMwxY(e.Location));
+                    this.UpdateSelectRectangle(this.GetCurRectangle(e.Location));
                 }
-                else if (this.sqBcakI3yY() == DrawStyle.None) {
+                else if (this.GetDrawStyle() == DrawStyle.None) {
                     // With no drawing tool chosen, movement resizes the selection only when a grip
                     // was grabbed at mouse down.
-                    if (this.JgKcwn2hGS() != SizableAnchors.None) {
-                        this.gVtwyTtBMp(e.Location);
+                    if (this.RectanglePointArea() != RectPanCornerDirect.None) {
+                        this.Rectangle_move_change(e.Location);
                     }
                 }
                 else {
-                    this.mOac2WV4KW = e.Location;
-                    if (this.sqBcakI3yY() == DrawStyle.Line) {
+                    this.end = e.Location;
+                    if (this.GetDrawStyle() == DrawStyle.Line) {
                         // Line style records every intermediate point so the stroke follows the
                         // pointer path, not a straight segment.
-                        this.YmgcFrcu5P().Add(this.mOac2WV4KW);
+                        this.GetLinePoints().Add(this.end);
                     }
                     this.Invalidate();
                 }
@@ -53,15 +53,15 @@ namespace PrireFen.CaptureImage {
                 if (!this.VJUwr3oO6S()) {
                     this.lRYcN2Vm9o.SetToolTip(this, hGIc1EeTrE);
                 }
-                else if (this.sqBcakI3yY() == DrawStyle.None) {
+                else if (this.GetDrawStyle() == DrawStyle.None) {
                     // Grip cursors are offered only while nothing has been drawn, so existing
                     // drawings cannot be shifted by a resize.
-                    if (this.g7qcoEewcM().Count == 0) {
-                        this.UU1wC3mk1k(e.Location);
+                    if (this.GetOperationManager().Count == 0) {
+                        this.ChangeCursor(e.Location);
                     }
                 }
                 else {
-                    Rectangle selectRect = this.P3uwbnp69t();
+                    Rectangle selectRect = this.GetSelectImageRect();
                     if (selectRect.Contains(e.Location)) {
                         this.Cursor = this.DrawCursor;
                     }
@@ -84,40 +84,40 @@ namespace PrireFen.CaptureImage {
                 {
                     // The final mouse-up point completes the rectangle; a click without movement
                     // yields an empty area and leaves selection mode.
-                    this.q2ewzOQ7tT(this.ut3wepMwxY(e.Location));
-                    Rectangle selectRect = this.P3uwbnp69t();
+                    this.UpdateSelectRectangle(this.GetCurRectangle(e.Location));
+                    Rectangle selectRect = this.GetSelectImageRect();
                     if (!selectRect.IsEmpty)
                     {
-                        this.Eh4wQhnwOx(true);
-                        this.hlrwHMtNgw();
+                        this.SetToolsVisible(true);
+                        this.SetDrawToolsLocation();
                     }
                 }
                 else
                 {
-                    this.mOac2WV4KW = e.Location;
+                    this.end = e.Location;
                     this.Invalidate();
-                    if (this.sqBcakI3yY() == DrawStyle.None)
+                    if (this.GetDrawStyle() == DrawStyle.None)
                     {
-                        if (this.JgKcwn2hGS() != SizableAnchors.None)
+                        if (this.RectanglePointArea() != RectPanCornerDirect.None)
                         {
                             // The resized rectangle becomes the new reference for later resizes
                             // before the grip anchor is cleared.
-                            this.emBcPZxeXS = this.P3uwbnp69t();
-                            this.hlrwHMtNgw();
-                            this.XxPccUbpWE(SizableAnchors.None);
+                            this.emBcPZxeXS = this.GetSelectImageRect();
+                            this.SetDrawToolsLocation();
+                            this.InitSelectRectanglePonit(RectPanCornerDirect.None);
                         }
                     }
                     else
                     {
                         // Drawing ends on release; the stroke is committed at the release point.
-                        this.E9Nwso8nmK(true);
-                        this.OifwE55UAx(e.Location);
+                        this.SetCursorClip(true);
+                        this.AddDrawOperation(e.Location);
                     }
                 }
                 // Reset after every left release so the next move is treated as hovering until a
                 // new press.
                 this.T8tcIQyNxa = false;
-                this.E94cv4Xbmy = Point.Empty;
+                this.start = Point.Empty;
             }
             else if (e.Button == MouseButtons.Right)
             {
@@ -128,17 +128,17 @@ namespace PrireFen.CaptureImage {
                 }
                 else
                 {
-                    Rectangle selectRect = this.P3uwbnp69t();
+                    Rectangle selectRect = this.GetSelectImageRect();
                     if (!selectRect.Contains(e.Location))
                     {
                         // Right click outside an existing selection discards it instead of
                         // closing.
-                        this.cPjwg26WTr();
+                        this.ResetCapture();
                     }
                     else
                     {
-                        this.mmVceH8VUk.Show(this, e.Location);
-                        this.r4Kciywa5W = true;
+                        this.contextMenuStrip1.Show(this, e.Location);
+                        this.shiftPress = true;
                     }
                 }
             }
@@ -150,7 +150,7 @@ namespace PrireFen.CaptureImage {
         /// <param name="e">MouseEventArgs</param>
         protected override void OnMouseDoubleClick(MouseEventArgs e) {
             base.OnMouseDoubleClick(e);
-            Rectangle selectRect = this.P3uwbnp69t();
+            Rectangle selectRect = this.GetSelectImageRect();
             // Computed once so both buttons test the same rectangle.
             bool inside = selectRect.Contains(e.Location);
             if (e.Button == MouseButtons.Left)
@@ -181,16 +181,16 @@ namespace PrireFen.CaptureImage {
             Graphics graphics = e.Graphics;
             // Only the selected part of the frozen screenshot is painted at full brightness;
             // source and destination rectangles match, so no scaling occurs.
-            graphics.DrawImage(this.BkScGiSCkA, this.P3uwbnp69t(), this.P3uwbnp69t(), GraphicsUnit.Pixel);
+            graphics.DrawImage(this.BkScGiSCkA, this.GetSelectImageRect(), this.GetSelectImageRect(), GraphicsUnit.Pixel);
             graphics.SmoothingMode = SmoothingMode.AntiAlias;
-            Rectangle selectRect = this.P3uwbnp69t();
+            Rectangle selectRect = this.GetSelectImageRect();
             // Nothing else is drawn for a degenerate area, so size text and grips never appear for
             // a zero-width or zero-height selection.
             if (selectRect.Width == 0 || selectRect.Height == 0)
                 return;
             CaptureImageToolColorTable colorTable = this.ColorTable;
             // The size label shows only while dragging a new area or resizing, not while drawing.
-            if (this.T8tcIQyNxa && (!this.VJUwr3oO6S() || this.JgKcwn2hGS() != SizableAnchors.None))
+            if (this.T8tcIQyNxa && (!this.VJUwr3oO6S() || this.RectanglePointArea() != RectPanCornerDirect.None))
             {
                 // Alpha 0 makes this fill fully transparent, leaving the screenshot unchanged
                 // underneath.
@@ -208,7 +208,7 @@ namespace PrireFen.CaptureImage {
                 graphics.DrawRectangle(borderPen, selectRect);
                 SolidBrush gripBrush = new SolidBrush(colorTable.BackColorPressed);
                 try {
-                    foreach (Rectangle gripRect in this.DFwcTSDRlZ().Values) {
+                    foreach (Rectangle gripRect in this.GetSizablePoints().Values) {
                         graphics.FillRectangle(gripBrush, gripRect);
                     }
                 }
@@ -221,8 +221,8 @@ namespace PrireFen.CaptureImage {
             }
             // Saved drawings are painted after the border and grips, so they lie over them.
             this.aMDw8jB6dT(graphics);
-            if (this.sqBcakI3yY() != DrawStyle.None) {
-                this.JeRwB40SZi(graphics, this.mOac2WV4KW);
+            if (this.GetDrawStyle() != DrawStyle.None) {
+                this.JeRwB40SZi(graphics, this.end);
             }
         }
 
