@@ -6,6 +6,7 @@ using System.Threading.Tasks;
 using Earth.Book;
 using Earth.COM.CAD;
 using Earth.Arith;
+using Snow;
 using Xunit;
 
 namespace Earth.Tests
@@ -17,25 +18,31 @@ namespace Earth.Tests
         {
             var reader = new BarDraw.OutDataReader();
             var got = Task.Run(() => reader.ReceiveOne());
+            var bar = new Steel2D("4C12", new[] { new Point2d(0, 0), new Point2d(3000, 0), new Point2d(3000, 2000) });
+            bar.AddJoin(68, 400, 1000);
             var b = new BookOutput();
             b.Name = "KL1";
             b.Start();
-            b.SLJBZJ = "4C12";
-            b.AddLength(3000, 0);
-            b.AddPoint(10, 10, 0);
-            b.AddPoint(10, 3010, 0);
+            bar.GetBook(b);
+            b.End();
+            b.Start();
+            new Steel2D("2C25", new[] { new Point2d(0, 0), new Point2d(0, 1500) }).GetBook(b);
             b.End();
             b.SendOut();
             Assert.True(got.Wait(10000));
             var list = (List<object>)got.Result;
             Assert.Equal("Earth.BookOutput2.0", list[0]);
             var row = (Hashtable)list[1];
-            Assert.Equal("KL1", row["构件名称"]);
-            Assert.Equal("C12", row["级别直径"]);
-            Assert.Equal("4", row["数量"]);
-            Assert.Equal(new[] { "3000" }, row["Lengths"]);
-            // normalised: main axis along X, from the origin
-            Assert.Equal(new double[] { 0, 0, 0, 3000, 0, 0 }, ((double[])row["Points"]).Select(v => Math.Round(v, 6)));
+            Assert.Equal(new object[] { "KL1", "C12", "4" }, new[] { row["构件名称"], row["级别直径"], row["数量"] });
+            // pieces carry half of the 400 lap on either side of it
+            Assert.Equal(new[] { "1200", "2200", "2000" }, row["Lengths"]);
+            Assert.Equal(new[] { "", "搭接", "", "" }, row["Jtous"]);
+            Assert.Equal(new[] { 0, 400, 0, 0 }, row["Jlens"]);
+            // normalised: from the origin, main axis along X, Y flipped
+            Assert.Equal(new double[] { 0, 0, 0, 1000, 0, 0, 3000, 0, 0, 3000, -2000, 0 }, ((double[])row["Points"]).Select(v => Math.Round(v, 6)));
+            // a straight bar goes as a shape code and its length
+            row = (Hashtable)list[2];
+            Assert.Equal(new object[] { "7530", new[] { "1500" } }, new[] { row["BH"], row["Lengths"] });
         }
 
         [Fact]
