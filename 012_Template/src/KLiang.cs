@@ -2,7 +2,6 @@ using System;
 using System.Collections.Generic;
 using System.Linq;
 using System.Windows.Forms;
-using Cloud.SnowEx;
 namespace Template
 {
     public class KLiang

@@ -244,7 +244,7 @@ namespace Template
             return lbs;
         }
         public EBian() { }
-        public EBian(SegmentLine2d l, double sy, double ey, int u, bool f)
+        public EBian(SegmentLine2d l, double sy, double ey, int u, bool f = true)
         {
             Sp = l.StartPoint;
             Ep = l.EndPoint;
@@ -257,7 +257,7 @@ namespace Template
             // derived in YunSuan.
             YS = new YunSuan(N * (Ep - Sp), Math.Abs(EY - SY), u, f);
         }
-        public EBian(Point2d sp, Point2d ep, double sy, double ey, int u, bool f)
+        public EBian(Point2d sp, Point2d ep, double sy, double ey, int u = 0, bool f = true)
         {
             Sp = sp;
             Ep = ep;
@@ -637,7 +637,7 @@ namespace Template
             return Math.Round(value * 0.001, MiJiWeiShu);
         }
 
-        public YunSuan(double _w, double _h, int u, bool f)
+        public YunSuan(double _w, double _h, int u = 0, bool f = true)
         {
             w = _w;
             h = _h;

@@ -1,7 +1,6 @@
 using System;
 using System.Collections.Generic;
 using Snow;
-using Snow.Drawing;
 
 namespace Template
 {

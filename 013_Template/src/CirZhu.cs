@@ -6,7 +6,6 @@ using System.Windows.Forms;
 using System.Collections.Generic;
 
 using Snow;
-using Snow.Drawing;
 using System.ComponentModel;
 
 namespace Template
@@ -30,7 +29,7 @@ namespace Template
 		/// Only set by the ZhuStu constructor or ReadFiele. With the parameterless constructor it
 		/// stays null, and MPt, Radius and the grips all throw until a file is read.
 		/// </summary>
-		private ZhuStu Cir = null;
+		private ZhuStu Cir;
 
 		[Browsable(false)]
 		//中心点
@@ -98,14 +97,14 @@ namespace Template
 		{
 			// The fill is drawn in XOR mode. The border is drawn in implied mode only when IsPrint
 			// is set.
-			e.SetMode(DrawMode.XOR);
+			e.SetMode(Geometry.DrawMode.XOR);
 			e.FillPolyline(PS);
 
 			e.EditText(new object[] { "BH", BianHao });
 
 			if (IsPrint)
 			{
-				e.SetMode(DrawMode.IMPLIED);
+				e.SetMode(Geometry.DrawMode.IMPLIED);
 				e.DrawPolyline(PS, 2, true);
 			}
 

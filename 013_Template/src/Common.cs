@@ -1,4 +1,3 @@
-using MBTable;
 using Snow;
 using System.Windows.Forms;
 

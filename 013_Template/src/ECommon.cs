@@ -151,11 +151,16 @@ namespace Template
             return (int)DelGeWei(Num ,1);
         }
 
+        public static int _1(this double Num)
+        {
+            return To1u(Num);
+        }
+
         /// <summary>
         /// 删除点阵中相同的点
         /// </summary>
         /// <param name="Pts"></param>
-        public static void DelSamePt(List<Point2d> Pts)
+        public static void DelSamePt(this List<Point2d> Pts)
         {
             if (Pts == null || Pts.Count < 2)
                 return;

@@ -3,7 +3,6 @@ using System.Collections.Generic;
 using System.Linq;
 using System.Data;
 using Snow;
-using Snow.Colors;
 using ThSnowIOMain = Snow;
 using CLRObject = System.Object;
 using DbEntity = Snow.Entity;

@@ -4,7 +4,6 @@ using System.Linq;
 using System.Collections.Generic;
 
 using Snow;
-using Snow.Drawing;
 
 namespace Template
 {

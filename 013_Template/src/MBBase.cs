@@ -3,10 +3,7 @@ using System.Collections.Generic;
 using System.ComponentModel;
 using System.Linq;
 using Snow;
-using Snow.Entities;
-using ICSharpCode.SharpZipLib.Checksums;
 using System.Xml.Linq;
-using MBtable;
 
 
 

@@ -6,7 +6,6 @@ using System.Linq;
 using ICSharpCode.SharpZipLib.Zip;
 using Snow;
 using System.Data;
-using Cloud;
 using System.Windows.Forms;
 using System.Drawing;
 

@@ -11,11 +11,9 @@ using System.Windows.Forms;
 using Snow;
 using System.Xml.Linq;
 using System.Data.OleDb;
-using System.Windows;
 using System.IO.Compression;
 using ICSharpCode.SharpZipLib.Zip;
 using System.Web;
-using Cloud;
 
 namespace Template
 {

@@ -14,6 +14,7 @@ namespace Template
         {
             Application.EnableVisualStyles();
             Application.SetCompatibleTextRenderingDefault(false);
+            Application.Run(new Host(typeof(Program).Assembly));
         }
     }
 }

@@ -1,4 +1,3 @@
-using MBtable;
 using Snow;
 using System;
 using System.Collections.Generic;
