@@ -79,6 +79,34 @@ namespace Template.Tests
             if (Running) throw new InvalidOperationException(cmd + " still waits");
         }
 
+        /// <summary>Answers the next modal form that fill accepts, from a timer tick of its loop.</summary>
+        public static void Answer(Func<Form, bool> fill)
+        {
+            System.Windows.Forms.Timer timer = new System.Windows.Forms.Timer { Interval = 50 };
+            timer.Tick += (s, e) =>
+            {
+                Form f = Application.OpenForms.Cast<Form>().FirstOrDefault(x => x.Modal && fill(x));
+                if (f == null) return;
+                timer.Dispose();
+                f.DialogResult = DialogResult.OK;
+            };
+            timer.Start();
+        }
+
+        public void Line(string layer, double x1, double y1, double x2, double y2)
+        {
+            Draw.AddEntity(new DbLine(new Point3d(x1, y1, 0), new Point3d(x2, y2, 0)) { Layer = layer });
+        }
+
+        /// <summary>A 400x400 column, a 4 m beam of 300 into its face and a 4.4 x 3 m slab.</summary>
+        public void Layout()
+        {
+            Run("MB_SBZhuD_Fun", "0,0", "400,0", "400,400", "0,400", "end", "end");
+            Run("MB_SBLiangD_Fun", "end", "400,50", "4400,50", "4400,350", "400,350", "end", "end");
+            Run("MB_SBBanD_Fun", "0,0", "4400,0", "4400,3000", "0,3000", "end", "end");
+            Run("MB_SBCalc_Fun", "box -100,-100 5000,3100", "end");
+        }
+
         public T[] All<T>() where T : Entity
         {
             return Draw.ToList().OfType<T>().ToArray();
