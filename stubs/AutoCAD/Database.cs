@@ -213,9 +213,21 @@ namespace Autodesk.AutoCAD.DatabaseServices
                 return Order.ObjectId;
             }
         }
-        public IEnumerator<ObjectId> GetEnumerator() => Entities.Where(e => !e.IsErased).Select(e => e.ObjectId).ToList().GetEnumerator();
+        public BlockTableRecordEnumerator GetEnumerator() => new BlockTableRecordEnumerator(Entities.Where(e => !e.IsErased).Select(e => e.ObjectId).ToList());
+        IEnumerator<ObjectId> IEnumerable<ObjectId>.GetEnumerator() => GetEnumerator();
         IEnumerator IEnumerable.GetEnumerator() => GetEnumerator();
         internal override DBObject Snapshot() { var s = (BlockTableRecord)base.Snapshot(); s.Entities = new List<Entity>(Entities); return s; }
+    }
+
+    public sealed class BlockTableRecordEnumerator : IEnumerator<ObjectId>
+    {
+        readonly List<ObjectId> ids; int i = -1;
+        internal BlockTableRecordEnumerator(List<ObjectId> l) { ids = l; }
+        public ObjectId Current => ids[i];
+        object IEnumerator.Current => Current;
+        public bool MoveNext() => ++i < ids.Count;
+        public void Reset() => i = -1;
+        public void Dispose() { }
     }
 
     /// <summary>Draw order of a block: MoveToBottom puts the entities first in the record's list.</summary>

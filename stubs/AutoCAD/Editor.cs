@@ -199,6 +199,7 @@ namespace Autodesk.AutoCAD.EditorInput
         public void WriteMessage(string message) => Host.Log(message.Replace("\n", " ").Trim());
         public void WriteMessage(string format, params object[] args) => WriteMessage(string.Format(format, args));
         public void Regen() => Host.Log("regen");
+        public void DrawVector(Point3d from, Point3d to, int color, bool highlighted) => Host.Log("  vector " + from + " " + to + " color " + color);
         public void UpdateScreen() { }
 
         public PromptPointResult GetPoint(string message) => GetPoint(new PromptPointOptions(message));

@@ -218,6 +218,22 @@ namespace Autodesk.AutoCAD.DatabaseServices
         internal string Widths => string.Join(" ", Vs.Select(v => Point2d.Fmt(v.Sw) + "/" + Point2d.Fmt(v.Ew)));
     }
 
+    /// <summary>Old-style 2D polyline: its vertices are objects of their own.</summary>
+    public class Polyline2d : Curve, IEnumerable<ObjectId>
+    {
+        internal List<Vertex2d> Vertices = new List<Vertex2d>();
+        public Point3d VertexPosition(Vertex2d v) => v.Position;
+        public IEnumerator<ObjectId> GetEnumerator() => Vertices.Select(v => v.ObjectId).ToList().GetEnumerator();
+        IEnumerator IEnumerable.GetEnumerator() => GetEnumerator();
+        internal override IEnumerable<Point3d> Points => Vertices.Select(v => v.Position);
+        internal override void Transform(Matrix3d m) { foreach (var v in Vertices) v.Position = m.Apply(v.Position); }
+    }
+
+    public class Vertex2d : Entity
+    {
+        public Point3d Position { get; set; }
+    }
+
     public class DBText : Entity
     {
         public string TextString { get; set; } = "";

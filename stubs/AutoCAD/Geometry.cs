@@ -247,6 +247,8 @@ namespace Autodesk.AutoCAD.Geometry
     {
         internal Point2d P1, P2;
         internal virtual bool Bounded => false;
+        public Point2d StartPoint => P1;
+        public Point2d EndPoint => P2;
         public Point2d PointOnLine => P1;
         public Vector2d Direction => (P2 - P1).GetNormal();
         public bool IsParallelTo(LinearEntity2d l) => Direction.IsParallelTo(l.Direction);
@@ -294,8 +296,6 @@ namespace Autodesk.AutoCAD.Geometry
         internal override bool Bounded => true;
         public LineSegment2d() { }
         public LineSegment2d(Point2d a, Point2d b) { P1 = a; P2 = b; }
-        public Point2d StartPoint => P1;
-        public Point2d EndPoint => P2;
         public double Length => P1.GetDistanceTo(P2);
         public Point2d MidPoint => new Point2d((P1.X + P2.X) / 2, (P1.Y + P2.Y) / 2);
     }

@@ -53,8 +53,9 @@ namespace Autodesk.AutoCAD.GraphicsInterface
         public FontDescriptor(string typeFace, bool bold, bool italic, int charset, int pitchAndFamily) { TypeFace = typeFace; Bold = bold; Italic = italic; }
     }
 
-    public class TextStyle
+    public class TextStyle : IDisposable
     {
+        public void Dispose() { }
         public double TextSize { get; set; } = 1;
         public double XScale { get; set; } = 1;
         public string FileName { get; set; } = "";
