@@ -299,3 +299,51 @@ Partial Public Class NumEval
         Return Eval(Express, Values.Select(Function(v) CStr(v)).ToArray)
     End Function
 End Class
+
+Partial Public Class 平板计算
+    ''' <summary>The slab's bar labels from its spec: X first, Y second (X when there is none).</summary>
+    Private Shared Sub SetLabels()
+        Dim s As String = 板属性.规格间距
+        DJ_Xjj = New OddsBet(s, True)
+        DJ_Yjj = New OddsBet(s, False)
+        If DJ_Yjj.Rate = 0 Then DJ_Yjj = DJ_Xjj
+        GjLabel = DJ_Xjj
+    End Sub
+
+    <Autodesk.AutoCAD.Runtime.CommandMethod("GangJingToolPinBanBuJingA")>
+    Public Shared Sub PinBanBuJingA()
+        SetLabels()
+        Do While 底筋()
+        Loop
+    End Sub
+    <Autodesk.AutoCAD.Runtime.CommandMethod("GangJingToolPinBanBuJingA2")>
+    Public Shared Sub PinBanBuJingA2()
+        SetLabels()
+        Do While 底筋单向(False)
+        Loop
+    End Sub
+    <Autodesk.AutoCAD.Runtime.CommandMethod("GangJingToolPinBanBuJingB")>
+    Public Shared Sub PinBanBuJingB()
+        SetLabels()
+        Do While 盖筋(False)
+        Loop
+    End Sub
+    <Autodesk.AutoCAD.Runtime.CommandMethod("GangJingToolPinBanBuJingB2")>
+    Public Shared Sub PinBanBuJingB2()
+        SetLabels()
+        Do While 盖筋(True)
+        Loop
+    End Sub
+    <Autodesk.AutoCAD.Runtime.CommandMethod("GangJingToolPinBanBuJingB3")>
+    Public Shared Sub PinBanBuJingB3()
+        SetLabels()
+        Do While 盖筋2()
+        Loop
+    End Sub
+    <Autodesk.AutoCAD.Runtime.CommandMethod("GangJingToolPinBanBuJingC")>
+    Public Shared Sub PinBanBuJingC()
+        SetLabels()
+        Do While 分步筋()
+        Loop
+    End Sub
+End Class
