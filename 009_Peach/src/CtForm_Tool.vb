@@ -49,7 +49,7 @@ Public Class CtForm_Tool
             rb = New ResultBuffer
             ' Group 1001 names the application and must come before that application's other XData
             ' values. CtFormToolB leaves out selected lines carrying this name.
-            rb.Add(New TypedValue(1001, "北京易筋软件"))
+            rb.Add(New TypedValue(1001, "fenvilix"))
             rb.Add(New TypedValue(1070, 13))
             mt.XData = rb
             mtid = btr.AppendEntity(mt)
@@ -365,7 +365,7 @@ Public Class CtForm_Tool
                         Dim ZJ As Line = tran1.GetObject(sSo.ObjectId, OpenMode.ForRead)
                         ' Lines carrying this tool's XData are left out. Each kept line adds both
                         ' end points, so shared corners appear twice.
-                        If ZJ.GetXDataForApplication("北京易筋软件") Is Nothing Then
+                        If ZJ.GetXDataForApplication("fenvilix") Is Nothing Then
                             PP.Add(New Double() {ZJ.StartPoint.X, ZJ.StartPoint.Y})
                             PP.Add(New Double() {ZJ.EndPoint.X, ZJ.EndPoint.Y})
                         End If

@@ -7,7 +7,7 @@ Public Class DrawRuleLine
         Dim zPoint As New Point3d
         Dim sLine As Line = drawable
         Try
-            Dim Value As ResultBuffer = sLine.GetXDataForApplication("北京易筋软件")
+            Dim Value As ResultBuffer = sLine.GetXDataForApplication("fenvilix")
             ' Fewer than four stored items means no bar data, and the line draws normally. Case
             ' values other than 2, 3, 5 and 6 also fall through to the plain line.
             If Not Value Is Nothing AndAlso Value.AsArray.Length > 3 Then

@@ -9,10 +9,10 @@ Public Class DrawRulePolyline
     Public Overrides Function WorldDraw(ByVal drawable As Autodesk.AutoCAD.GraphicsInterface.Drawable, ByVal wd As Autodesk.AutoCAD.GraphicsInterface.WorldDraw) As Boolean
         ' Any drawable that is not a Polyline fails this implicit cast.
         Dim ent As Polyline = drawable
-        Dim rb As ResultBuffer = ent.GetXDataForApplication("北京易筋软件")
-        ' Only polylines whose second xdata item is integer 4 are redrawn; all others draw
-        ' normally.
-        If rb IsNot Nothing AndAlso TypeOf rb(1).Value Is Integer AndAlso rb(1).Value = 4 Then
+        Dim rb As ResultBuffer = ent.GetXDataForApplication("fenvilix")
+        ' Only polylines whose second xdata item is the 16-bit integer 4 (the host returns 1070
+        ' items as Short) are redrawn; all others draw normally.
+        If rb IsNot Nothing AndAlso TypeOf rb(1).Value Is Short AndAlso rb(1).Value = 4 Then
             If ent.ColorIndex = 1 Then
                 Dim p2 As Point3d
                 Dim p1 As Point3d

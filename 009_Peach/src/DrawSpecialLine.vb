@@ -14,7 +14,7 @@ Public Class DrawSpecialLine
 
     Public Overrides Function WorldDraw(drawable As Drawable, wd As WorldDraw) As Boolean
         Dim pline As Polyline = drawable
-        Dim Data As ResultBuffer = pline.GetXDataForApplication("北京易筋软件")
+        Dim Data As ResultBuffer = pline.GetXDataForApplication("fenvilix")
         Try
             If Not Data Is Nothing Then
                 If Data(1).Value = 11 Then

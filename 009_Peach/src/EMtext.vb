@@ -9,7 +9,7 @@ Public Class EMtext
     Inherits DrawableOverrule
     Public Overrides Function WorldDraw(drawable As Drawable, wd As WorldDraw) As Boolean
         Dim Text = DirectCast(drawable, MText)
-        Dim rb = Text.GetXDataForApplication("北京易筋软件")
+        Dim rb = Text.GetXDataForApplication("fenvilix")
         If rb Is Nothing Then
             Return MyBase.WorldDraw(drawable, wd)
         End If
@@ -127,7 +127,7 @@ Public Class EMtext
     End Function
     Public Shared Sub GJFdata(Text As MText, OutArr As List(Of Object()))
         Dim A As New List(Of String())
-        Dim rb = Text.GetXDataForApplication("北京易筋软件")
+        Dim rb = Text.GetXDataForApplication("fenvilix")
         If rb(1).Value <> 13 Then Return
         Dim N = ""
         Dim First As Boolean = True

@@ -15,7 +15,7 @@ Public Class GripSteelLine
         Dim DBhaveHook As Boolean = False
         ' Nothing when the line has no XData under this application name. Such a line then shows
         ' only the default line grips.
-        Dim XRds As ResultBuffer = dL.GetXDataForApplication("北京易筋软件")
+        Dim XRds As ResultBuffer = dL.GetXDataForApplication("fenvilix")
 
         Try
             If XRds Is Nothing = False Then
@@ -175,7 +175,7 @@ Public Class GripSteelLine
     ''' </summary>
     Public Overrides Sub MoveGripPointsAt(ByVal entity As Autodesk.AutoCAD.DatabaseServices.Entity, ByVal grips As Autodesk.AutoCAD.DatabaseServices.GripDataCollection, ByVal offset As Autodesk.AutoCAD.Geometry.Vector3d, ByVal bitFlags As Autodesk.AutoCAD.DatabaseServices.MoveGripPointsFlags)
         Dim dL As Line = entity
-        Dim XRds As ResultBuffer = dL.GetXDataForApplication("北京易筋软件")
+        Dim XRds As ResultBuffer = dL.GetXDataForApplication("fenvilix")
 
         If TypeOf grips.Item(0) Is LineGrip Then
             If XRds Is Nothing = False Then

@@ -12,7 +12,7 @@ Public Class LineExplode
 
     Public Overrides Sub Explode(entity As Autodesk.AutoCAD.DatabaseServices.Entity, entitySet As Autodesk.AutoCAD.DatabaseServices.DBObjectCollection)
         Dim Line As Line = entity
-        Dim resBuf As ResultBuffer = Line.GetXDataForApplication("北京易筋软件")
+        Dim resBuf As ResultBuffer = Line.GetXDataForApplication("fenvilix")
         ' Lines without this application's XData explode normally.
         If resBuf Is Nothing Then
             MyBase.Explode(entity, entitySet)

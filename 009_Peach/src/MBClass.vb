@@ -58,7 +58,7 @@ Public Class MBClass
         Dim ers As New ResultBuffer
         ' XData layout: item 3 tp, 4 n, 5 h, 6 text point. The other methods read these by
         ' position, so the order must not change.
-        ers.Add(New TypedValue(1001, "北京易筋软件"))
+        ers.Add(New TypedValue(1001, "fenvilix"))
         ers.Add(New TypedValue(1070, 30))
         ers.Add(New TypedValue(1070, 1))
         ers.Add(New TypedValue(1070, tp))
@@ -79,7 +79,7 @@ Public Class MBClass
             Dim tp As Point3d = CType(ers(6).Value, Point3d)
             tp += offset
             Dim nrbs As New ResultBuffer
-            nrbs.Add(New TypedValue(1001, "北京易筋软件"))
+            nrbs.Add(New TypedValue(1001, "fenvilix"))
             nrbs.Add(New TypedValue(1070, 30))
             nrbs.Add(New TypedValue(1070, 1))
             nrbs.Add(ers(3))
@@ -176,7 +176,7 @@ Public Class MBClass
             plx.Closed = True
             Dim xers = pl.XData
             Dim ers As New ResultBuffer
-            ers.Add(New TypedValue(1001, "北京易筋软件"))
+            ers.Add(New TypedValue(1001, "fenvilix"))
             ers.Add(New TypedValue(1070, 30))
             ers.Add(New TypedValue(1070, 1))
             ers.Add(xers(3))

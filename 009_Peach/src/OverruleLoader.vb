@@ -102,7 +102,7 @@ Public Class OverruleLoader
                         Dim objDB As Database = HostApplicationServices.WorkingDatabase
                         Using ta As Transaction = objDB.TransactionManager.StartOpenCloseTransaction
                             Dim pLine As Line = CType(ta.GetObject(属性块, OpenMode.ForRead), Line)
-                            Dim pBuff As ResultBuffer = pLine.GetXDataForApplication("北京易筋软件")
+                            Dim pBuff As ResultBuffer = pLine.GetXDataForApplication("fenvilix")
                             If Not pBuff Is Nothing Then
                                 ' Entry 0 of the XData is the application name. Entry 1 holds the
                                 ' type code that picks the dialog. Codes not listed fall through
@@ -166,7 +166,7 @@ Public Class OverruleLoader
                             If TypeOf (pEntity) Is BlockReference Then
                                 Dim pBlock As BlockReference = CType(pEntity, BlockReference)
 
-                                Dim pBuff As ResultBuffer = pBlock.GetXDataForApplication("北京易筋软件")
+                                Dim pBuff As ResultBuffer = pBlock.GetXDataForApplication("fenvilix")
                                 If Not pBuff Is Nothing Then
                                     If pBuff(1).Value = 1 Then
                                         e.Veto()
@@ -193,7 +193,7 @@ Public Class OverruleLoader
                         Dim objDB As Database = HostApplicationServices.WorkingDatabase
                         Using ta As Transaction = objDB.TransactionManager.StartOpenCloseTransaction
                             Dim pLine As Polyline = CType(ta.GetObject(属性块, OpenMode.ForRead), Polyline)
-                            Dim pBuff As ResultBuffer = pLine.GetXDataForApplication("北京易筋软件")
+                            Dim pBuff As ResultBuffer = pLine.GetXDataForApplication("fenvilix")
                             If Not pBuff Is Nothing Then
                                 ' On polylines, codes 11, 14 and 30 each open their own dialog.
                                 ' Code 11 here maps to a different dialog than code 11 on a line

@@ -8,7 +8,7 @@ Public Class OverrulePolylineGrip
         Dim LD As Polyline = entity
         ' XData under this application name: item 1 is the kind tag (4 is a spaced-line layout, 30
         ' is a labelled line), and later items hold that kind's stored values.
-        Dim rb_E As ResultBuffer = LD.GetXDataForApplication("北京易筋软件")
+        Dim rb_E As ResultBuffer = LD.GetXDataForApplication("fenvilix")
         If rb_E IsNot Nothing Then
             If rb_E(1).Value = 4 Then
                 ' The X of point 4 is the stored layout length, which becomes L in GetPointS.
@@ -54,7 +54,7 @@ Public Class OverrulePolylineGrip
     End Function
     Public Overrides Sub MoveGripPointsAt(ByVal entity As Entity, ByVal grips As GripDataCollection, ByVal offset As Vector3d, ByVal bitFlags As MoveGripPointsFlags)
         Dim Line As Polyline = entity
-        Dim rb_E As ResultBuffer = Line.GetXDataForApplication("北京易筋软件")
+        Dim rb_E As ResultBuffer = Line.GetXDataForApplication("fenvilix")
         If rb_E IsNot Nothing Then
             If rb_E(1).Value = 4 Then
                 Dim sp As Point3d = grips(0).GripPoint, index As Integer = rb_E(2).Value, c As Point3d = rb_E(4).Value, 偏移 As Double = rb_E(7).Value

@@ -19,7 +19,7 @@ Public Class OverrulelineGrip
     
     Overloads Overrides Sub GetGripPoints(ByVal entity As Entity, ByVal grips As GripDataCollection, ByVal curViewUnitSize As Double, ByVal gripSize As Integer, ByVal curViewDir As Vector3d, ByVal bitFlags As GetGripPointsFlags)
         Dim Line As Line = entity
-        Dim xdata As ResultBuffer = Line.GetXDataForApplication("北京易筋软件")
+        Dim xdata As ResultBuffer = Line.GetXDataForApplication("fenvilix")
         If xdata IsNot Nothing Then
             ' xdata(1) holds the detail type: 3 is a length set across the line, 5 is a single
             ' extent along it, and 6 is a bar with end hooks. Any other type gets only the base
@@ -364,7 +364,7 @@ Public Class OverrulelineGrip
     Overloads Overrides Sub MoveGripPointsAt(ByVal entity As Entity, ByVal grips As GripDataCollection, ByVal offset As Vector3d, ByVal bitFlags As MoveGripPointsFlags)
 
         Dim Line As Line = entity
-        Dim xdata As ResultBuffer = Line.GetXDataForApplication("北京易筋软件")
+        Dim xdata As ResultBuffer = Line.GetXDataForApplication("fenvilix")
         If Not (xdata Is Nothing) Then
             If xdata(1).Value = 3 Then
                 Dim PTX As Point3d = grips(0).GripPoint

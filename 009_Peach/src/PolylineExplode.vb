@@ -13,7 +13,7 @@ Public Class PolylineExplode
     ''' all others explode normally.
     ''' </summary>
     Public Overrides Sub Explode(entity As Entity, entitySet As DBObjectCollection)
-        Dim vTyped = entity.GetXDataForApplication("北京易筋软件")
+        Dim vTyped = entity.GetXDataForApplication("fenvilix")
         If vTyped Is Nothing Then
             MyBase.Explode(entity, entitySet)
             Exit Sub

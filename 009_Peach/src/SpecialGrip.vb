@@ -8,7 +8,7 @@ Public Class SpecialGrip
     Inherits GripOverrule
     Public Overrides Sub GetGripPoints(entity As Entity, grips As GripDataCollection, curViewUnitSize As Double, gripSize As Integer, curViewDir As Vector3d, bitFlags As GetGripPointsFlags)
         Dim pline As Polyline = entity
-        Dim Data As ResultBuffer = pline.GetXDataForApplication("北京易筋软件")
+        Dim Data As ResultBuffer = pline.GetXDataForApplication("fenvilix")
         If Not Data Is Nothing Then
             If Data(1).Value = 11 Then
                 Dim NumOfPoint As Integer = pline.NumberOfVertices
@@ -66,7 +66,7 @@ Public Class SpecialGrip
 
     Public Overrides Sub MoveGripPointsAt(entity As Entity, grips As GripDataCollection, offset As Vector3d, bitFlags As MoveGripPointsFlags)
         Dim pline As Polyline = entity
-        Dim Data As ResultBuffer = pline.GetXDataForApplication("北京易筋软件")
+        Dim Data As ResultBuffer = pline.GetXDataForApplication("fenvilix")
         If Data Is Nothing Then
             MyBase.MoveGripPointsAt(entity, grips, offset, bitFlags)
             Return

@@ -80,7 +80,7 @@ Public Class 平板计算
                         If TypeOf (Obj) Is Line Then
                             ' Lines already carrying this application's xdata are skipped, so bars
                             ' drawn by these commands are not taken as grid lines.
-                            If Obj.GetXDataForApplication("北京易筋软件") Is Nothing Then
+                            If Obj.GetXDataForApplication("fenvilix") Is Nothing Then
                                 Dim L As Line = CType(Obj, Line)
                                 ' Lines of 300 units or less are ignored and cannot set the
                                 ' direction.
@@ -125,7 +125,7 @@ Public Class 平板计算
                                 texts.Add(dbt)
                             End If
                         ElseIf TypeOf (Obj) Is Polyline Then
-                            If Obj.GetXDataForApplication("北京易筋软件") Is Nothing Then
+                            If Obj.GetXDataForApplication("fenvilix") Is Nothing Then
                                 ps.Add(CType(Obj, Polyline))
                             End If
                         ElseIf TypeOf (Obj) Is BlockReference Then
@@ -446,7 +446,7 @@ Public Class 平板计算
                     If IsDBNull(uid) = False Then
                         Dim Obj As Entity = Tr.GetObject(uid.ObjectId, 1)
                         If TypeOf (Obj) Is Line Then
-                            If Obj.GetXDataForApplication("北京易筋软件") Is Nothing Then
+                            If Obj.GetXDataForApplication("fenvilix") Is Nothing Then
                                 Dim L As Line = CType(Obj, Line)
                                 If NewModule.GetDbLineLength(L) > 300 Then
                                     If 是第一根 = True Then
@@ -479,12 +479,12 @@ Public Class 平板计算
                             db_Label.Add(dbt, 板属性)
                             texts.Add(dbt)
                         ElseIf TypeOf (Obj) Is Polyline Then
-                            If Obj.GetXDataForApplication("北京易筋软件") Is Nothing Then
+                            If Obj.GetXDataForApplication("fenvilix") Is Nothing Then
                                 pline.Add(Obj)
                             End If
 
                         ElseIf TypeOf (Obj) Is Polyline2d Then
-                            If Obj.GetXDataForApplication("北京易筋软件") Is Nothing Then
+                            If Obj.GetXDataForApplication("fenvilix") Is Nothing Then
                                 pline.Add(Obj)
                             End If
                         ElseIf TypeOf (Obj) Is RotatedDimension Then
@@ -932,7 +932,7 @@ Public Class 平板计算
                     If IsDBNull(uid) = False Then
                         Dim Obj As Entity = Tr.GetObject(uid.ObjectId, 1)
                         If TypeOf (Obj) Is Line Then
-                            If Obj.GetXDataForApplication("北京易筋软件") Is Nothing Then
+                            If Obj.GetXDataForApplication("fenvilix") Is Nothing Then
                                 Dim L As Line = CType(Obj, Line)
                                 If NewModule.GetDbLineLength(L) > 300 Then
                                     If 是第一根 = True Then
@@ -962,7 +962,7 @@ Public Class 平板计算
                             db_Label.Add(dbt, 板属性)
                             texts.Add(dbt)
                         ElseIf TypeOf (Obj) Is Polyline Then
-                            If Obj.GetXDataForApplication("北京易筋软件") Is Nothing Then
+                            If Obj.GetXDataForApplication("fenvilix") Is Nothing Then
                                 ps.Add(CType(Obj, Polyline))
                             End If
                         ElseIf TypeOf (Obj) Is BlockReference Then
@@ -1459,7 +1459,7 @@ Public Class 平板计算
         Dim pBuff As New ResultBuffer()
         ' The application name must already be registered in the drawing's RegApp table, or
         ' assigning XData fails. 12 is stored as a 16-bit integer (1070).
-        pBuff.Add(New TypedValue(1001, "北京易筋软件"))
+        pBuff.Add(New TypedValue(1001, "fenvilix"))
         pBuff.Add(New TypedValue(1070, 12))
         pText.XData = pBuff
         pText.Layer = "E计算_分步筋"
@@ -1533,7 +1533,7 @@ Public Class 平板计算
                     If IsDBNull(uid) = False Then
                         Dim Obj As Entity = Tr.GetObject(uid.ObjectId, 1)
                         If TypeOf (Obj) Is Line Then
-                            If Obj.GetXDataForApplication("北京易筋软件") Is Nothing Then
+                            If Obj.GetXDataForApplication("fenvilix") Is Nothing Then
                                 Dim L As Line = CType(Obj, Line)
                                 If NewModule.GetDbLineLength(L) > 300 Then
                                     If 是第一根 = True Then
@@ -1571,11 +1571,11 @@ Public Class 平板计算
                             End If
 
                         ElseIf TypeOf (Obj) Is Polyline Then
-                            If Obj.GetXDataForApplication("北京易筋软件") Is Nothing Then
+                            If Obj.GetXDataForApplication("fenvilix") Is Nothing Then
                                 pline.Add(Obj)
                             End If
                         ElseIf TypeOf (Obj) Is Polyline2d Then
-                            If Obj.GetXDataForApplication("北京易筋软件") Is Nothing Then
+                            If Obj.GetXDataForApplication("fenvilix") Is Nothing Then
                                 pline.Add(Obj)
                             End If
                         ElseIf TypeOf (Obj) Is BlockReference Then

@@ -311,7 +311,7 @@ Partial Public Class 基础构件
                                 ' is moved further down, because the new end piece is built from
                                 ' them.
                                 Dim ePt As Point3d = LS.Item(i).EndPoint
-                                Dim X As ResultBuffer = LS.Item(i).GetXDataForApplication("北京易筋软件")
+                                Dim X As ResultBuffer = LS.Item(i).GetXDataForApplication("fenvilix")
                                 Dim SegL = New X_LineD(Pt, ePt)
                                 If SegL.Length > 100 Then
                                     ' Each piece runs 缩进 past the cut point into the other piece's
@@ -434,13 +434,13 @@ Partial Public Class 基础构件
                                 LS.Item(i).UpgradeOpen()
                                 Dim sa As Double = LS.Item(i).Angle
                                 LS.Item(i).StartPoint = New Point3d(PT(0)(0) - 缩进 * Math.Cos(sa), PT(0)(1) - 缩进 * Math.Sin(sa), 0)
-                                Dim X As ResultBuffer = LS.Item(i).GetXDataForApplication("北京易筋软件")
+                                Dim X As ResultBuffer = LS.Item(i).GetXDataForApplication("fenvilix")
                                 LS.Item(i).XData = CalSteelLine.SetNewXData(X(1).Value, X(2).Value, X(4).Value, X(3).Value, 弯钩2, X(6).Value, GetDbLineLength(LS.Item(i)) / 2, X(7).Value)
                             ElseIf IsVisible(LX.EPoint, Pts) Then
                                 LS.Item(i).UpgradeOpen()
                                 Dim sa As Double = LS.Item(i).Angle
                                 LS.Item(i).EndPoint = New Point3d(PT(0)(0) + 缩进 * Math.Cos(sa), PT(0)(1) + 缩进 * Math.Sin(sa), 0)
-                                Dim X As ResultBuffer = LS.Item(i).GetXDataForApplication("北京易筋软件")
+                                Dim X As ResultBuffer = LS.Item(i).GetXDataForApplication("fenvilix")
                                 LS.Item(i).XData = CalSteelLine.SetNewXData(X(1).Value, X(2).Value, X(4).Value, X(3).Value, X(5).Value, 弯钩2, GetDbLineLength(LS.Item(i)) / 2, X(7).Value)
                             End If
                         Else
@@ -479,7 +479,7 @@ Partial Public Class 基础构件
         ' The old end point must be read before L.EndPoint is moved below, because the tail piece
         ' is built from it.
         Dim ePt As Point3d = L.EndPoint
-        Dim X As ResultBuffer = L.GetXDataForApplication("北京易筋软件")
+        Dim X As ResultBuffer = L.GetXDataForApplication("fenvilix")
         Dim Sp As New Point3d(Pt2(0) - 缩进 * coss, Pt2(1) - 缩进 * sins, 0)
         Dim line As New Line(Sp, ePt)
         L.EndPoint = New Point3d(Pt1(0) + 缩进 * coss, Pt1(1) + 缩进 * sins, 0)
@@ -502,7 +502,7 @@ Partial Public Class 基础构件
         Dim pp2 As New Point3d(p2(0), p2(1), 0)
         Dim Tvs(1) As TypedValue
         Tvs.SetValue(New TypedValue(DxfCode.Start, "LINE"), 0)
-        Tvs.SetValue(New TypedValue(DxfCode.ExtendedDataRegAppName, "北京易筋软件"), 1)
+        Tvs.SetValue(New TypedValue(DxfCode.ExtendedDataRegAppName, "fenvilix"), 1)
         Dim Selector As New SelectionFilter(Tvs)  '定义选择过滤器
 
         ' Crossing-window selection works on the displayed view, so the view is zoomed to the
@@ -516,7 +516,7 @@ Partial Public Class 基础构件
             For Each item As SelectedObject In Sl
                 If Not IsDBNull(item) Then
                     Dim L As Line = acTrans.GetObject(item.ObjectId, OpenMode.ForRead)
-                    Dim X As ResultBuffer = L.GetXDataForApplication("北京易筋软件")
+                    Dim X As ResultBuffer = L.GetXDataForApplication("fenvilix")
                     If (X(1).Value = -11) Then
                         Lines.Add(L)
                     End If
@@ -573,7 +573,7 @@ Partial Public Class 基础构件
         Using acTrans As Transaction = 数据库.TransactionManager.StartTransaction
             Dim Tvs(1) As TypedValue
             Tvs.SetValue(New TypedValue(DxfCode.Start, "LINE"), 0)
-            Tvs.SetValue(New TypedValue(DxfCode.ExtendedDataRegAppName, "北京易筋软件"), 1)
+            Tvs.SetValue(New TypedValue(DxfCode.ExtendedDataRegAppName, "fenvilix"), 1)
 
             Dim Selector As New SelectionFilter(Tvs)  '定义选择过滤器
             Dim pr As PromptSelectionResult = 文档.Editor.GetSelection(Selector)
@@ -583,7 +583,7 @@ Partial Public Class 基础构件
                 For Each item As SelectedObject In Sl
                     L = acTrans.GetObject(item.ObjectId, OpenMode.ForRead)
                     If Not IsDBNull(item) Then
-                        Dim X As ResultBuffer = L.GetXDataForApplication("北京易筋软件")
+                        Dim X As ResultBuffer = L.GetXDataForApplication("fenvilix")
                         If (X(1).Value = -11) Then
                             Lines.Add(L)
                         End If
@@ -614,7 +614,7 @@ Partial Public Class 基础构件
                 End If
                 ' A reference bar of 100 or less is erased instead of getting joints.
                 If ReferenceLine.Length > 100 Then
-                    Dim X As ResultBuffer = ReferenceLine.GetXDataForApplication("北京易筋软件")
+                    Dim X As ResultBuffer = ReferenceLine.GetXDataForApplication("fenvilix")
                     Dim JJ As New ComboBet(X(2).Value, False)
                     JJ.Count1 = Num
                     Dim Rxa = GetJoint(ReferenceLine, JJ, X)
@@ -659,8 +659,8 @@ Partial Public Class 基础构件
             If Math.Abs(GetDbLineLength(L1) - GetDbLineLength(L2)) > 50 Then
                 Return False
             End If
-            Dim JJ1 As ResultBuffer = L1.GetXDataForApplication("北京易筋软件")
-            Dim JJ2 As ResultBuffer = L2.GetXDataForApplication("北京易筋软件")
+            Dim JJ1 As ResultBuffer = L1.GetXDataForApplication("fenvilix")
+            Dim JJ2 As ResultBuffer = L2.GetXDataForApplication("fenvilix")
             If JJ1(2).Value <> JJ2(2).Value Then Return False
             If JJ1(4).Value <> JJ2(4).Value Then Return False
             If JJ1(5).Value <> JJ2(5).Value Then Return False
@@ -824,7 +824,7 @@ Partial Public Class 基础构件
     End Function
     Public Shared Sub GetData(ByVal Lx As Line, ByVal OutArr As Dictionary(Of String, List(Of Object)))
         Dim Texts As New List(Of Object), TL As String, Jk As List(Of Integer)
-        Dim X As ResultBuffer = Lx.GetXDataForApplication("北京易筋软件")
+        Dim X As ResultBuffer = Lx.GetXDataForApplication("fenvilix")
         Dim jjc As String = X(3).Value
         TL = Expression.GetValue(jjc, "号", False)
 

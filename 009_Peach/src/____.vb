@@ -281,7 +281,7 @@ Public Class 钢筋工具
             TVs.SetValue(New TypedValue(DxfCode.Start, "LWPOLYLINE"), 3)
             TVs.SetValue(New TypedValue(DxfCode.Start, "MTEXT"), 4)
             TVs.SetValue(New TypedValue(DxfCode.Operator, "or>"), 5)
-            TVs.SetValue(New TypedValue(1001, "北京易筋软件"), 6)
+            TVs.SetValue(New TypedValue(1001, "fenvilix"), 6)
             Dim SelF As New SelectionFilter(TVs)
             Dim Res As PromptSelectionResult = 文档.Editor.GetSelection(SelF)
             If Res.Status = PromptStatus.OK Then
@@ -290,7 +290,7 @@ Public Class 钢筋工具
                     If IsDBNull(SO) Then Continue For
                     Dim Ent As Entity = Trans.GetObject(SO.ObjectId, OpenMode.ForRead)
                     If IsDBNull(Ent) Then Continue For
-                    Dim XD As ResultBuffer = Ent.GetXDataForApplication("北京易筋软件")
+                    Dim XD As ResultBuffer = Ent.GetXDataForApplication("fenvilix")
                     ' XD(1) holds the record type. Types 3, 4 and 5 are formatted here; the others
                     ' are delegated to their own classes.
                     If TypeOf Ent Is Line And XD(1).Value = 3 Then

@@ -78,7 +78,7 @@ public class HostTests
 {
     static void Start(params string[] script)
     {
-        Host.New();
+        Host.NewDrawing();
         Host.Load(typeof(TestPlugin).Assembly);
         CadCore.CadScript.Current = CadCore.CadScript.Parse(string.Join("\n", script));
     }
