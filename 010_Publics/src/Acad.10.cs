@@ -140,7 +140,7 @@ namespace Publics
         public string PickFloorReinforcingBars(string info, string wzmpj, Hashtable has_zdybh)
         {
             string str = "";
-            string text = PickText(info, GlobalSetup.SequenceOrder);
+            string text = PickText(info, GlobalSetup.sqhwzys);
             if (!IsStringEmpty(text))
             {
                 text = ReplacePlaceholders(text, GlobalSetup.FirstLevelRef, GlobalSetup.SecondLevelRef, GlobalSetup.ThirdLevelRef, GlobalSetup.FourthLevelRef);

@@ -2,7 +2,6 @@ using System;
 using System.Collections;
 using System.Collections.Generic;
 using ToCAD;
-using ToCAD.Colors;
 using System.Text.RegularExpressions;
 
 using Publics;

@@ -4,7 +4,6 @@ using System.IO.Compression;
 using System.Web;
 using ICSharpCode.SharpZipLib.Zip;
 using ToCAD;
-using Earth.Common;
 using Microsoft.VisualBasic;
 
 namespace Publics

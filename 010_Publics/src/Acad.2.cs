@@ -140,7 +140,7 @@ namespace Publics
 		{
 			Match num;
 			string str = "", s1, s3;
-			s1 = PickText(info, GlobalSetup.SequenceOrder);
+			s1 = PickText(info, GlobalSetup.sqhwzys);
 			bool b1 = !IsStringEmpty(s1);
 			if (b1)
 			{
@@ -177,7 +177,7 @@ namespace Publics
 		{
 			Match num;
 			string str = "", s1, s3;
-			s1 = PickText(info, GlobalSetup.SequenceOrder);
+			s1 = PickText(info, GlobalSetup.sqhwzys);
 			bool b1 = !IsStringEmpty(s1);
 			if (b1)
 			{

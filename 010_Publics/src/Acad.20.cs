@@ -97,7 +97,7 @@ namespace Publics
         public List<string[]> MB_NormalPositionSection(int color)
         {
             List<string[]> list = new List<string[]>();
-            this.BoFang(StringTable.StringLookup.pIFxCpRCA9(22650));
+            BoFang(StringTable.StringLookup.pIFxCpRCA9(22650));
             SelectionSet selectionSet = BuildSelectionSet(StringTable.StringLookup.pIFxCpRCA9(22662), "");
             int num = 0;
             while (num < selectionSet.Count)

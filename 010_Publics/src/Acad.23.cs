@@ -92,12 +92,6 @@ namespace Publics
             // rather than a direct null test on the value.
             return RunConfiguredSoundPrompt(value);
         }
-        internal static bool IsStringDifferent(object first, object second)
-        {
-            // Both arguments must be strings or null, or the cast throws. Two nulls compare as
-            // equal.
-            return (string)first != (string)second;
-        }
         internal static void CancelSpeech(object synthesizer)
         {
             ((System.Speech.Synthesis.SpeechSynthesizer)synthesizer).SpeakAsyncCancelAll();
@@ -222,16 +216,6 @@ namespace Publics
         {
             return ((Layer)layer).Name;
         }
-        internal static bool IsEqualString2(object first, object second)
-        {
-            // Instance Equals throws a NullReferenceException when the first argument is null.
-            // StaticStringEquals below accepts null on either side.
-            return ((string)first).Equals((string)second);
-        }
-        internal static bool StringContains(object text, object value)
-        {
-            return ((string)text).Contains((string)value);
-        }
         internal static object InvokeSelectionMethod(object first, object second)
         {
             return BuildSelectionSet(first, second);
@@ -239,12 +223,6 @@ namespace Publics
         internal static int GetSelectionCount(object selectionSet)
         {
             return ((SelectionSet)selectionSet).Count;
-        }
-        internal static object SplitText(object text, object separators)
-        {
-            // Split with a char array keeps empty entries, so "a,,b" split on ',' yields three
-            // parts, one of them empty.
-            return ((string)text).Split((char[])separators);
         }
         internal static object GetSelectionItem(object selectionSet, int index)
         {
@@ -298,16 +276,6 @@ namespace Publics
         {
             return Regex.Match((string)input, (string)pattern);
         }
-        internal static object GetMatchGroups(object match)
-        {
-            return ((Match)match).Groups;
-        }
-        internal static object GetGroupByName(object groups, object name)
-        {
-            // An unknown group name does not throw. It returns a group whose Success is false and
-            // whose Value is empty.
-            return ((GroupCollection)groups)[(string)name];
-        }
         internal static object GetCaptureValue(object capture)
         {
             return ((Capture)capture).Value;
@@ -360,12 +328,6 @@ namespace Publics
         {
             return ((Entity)entity).GetXData((string)appName);
         }
-        internal static int ParseInt2(object text)
-        {
-            // Throws a FormatException for text that is not a plain integer, such as "1.5", and an
-            // OverflowException beyond the range of Int32.
-            return int.Parse((string)text);
-        }
         internal static object ConcatObjects(object first, object second)
         {
             // string.Concat treats null as empty, so ("A", null) gives "A". Non-string values are
@@ -375,10 +337,6 @@ namespace Publics
         internal static object GetCoordinates(object entity)
         {
             return ((Entity)entity).Coordinates;
-        }
-        internal static int GetStringLength(object text)
-        {
-            return ((string)text).Length;
         }
         internal static void RotateEntity(object entity, object basePoint, double angle)
         {

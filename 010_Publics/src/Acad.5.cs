@@ -156,7 +156,7 @@ namespace Publics
                             长度 = 宽度;
                             水平 = true;
                         }
-                        string 模式 = PickText((string)ConcatThreeStrings("宋体", names[i], "汉字"), GlobalSetup.SequenceOrder);
+                        string 模式 = PickText((string)ConcatThreeStrings("宋体", names[i], "汉字"), GlobalSetup.sqhwzys);
                         if (!AreStringsEqual2(模式, ""))
                         {
                             模式 = ReplacePlaceholders(模式, GlobalSetup.FirstLevelRef, GlobalSetup.SecondLevelRef, GlobalSetup.ThirdLevelRef, GlobalSetup.FourthLevelRef);

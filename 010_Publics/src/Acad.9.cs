@@ -12,7 +12,6 @@ namespace Publics
    
     public partial class Acad : Methods 
     {
-        private ToCAD.Entity currentEntity;
         #region 批量匹配属性  
         /// <summary>
         /// 描述：批量匹配属性

@@ -9,31 +9,32 @@ namespace Publics
 
      public class EssInfo
     {
-        public static string DqxmText = "",DqszText="";
+        public static string dqxm = "",dqsz="";
         public static float maxTime = 0;
         public static int num = 0;
-        public static string Sh = "";
+        public static string sh = "";
         public static string upInfo = "";
         public static string UpVer = "";
         public static string minVer = "";
-        public static string Dm = "";
-        public static string[] Sh32;
+        public static string dm = "";
+        public static string[] sh32;
         public static string requir = "";
-        public static string ExeVersion = "";
+        public static string exeVer = "";
         public static string equal = "";
         public static string InForm = "";
-        public static string Eip = "";
-        public static string Non="";
-        public static float XtxScale = 1f;
+        public static string eip = "";
+        public static string non="";
+        public static float xtxsbl = 1f;
+        public static System.Drawing.Imaging.ImageFormat imageFormat = System.Drawing.Imaging.ImageFormat.Png;
         public static int state { get; private set; }
-        public static EJService Service = new EJService();
+        public static EJService ser = new EJService();
         public static EHeader header = new EHeader();
         public static string gjbPath = Application.StartupPath + StringTable.StringLookup.pIFxCpRCA9(23590);
         public static string szPath = Application.StartupPath + StringTable.StringLookup.pIFxCpRCA9(23604);
         public static string confPath = Application.StartupPath + StringTable.StringLookup.pIFxCpRCA9(23616);
         public static bool ZdlEnabled = false;
         public static string userPath = Application.StartupPath;
-        public static string DqszPath = Application.StartupPath + StringTable.StringLookup.pIFxCpRCA9(23632);
+        public static string dqszPath = Application.StartupPath + StringTable.StringLookup.pIFxCpRCA9(23632);
         public static string open_path = "";
         public static float time = 0;
         public static double update = 0;
@@ -54,7 +55,7 @@ namespace Publics
             es.WriteByte(1);
             es.WriteBool(ZdlEnabled);
             es.WriteText2(userPath);
-            es.WriteText2(DqszPath);
+            es.WriteText2(dqszPath);
             es.WriteText2(open_path);
             es.WriteFloat(time);
             es.WriteDouble(update);
@@ -84,7 +85,7 @@ namespace Publics
                 // The save order writes userPath here, but the load puts that value in a local and
                 // does not assign userPath yet; it becomes userPath only after the checks below
                 // pass.
-                DqszPath = es.ReadText2() as string;
+                dqszPath = es.ReadText2() as string;
                 open_path = es.ReadText2() as string;
                 time = es.ReadFloat();
                 update = es.ReadDouble();

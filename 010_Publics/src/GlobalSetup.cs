@@ -52,13 +52,13 @@ namespace Publics
         public static string ThirdLevelRef;
         public static string FourthLevelRef;
         public static string AnnotationColor;
-        public static float AnnotationHeight;
+        public static float bzzg;
         public static float AnnotationWidth;
 
         // 涉外焊锡的范围
         public static float HorizontalGap;
 
-        public static int SequenceOrder;
+        public static int sqhwzys;
         public static int ListType;
 
         public static string TableLayout;
@@ -81,8 +81,13 @@ namespace Publics
         public static string RawMaterialLength;
         public static string LengthWeight;
 
-        public static List<string> PlanList;
-        public static List<int> CountList;
+        public static List<string> Lb_lmpl;
+        public static int[] Lb_lk;
+
+        // 003_DataTables and 005_LANMEREX read these; no settings file holds them.
+        public static float hxxk, gssrsz;
+        public static bool ygdbwg;
+        public static string tjbb = "", dszdbc, img_XiaZhuang = "", img_ZhuanRen = "";
 
         public static Hashtable has_dh_xm;
         public static Hashtable has_szgl;
@@ -121,10 +126,10 @@ namespace Publics
             ThirdLevelRef = "1474|1445|0|0_A方向眼、B方向眼或C方向眼定位孔|2241";
             FourthLevelRef = "1729|1549|0|180_使用量孔、PI孔|2250";
             AnnotationColor = "放置";
-            AnnotationHeight = 300F;
+            bzzg = 300F;
             AnnotationWidth = 0.7F;
             HorizontalGap = 40F;
-            SequenceOrder = 0;
+            sqhwzys = 0;
             ListType = 100;
             TableLayout = "";
             toolStrip_location = 1;
@@ -142,8 +147,8 @@ namespace Publics
             jxh_lpys = "红《白《中天《紫《暗红《绿《土黄《蓝";
             RawMaterialLength = "";
             LengthWeight = StringTable.StringLookup.pIFxCpRCA9(3170);
-            PlanList = new List<string>();
-            CountList = new List<int>();
+            Lb_lmpl = new List<string>();
+            Lb_lk = new int[0];
         }
 
         // 取得异常长度设置字符串
@@ -293,10 +298,10 @@ namespace Publics
             list.Add("<三级功板点层防呆>" + ThirdLevelRef + "</三级功板点层防呆>");
             list.Add("<四级功板点层防呆>" + FourthLevelRef + "</四级功板点层防呆>");
             list.Add("<底层补强层钉板层状态>" + AnnotationColor + "</底层补强层钉板层状态>");
-            list.Add("<补强层补强重叠>" + AnnotationHeight + "</补强层补强重叠>");
+            list.Add("<补强层补强重叠>" + bzzg + "</补强层补强重叠>");
             list.Add(StringTable.StringLookup.pIFxCpRCA9(1238) + AnnotationWidth + StringTable.StringLookup.pIFxCpRCA9(1254));
             list.Add("<涉外焊锡的范围>" + HorizontalGap + "</涉外焊锡的范围>");
-            list.Add("<师傅手动保存时长>" + SequenceOrder + "</师傅手动保存时长>");
+            list.Add("<师傅手动保存时长>" + sqhwzys + "</师傅手动保存时长>");
             list.Add("<导向孔数据交换时最少数量>" + ListType + "</导向孔数据交换时最少数量>");
             list.Add("<一键完铜资料临时加载>" + TableLayout + "</一键完铜资料临时加载>");
             list.Add("<菜单工具栏图标位置>" + toolStrip_location + "</菜单工具栏图标位置>");
@@ -323,8 +328,8 @@ namespace Publics
             // The lists are stored as JSON text inside an element. On load the list is replaced
             // only when the text is longer than the threshold, so shorter content keeps the
             // current list.
-            list.Add("<料号名品显示列表>" + js.Serialize(PlanList) + "</料号名品显示列表>");
-            list.Add(StringTable.StringLookup.pIFxCpRCA9(2234) + js.Serialize(CountList) + StringTable.StringLookup.pIFxCpRCA9(2252));
+            list.Add("<料号名品显示列表>" + js.Serialize(Lb_lmpl) + "</料号名品显示列表>");
+            list.Add(StringTable.StringLookup.pIFxCpRCA9(2234) + js.Serialize(Lb_lk) + StringTable.StringLookup.pIFxCpRCA9(2252));
             list.Add(StringTable.StringLookup.pIFxCpRCA9(2272));
             #endregion
 
@@ -399,13 +404,13 @@ namespace Publics
                     else if (name == "底层补强层钉板层状态")
                         AnnotationColor = text;
                     else if (name == "补强层补强重叠")
-                        AnnotationHeight = float.Parse(text);
+                        bzzg = float.Parse(text);
                     else if (name == StringTable.StringLookup.pIFxCpRCA9(2586))
                         AnnotationWidth = float.Parse(text);
                     else if (name == "涉外焊锡的范围")
                         HorizontalGap = float.Parse(text);
                     else if (name == "师傅手动保存时长")
-                        SequenceOrder = int.Parse(text);
+                        sqhwzys = int.Parse(text);
                     else if (name == "导向孔数据交换时最少数量")
                         ListType = int.Parse(text);
                     else if (name == "一键完铜资料临时加载")
@@ -447,9 +452,9 @@ namespace Publics
                     else if (name == "基础形象占位符字母")
                         jichu_xx = text;
                     else if (name == "料号名品显示列表" && text.Length > 100)
-                        PlanList = js.Deserialize<List<string>>(text);
+                        Lb_lmpl = js.Deserialize<List<string>>(text);
                     else if (name == StringTable.StringLookup.pIFxCpRCA9(2964) && text.Length > 40)
-                        CountList = js.Deserialize<List<int>>(text);
+                        Lb_lk = js.Deserialize<int[]>(text);
                 }
             }
             catch (Exception ee)

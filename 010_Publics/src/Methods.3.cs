@@ -98,7 +98,7 @@ namespace Publics
             m = reg.Match(pj);
             while (m.Success)
             {
-                rs += ParseInt(m.Groups["sl"].ToString());
+                rs += ParseInt2(m.Groups["sl"].ToString());
                 m=m.NextMatch();
             }
             return rs;
@@ -175,7 +175,7 @@ namespace Publics
             Match m;
             int n;            
 
-            m = Regex.Match(pj, jj_zsdd); n= ParseInt(m.Groups[2].ToString());
+            m = Regex.Match(pj, jj_zsdd); n= ParseInt2(m.Groups[2].ToString());
             return n;
         }
 
@@ -190,9 +190,9 @@ namespace Publics
             while(m.Success)
             {
                 // Empty matches are skipped and do not add to the total.
-                if (IsNotEqual(m.ToString(), ""))
+                if (IsStringDifferent(m.ToString(), ""))
                 {
-                    szlj = szlj + ParseInt(m.ToString());
+                    szlj = szlj + ParseInt2(m.ToString());
                 }
                 m = m.NextMatch();
             }
@@ -208,8 +208,8 @@ namespace Publics
             Match m;
             
             m =Regex.Match(jiemian, jj_lmc); 
-            kuan = ParseInt(m.Groups["kuan"].ToString());
-            gao = ParseInt(m.Groups["gao"].ToString());
+            kuan = ParseInt2(m.Groups["kuan"].ToString());
+            gao = ParseInt2(m.Groups["gao"].ToString());
         }
 
     }

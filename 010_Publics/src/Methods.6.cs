@@ -20,7 +20,7 @@ namespace Publics
             if (Regex.IsMatch(pj, strPattern))
             {
                 match = Regex.Match(pj, strPattern);//进行匹配
-                value = ParseInt(CuCIJ20lOyIwdyqrBgh(Fao1dn0cJl6uIq2DdVZ(match), StringTable.StringLookup.pIFxCpRCA9(10482)).ToString());
+                value = ParseInt2(GetGroupByName(GetMatchGroups(match), StringTable.StringLookup.pIFxCpRCA9(10482)).ToString());
                 return value;
             }
 
@@ -38,7 +38,7 @@ namespace Publics
         [System.Runtime.CompilerServices.MethodImpl(System.Runtime.CompilerServices.MethodImplOptions.NoInlining)]
         public int GetRangeErrorCode(string bw, string jb, int d1, int d5)
         {
-            bool isKey = IsEqualString(bw, StringTable.StringLookup.pIFxCpRCA9(10604));
+            bool isKey = IsEqualString2(bw, StringTable.StringLookup.pIFxCpRCA9(10604));
 
             // Both limits set takes precedence over either one alone, so the order of these checks
             // decides the code. Any value of 1 or more counts as set; zero and negatives count as
@@ -65,7 +65,7 @@ namespace Publics
         {
             // For any other jb the plain 2-family codes apply; the matching jb gets its own table,
             // including 12222 when neither limit is set.
-            if (!IsEqualString(jb, StringTable.StringLookup.pIFxCpRCA9(10612)))
+            if (!IsEqualString2(jb, StringTable.StringLookup.pIFxCpRCA9(10612)))
             {
                 if (d1 >= 1 && d5 >= 1)
                 {
@@ -107,7 +107,7 @@ namespace Publics
         [System.Runtime.CompilerServices.MethodImpl(System.Runtime.CompilerServices.MethodImplOptions.NoInlining)]
         public int GetExtendedErrorCode(string bw, string jb, int d1, int d5)
         {
-            if (!IsEqualString(bw, StringTable.StringLookup.pIFxCpRCA9(10738)))
+            if (!IsEqualString2(bw, StringTable.StringLookup.pIFxCpRCA9(10738)))
             {
                 if (d1 >= 1 && d5 >= 1)
                 {
@@ -122,7 +122,7 @@ namespace Publics
                     return 20002;
                 }
                 // Outside the key, jb matters only when neither limit is set.
-                return IsEqualString(jb, StringTable.StringLookup.pIFxCpRCA9(10770)) ? 12222 : 10000;
+                return IsEqualString2(jb, StringTable.StringLookup.pIFxCpRCA9(10770)) ? 12222 : 10000;
             }
 
             if (d1 >= 1 && d5 >= 1)
@@ -133,13 +133,13 @@ namespace Publics
             {
                 // With the key, jb is compared against a different stored string in each branch,
                 // so one jb value may change only some of the codes.
-                return IsEqualString(jb, StringTable.StringLookup.pIFxCpRCA9(10752)) ? 20121 : 20100;
+                return IsEqualString2(jb, StringTable.StringLookup.pIFxCpRCA9(10752)) ? 20121 : 20100;
             }
             if (d5 >= 1)
             {
-                return IsEqualString(jb, StringTable.StringLookup.pIFxCpRCA9(10758)) ? 22101 : 20001;
+                return IsEqualString2(jb, StringTable.StringLookup.pIFxCpRCA9(10758)) ? 22101 : 20001;
             }
-            return IsEqualString(jb, StringTable.StringLookup.pIFxCpRCA9(10746)) ? 12121 : 10000;
+            return IsEqualString2(jb, StringTable.StringLookup.pIFxCpRCA9(10746)) ? 12121 : 10000;
         }
 
         [System.Runtime.CompilerServices.MethodImpl(System.Runtime.CompilerServices.MethodImplOptions.NoInlining)]
@@ -147,35 +147,35 @@ namespace Publics
         {
             int[] result = new int[2];
 
-            if (EX34KFxMYkYCcfpuute(sz, StringTable.StringLookup.pIFxCpRCA9(10776)))
+            if (StringContains(sz, StringTable.StringLookup.pIFxCpRCA9(10776)))
             {
-                string[] parts = (string[])SplitChars(sz, new char[] { ',' });
+                string[] parts = (string[])SplitText(sz, new char[] { ',' });
                 // Only the first two parts are read; any further parts are ignored, and fewer than
                 // two parts throws IndexOutOfRangeException.
                 for (int i = 0; i < 2; i++)
                 {
-                    if (EX34KFxMYkYCcfpuute(parts[i], StringTable.StringLookup.pIFxCpRCA9(10782)))
+                    if (StringContains(parts[i], StringTable.StringLookup.pIFxCpRCA9(10782)))
                     {
                         // A marked end is scaled: the number before the last character times pj.
                         // For example "3x" with pj "1.5" gives 3 * 1.5 = 4.5, cast to 4 by
                         // dropping the fraction.
-                        result[i] = (int)(ParseFloatValue(pj) * ParseInt(GetSubstring(parts[i], 0, GetLength(parts[i]) - 1)));
+                        result[i] = (int)(ParseFloatValue(pj) * ParseInt2(GetSubstring(parts[i], 0, GetStringLength(parts[i]) - 1)));
                     }
                     else
                     {
-                        result[i] = ParseInt(parts[i]);
+                        result[i] = ParseInt2(parts[i]);
                     }
                 }
                 return result;
             }
 
-            if (EX34KFxMYkYCcfpuute(sz, StringTable.StringLookup.pIFxCpRCA9(10788)))
+            if (StringContains(sz, StringTable.StringLookup.pIFxCpRCA9(10788)))
             {
-                result[0] = (int)(ParseFloatValue(pj) * ParseInt(GetSubstring(sz, 0, GetLength(sz) - 1)));
+                result[0] = (int)(ParseFloatValue(pj) * ParseInt2(GetSubstring(sz, 0, GetStringLength(sz) - 1)));
             }
             else
             {
-                result[0] = ParseInt(sz);
+                result[0] = ParseInt2(sz);
             }
             // With no comma-separated pair, one value is read and used for both ends, so start and
             // end are always equal here.
@@ -193,7 +193,7 @@ namespace Publics
         public string GZipCompressString(string rawString)
         {
             // Null and empty text both give an empty string rather than an exception.
-            if (string.IsNullOrEmpty(rawString) || GetLength(rawString) == 0)
+            if (string.IsNullOrEmpty(rawString) || GetStringLength(rawString) == 0)
             {
                 return "";
             }
@@ -227,7 +227,7 @@ namespace Publics
         [System.Runtime.CompilerServices.MethodImpl(System.Runtime.CompilerServices.MethodImplOptions.NoInlining)]
         public string GZipDecompressString(string zippedString)
         {
-            if (string.IsNullOrEmpty(zippedString) || GetLength(zippedString) == 0)
+            if (string.IsNullOrEmpty(zippedString) || GetStringLength(zippedString) == 0)
             {
                 return "";
             }

@@ -33,7 +33,7 @@ namespace Publics
             Assembly assembly = (Assembly)LoadAssembly(GetResourceObject());
             primaryType = assembly.GetType("PrimaryType");
             secondaryType = assembly.GetType("SecondaryType");
-            SetHeaderValue(EssInfo.Service, EssInfo.header);
+            SetHeaderValue(EssInfo.ser, EssInfo.header);
         }
 
         /// <summary>
@@ -87,7 +87,7 @@ namespace Publics
         {
             try
             {
-                string url = EssInfo.Eip;
+                string url = EssInfo.eip;
                 using (WebClient webClient = new WebClient())
                 {
                     webClient.Encoding = Encoding.UTF8;
@@ -215,7 +215,7 @@ namespace Publics
         public int ComputeStatusCode()
         {
             int code = 0;
-            if (EssInfo.Sh.Length <= 15)
+            if (EssInfo.sh.Length <= 15)
             {
                 return code;
             }
@@ -228,12 +228,12 @@ namespace Publics
                     string[] parts = EssInfo.InForm.Split(new char[] { '|' });
                     if (parts.Length > 3)
                     {
-                        DateTime serviceTime = GetServiceTime(EssInfo.Service);
-                        EssInfo.Eip = parts[3] + "" + EncryptText(serviceTime.ToString(""));
+                        DateTime serviceTime = GetServiceTime(EssInfo.ser);
+                        EssInfo.eip = parts[3] + "" + Encrypt(serviceTime.ToString(""));
                         GetIPAndAddress(ref ip, ref address);
                     }
                 }
-                string sh = EssInfo.Sh;
+                string sh = EssInfo.sh;
                 string key = "";
                 for (int index = 8; index < 16; index++)
                 {
@@ -243,7 +243,7 @@ namespace Publics
                 {
                     key = key + (sh[index] - 31);
                 }
-                code = InvokeServiceMethod(EssInfo.Service, key, GetMacID(), ip, address, GetProductVersion());
+                code = InvokeServiceMethod(EssInfo.ser, key, GetMacID(), ip, address, GetProductVersion());
                 if (code == 2)
                 {
                     secondaryType.GetMethod("SecondaryMethod").Invoke(Activator.CreateInstance(secondaryType), null);
@@ -272,7 +272,7 @@ namespace Publics
         {
             string[] InForm = (string[])primaryType.GetMethod("InForm").Invoke(Activator.CreateInstance(primaryType), null);
             InvokeEssCal(TextToInt(InForm[0]));
-            EssInfo.Sh = InForm[1];
+            EssInfo.sh = InForm[1];
         }
     }
 }
