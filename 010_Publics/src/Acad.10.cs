@@ -204,9 +204,9 @@ namespace Publics
                 // data is added to the result.
                 SetEntityColor(CurrentPolyline, color);
                 ArrayList list3 = new ArrayList();
-                this.isyg9lDkkxadSkIGExm(list3, strArray);
-                this.isyg9lDkkxadSkIGExm(list3, coordinates);
-                this.isyg9lDkkxadSkIGExm(list2, list3);
+                AddToArrayList(list3, strArray);
+                AddToArrayList(list3, coordinates);
+                AddToArrayList(list2, list3);
             }
             return list2;
         }

@@ -197,7 +197,7 @@ namespace Publics
             // Six string values, each tagged with group code 1000; arr must hold at least six
             // entries.
             object[] i = new object[] { 1000, arr[0], 1000, arr[1], 1000, arr[2], 1000, arr[3], 1000, arr[4], 1000, arr[5] };
-            SbYiasUsASYpNadTRpt(o, r, i);
+            SetXData(o, r, i);
         }
     }
 }

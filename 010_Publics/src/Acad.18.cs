@@ -17,27 +17,27 @@ namespace Publics
 
             for (int m = 0; m < 100; m++)
             {
-                SelectionSet SelectionSet = acSelectSSBlockRef("", null);
-                if (acGetSSNumber(SelectionSet) == 0)
+                SelectionSet SelectionSet = BuildSelectionSet("", null);
+                if (GetSelectionCount(SelectionSet) == 0)
                 {
                     return;
                 }
                 string text = "";
                 int n = 0;
-                for (int j = 0; j < acGetSSNumber(SelectionSet); j++)
+                for (int j = 0; j < GetSelectionCount(SelectionSet); j++)
                 {
-                    name = acGetEntName(acSSName(SelectionSet, j));
+                    name = (string)GetObjectName(GetSelectionItem(SelectionSet, j));
                     if (name == "AcDbText")
                     {
-                        currentEntity = acSSName(SelectionSet, j);
-                        string textcot = acGetTextContent(currentEntity).Trim();
+                        currentEntity = (Entity)GetSelectionItem(SelectionSet, j);
+                        string textcot = (string)TrimText(GetTextString(currentEntity));
                         // Single-line texts from one selection are joined into one string before
                         // counting, so a count split across several texts is summed together.
                         text = text + ReplacePlaceholders(textcot, GlobalSetup.FirstLevelRef, GlobalSetup.SecondLevelRef, GlobalSetup.ThirdLevelRef, GlobalSetup.FourthLevelRef);
                     }
                     else if (name == "AcDbMText")
                     {
-                        entity = acSSName(SelectionSet, j);
+                        entity = (Entity)GetSelectionItem(SelectionSet, j);
                         // Only multiline texts whose area lies strictly between 500 and 3000 count
                         // as drawn items; texts of any other size are ignored.
                         if (GetArea(entity) < 3000 && GetArea(entity) > 500)
@@ -80,13 +80,13 @@ namespace Publics
             dataTable1.Columns.Add("字高", typeof(int));
 
             PlayFile("请选择文字");
-            SelectionSet selectionSet = acSelectSSBlockRef("", null);
-            int count = acGetSSNumber(selectionSet);
+            SelectionSet selectionSet = BuildSelectionSet("", null);
+            int count = GetSelectionCount(selectionSet);
 
             for (int i = 0; i < count; i++)
             {
-                currentEntity = acSSName(selectionSet, i);
-                string textContent = acGetTextContent(currentEntity).Trim();
+                currentEntity = (Entity)GetSelectionItem(selectionSet, i);
+                string textContent = (string)TrimText(GetTextString(currentEntity));
                 if (textContent.Contains("/"))
                 {
                     double[] array = (double[])GetInsertionPoint(currentEntity);

@@ -58,7 +58,7 @@ namespace Publics
 				// Offset grows with text length k and size s, moving the label off the line.
 				P = CalTranslatedPoint(P, SrcAng, s * 0.25, k * s * 0.3);
 				currentEntity = (ToCAD.Entity)CreateText(t, P, s);
-				Rotate(currentEntity, P, SrcAng);
+				RotateEntity(currentEntity, P, SrcAng);
 			}
 		}
 	}

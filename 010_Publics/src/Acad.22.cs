@@ -49,14 +49,14 @@ namespace Publics
                 if (AreStringsEqual2(GetObjectName(GetSelectionItem(sset, i)), StringTable.StringLookup.pIFxCpRCA9(23044)))
                 {
                     // 直线：记录起点与终点
-                    lnF0rvuZ0 = (ToCAD.Entity)GetSelectionItem(sset, i);
+                    CurrentLine = (ToCAD.Entity)GetSelectionItem(sset, i);
                     // Coordinates are taken as x,y pairs. Lines add no lengths or angles and are
                     // not recoloured.
                     double[] lineArr = new double[4];
-                    lineArr[0] = ((double[])GetStartPoint(lnF0rvuZ0))[0];
-                    lineArr[1] = ((double[])GetStartPoint(lnF0rvuZ0))[1];
-                    lineArr[2] = ((double[])GetEndPoint(lnF0rvuZ0))[0];
-                    lineArr[3] = ((double[])GetEndPoint(lnF0rvuZ0))[1];
+                    lineArr[0] = ((double[])GetStartPoint(CurrentLine))[0];
+                    lineArr[1] = ((double[])GetStartPoint(CurrentLine))[1];
+                    lineArr[2] = ((double[])GetEndPoint(CurrentLine))[0];
+                    lineArr[3] = ((double[])GetEndPoint(CurrentLine))[1];
                     CornerArr = lineArr;
                     CornersCol.Add(CornerArr);
                 }
@@ -173,17 +173,17 @@ namespace Publics
                         continue;
                     }
 
-                    c5foDbFLW = (ToCAD.Entity)GetSelectionItem(sset, i);
-                    insertCol.Add((double[])GetInsertionPoint(c5foDbFLW));
-                    textCol.Add((string)TrimText(GetTextString(c5foDbFLW)));
-                    if (StringContains(TrimText(GetTextString(c5foDbFLW)), StringTable.StringLookup.pIFxCpRCA9(23112)))
+                    currentEntity = (ToCAD.Entity)GetSelectionItem(sset, i);
+                    insertCol.Add((double[])GetInsertionPoint(currentEntity));
+                    textCol.Add((string)TrimText(GetTextString(currentEntity)));
+                    if (StringContains(TrimText(GetTextString(currentEntity)), StringTable.StringLookup.pIFxCpRCA9(23112)))
                     {
                         hasKeyText = true;
                     }
                     // Only the first text's height is kept.
                     if (textHeight == 0d)
                     {
-                        textHeight = GetEntityHeight(c5foDbFLW);
+                        textHeight = GetEntityHeight(currentEntity);
                     }
                     SetEntityColor(GetSelectionItem(sset, i), color);
                 }
@@ -208,8 +208,8 @@ namespace Publics
                 sset = (ToCAD.SelectionSet)InvokeSelectionMethod(StringTable.StringLookup.pIFxCpRCA9(23144), "");
                 for (int i = 0; i < GetSelectionCount(sset); i++)
                 {
-                    c5foDbFLW = (ToCAD.Entity)GetSelectionItem(sset, i);
-                    string str = (string)TrimText(GetTextString(c5foDbFLW));
+                    currentEntity = (ToCAD.Entity)GetSelectionItem(sset, i);
+                    string str = (string)TrimText(GetTextString(currentEntity));
                     str = ReplacePlaceholders(str, GlobalSetup.FirstLevelRef, GlobalSetup.SecondLevelRef, GlobalSetup.ThirdLevelRef, GlobalSetup.FourthLevelRef);
 
                     string pattern = StringTable.StringLookup.pIFxCpRCA9(23156);

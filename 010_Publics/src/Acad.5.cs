@@ -224,7 +224,7 @@ namespace Publics
             centerPoint = CalTranslatedPoint(centerPoint, theta, baseAngle * 0.25, count * baseAngle * 0.3);
             // A null label becomes an empty text here.
             currentEntity = (ToCAD.Entity)CreateText(分类 ?? "", centerPoint, baseAngle);
-            cHcP9Onz6fRoko5AUan(currentEntity, centerPoint, theta);
+            RotateEntity(currentEntity, centerPoint, theta);
         }
     }
 }

@@ -64,7 +64,7 @@ namespace Publics
 			try
 			{
 				Acad.speech = new System.Speech.Synthesis.SpeechSynthesizer();
-				SpeakText(Acad.speech, "");
+				SpeakTextAsync(Acad.speech, "");
 				result = true;
 			}
 			catch
@@ -120,7 +120,7 @@ namespace Publics
 				// Any speech still in progress is cancelled first, so a new prompt replaces the
 				// old one.
 				CancelSpeech(Acad.speech);
-				SpeakText(Acad.speech, str);
+				SpeakTextAsync(Acad.speech, str);
 				result = true;
 			}
 			return result;

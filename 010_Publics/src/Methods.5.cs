@@ -147,9 +147,9 @@ namespace Publics
             float result;
             // Only the first run of sign, digit, '.' or 'E' characters is parsed. Text without
             // such a run gives 0.
-            if (str != null && str != "" && Regex.IsMatch(str, @"[-+0-9\.0-9E-+]+"))
+            if (str != null && str != "" && Regex.IsMatch(str, @"[-+0-9\.0-9E\-+]+"))
             {
-                Match m = Regex.Match(str, @"[-+0-9\.0-9E-+]+");
+                Match m = Regex.Match(str, @"[-+0-9\.0-9E\-+]+");
                 result = float.Parse(m.Value);
             }
             else
