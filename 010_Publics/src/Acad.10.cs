@@ -140,7 +140,7 @@ namespace Publics
         public string PickFloorReinforcingBars(string info, string wzmpj, Hashtable has_zdybh)
         {
             string str = "";
-            string text = PickText(info, GlobalSetup.SequenceOrder);
+            string text = PickText(info, GlobalSetup.sqhwzys);
             if (!IsStringEmpty(text))
             {
                 text = ReplacePlaceholders(text, GlobalSetup.FirstLevelRef, GlobalSetup.SecondLevelRef, GlobalSetup.ThirdLevelRef, GlobalSetup.FourthLevelRef);
@@ -204,9 +204,9 @@ namespace Publics
                 // data is added to the result.
                 SetEntityColor(CurrentPolyline, color);
                 ArrayList list3 = new ArrayList();
-                this.isyg9lDkkxadSkIGExm(list3, strArray);
-                this.isyg9lDkkxadSkIGExm(list3, coordinates);
-                this.isyg9lDkkxadSkIGExm(list2, list3);
+                AddToArrayList(list3, strArray);
+                AddToArrayList(list3, coordinates);
+                AddToArrayList(list2, list3);
             }
             return list2;
         }
