@@ -199,6 +199,97 @@ namespace Snow.Tests
         }
 
         [Fact]
+        public void ClicksNearAnEndOrMiddleSnapToIt()
+        {
+            using (var d = new Canvas())
+            {
+                Line(d, 0, 0, 1000, 0);
+                d.Shown();
+                d.Run("line");
+                var near = d.At(1000, 0);
+                d.Move(new Point(near.X + 4, near.Y - 3));
+                d.Click(new Point(near.X + 4, near.Y - 3));
+                var mid = d.At(500, 0);
+                d.Move(new Point(mid.X - 3, mid.Y + 4));
+                d.Click(new Point(mid.X - 3, mid.Y + 4));
+                d.Key(Keys.Escape);
+                var l = d.ToList().OfType<DbLine>().Last();
+                Assert.True(l.StartPoint() == new Point3d(1000, 0, 0));
+                Assert.True(l.EndPoint() == new Point3d(500, 0, 0));
+            }
+        }
+
+        [Fact]
+        public void View3DPaintsFacesFromEachCorner()
+        {
+            using (var f = new Form { Width = 300, Height = 300 })
+            {
+                var v = new SnowDraw3D { Dock = DockStyle.Fill };
+                f.Controls.Add(v);
+                f.Show();
+                var box = new Box3d { color = Color.Red };
+                v.SetShow(2000);
+                v.AddEntityS(new System.Collections.Generic.List<Entity> { box });
+                for (int n = 0; n < 5; n++)
+                {
+                    v.View(n);
+                    using (var bm = new Bitmap(v.Width, v.Height))
+                    {
+                        v.DrawToBitmap(bm, new Rectangle(0, 0, v.Width, v.Height));
+                        Assert.True(bm.GetPixel(v.Width / 2, v.Height / 2).R > 100);
+                        Assert.Equal(Color.Black.ToArgb(), bm.GetPixel(2, 2).ToArgb());
+                    }
+                }
+                // hidden entities are left out once the view is told
+                box.Visible = true;
+                v.Created(null);
+                using (var bm = new Bitmap(v.Width, v.Height))
+                {
+                    v.DrawToBitmap(bm, new Rectangle(0, 0, v.Width, v.Height));
+                    Assert.Equal(Color.Black.ToArgb(), bm.GetPixel(v.Width / 2, v.Height / 2).ToArgb());
+                }
+            }
+        }
+
+        /// <summary>A 1000 cube drawn as 3D views draw: top and bottom faces, side walls.</summary>
+        class Box3d : Entity
+        {
+            public override void Draw(Geometry g)
+            {
+                var ps = new[] { new Point2d(0, 0), new Point2d(1000, 0), new Point2d(1000, 1000), new Point2d(0, 1000) };
+                g.FillPolyline(ps);
+                g.FillPolyline(ps, 1000, true);
+                g.PushMatrix();
+                g.Translated(new Point3d(0, 0, 1000));
+                g.FillPolyline(ps);
+                g.PopMatrix();
+            }
+        }
+
+        [Fact]
+        public void QueriesFindCrossingsAndBoxes()
+        {
+            using (var d = new SnowDraw())
+            {
+                // a half circle below the chord (0,0)-(1000,0), and a circle round (3000,0)
+                var arc = new DbPolyline(new Point2d[0]);
+                arc.AddPoint(new Point2d(0, 0), 1);
+                arc.AddPoint(new Point2d(1000, 0));
+                var c = new DbCircle(new Point3d(3000, 0, 0), 500);
+                var es = new System.Collections.Generic.List<Entity> { arc, c };
+                var down = d.Intersect(es, new Line2d(new Point2d(500, 100), Vector2d.YAxis));
+                Assert.Equal(-500, down.Single().Y, 6);
+                var across = d.Intersect(es, new Line2d(new Point2d(0, 0), Vector2d.XAxis)).OrderBy(p => p.X).ToList();
+                Assert.Equal(new[] { 0.0, 1000, 2500, 3500 }, across.Select(p => Math.Round(p.X, 6)));
+                Point3d lo = new Point3d(), hi = new Point3d();
+                SnowDraw.GetListBoundingBox(es, ref lo, ref hi);
+                Assert.Equal(new[] { 0.0, -500, 3500, 500 }, new[] { lo.X, lo.Y, hi.X, hi.Y }.Select(v => Math.Round(v, 6)));
+                var parts = d.ExplodeEntity(arc);
+                Assert.IsType<DbArc>(parts.Single());
+            }
+        }
+
+        [Fact]
         public void UndoAndRedoStepThroughEdits()
         {
             using (var d = new Canvas())

@@ -134,22 +134,6 @@ namespace Snow
                 SetPoint(i, m * pts[i].Point());
         }
 
-        /// <summary>分解 into its lines and arcs</summary>
-        public override bool Explode(List<Entity> es)
-        {
-            for (int i = 0; i < (closed ? pts.Count : pts.Count - 1); i++)
-            {
-                PolyPoint a = pts[i], b = pts[(i + 1) % pts.Count];
-                object o = Arc2d.CreatorArc(a.Point(), b.Point(), a.C);
-                Entity e = o == null ? (Entity)new DbLine(a.To3d(), b.To3d())
-                    : new DbArc(((Arc2d)o).Circle.To3d(), ((Arc2d)o).Radius, ((Arc2d)o).StartAngle, ((Arc2d)o).EndAngle);
-                e.color = color;
-                e.Layer = Layer;
-                es.Add(e);
-            }
-            return true;
-        }
-
         public override void WriteFiele(SnowFile f)
         {
             base.WriteFiele(f);

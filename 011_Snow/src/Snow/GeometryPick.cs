@@ -314,7 +314,7 @@ namespace Snow
         }
     }
 
-    /// <summary>分解: what is drawn, as plain entities in world coordinates.</summary>
+    /// <summary>分解: what is drawn, as lines, arcs, circles, texts and filled outlines in world coordinates.</summary>
     internal class ExplodeGeometry : WorldGeometry
     {
         public List<Entity> EntityS = new List<Entity>();
@@ -355,31 +355,6 @@ namespace Snow
                 Add(new DbPolyline(new Point2d[] { W(sp), W(ep) }, startW, false));
             else
                 base.DrawLine(sp, ep, startW, endW);
-        }
-
-        public override void DrawPolyline(IList<PolyPoint> ps, double wide, bool close)
-        {
-            if (ps == null || ps.Count < 2)
-                return;
-            DbPolyline l = new DbPolyline(new Point2d[0], wide, close);
-            foreach (PolyPoint p in ps)
-                l.AddPoint(W(p.Point()), p.C);
-            Add(l);
-        }
-
-        public override void DrawPolyline(IList<Point2d> ps, double wide, bool close)
-        {
-            if (ps == null || ps.Count < 2)
-                return;
-            Point2d[] r = new Point2d[ps.Count];
-            for (int i = 0; i < r.Length; i++)
-                r[i] = W(ps[i]);
-            Add(new DbPolyline(r, wide, close));
-        }
-
-        public override void DrawPolyline(IList<Point2d> ps, bool close)
-        {
-            DrawPolyline(ps, 0, close);
         }
 
         protected override void Words(string txt, Point3d pt, double H, double A, double Xz, int alignment)

@@ -178,12 +178,13 @@ namespace Snow
                 PointF[] ps = i.P.Select(S).ToArray();
                 if (i.Face && ps.Length > 2)
                 {
-                    // shade by how squarely the face looks at the eye
+                    // shade by how squarely the face meets a light from above and the south-west
                     Vector3d n = ((i.P[1] - i.P[0]) % (i.P[2] - i.P[0])).Normal();
-                    double k = 0.45 + 0.55 * Math.Abs(n * eye);
+                    double k = 0.4 + 0.6 * Math.Abs(n * new Vector3d(-0.3, -0.5, 0.81));
                     using (Brush b = new SolidBrush(Color.FromArgb((int)(i.C.R * k), (int)(i.C.G * k), (int)(i.C.B * k))))
                         g.FillPolygon(b, ps);
-                    g.DrawPolygon(Pens.DimGray, ps);
+                    if (ps.Length > 3)
+                        g.DrawPolygon(Pens.DimGray, ps);
                 }
                 else if (ps.Length > 1)
                     using (Pen p = new Pen(i.C, Math.Max(1f, i.W / (float)zoom)))
