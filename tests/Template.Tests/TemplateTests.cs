@@ -104,6 +104,18 @@ namespace Template.Tests
         }
 
         [Fact]
+        public void WallOpening_AlongTheWall_MakesAHoleAtTheSetElevation()
+        {
+            using (Tried t = new Tried())
+            {
+                t.Run("MB_SBZhuD_Fun", "0,0", "3000,0", "3000,200", "0,200", "end", "end");
+                t.Run("MB_ZhuDong_Fun", "1000,100", "2000,100");
+                Hole hole = t.All<Hole>().Single();
+                Assert.Equal(EStep.GetModel().ZhuDongBG, hole.BiaoGao);
+            }
+        }
+
+        [Fact]
         public void DoubleClick_EditsTheEntityThroughShowTxt()
         {
             using (Tried t = new Tried())
