@@ -21,7 +21,7 @@ namespace Earth.Tests
             Pump(() => IsHandleCreated, 50);
         }
 
-        static void Pump(Func<bool> until, int ms)
+        public static void Pump(Func<bool> until, int ms = 3000)
         {
             var end = DateTime.Now.AddMilliseconds(ms);
             do
@@ -48,7 +48,7 @@ namespace Earth.Tests
         {
             OnMouseMove(new MouseEventArgs(MouseButtons.None, 0, p.X, p.Y, 0));
             OnMouseDoubleClick(new MouseEventArgs(MouseButtons.Left, 2, p.X, p.Y, 0));
-            Settle();
+            Pump(() => textBox != null);
             foreach (char c in txt)
             {
                 var m = Message.Create(Handle, 0x102, (IntPtr)c, IntPtr.Zero);
@@ -135,8 +135,11 @@ namespace Earth.Tests
                 Assert.Equal(4, grips.Count);
                 // retype the first length label: the corner and what follows move along the bar
                 d.Click(d.At(1000, 0));
+                Canvas.Pump(() => d.SeleEntityS.Count > 0);
                 d.Edit(d.At(1500, -75), "\b\b\b\b3500");
+                Assert.NotNull(d.textBox);
                 d.Click(d.At(1500, 1500));
+                Canvas.Pump(() => d.textBox == null);
                 Assert.Equal(3500, s[1].X, 6);
                 Assert.Equal(3500, s[2].X, 6);
                 s.JBZJ = "4C12";
@@ -167,6 +170,8 @@ namespace Earth.Tests
                 d.Shown();
                 d.Run("placejoin");
                 d.Click(d.At(1000, 0));
+                Canvas.Pump(() => s.JoinCount() > 0);
+                d.Settle();
                 Assert.Equal(1, s.JoinCount());
                 Assert.InRange(s.mJoins[0].Position, 990u, 1010u);
                 d.PushRecord();
