@@ -558,7 +558,9 @@ namespace BeamLib
                     l1 = new Line2d(Origin, StartPoint.Point);
                     l1.Point = StartPoint.Point; v = (id == 1 ? TopStartPoint : BottomStartPoint) + off - StartPoint.Point;
                     a = l1.Vector.Angle(v);
-                    if (id < 0) a -= Math.PI;
+                    // The inner corner lies against the radius: the bottom one, or the top one when a
+                    // positive curvature put the top side inside.
+                    if ((id < 0) == (TopRadius > BottomRadius)) a -= Math.PI;
                     if (l1.Vector.Rotate90() * v < 0) a = -a;
                     if (Math.Abs(a) < 0.0175) a = 0;
                     if (Math.Abs(a) > 1) a = a < 0 ? -1 : 1;
@@ -569,7 +571,7 @@ namespace BeamLib
                     l1 = new Line2d(Origin, EndPoint.Point);
                     l1.Point = EndPoint.Point; v = (id == 2 ? TopEndPoint : BottomEndPoint) + off - EndPoint.Point;
                     a = l1.Vector.Angle(v);
-                    if (id < 0) a -= Math.PI;
+                    if ((id < 0) == (TopRadius > BottomRadius)) a -= Math.PI;
                     if (l1.Vector.Rotate90() * v < 0) a = -a;
                     if (Math.Abs(a) < 0.0175) a = 0;
                     if (Math.Abs(a) > 1) a = a < 0 ? -1 : 1;
