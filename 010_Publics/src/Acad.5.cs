@@ -156,7 +156,7 @@ namespace Publics
                             长度 = 宽度;
                             水平 = true;
                         }
-                        string 模式 = PickText((string)ConcatThreeStrings("宋体", names[i], "汉字"), GlobalSetup.SequenceOrder);
+                        string 模式 = PickText((string)ConcatThreeStrings("宋体", names[i], "汉字"), GlobalSetup.sqhwzys);
                         if (!AreStringsEqual2(模式, ""))
                         {
                             模式 = ReplacePlaceholders(模式, GlobalSetup.FirstLevelRef, GlobalSetup.SecondLevelRef, GlobalSetup.ThirdLevelRef, GlobalSetup.FourthLevelRef);
@@ -224,7 +224,7 @@ namespace Publics
             centerPoint = CalTranslatedPoint(centerPoint, theta, baseAngle * 0.25, count * baseAngle * 0.3);
             // A null label becomes an empty text here.
             currentEntity = (ToCAD.Entity)CreateText(分类 ?? "", centerPoint, baseAngle);
-            cHcP9Onz6fRoko5AUan(currentEntity, centerPoint, theta);
+            RotateEntity(currentEntity, centerPoint, theta);
         }
     }
 }
