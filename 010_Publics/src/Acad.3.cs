@@ -339,7 +339,7 @@ namespace Publics
             if (sscnt > 0)
             {
                 BoFang(NowsexType);
-                string str0 = "StartPoint[0]";
+                string str0 = "STx";
                 CurrentLine = ss[0];
                 // The first line's direction picks the label layer and colour for the whole
                 // selection.
@@ -349,7 +349,7 @@ namespace Publics
                 }
                 else
                 {
-                    str0 = "StartPoint[1]";
+                    str0 = "STy";
                     AddLayer("标注横向", 4);
                 }
                 // Every label uses the first line's angle, so the selected lines are expected to

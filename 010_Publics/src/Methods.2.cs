@@ -260,7 +260,7 @@ namespace Publics
         public void LoadMapData()
         {
             //获取图集配置表并生成总表
-            DataTable jiantu = (DataTable)BinaryDeserialize(Application.StartupPath + "Configure.dat");
+            DataTable jiantu = (DataTable)BinaryDeserialize(Application.StartupPath + "\\Configure.dat");
             GlobalSetup.jiantu0 = jiantu.Clone().Copy();
             //判断路径表是否已有索引表格 如果有则读取
             if (File.Exists(EssInfo.szPath + "\\Part.txt"))
