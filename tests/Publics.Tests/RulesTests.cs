@@ -18,6 +18,8 @@ namespace Publics.Tests
             Assert.Equal(0, met.GetRegState());
             Assert.Equal("", met.GetMachineCode());
             Assert.Equal(0, met.ComputeStatusCode());
+            // The licence service's URL setting points at this machine, where nothing answers.
+            Assert.ThrowsAny<System.Net.WebException>(() => EssInfo.ser.jmsxf("0123456789abcdef"));
         }
 
         [Fact]
