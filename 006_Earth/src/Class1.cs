@@ -1,6 +1,4 @@
 using System.Collections.Generic;
-using System.IO;
-using System.Runtime.Serialization.Formatters.Binary;
 
 namespace Earth
 {
@@ -10,21 +8,6 @@ namespace Earth
     public class Class1
     {
         public static Dictionary<char, int> FUN=new Dictionary<char, int>();
-
-        public static byte[] ObjectToBytes(object obj)
-        {
-            using (MemoryStream ms = new MemoryStream())
-            {
-                new BinaryFormatter().Serialize(ms, obj);
-                return ms.ToArray();
-            }
-        }
-
-        public static object BytesToObject(byte[] bytes)
-        {
-            using (MemoryStream ms = new MemoryStream(bytes))
-                return new BinaryFormatter().Deserialize(ms);
-        }
     }
 
 

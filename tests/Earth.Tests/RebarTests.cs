@@ -36,8 +36,12 @@ namespace Earth.Tests
         }
 
         [Fact]
-        public void HiddenBeamPatternsMatchNoAnnotation()
+        public void BeamAnnotationsParseWhereTheirPatternsAreKnown()
         {
+            string b = "2(1)C25 other";
+            var bars = SLJBZJB.Extract(ref b, true).Value;
+            Assert.Equal(new object[] { "2C25", true, " other" }, new object[] { bars.ToString(), bars.isB, b });
+            // the hidden patterns are their ids and match no annotation
             string t = "C12@200(2)";
             Assert.Null(GuJin.Extract(ref t, true));
             Assert.Null(BeamJin.Extract(ref t, true));

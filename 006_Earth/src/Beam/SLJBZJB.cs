@@ -124,7 +124,7 @@ namespace Earth.Beam
 			if(m_sl == 0)return "";
 			if(m_zj == 0)return "";
 
-			return $"{m_sl+(int)JB}{m_zj}";
+			return $"{m_sl}{JB}{m_zj}";
 		}
 		public bool IsEmpty
 		{
