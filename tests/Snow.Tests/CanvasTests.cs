@@ -345,9 +345,9 @@ namespace Snow.Tests
                 d.Click(d.At(1000, 1000));
                 d.Move(d.At(1000, 1500));
                 d.Type("200");
-                Assert.Equal(1200, p.GetPoint(1).Y, 6);
+                Assert.Equal(1200, p.GetPoints()[1].Y, 6);
                 d.PushRecord();
-                Assert.Equal(1000, p.GetPoint(1).Y, 6);
+                Assert.Equal(1000, p.GetPoints()[1].Y, 6);
             }
         }
 

@@ -77,8 +77,6 @@ namespace Snow
             doc = d;
         }
 
-        public SnowDraw Document { get { return doc; } }
-
         void Call(Action a)
         {
             if (doc.InvokeRequired)
@@ -152,7 +150,6 @@ namespace Snow
         }
 
         public void ClearSeleEntityS() { Call(() => SnowDraw._ClearSeleEntityS(doc)); }
-        public void ClearSeleEntityS(Entity e) { Call(() => SnowDraw._RemoveSeleEntityS(doc, e)); }
         public void AddEntity(Entity e) { Call(() => SnowDraw._AddEntity(doc, e)); }
         public void AddEntitys(IList<Entity> es) { Call(() => SnowDraw._AddEntitys(doc, es)); }
         public void Remove(Entity e) { Call(() => SnowDraw._Remove(doc, e)); }

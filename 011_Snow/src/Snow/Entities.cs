@@ -90,8 +90,6 @@ namespace Snow
         [Browsable(false)]
         public int PointCount { get { return pts.Count; } }
 
-        public Point2d GetPoint(int i) { return pts[i].Point(); }
-
         public void SetPoint(int i, Point2d p) { pts[i] = new PolyPoint(p, pts[i].C); }
 
         public PolyPoint P_Point(int i) { return pts[i]; }

@@ -10,14 +10,12 @@ namespace Snow
     {
         public const int InPoint = 1;
         public const int OutPoint = 0;
-        public const int OnPoint = -1;
     }
 
     public static class PolPtPos
     {
         public const int In = 1;
         public const int Out = 0;
-        public const int On = -1;
     }
 
     /// <summary>
