@@ -107,8 +107,18 @@ namespace Snow
                     ScreenGeometry s = Screen(g);
                     if (StartDraw != null)
                         StartDraw(s);
-                    using (Lock lok = new Lock(ShowEntityS))
-                        foreach (Entity e in ShowEntityS)
+                    // Commit2 refills the list on a pool thread: draw a copy, taken again if it changed under us
+                    Entity[] es = null;
+                    for (int i = 0; es == null && i < 10; i++)
+                        try
+                        {
+                            es = ShowEntityS.ToArray();
+                        }
+                        catch (ArgumentException)
+                        {
+                        }
+                    foreach (Entity e in es ?? new Entity[0])
+                        if (e != null)
                             DrawEntity(e, s);
                     if (EndDraw != null)
                         EndDraw(s);
