@@ -212,7 +212,7 @@ namespace DataTables
             TableSetup.Yctm_btmc = headTitleTb.Text;
             TableSetup.Yctm_bhqz = footTitleTb.Text;
             TableSetup.Yctm_qzbh = barcodeTb.Text;
-            TableSetup.XmlSerialize(Publics.EssInfo.DqszPath + @"\Yctm_xmmc.xml");
+            TableSetup.XmlSerialize(Publics.EssInfo.dqszPath + @"\Yctm_xmmc.xml");
         }
 
         #region//按鼠标滚轮放大缩小控件----------------------------------

@@ -36,8 +36,8 @@ namespace DataTables
             DB = vb.BinaryDeserialize(ConFile) as DataTable;
             gv5.DataSource = DB.DefaultView;
             gv5.Columns[0].Visible = false;
-            gv5.Columns[1].Width = vb.ceiling(150 * EssInfo.XtxScale, 1);
-            gv5.Columns[2].Width = vb.ceiling(150 * EssInfo.XtxScale, 1);
+            gv5.Columns[1].Width = vb.ceiling(150 * EssInfo.xtxsbl, 1);
+            gv5.Columns[2].Width = vb.ceiling(150 * EssInfo.xtxsbl, 1);
             gv5.Columns[1].SortMode = DataGridViewColumnSortMode.NotSortable;
             gv5.Columns[2].SortMode = DataGridViewColumnSortMode.NotSortable;
             gv5.ColumnHeadersDefaultCellStyle.Alignment = DataGridViewContentAlignment.MiddleCenter;

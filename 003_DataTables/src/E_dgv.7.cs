@@ -136,7 +136,7 @@ namespace DataTables
                              this.Columns.Add(newCol);
                              this.Columns[n].SortMode = DataGridViewColumnSortMode.NotSortable;
                              // Each added column takes the first column's width scaled by xtxsbl.
-                             this.Columns[n].Width = ceiling(this.Columns[0].Width * Publics.EssInfo.XtxScale, 1);
+                             this.Columns[n].Width = ceiling(this.Columns[0].Width * Publics.EssInfo.xtxsbl, 1);
                          }
                      }
 

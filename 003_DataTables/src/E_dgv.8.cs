@@ -18,18 +18,18 @@ namespace DataTables
         [MethodImpl(MethodImplOptions.NoInlining)]
         public void lbgl()
         {
-            if (EssInfo.Sh32 == null || EssInfo.Sh32.Length == 0)
+            if (EssInfo.sh32 == null || EssInfo.sh32.Length == 0)
                 return;
-            if (EssInfo.Dm != "")
+            if (EssInfo.dm != "")
                 return;
             string code = (string)met.GetMachineCode();
             if (code.Length != 16)
                 return;
             try
             {
-                for (int i = 0; i < EssInfo.Sh32.Length; i++)
+                for (int i = 0; i < EssInfo.sh32.Length; i++)
                 {
-                    if (EssInfo.Sh32[i].Length == 32 && code == tran32to16(EssInfo.Sh32[i]))
+                    if (EssInfo.sh32[i].Length == 32 && code == tran32to16(EssInfo.sh32[i]))
                     {
                         lbcl(code);
                         break;
@@ -47,21 +47,21 @@ namespace DataTables
                 string code = (string)met.GetMachineCode();
                 if (code.Length != 16)
                     return;
-                if (EssInfo.Non != "" && met.GetRegState() == 0)
+                if (EssInfo.non != "" && met.GetRegState() == 0)
                 {
                     lbcl(code);
                     return;
                 }
                 if (EssInfo.equal.Length <= 10)
                 {
-                    if (EssInfo.ExeVersion.Length <= 6 || EssInfo.Dm == "")
+                    if (EssInfo.exeVer.Length <= 6 || EssInfo.dm == "")
                     {
-                        if (EssInfo.Sh32.Length > 0 && EssInfo.Dm != "")
-                            met.SaveRegCode(EssInfo.Dm);
+                        if (EssInfo.sh32.Length > 0 && EssInfo.dm != "")
+                            met.SaveRegCode(EssInfo.dm);
                     }
-                    else if (Application.ProductVersion == EssInfo.ExeVersion)
+                    else if (Application.ProductVersion == EssInfo.exeVer)
                     {
-                        met.SaveRegCode(EssInfo.Dm);
+                        met.SaveRegCode(EssInfo.dm);
                     }
                 }
                 else

@@ -127,7 +127,7 @@ namespace DataTables
             bool isSiXiang = !goujian.Equals("tbl_PipingMaterialAnalysis");
             if (isSiXiang)
             {
-                xtxsbl = Publics.EssInfo.XtxScale;
+                xtxsbl = Publics.EssInfo.xtxsbl;
             }
             else
             {

@@ -67,13 +67,13 @@ namespace DataTables
         /// <param name="list_colWidth">表格内容宽度</param>
         public void gangjinmingxibiao(List<DataTable> list_table, List<string> list_fileName, List<string> list_colName, List<string> list_colHead, List<int> list_colWidth, ArrayList arrL = null)
         {
-            if (Publics.EssInfo.XtxScale > 1)
+            if (Publics.EssInfo.xtxsbl > 1)
             {
                 for (int i = 0; i < list_colWidth.Count; i++)
                 {
                     // This overwrites the caller's list in place. Calling again with the same list
                     // divides the widths again.
-                    list_colWidth[i] = MB.ceiling(list_colWidth[i] / Publics.EssInfo.XtxScale, 1);
+                    list_colWidth[i] = MB.ceiling(list_colWidth[i] / Publics.EssInfo.xtxsbl, 1);
                 }
             }
             borderMode = 2;
@@ -566,12 +566,12 @@ namespace DataTables
         /// </summary>
         public void kaibojiagongshuju(List<DataTable> list_table, List<string> list_fileName, string[] colName, int[] colWidth)
         {
-            if (Publics.EssInfo.XtxScale > 1)
+            if (Publics.EssInfo.xtxsbl > 1)
             {
                 // This changes the caller's array in place, as in gangjinmingxibiao.
                 for (int i = 0; i < colWidth.Length; i++)
                 {
-                    colWidth[i] = MB.ceiling(colWidth[i] / Publics.EssInfo.XtxScale, 1);
+                    colWidth[i] = MB.ceiling(colWidth[i] / Publics.EssInfo.xtxsbl, 1);
                 }
             }
             borderMode = 2;

@@ -420,7 +420,7 @@ namespace DataTables
             // With Lb_lmpl null or holding 10 names or fewer, columns follow the grid order.
             // Otherwise they follow Lb_lmpl, and every name in it must be a column of dgvDetail.
             // Either way, hidden columns and the two named columns are left out.
-            if (Publics.GlobalSetup.PlanList == null || Publics.GlobalSetup.PlanList.Count <= 10)
+            if (Publics.GlobalSetup.Lb_lmpl == null || Publics.GlobalSetup.Lb_lmpl.Count <= 10)
             {
                 for (int i = 0; i < dgvDetail.ColumnCount; i++)
                 {
@@ -435,9 +435,9 @@ namespace DataTables
             }
             else
             {
-                for (int i = 0; i < Publics.GlobalSetup.PlanList.Count; i++)
+                for (int i = 0; i < Publics.GlobalSetup.Lb_lmpl.Count; i++)
                 {
-                    string columnName = Publics.GlobalSetup.PlanList[i];
+                    string columnName = Publics.GlobalSetup.Lb_lmpl[i];
                     if (dgvDetail.Columns[columnName].Visible
                         && columnName != nqpOtXOo470rCyblmb.qAu11ncqB4T8O9KPkm.Y1F3i8yoos(77556)
                         && columnName != nqpOtXOo470rCyblmb.qAu11ncqB4T8O9KPkm.Y1F3i8yoos(77588))

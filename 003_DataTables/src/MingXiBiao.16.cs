@@ -44,7 +44,7 @@ namespace DataTables
 
                    // Stored height is scaled and rounded up, e.g. RowH 20 × Lb_hg 1 × xtxsbl 1.25
                    // = 25 pixels.
-                   dgv.Rows[rowIndex].Updata_DataGridViewRowSTEP2Only(Convert.ToInt32(Math.Ceiling(rowProp.RowH*TableSetup.Lb_hg * Publics.EssInfo.XtxScale)), 1);
+                   dgv.Rows[rowIndex].Updata_DataGridViewRowSTEP2Only(Convert.ToInt32(Math.Ceiling(rowProp.RowH*TableSetup.Lb_hg * Publics.EssInfo.xtxsbl)), 1);
                }
                    
             // The last source column is not copied into cells; it holds only the byte[] row

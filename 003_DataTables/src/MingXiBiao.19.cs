@@ -139,7 +139,7 @@ namespace DataTables
                 {
                     rowProp = RowProp.Read_RowProp((byte[])dt3.Rows[j]["SolidProp"]);
                     // The stored row height is never allowed below Lb_hg before scaling.
-                    dgv2.Rows[irow].Height = ceiling(Math.Max(rowProp.RowH, TableSetup.Lb_hg) * Publics.EssInfo.XtxScale, 1);
+                    dgv2.Rows[irow].Height = ceiling(Math.Max(rowProp.RowH, TableSetup.Lb_hg) * Publics.EssInfo.xtxsbl, 1);
                 }
 
                 // The last three columns of dt3 are not copied to the grid.

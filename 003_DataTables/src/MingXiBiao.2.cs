@@ -151,7 +151,7 @@ namespace DataTables
                     w = (List_diagram)List_diagram.ExRead(this[nqpOtXOo470rCyblmb.qAu11ncqB4T8O9KPkm.Y1F3i8yoos(17390), nLpt].Value);
                     // Vertical offset centres the diagram. It uses the larger of the diagram
                     // height and TableSetup.Lb_hg.
-                    BdLlxRmLDu = (ceiling(Rows[nLpt].Height / Publics.EssInfo.XtxScale, 1)
+                    BdLlxRmLDu = (ceiling(Rows[nLpt].Height / Publics.EssInfo.xtxsbl, 1)
                         - Math.Max(w.diaHeight, TableSetup.Lb_hg)) / 2;
                     // For a column width of 380, the horizontal offset is 100.
                     N95lc6BV8g = ceiling((Columns[nqpOtXOo470rCyblmb.qAu11ncqB4T8O9KPkm.Y1F3i8yoos(17420)].Width - 180) / 2, 1);

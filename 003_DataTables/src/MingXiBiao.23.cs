@@ -171,7 +171,7 @@ namespace DataTables
                  }
              }
 
-             dgv.RowTemplate.Height = ceiling(30 * Publics.EssInfo.XtxScale, 1);
+             dgv.RowTemplate.Height = ceiling(30 * Publics.EssInfo.xtxsbl, 1);
              dgv.Columns.Clear();
              int col_count = source_dt.Columns.Count;
              int col_width = 680 / col_count;
@@ -179,9 +179,9 @@ namespace DataTables
              {
                  col_width = 950 / col_count;
              }
-             if (Publics.EssInfo.XtxScale > 0)
+             if (Publics.EssInfo.xtxsbl > 0)
              {
-                 col_width = ceiling(col_width * Publics.EssInfo.XtxScale, 1);
+                 col_width = ceiling(col_width * Publics.EssInfo.xtxsbl, 1);
              }
              for (z = 0; z < col_count; z++)
              {
@@ -195,16 +195,16 @@ namespace DataTables
                  }
                  dgv.Columns[z].Width = Math.Max(50, col_width);
              }
-             dgv.Columns[0].Width = ceiling(45 * Publics.EssInfo.XtxScale, 1);
+             dgv.Columns[0].Width = ceiling(45 * Publics.EssInfo.xtxsbl, 1);
              if (xm_lc != "")
              {
-                 dgv.Columns[1].Width = ceiling(170 * Publics.EssInfo.XtxScale, 1);
+                 dgv.Columns[1].Width = ceiling(170 * Publics.EssInfo.xtxsbl, 1);
              }
              else
              {
-                 dgv.Columns[1].Width = ceiling(90 * Publics.EssInfo.XtxScale, 1);
+                 dgv.Columns[1].Width = ceiling(90 * Publics.EssInfo.xtxsbl, 1);
              }
-             dgv.Columns[3].Width = ceiling(45 * Publics.EssInfo.XtxScale, 1);
+             dgv.Columns[3].Width = ceiling(45 * Publics.EssInfo.xtxsbl, 1);
              dgv.Columns[dgv.ColumnCount - 1].Width = Math.Max(70, col_width);
 
              // Sorting by Type groups rows by label, so the creation-time No values are replaced

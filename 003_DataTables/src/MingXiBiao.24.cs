@@ -28,7 +28,7 @@ namespace DataTables
                 return;
 
             dgv.Columns.Clear();
-            dgv.RowTemplate.Height = ceiling(28f * EssInfo.XtxScale, 1);
+            dgv.RowTemplate.Height = ceiling(28f * EssInfo.xtxsbl, 1);
 
             // Two label columns, one column per item, and one total column at index Rows.Count +
             // 2.

@@ -23,7 +23,7 @@ namespace DataTables
             int l = TextToInt(s.Substring(6, 1));
             if (l < 2)
                 return;
-            string xlh = Publics.EssInfo.Sh;
+            string xlh = Publics.EssInfo.sh;
             string[] cdqz = new string[4];
             cdqz[2] = xlh.Substring(0, 3);
             cdqz[3] = xlh.Substring(3, 5);

@@ -128,18 +128,18 @@ namespace DataTables
             sum_length = 0;
             for (int X = 0; X < ColumnCount; X++)
             {
-                Publics.GlobalSetup.CountList[X] = Columns[X].Width;
+                Publics.GlobalSetup.Lb_lk[X] = Columns[X].Width;
                 if (Columns[X].Visible)
                 {
                     sum_length += Columns[X].Width;
                 }
             }
             // Above a scale of 1, stored widths are divided back: 150 at 1.5 stores 100.
-            if (Publics.EssInfo.XtxScale > 1f)
+            if (Publics.EssInfo.xtxsbl > 1f)
             {
-                for (int X = 0; X < Publics.GlobalSetup.CountList.Count; X++)
+                for (int X = 0; X < Publics.GlobalSetup.Lb_lk.Length; X++)
                 {
-                    Publics.GlobalSetup.CountList[X] = ceiling(Publics.GlobalSetup.CountList[X] / Publics.EssInfo.XtxScale, 1);
+                    Publics.GlobalSetup.Lb_lk[X] = ceiling(Publics.GlobalSetup.Lb_lk[X] / Publics.EssInfo.xtxsbl, 1);
                 }
             }
             tip1.Show("小的每该的列：" + Columns[e.Column.Index].Width, this, vatlz8Fwtt - 25, oBsS72CZpg - 25);

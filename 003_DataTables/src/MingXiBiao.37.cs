@@ -26,7 +26,7 @@ namespace DataTables
 
         /// <summary>
         /// Gives an empty grid the columns of a detail table, as E_Table.CreateDataTable lays
-        /// them out; the widths come from GlobalSetup.CountList where it holds one.
+        /// them out; the widths come from GlobalSetup.Lb_lk where it holds one.
         /// </summary>
         public void NewTable()
         {
@@ -36,8 +36,8 @@ namespace DataTables
             for (int i = 0; i < names.Length; i++)
             {
                 names[i] = table.Columns[i].ColumnName;
-                var list = Publics.GlobalSetup.CountList;
-                widths[i] = list != null && i < list.Count ? list[i] : 100;
+                var list = Publics.GlobalSetup.Lb_lk;
+                widths[i] = list != null && i < list.Length ? list[i] : 100;
             }
             NewTable(names, names, widths);
         }
@@ -149,7 +149,11 @@ namespace DataTables
         }
 
         /// <summary>The stored joint list of a shape (a serialized string array).</summary>
-        static object BytesToObject(byte[] bytes) => Earth.Class1.BytesToObject(bytes);
+        static object BytesToObject(byte[] bytes)
+        {
+            using (MemoryStream ms = new MemoryStream(bytes))
+                return new System.Runtime.Serialization.Formatters.Binary.BinaryFormatter().Deserialize(ms);
+        }
 
         static byte[] ImageToBytes(Image image)
         {

@@ -96,7 +96,7 @@ namespace DataTables
                 tableDiagram = (List_diagram)List_diagram.Deserialize(this[TableSetup.Lb_SPBH, curRow].Value);
                 // Vertical offset that centres the diagram in the row; the row height is scaled by
                 // xtxsbl and the diagram height is capped at Lb_hg.
-                BdLlxRmLDu = (ceiling(this.Rows[curRow].Height / Publics.EssInfo.XtxScale, 1) - Math.Min(tableDiagram.diaHeight, TableSetup.Lb_hg)) / 2;
+                BdLlxRmLDu = (ceiling(this.Rows[curRow].Height / Publics.EssInfo.xtxsbl, 1) - Math.Min(tableDiagram.diaHeight, TableSetup.Lb_hg)) / 2;
                 N95lc6BV8g = ceiling((this.Columns["unreadable-3"].Width - 180) / 2, 1);
                 // The click point is shifted by both offsets into diagram coordinates.
                 tableDiagram.Add_edit_row(txt_input, new Point(e.X - N95lc6BV8g, e.Y - BdLlxRmLDu), iwNlo1ygir + N95lc6BV8g, ipMliCWxfg + BdLlxRmLDu, false);

@@ -106,7 +106,7 @@ namespace DataTables
                 {
                     var lt = (List_diagram)List_diagram.ExRead(this[curCol + 1, i].Value);
                     // Rows whose cell holds no drawing bytes keep their height.
-                    Rows[i].Height = ceiling((rowH * (lt.diaHeight + lt.textHeight)) * Publics.EssInfo.XtxScale, 1);
+                    Rows[i].Height = ceiling((rowH * (lt.diaHeight + lt.textHeight)) * Publics.EssInfo.xtxsbl, 1);
                 }
                 i++;
             }
@@ -150,7 +150,7 @@ namespace DataTables
 
                 // The height grows with the line count: 15 per line, scaled by the drawing's text
                 // and diagram heights and by xtxsbl.
-                dgv.Rows[i].Height = ceiling((lv.Count * 15 * (lgt.textHeight + lgt.diaHeight)) * Publics.EssInfo.XtxScale, 1);
+                dgv.Rows[i].Height = ceiling((lv.Count * 15 * (lgt.textHeight + lgt.diaHeight)) * Publics.EssInfo.xtxsbl, 1);
             }
             TableSetup.bool_save = true;
         }

@@ -30,7 +30,7 @@ namespace DataTables
                 dgv[Constants.型材密度, i].Value = CanShu[1];
                 if (CanShu[2] != "" && goujian != Constants.构件)
                 {
-                    var rowHeight = ceiling(Convert.ToDouble(CanShu[2]) * EssInfo.XtxScale, 1); //线芯数
+                    var rowHeight = ceiling(Convert.ToDouble(CanShu[2]) * EssInfo.xtxsbl, 1); //线芯数
                     if (rowHeight != dgv.Rows[i].Height)
                     {
                         // Row height only grows here; a smaller computed height leaves the row as

@@ -139,18 +139,18 @@ namespace DataTables
             int k = dqxm.IndexOf('\\');
             if (k > 0)
                 dqxm = dqxm.Substring(0, k);
-            if (dqxm != "" && dqxm == EssInfo.DqxmText)
+            if (dqxm != "" && dqxm == EssInfo.dqxm)
                 return;
-            EssInfo.DqxmText = dqxm;
+            EssInfo.dqxm = dqxm;
             string dqszz = Convert.ToString(GlobalSetup.has_szgl[dqxm]);
             // A setting set without this subfolder falls back to none.
             if (!(dqszz != "" && Directory.Exists(EssInfo.szPath + dqszz + "\\通用造价指标")))
                 dqszz = "";
-            if (dqszz != EssInfo.DqszText || TableSetup.Has_gjzl == null)
+            if (dqszz != EssInfo.dqsz || TableSetup.Has_gjzl == null)
             {
-                EssInfo.DqszText = dqszz;
-                EssInfo.DqszPath = EssInfo.szPath + dqszz + "\\通用造价指标";
-                G_Function.DirPath_Delete(Path.Combine(EssInfo.DqszPath, "图文超链接"));
+                EssInfo.dqsz = dqszz;
+                EssInfo.dqszPath = EssInfo.szPath + dqszz + "\\通用造价指标";
+                G_Function.DirPath_Delete(Path.Combine(EssInfo.dqszPath, "图文超链接"));
             }
             if (comboBox_szgl.Text != dqszz)
                 comboBox_szgl.Text = dqszz;

@@ -85,7 +85,7 @@ namespace DataTables
                 // Lb_lmpl must have at least ColumnCount entries, each naming an existing column;
                 // indexes are assigned in order, so a later assignment shifts the columns placed
                 // before it.
-                this.Columns[Publics.GlobalSetup.PlanList[i]].DisplayIndex = i;
+                this.Columns[Publics.GlobalSetup.Lb_lmpl[i]].DisplayIndex = i;
             }
 
             sum_length = 0;
@@ -95,8 +95,8 @@ namespace DataTables
                 {
                     // Widths come from Lb_lk by column index, not display order; sum_length totals
                     // only the visible columns.
-                    this.Columns[i].Width = Publics.GlobalSetup.CountList[i];
-                    sum_length += Publics.GlobalSetup.CountList[i];
+                    this.Columns[i].Width = Publics.GlobalSetup.Lb_lk[i];
+                    sum_length += Publics.GlobalSetup.Lb_lk[i];
                 }
             }
         }

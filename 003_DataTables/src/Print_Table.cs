@@ -114,7 +114,7 @@ namespace DataTables
             #region 得到打印字段
             // With Lb_lmpl null or holding ten names or fewer, the grid's own column order is
             // used; otherwise the order in Lb_lmpl.
-            if (GlobalSetup.PlanList == null || GlobalSetup.PlanList.Count <= 10)
+            if (GlobalSetup.Lb_lmpl == null || GlobalSetup.Lb_lmpl.Count <= 10)
             {
                 for (int i = 0; i < dgvPrint.ColumnCount; i++)
                 {
@@ -127,11 +127,11 @@ namespace DataTables
             }
             else
             {
-                for (int i = 0; i < GlobalSetup.PlanList.Count; i++)
+                for (int i = 0; i < GlobalSetup.Lb_lmpl.Count; i++)
                 {
-                    if (dgvPrint.Columns[GlobalSetup.PlanList[i]].Visible && GlobalSetup.PlanList[i] != "" && GlobalSetup.PlanList[i] != "")
+                    if (dgvPrint.Columns[GlobalSetup.Lb_lmpl[i]].Visible && GlobalSetup.Lb_lmpl[i] != "" && GlobalSetup.Lb_lmpl[i] != "")
                     {
-                        listColCode.Add(GlobalSetup.PlanList[i]);
+                        listColCode.Add(GlobalSetup.Lb_lmpl[i]);
                     }
                 }
             }
@@ -146,7 +146,7 @@ namespace DataTables
             for (int i = 0; i < listColCode.Count; i++)
             {
                 //明细栏列的宽度
-                maxWidth[i + 1] = met.ceiling(dgvPrint.Columns[listColCode[i]].Width / EssInfo.XtxScale, 1);
+                maxWidth[i + 1] = met.ceiling(dgvPrint.Columns[listColCode[i]].Width / EssInfo.xtxsbl, 1);
 
                 //明细栏列的字体
                 columFontCollection[i] = (Font)dgvPrint.Columns[listColCode[i]].InheritedStyle.Font;
@@ -237,7 +237,7 @@ namespace DataTables
                 //安排表体至当前页
                 while (height + dgvPrint.Rows[row].Height <= PHeigh - PBottom && row < dgvPrint.RowCount - 1)
                 {
-                    height += met.ceiling(dgvPrint.Rows[row].Height / EssInfo.XtxScale, 1);
+                    height += met.ceiling(dgvPrint.Rows[row].Height / EssInfo.xtxsbl, 1);
                     row++;
 
                     // This must use the same group rule as dgvPrinter_PrintPage, so that totalPage
@@ -309,7 +309,7 @@ namespace DataTables
 
                 while (height <= PHeigh - PBottom && row < dgvPrint.RowCount)
                 {
-                    height += met.ceiling(dgvPrint.Rows[row].Height / EssInfo.XtxScale, 1);
+                    height += met.ceiling(dgvPrint.Rows[row].Height / EssInfo.xtxsbl, 1);
                     row++;
                 }
 
@@ -472,7 +472,7 @@ namespace DataTables
             #region 表体
             // currentRow is kept across PrintPage calls, so each page resumes where the last one
             // stopped. The height test matches ComputeTotalPage.
-            while (top + met.ceiling(dgvPrint.Rows[currentRow].Height / EssInfo.XtxScale, 1) <= PHeigh - PBottom && currentRow < dgvPrint.RowCount - 1)
+            while (top + met.ceiling(dgvPrint.Rows[currentRow].Height / EssInfo.xtxsbl, 1) <= PHeigh - PBottom && currentRow < dgvPrint.RowCount - 1)
             {
                 //行显示标记
                 if (dgvPrint["", currentRow].Value is byte[])
@@ -480,7 +480,7 @@ namespace DataTables
                 else
                     cRowProp = null;
 
-                height = met.ceiling(dgvPrint.Rows[currentRow].Height / EssInfo.XtxScale, 1);
+                height = met.ceiling(dgvPrint.Rows[currentRow].Height / EssInfo.xtxsbl, 1);
 
                 //行背景色
                 if (cRowProp != null && cRowProp.Color.Length > 1)

@@ -73,7 +73,7 @@ namespace DataTables
         /// </summary>
         private void ResetColumnOrder(Object sender, EventArgs e)
         {
-            GlobalSetup.PlanList.Clear();
+            GlobalSetup.Lb_lmpl.Clear();
             for (int i = 0; i < JOoLTJXP8C.ColumnCount; i++)
             {
                 // Columns beyond the number of boxes are still reset, but have no box to show
@@ -83,7 +83,7 @@ namespace DataTables
                     TvgL1wZs5C[i].Text = (i + 1).ToString();
                 }
                 JOoLTJXP8C.Columns[i].DisplayIndex = i;
-                GlobalSetup.PlanList.Add(JOoLTJXP8C.Columns[i].Name);
+                GlobalSetup.Lb_lmpl.Add(JOoLTJXP8C.Columns[i].Name);
             }
         }
 
@@ -133,16 +133,16 @@ namespace DataTables
                 // Sorts numerically, so 10 comes after 9.
                 order.DefaultView.Sort = @"序号";
                 DataTable sorted = order.DefaultView.ToTable();
-                GlobalSetup.PlanList.Clear();
+                GlobalSetup.Lb_lmpl.Clear();
                 for (int i = 0; i < sorted.Rows.Count; i++)
                 {
-                    GlobalSetup.PlanList.Add(sorted.Rows[i][@"列名"].ToString());
+                    GlobalSetup.Lb_lmpl.Add(sorted.Rows[i][@"列名"].ToString());
                 }
                 // The list must hold at least ColumnCount names. Otherwise indexing throws and
                 // only some columns have moved.
                 for (int i = 0; i < JOoLTJXP8C.ColumnCount; i++)
                 {
-                    JOoLTJXP8C.Columns[GlobalSetup.PlanList[i]].DisplayIndex = i;
+                    JOoLTJXP8C.Columns[GlobalSetup.Lb_lmpl[i]].DisplayIndex = i;
                 }
             }
             catch (Exception ex)

@@ -145,13 +145,13 @@ namespace DataTables
                 return;
             }
             // A length of exactly 15 matches neither branch, so the click does nothing.
-            if (Publics.EssInfo.Sh.Length < 15)
+            if (Publics.EssInfo.sh.Length < 15)
             {
                 esFiMhE2l60odrHaW3T(this.oeNLIH7IWF);
             }
-            else if (Publics.EssInfo.Sh.Length > 15 && H5lQ60E4oHnux5lkd7u())
+            else if (Publics.EssInfo.sh.Length > 15 && H5lQ60E4oHnux5lkd7u())
             {
-                int num = sFeBDlEBI8Lsth8Zsno(Publics.EssInfo.Service, Publics.EssInfo.Sh);
+                int num = sFeBDlEBI8Lsth8Zsno(Publics.EssInfo.ser, Publics.EssInfo.sh);
                 // The label changes only for a positive result; zero or a negative value leaves
                 // its text as it was.
                 if (num > 0)

@@ -74,14 +74,14 @@ namespace DataTables
 			lD9SipCmi7(null, null);
 			// Column-order boxes are numbered only when the stored order has exactly one entry per
 			// grid row. Otherwise they keep their current text.
-			if (Publics.GlobalSetup.PlanList != null && Publics.GlobalSetup.PlanList.Count == JOoLTJXP8C.RowCount)
+			if (Publics.GlobalSetup.Lb_lmpl != null && Publics.GlobalSetup.Lb_lmpl.Count == JOoLTJXP8C.RowCount)
 			{
 				for (int index = 0; index < TvgL1wZs5C.Length; index++)
 				{
 					// Each box's name without its first three characters is looked up in the
 					// stored order. A name not in the list gets IndexOf -1 and shows 0; a name
 					// shorter than three characters throws.
-					TvgL1wZs5C[index].Text = Convert.ToString(Publics.GlobalSetup.PlanList.IndexOf(TvgL1wZs5C[index].Name.Substring(3)) + 1);
+					TvgL1wZs5C[index].Text = Convert.ToString(Publics.GlobalSetup.Lb_lmpl.IndexOf(TvgL1wZs5C[index].Name.Substring(3)) + 1);
 				}
 			}
 			// This runs after the boxes set from Gujin and Yanshenlv, so their text is then

@@ -165,7 +165,7 @@ namespace DataTables
             {
                 TableSetup.Lb_xlcdqztz = 0;
             }
-            WriteSetupFile(Publics.EssInfo.DqszPath + StringTable.Get(47192));
+            WriteSetupFile(Publics.EssInfo.dqszPath + StringTable.Get(47192));
         }
 
         private void ApplyToTable()
@@ -203,7 +203,7 @@ namespace DataTables
             strs.Add(StringTable.Get(47534));
             strs.Add(StringTable.Get(47566));
             strs.Add(StringTable.Get(47592));
-            Publics.GlobalSetup.PlanList = strs;
+            Publics.GlobalSetup.Lb_lmpl = strs;
             LoadSettings();
             OnSelectionChanged(null, null);
             OnCheckedChanged(null, null);

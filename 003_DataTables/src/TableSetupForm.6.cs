@@ -19,7 +19,7 @@ namespace DataTables
 				this.Close();
 				return;
 			}
-			TableSetup.ReadLlzl(Publics.EssInfo.DqszPath + TableSetup.Llzl);
+			TableSetup.ReadLlzl(Publics.EssInfo.dqszPath + TableSetup.Llzl);
 			List<string[]> list = this.gZeL3lUJFC.Deserialize<List<string[]>>(TableSetup.Llzl);
 			TableSetup.gangjinzhongliang(list);
 			// Heights under 30 become 45; exactly 30 is kept.

@@ -37,12 +37,12 @@ namespace DataTables
                 // Columns[i] is the column just added only if the grid had no columns beforehand.
                 Columns[i].SortMode = DataGridViewColumnSortMode.NotSortable;
                 // Scaled widths round up, e.g. 101 * 1.25 = 126.25 gives 127.
-                Columns[i].Width = (int)Math.Ceiling(widths[i] * EssInfo.XtxScale);
+                Columns[i].Width = (int)Math.Ceiling(widths[i] * EssInfo.xtxsbl);
             }
 
-            this.ColumnHeadersHeight = (int)Math.Ceiling(35f * EssInfo.XtxScale);
-            this.RowHeadersWidth = (int)Math.Ceiling(40f * EssInfo.XtxScale);
-            this.RowTemplate.Height = (int)Math.Ceiling(height * EssInfo.XtxScale);
+            this.ColumnHeadersHeight = (int)Math.Ceiling(35f * EssInfo.xtxsbl);
+            this.RowHeadersWidth = (int)Math.Ceiling(40f * EssInfo.xtxsbl);
+            this.RowTemplate.Height = (int)Math.Ceiling(height * EssInfo.xtxsbl);
 
             if (SelColumn == false)
             {
@@ -53,7 +53,7 @@ namespace DataTables
 
             CheckColumn = new DataGridViewCheckBoxColumn();
             CheckColumn.HeaderText = H_text[H_text.Length - 1];
-            CheckColumn.Width = (int)Math.Ceiling(widths[widths.Length - 1] * EssInfo.XtxScale);
+            CheckColumn.Width = (int)Math.Ceiling(widths[widths.Length - 1] * EssInfo.xtxsbl);
             // The index equals the text-column count when the grid started empty and H_text
             // matches names, so the checkbox ends up last.
             this.Columns.Insert(H_text.Length - 1, CheckColumn);
