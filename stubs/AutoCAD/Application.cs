@@ -127,7 +127,17 @@ namespace Autodesk.AutoCAD.Windows
         public string Name { get => Form.Text; set => Form.Text = value; }
         public PaletteSetStyles Style { get; set; }
         public DockSides Dock { get; set; }
-        public bool Visible { get => Form.Visible; set { if (value) Form.Show(); else Form.Hide(); } }
+        /// <summary>Showing the set shows each of its palettes once (so each loads), then the first.</summary>
+        public bool Visible
+        {
+            get => Form.Visible;
+            set
+            {
+                if (!value) { Form.Hide(); return; }
+                Form.Show();
+                for (int i = tabs.TabPages.Count - 1; i >= 0; i--) tabs.SelectedIndex = i;
+            }
+        }
         public Size Size { get => Form.Size; set => Form.Size = value; }
         public Size MinimumSize { get => Form.MinimumSize; set => Form.MinimumSize = value; }
         public Point Location { get => Form.Location; set => Form.Location = value; }
@@ -139,6 +149,7 @@ namespace Autodesk.AutoCAD.Windows
             control.Dock = System.Windows.Forms.DockStyle.Fill;
             page.Controls.Add(control);
             tabs.TabPages.Add(page);
+            if (Form.Visible) { tabs.SelectedTab = page; tabs.SelectedIndex = 0; }
             return new Palette(name, this);
         }
         /// <summary>The palette controls, for the host and tests.</summary>

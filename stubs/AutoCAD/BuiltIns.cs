@@ -15,6 +15,8 @@ namespace Autodesk.AutoCAD
         static Editor Ed => Host.Document.Editor;
         static Database Db => Host.Document.Database;
 
+        internal static bool Known(string name) => new[] { "pline", "layon", "layoff", "laylck", "explode", "erase", "grip", "properties", "pedit", "eattedit", "regen" }.Contains(name.ToLowerInvariant());
+
         internal static bool Run(string name)
         {
             switch (name.ToLowerInvariant())

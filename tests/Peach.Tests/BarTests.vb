@@ -4,8 +4,9 @@ Public Class BarTests
     <Fact>
     Public Sub SetWindowIconBuildsMenuOverrulesAndHooks()
         Start()
-        Assert.Contains("menu E计算", Host.Messages)
-        Assert.Contains(Host.Messages, Function(m) m.Contains("模板计算 -> _AddMBTOOLForm"))
+        Dim menu = Module1.COM_Application.MenuGroups.Item(0).Menus.Item("E计算")
+        Assert.True(menu.OnMenuBar)
+        Assert.Equal("_AddMBTOOLForm ", menu.Item(4).Macro)
         Assert.NotNull(OverruleLoader.theOverrule)
         Assert.True(CType(Db.RegAppTableId.GetObject(OpenMode.ForRead), RegAppTable).Has("fenvilix"))
     End Sub

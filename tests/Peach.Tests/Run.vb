@@ -1,12 +1,31 @@
+Imports System.Windows.Forms
 Imports Peach
 
 ''' <summary>Runs Peach's commands in the AutoCAD stand-in: a fresh drawing, the plug-in loaded and started, a script of answers.</summary>
+<Assembly: CollectionBehavior(DisableTestParallelization:=True)>
+
 Public Module Run
     Private started As Boolean
+    Private WithEvents Closer As New Timer With {.Interval = 100}
+    ''' <summary>Sees each modal dialog or message box before it is closed with OK (it may set another result).</summary>
+    Public OnDialog As Action(Of Form) = Nothing
+    ''' <summary>Titles of the modal dialogs met.</summary>
+    Public ReadOnly Dialogs As New List(Of String)
+
+    Private Sub Closer_Tick(sender As Object, e As EventArgs) Handles Closer.Tick
+        For Each f In Application.OpenForms.Cast(Of Form).Where(Function(x) x.Modal).ToList
+            Dialogs.Add(f.Text)
+            OnDialog?.Invoke(f)
+            If f.DialogResult = DialogResult.None Then f.DialogResult = DialogResult.OK
+        Next
+    End Sub
 
     ''' <summary>A new drawing with Peach loaded and SetWindowIcon run; the lines are the script's answers.</summary>
     Public Sub Start(ParamArray answers() As String)
         Host.NewDrawing()
+        Closer.Start()
+        Dialogs.Clear()
+        OnDialog = Nothing
         If Not started Then Host.Load(GetType(OverruleLoader).Assembly) : started = True
         Script(answers)
         Host.Run("SetWindowIcon")
