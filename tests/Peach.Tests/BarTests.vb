@@ -1,6 +1,22 @@
 Imports Peach
 
 Public Class BarTests
+    Shared Sub Tools()
+        Host.Run("AddGangJingTooLForm")
+        With 钢筋工具.设置
+            .SpacingSpec = "C10@200" : .LeftHook = "150" : .RightHook = "150" : .TextHeight = 250
+            .接头长度 = "35*d" : .原材长度 = 9000 : .WallHeight = 3000 : .RowCount = 2 : .StartStepDistance = 50
+        End With
+    End Sub
+    Shared Function L(x1#, y1#, x2#, y2#) As Line
+        Dim x As New Line(New Point3d(x1, y1, 0), New Point3d(x2, y2, 0))
+        Db.ModelSpace.AppendEntity(x)
+        Return x
+    End Function
+    Shared Function Bars() As List(Of Line)
+        Return All(Of Line)().Where(Function(x) XD(x) IsNot Nothing AndAlso XD(x)(1).Value = 11).ToList
+    End Function
+
     <Fact>
     Public Sub SetWindowIconBuildsMenuOverrulesAndHooks()
         Start()
@@ -12,21 +28,68 @@ Public Class BarTests
     End Sub
 
     <Fact>
-    Public Sub FreeBarIsDrawnWithXDataAndItsOverruleDrawsIt()
+    Public Sub FreeBarIsDrawnWithXDataAndItsOverruleDrawsHooksAndLabel()
         Start()
-        Host.Run("AddGangJingTooLForm")
-        钢筋工具.设置.SpacingSpec = "C12@200"
-        钢筋工具.设置.LeftHook = "150"
-        钢筋工具.设置.RightHook = "150"
-        钢筋工具.设置.TextHeight = 250
+        Tools()
         Script("point 0,0", "point 6000,0", "point 1000,-500", "point 1000,500", "cancel")
         Host.Run("GangJingToolZhiYuBuJing")
-        Dim bars = All(Of Line)().Where(Function(l) XD(l) IsNot Nothing).ToList
-        Assert.Single(bars)
-        Dim x = XD(bars(0))
-        Assert.Equal(CShort(11), x(1).Value)
-        Assert.Contains("C12", CStr(x(2).Value))
+        Dim x = XD(Bars.Single)
+        Assert.Equal("6C10", x(2).Value)
+        Assert.Equal("@200", x(3).Value)
         Dim dump = Host.Dump()
-        Assert.Contains("draw polyline", dump)
+        Assert.Contains("draw polyline (0,-150) (0,0) (6000,0) (6000,-150)", dump)
+        Assert.Contains("""6%%13210@200""", dump)
+    End Sub
+
+    <Fact>
+    Public Sub WallBarsLongerThanStockGetAJoint()
+        Start()
+        Tools()
+        Script("point 0,0", "point 12000,0", "cancel")
+        Host.Run("QiangBuZiSuiPing")
+        Dim b = Bars()
+        Assert.Equal(2, b.Count)
+        Dim joint As Point3d = XD(b(0))(9).Value
+        Assert.Equal(New Point3d(9000 - 130 - 175, 0, 350), joint)
+    End Sub
+
+    <Fact>
+    Public Sub SpecialShapeBarsSpanBetweenSlantedEdges()
+        Start()
+        Tools()
+        L(-200, 0, -200, 3000) : L(0, 0, 0, 3000) : L(4000, 0, 5000, 3000) : L(4200, 0, 5200, 3000)
+        Script("pick -200,1500", "pick 0,1500", "pick 4500,1500", "pick 4700,1500", "point 1000,100", "point 1000,2900", "cancel")
+        Host.Run("GangJingToolYixing")
+        Dim pl = All(Of Polyline)().Single(Function(p) XD(p) IsNot Nothing)
+        Assert.True(pl.NumberOfVertices >= 4)
+        Assert.StartsWith(CStr(pl.NumberOfVertices \ 2), CStr(XD(pl)(2).Value))
+    End Sub
+
+    <Fact>
+    Public Sub BarEditsSplitGripAndExplode()
+        Start()
+        Tools()
+        Script("point 0,0", "point 6000,0", "point 1000,-500", "point 1000,500", "cancel")
+        Host.Run("GangJingToolZhiYuBuJing")
+        Dim page As New EditSteelLine
+        page.EndPot.Text = "300"
+        page.Apply()
+        Script("pick 100,0", "cancel", "int 500", "pick 5900,0", "cancel", "point 3000,0", "cancel")
+        Host.Run("SteelLineToolCoomA")
+        Host.Run("SteelLineToolCoomF")
+        Host.Run("SteelLineToolCoomG")
+        Dim b = Bars().OrderBy(Function(x) x.StartPoint.X).ToList
+        Assert.Equal(2, b.Count)
+        Assert.Equal(New Point3d(0, 300, 0), XD(b(0))(5).Value)
+        Assert.Equal(3000, b(0).EndPoint.X, 3)
+        Assert.Equal(6500, b(1).EndPoint.X, 3)
+        Dim hook As Point3d = XD(b(1))(6).Value
+        Script("pick 6000,0", "int 0", "point 0,100")
+        Host.Run("grip")
+        Assert.NotEqual(hook, XD(b(1))(6).Value)
+        Script("select " & b(0).Handle.Value)
+        Host.Run("explode")
+        Assert.Single(Bars())
+        Assert.Contains(All(Of DBText), Function(t) t.TextString = "6%%13210@200")
     End Sub
 End Class
