@@ -1,0 +1,90 @@
+Imports Peach
+
+Public Class WorkTests
+    Shared Function L(x1#, y1#, x2#, y2#, Optional layer As String = "0") As Line
+        Dim x As New Line(New Point3d(x1, y1, 0), New Point3d(x2, y2, 0))
+        x.Layer = layer
+        Db.ModelSpace.AppendEntity(x)
+        Return x
+    End Function
+
+    <Fact>
+    Public Sub WallBlockGetsItsXDataFromTheLispAndIsExported()
+        Start("point 0,0", "point 6000,0", "cancel", "point 1000,-100", "point 1000,100", "cancel", "cancel", "window -1000,-1000 8000,8000")
+        Host.Run("ADDWALLMANAGE")
+        Host.Run("Thearrangementofthewall")
+        Host.Run("AddNewWall")
+        Dim wall = All(Of BlockReference).Single
+        Assert.Equal(CShort(1), XD(wall)(1).Value)
+        Assert.Contains(wall.AttributeCollection.Cast(Of ObjectId).Select(Function(i) CType(i.GetObject(OpenMode.ForRead), AttributeReference)), Function(a) a.Tag = "长度" AndAlso a.TextString = "6000")
+        Host.Run("SelectObjectsOnscreenx")
+        Dim lines = IO.File.ReadAllLines(ScheduleFile)
+        Assert.Contains(lines, Function(x) x.StartsWith("Q1|1|C10|") AndAlso x.Contains("水平筋@200"))
+        Assert.Contains(lines, Function(x) x.StartsWith("Q1|1|C12|00|"))
+    End Sub
+
+    <Fact>
+    Public Sub PileCapGetsBarBlockAndTable()
+        Start("point 0,0", "point 2000,1500", "cancel")
+        Host.Run("AddGangJingTooLForm")
+        CtForm_Tool.Settings.XDirectionBar = "C16@150" : CtForm_Tool.Settings.YDirectionBar = "C16@150" : CtForm_Tool.Settings.CoverThickness = 50
+        Host.Run("CtFormToolA")
+        Dim table = All(Of MText).Single
+        Assert.Equal(CShort(13), XD(table)(1).Value)
+        Assert.Contains("10C16 1900 [X@150]", table.Contents)
+        Assert.Single(All(Of BlockReference))
+    End Sub
+
+    <Fact>
+    Public Sub IrregularPileCapFromPickedOutline()
+        Start("window -100,-100 2600,1600")
+        Host.Run("AddGangJingTooLForm")
+        CtForm_Tool.Settings.XDirectionBar = "C16@150" : CtForm_Tool.Settings.YDirectionBar = "C16@150" : CtForm_Tool.Settings.CoverThickness = 50
+        L(0, 0, 2500, 0) : L(2500, 0, 1500, 1500) : L(1500, 1500, 0, 1500) : L(0, 1500, 0, 0)
+        Host.Run("CtFormToolB")
+        Assert.Contains("[X1@150]", All(Of MText).Single.Contents)
+    End Sub
+
+    <Fact>
+    Public Sub LayersHideShowLockAndAreaBoundary()
+        Start("pick 50,0", "pick 50,0", "point 0,0", "point 1000,0", "point 1000,1000", "string ", "point 500,500")
+        AddLayer("A1") : AddLayer("B1")
+        L(0, 0, 100, 0, "A1") : L(0, 500, 100, 500, "B1")
+        Host.Run("SelectLayersHideAll")
+        Dim lt As LayerTable = Db.LayerTableId.GetObject(OpenMode.ForRead)
+        Dim layer = Function(n As String) CType(lt(n).GetObject(OpenMode.ForRead), LayerTableRecord)
+        Assert.True(layer("A1").IsOff)
+        Assert.False(layer("B1").IsOff)
+        Host.Run("LayersHideAll")
+        Assert.False(layer("A1").IsOff)
+        Host.Run("SelectLayersUnlockAll")
+        Assert.True(layer("A1").IsLocked)
+        Host.Run("LayersExplodeArea")
+        Dim pl = All(Of Polyline).Single
+        Assert.Equal("E计算_面积边线", pl.Layer)
+        Assert.Equal(50, pl.GetStartWidthAt(0))
+        Host.Run("LayersExplodeAreaPoint")
+        Assert.Contains(Host.Messages, Function(m) m.StartsWith("lisp not run (unknown command BPOLY)"))
+    End Sub
+
+    <Fact>
+    Public Sub FormworkOutlinesAreasExchangeFileVolumeSolidsReset()
+        Start("point 0,0", "point 3000,0", "point 3000,2000", "point 0,2000", "cancel", "cancel",
+              "point -1000,-1000", "point 5000,4000", "cancel",
+              "window -2000,-2000 6000,6000", "window -2000,-2000 6000,6000", "window -2000,-2000 6000,6000", "window -2000,-2000 6000,6000")
+        Host.Run("AddMBTOOLForm")
+        Host.Run("MBTOOLWRALLAA")
+        Host.Run("MBTOOLWRALLBA")
+        Dim outlines = All(Of Polyline)()
+        Assert.Equal(3, outlines.Count)
+        Assert.Equal(6000 * 5000 + 2 * 3000 * 2000, outlines.Sum(Function(p) p.Area), 0)
+        Host.Run("MBTOOLWRALLD")
+        Assert.True(IO.File.Exists(IO.Path.Combine(GetDLLPath(), "embfile.mb")))
+        Host.Run("MBTOOLWRALLGG")
+        Assert.Contains("体积", Dialogs)
+        Host.Run("EMBLineToSolid")
+        Assert.Equal(3, All(Of Solid3d).Count)
+        Host.Run("MBTOOLWRALLHH")
+        Assert.All(All(Of Polyline), Sub(p) Assert.Equal(CShort(0), p.ColorIndex))
+    End Sub
+End Class
