@@ -301,8 +301,9 @@ Partial Public Class NumEval
 End Class
 
 Partial Public Class 平板计算
-    ''' <summary>The slab's bar labels from its spec: X first, Y second (X when there is none).</summary>
-    Private Shared Sub SetLabels()
+    ''' <summary>The slab's bar layer, and its bar labels from its spec: X first, Y second (X when there is none).</summary>
+    Private Shared Sub SetLabels(ByVal layer As String)
+        AddLayer(layer)
         Dim s As String = 板属性.规格间距
         DJ_Xjj = New OddsBet(s, True)
         DJ_Yjj = New OddsBet(s, False)
@@ -312,37 +313,37 @@ Partial Public Class 平板计算
 
     <Autodesk.AutoCAD.Runtime.CommandMethod("GangJingToolPinBanBuJingA")>
     Public Shared Sub PinBanBuJingA()
-        SetLabels()
+        SetLabels("E计算_板底筋")
         Do While 底筋()
         Loop
     End Sub
     <Autodesk.AutoCAD.Runtime.CommandMethod("GangJingToolPinBanBuJingA2")>
     Public Shared Sub PinBanBuJingA2()
-        SetLabels()
+        SetLabels("E计算_板底筋")
         Do While 底筋单向(False)
         Loop
     End Sub
     <Autodesk.AutoCAD.Runtime.CommandMethod("GangJingToolPinBanBuJingB")>
     Public Shared Sub PinBanBuJingB()
-        SetLabels()
+        SetLabels("E计算_板盖筋")
         Do While 盖筋(False)
         Loop
     End Sub
     <Autodesk.AutoCAD.Runtime.CommandMethod("GangJingToolPinBanBuJingB2")>
     Public Shared Sub PinBanBuJingB2()
-        SetLabels()
+        SetLabels("E计算_板盖筋")
         Do While 盖筋(True)
         Loop
     End Sub
     <Autodesk.AutoCAD.Runtime.CommandMethod("GangJingToolPinBanBuJingB3")>
     Public Shared Sub PinBanBuJingB3()
-        SetLabels()
+        SetLabels("E计算_板盖筋")
         Do While 盖筋2()
         Loop
     End Sub
     <Autodesk.AutoCAD.Runtime.CommandMethod("GangJingToolPinBanBuJingC")>
     Public Shared Sub PinBanBuJingC()
-        SetLabels()
+        SetLabels("E计算_分步筋")
         Do While 分步筋()
         Loop
     End Sub

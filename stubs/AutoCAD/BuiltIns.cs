@@ -1,5 +1,6 @@
 // Stand-in of the AutoCAD built-in commands that the plug-in sends to the command line or that
 // open its edit hooks: PLINE, LAYON/LAYOFF/LAYLCK, EXPLODE, ERASE, grip editing, and
+// select (the pick-first set), and
 // PROPERTIES/PEDIT/EATTEDIT (these run only the plug-in's handler of the lock event).
 using System;
 using System.Linq;
@@ -15,7 +16,7 @@ namespace Autodesk.AutoCAD
         static Editor Ed => Host.Document.Editor;
         static Database Db => Host.Document.Database;
 
-        internal static bool Known(string name) => new[] { "pline", "layon", "layoff", "laylck", "explode", "erase", "grip", "properties", "pedit", "eattedit", "regen" }.Contains(name.ToLowerInvariant());
+        internal static bool Known(string name) => new[] { "pline", "layon", "layoff", "laylck", "explode", "erase", "grip", "properties", "pedit", "eattedit", "regen", "select" }.Contains(name.ToLowerInvariant());
 
         internal static bool Run(string name)
         {
@@ -30,6 +31,7 @@ namespace Autodesk.AutoCAD
                 case "grip": Grip(); return true;
                 case "properties": case "pedit": case "eattedit": return true; // nothing vetoed it: the host's own editor would open here
                 case "regen": Ed.Regen(); return true;
+                case "select": Ed.GetSelection(); return true; // the pick-first selection a later PROPERTIES/PEDIT/EATTEDIT edits
                 default: return false;
             }
         }

@@ -1,0 +1,111 @@
+Imports System.Windows.Forms
+Imports Peach
+
+Public Class MoreTests
+    Shared Sub L(x1#, y1#, x2#, y2#)
+        Db.ModelSpace.AppendEntity(New Line(New Point3d(x1, y1, 0), New Point3d(x2, y2, 0)))
+    End Sub
+    Shared Function Bars() As List(Of Line)
+        Return All(Of Line)().Where(Function(x) XD(x) IsNot Nothing).ToList
+    End Function
+
+    <Fact>
+    Public Sub SlabBottomBarsFromTheSupportGrid()
+        Start("window -500,-500 7000,5000", "cancel")
+        Host.Run("AddGangJingTooLForm")
+        平板计算.板属性.规格间距 = "C8@200 C10@150"
+        平板计算.板属性.底筋锚入 = "W/2"
+        For Each x In {0, 200, 6000, 6200} : L(x, -200, x, 4400) : Next
+        For Each y In {0, 200, 4000, 4200} : L(-200, y, 6400, y) : Next
+        Dim tabs = CType(Application.OpenForms.Cast(Of Form).First(Function(f) f.Text.StartsWith("钢筋计算工具")).Controls(0), TabControl)
+        tabs.SelectedIndex = 2
+        Dim slab = tabs.TabPages(2).Controls(0)
+        CType(slab.Controls.Find("Button1", True)(0), Button).PerformClick()
+        Dim b = Bars().Where(Function(x) x.Layer = "E计算_板底筋").OrderBy(Function(x) x.Angle).ToList
+        Assert.Equal(2, b.Count)
+        Assert.Equal("20C8", XD(b(0))(2).Value)
+        Assert.Equal("@150", XD(b(1))(3).Value)
+    End Sub
+
+    <Fact>
+    Public Sub RaftGridFromTheBoundaryThenCutByALine()
+        Start("point 0,0", "point 20000,0", "point 20000,10000", "point 0,10000", "cancel", "point 5000,-100", "point 5000,10100", "cancel")
+        Dim p As New 基础构件面板
+        Dim f As New Form : f.Controls.Add(p) : f.Show()
+        CType(p.Controls.Find("ComboBox3", True)(0), ComboBox).SelectedIndex = 0
+        CType(p.Controls.Find("Button1", True)(0), Button).PerformClick()
+        Dim grid = Bars()
+        Assert.Equal(50 + 100, grid.Count)
+        Assert.All(grid, Sub(x) Assert.Equal(CShort(-11), XD(x)(1).Value))
+        CType(p.Controls.Find("Button2", True)(0), Button).PerformClick()
+        Assert.True(Bars().Count > grid.Count)
+        f.Close()
+    End Sub
+
+    <Fact>
+    Public Sub ScheduleExportAndBeamReport()
+        Start("point 0,0", "point 6000,0", "point 1000,-500", "point 1000,500", "cancel", "window -1000,-1000 7000,1000", "window -1000,-1000 7000,1000")
+        Host.Run("AddGangJingTooLForm")
+        钢筋工具.设置.SpacingSpec = "C10@200" : 钢筋工具.设置.LeftHook = "150" : 钢筋工具.设置.RightHook = "150" : 钢筋工具.设置.Number = "B1+"
+        Host.Run("GangJingToolZhiYuBuJing")
+        Host.Run("GangJingTooLFormToolB")
+        Assert.Equal({"B1|1|C10|30101|150;6000;150|@200|6"}, IO.File.ReadAllLines(ScheduleFile))
+        Dim beam As New Polyline
+        beam.AddVertexAt(0, New Point2d(0, 0), 0, 0, 0)
+        beam.AddVertexAt(1, New Point2d(400, 0), 0, 300, 300)
+        beam.AddVertexAt(2, New Point2d(6400, 0), 0, 0, 0)
+        beam.AddVertexAt(3, New Point2d(6800, 0), 0, 0, 0)
+        Dim d As New LangPolyline.LData(1)
+        d.JiZong = "KL1(1) 300x600" & Microsoft.VisualBasic.vbCrLf & "A8@100/200(2)" & Microsoft.VisualBasic.vbCrLf & "2C25;4C25"
+        beam.XData = d.GetXData
+        Db.ModelSpace.AppendEntity(beam)
+        Dim report As String = Nothing
+        OnDialog = Sub(f) report = f.Controls.Cast(Of Control).Select(Function(c) c.Text).FirstOrDefault(Function(t) t.Contains("Kg"))
+        Host.Run("LangFengXIToolSelOut")
+        Assert.Contains("本次计算1条梁", report)
+        Assert.Contains("C25:", report)
+        Assert.Contains("A8:", report)
+    End Sub
+
+    <Fact>
+    Public Sub PropertiesOfABarOpenItsDialogAndOkCommitsTheEdit()
+        Start("point 0,0", "point 6000,0", "point 1000,-500", "point 1000,500", "cancel", "pick 3000,0")
+        Host.Run("AddGangJingTooLForm")
+        钢筋工具.设置.SpacingSpec = "C10@200" : 钢筋工具.设置.LeftHook = "150" : 钢筋工具.设置.RightHook = "150"
+        Host.Run("GangJingToolZhiYuBuJing")
+        Host.Run("select")
+        OnDialog = Sub(f)
+                       CType(f.Controls(0), TableLayoutPanel).Controls.OfType(Of TextBox).Last.Text = "K7"
+                       CType(f, Dialog2).OK_Button.PerformClick()
+                   End Sub
+        Host.Run("properties")
+        Assert.Contains("钢筋", Dialogs)
+        Assert.Contains(Host.Messages, Function(m) m = "vetoed: properties")
+        Assert.Equal("K7", XD(Bars.Single)(4).Value)
+    End Sub
+
+    Private Class Canvas
+        Inherits SmallCAD
+        Public Sub Click(x As Integer, y As Integer, Optional b As MouseButtons = MouseButtons.Left)
+            MousePoint = GetMousePoint(x, y)
+            OnMouseDown(New MouseEventArgs(b, 1, x, y, 0))
+            OnMouseUp(New MouseEventArgs(b, 1, x, y, 0))
+        End Sub
+    End Class
+
+    <Fact>
+    Public Sub SmallCADDrawsALineAndEditsAText()
+        Dim c As New Canvas With {.Size = New Drawing.Size(300, 200)}
+        Dim f As New Form : f.Controls.Add(c) : f.Show()
+        c.ActiveTool = New DrawLine_TooL(c)
+        c.Click(10, 10) : c.Click(100, 10)
+        Assert.IsType(Of Y_Line)(c.Document.Single)
+        c.ActiveTool = New DrawText_TooL(c)
+        c.Click(50, 100)
+        c.Controls.OfType(Of TextBox).Single.Text = "C12@200"
+        c.ActiveTool = c.LastTooL
+        c.Click(200, 150)
+        Assert.Equal("C12@200", c.Document.OfType(Of Y_Text).Single.Text)
+        f.Close()
+    End Sub
+End Class
