@@ -22,8 +22,6 @@ namespace Autodesk.AutoCAD.Geometry
         public Vector2d GetVectorTo(Point2d p) => new Vector2d(p.X - X, p.Y - Y);
         public bool IsEqualTo(Point2d p) => GetDistanceTo(p) <= 1e-10;
         public bool IsEqualTo(Point2d p, Tolerance t) => GetDistanceTo(p) <= t.EqualPoint;
-        public Point2d TransformBy(Matrix2d m) => m.Apply(this);
-        public Point2d RotateBy(double angle, Point2d c) { double s = Math.Sin(angle), k = Math.Cos(angle), dx = X - c.X, dy = Y - c.Y; return new Point2d(c.X + dx * k - dy * s, c.Y + dx * s + dy * k); }
         public Point2d Add(Vector2d v) => this + v;
         public double[] ToArray() => new[] { X, Y };
         public double this[int i] => i == 0 ? X : Y;
@@ -51,7 +49,6 @@ namespace Autodesk.AutoCAD.Geometry
         public double DotProduct(Vector2d v) => X * v.X + Y * v.Y;
         public Vector2d Negate() => new Vector2d(-X, -Y);
         public Vector2d GetNormal() { double l = Length; return l == 0 ? this : new Vector2d(X / l, Y / l); }
-        public Vector2d GetPerpendicularVector() => new Vector2d(-Y, X);
         public double GetAngleTo(Vector2d v) { double c = DotProduct(v) / (Length * v.Length); return Math.Acos(Math.Max(-1, Math.Min(1, c))); }
         public bool IsParallelTo(Vector2d v) => Math.Abs(X * v.Y - Y * v.X) <= 1e-10 * Math.Max(1, Length * v.Length);
         public bool IsPerpendicularTo(Vector2d v) => Math.Abs(DotProduct(v)) <= 1e-10 * Math.Max(1, Length * v.Length);
@@ -81,7 +78,6 @@ namespace Autodesk.AutoCAD.Geometry
         public bool IsEqualTo(Point3d p, Tolerance t) => DistanceTo(p) <= t.EqualPoint;
         public Point2d Convert2d(Plane plane) { var v = this - plane.PointOnPlane; return new Point2d(v.DotProduct(plane.XAxis), v.DotProduct(plane.YAxis)); }
         public Point3d Add(Vector3d v) => this + v;
-        public Point3d RotateBy(double angle, Vector3d axis, Point3d c) => TransformBy(Matrix3d.Rotation(angle, axis, c));
         public double[] ToArray() => new[] { X, Y, Z };
         public double this[int i] => i == 0 ? X : i == 1 ? Y : Z;
         public static Point3d operator +(Point3d p, Vector3d v) => new Point3d(p.X + v.X, p.Y + v.Y, p.Z + v.Z);
@@ -111,10 +107,8 @@ namespace Autodesk.AutoCAD.Geometry
         public Vector3d Negate() => -this;
         public Vector3d TransformBy(Matrix3d m) => m.Apply(this);
         public double GetAngleTo(Vector3d v) { double c = DotProduct(v) / (Length * v.Length); return Math.Acos(Math.Max(-1, Math.Min(1, c))); }
-        public double GetAngleTo(Vector3d v, Vector3d reference) { double a = GetAngleTo(v); return CrossProduct(v).DotProduct(reference) < 0 ? 2 * Math.PI - a : a; }
         public bool IsParallelTo(Vector3d v) => CrossProduct(v).Length <= 1e-10 * Math.Max(1, Length * v.Length);
         public bool IsPerpendicularTo(Vector3d v) => Math.Abs(DotProduct(v)) <= 1e-10 * Math.Max(1, Length * v.Length);
-        public Vector3d GetPerpendicularVector() => Math.Abs(X) < 0.9 ? CrossProduct(XAxis).GetNormal() : CrossProduct(YAxis).GetNormal();
         public Vector2d Convert2d(Plane plane) => new Vector2d(DotProduct(plane.XAxis), DotProduct(plane.YAxis));
         public bool IsEqualTo(Vector3d v) => (this - v).Length <= 1e-12;
         public static Vector3d operator +(Vector3d a, Vector3d b) => new Vector3d(a.X + b.X, a.Y + b.Y, a.Z + b.Z);
@@ -128,16 +122,6 @@ namespace Autodesk.AutoCAD.Geometry
         public override bool Equals(object o) => o is Vector3d p && p == this;
         public override int GetHashCode() => X.GetHashCode() ^ Y.GetHashCode() ^ Z.GetHashCode();
         public override string ToString() => $"({Point2d.Fmt(X)},{Point2d.Fmt(Y)},{Point2d.Fmt(Z)})";
-    }
-
-    /// <summary>2D affine matrix (used by Point2d.TransformBy).</summary>
-    public struct Matrix2d
-    {
-        internal double A, B, C, D, E, F; // x' = A x + B y + C ; y' = D x + E y + F
-        internal Point2d Apply(Point2d p) => new Point2d(A * p.X + B * p.Y + C, D * p.X + E * p.Y + F);
-        public static Matrix2d Identity => new Matrix2d { A = 1, E = 1 };
-        public static Matrix2d Displacement(Vector2d v) => new Matrix2d { A = 1, E = 1, C = v.X, F = v.Y };
-        public static Matrix2d Rotation(double a, Point2d c) { double s = Math.Sin(a), k = Math.Cos(a); return new Matrix2d { A = k, B = -s, D = s, E = k, C = c.X - k * c.X + s * c.Y, F = c.Y - s * c.X - k * c.Y }; }
     }
 
     /// <summary>4x4 affine transform (row-major, points as columns).</summary>
@@ -162,23 +146,6 @@ namespace Autodesk.AutoCAD.Geometry
             r[3] = c.X - moved.X; r[7] = c.Y - moved.Y; r[11] = c.Z - moved.Z;
             return new Matrix3d(r);
         }
-        public static Matrix3d Mirroring(Line3d line)
-        {
-            var d = line.Direction.GetNormal(); var p = line.PointOnLine;
-            // reflect across the vertical plane through the line (2D mirror)
-            var n = new Vector3d(-d.Y, d.X, 0).GetNormal();
-            var r = new double[] { 1 - 2 * n.X * n.X, -2 * n.X * n.Y, 0, 0, -2 * n.X * n.Y, 1 - 2 * n.Y * n.Y, 0, 0, 0, 0, 1, 0, 0, 0, 0, 1 };
-            var rm = new Matrix3d(r); var moved = rm.Apply(p);
-            r[3] = p.X - moved.X; r[7] = p.Y - moved.Y;
-            return new Matrix3d(r);
-        }
-        public static Matrix3d AlignCoordinateSystem(Point3d o1, Vector3d x1, Vector3d y1, Vector3d z1, Point3d o2, Vector3d x2, Vector3d y2, Vector3d z2)
-        {
-            var from = new Matrix3d(new double[] { x1.X, y1.X, z1.X, o1.X, x1.Y, y1.Y, z1.Y, o1.Y, x1.Z, y1.Z, z1.Z, o1.Z, 0, 0, 0, 1 });
-            var to = new Matrix3d(new double[] { x2.X, y2.X, z2.X, o2.X, x2.Y, y2.Y, z2.Y, o2.Y, x2.Z, y2.Z, z2.Z, o2.Z, 0, 0, 0, 1 });
-            return to * from.Inverse();
-        }
-        public CoordinateSystem3d CoordinateSystem3d => new CoordinateSystem3d(Apply(Point3d.Origin), Apply(Vector3d.XAxis), Apply(Vector3d.YAxis));
         internal Point3d Apply(Point3d p) { var a = M; return new Point3d(a[0] * p.X + a[1] * p.Y + a[2] * p.Z + a[3], a[4] * p.X + a[5] * p.Y + a[6] * p.Z + a[7], a[8] * p.X + a[9] * p.Y + a[10] * p.Z + a[11]); }
         internal Vector3d Apply(Vector3d p) { var a = M; return new Vector3d(a[0] * p.X + a[1] * p.Y + a[2] * p.Z, a[4] * p.X + a[5] * p.Y + a[6] * p.Z, a[8] * p.X + a[9] * p.Y + a[10] * p.Z); }
         internal double Scale => Apply(Vector3d.XAxis).Length;
@@ -188,8 +155,6 @@ namespace Autodesk.AutoCAD.Geometry
             for (int i = 0; i < 4; i++) for (int j = 0; j < 4; j++) for (int k = 0; k < 4; k++) r[i * 4 + j] += a[i * 4 + k] * b[k * 4 + j];
             return new Matrix3d(r);
         }
-        public Matrix3d PreMultiplyBy(Matrix3d l) => l * this;
-        public Matrix3d PostMultiplyBy(Matrix3d r) => this * r;
         public Matrix3d Inverse()
         {
             // affine inverse: invert the 3x3 part, then the translation
@@ -204,13 +169,6 @@ namespace Autodesk.AutoCAD.Geometry
             return new Matrix3d(i);
         }
         public override string ToString() => string.Join(",", M);
-    }
-
-    public struct CoordinateSystem3d
-    {
-        public Point3d Origin; public Vector3d Xaxis, Yaxis;
-        public CoordinateSystem3d(Point3d o, Vector3d x, Vector3d y) { Origin = o; Xaxis = x; Yaxis = y; }
-        public Vector3d Zaxis => Xaxis.CrossProduct(Yaxis);
     }
 
     public class Plane
@@ -231,12 +189,6 @@ namespace Autodesk.AutoCAD.Geometry
     {
         public Point3dCollection() { }
         public Point3dCollection(Point3d[] points) : base(points) { }
-    }
-
-    public class Point2dCollection : List<Point2d>
-    {
-        public Point2dCollection() { }
-        public Point2dCollection(Point2d[] points) : base(points) { }
     }
 
     public class Curve2d { }
