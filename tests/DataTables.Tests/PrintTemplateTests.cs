@@ -1,0 +1,44 @@
+using System.Drawing;
+using System.Drawing.Printing;
+using DataTables;
+using Xunit;
+
+namespace DataTables.Tests
+{
+    // Job: print preview of a template table (Print_MoBan), drawn page by page onto a bitmap.
+    public class PrintTemplateTests
+    {
+        [Fact]
+        public void TemplatePagesAreCountedAndDrawnUntilTheLastRow()
+        {
+            // 81834 and 81860 are the hidden names of the row-property and merged-text columns.
+            var mb = TemplateTableTests.NewTemplate("c0", "c1", "81834", "81860");
+            for (int i = 0; i < 60; i++) mb.Rows.Add((i + 1).ToString(), "构件" + i, "", "");
+            foreach (System.Windows.Forms.DataGridViewRow r in mb.Rows) r.Height = 30;
+            // Mono leaves a column's inherited font empty, so each column carries its own.
+            foreach (System.Windows.Forms.DataGridViewColumn c in mb.Columns) c.DefaultCellStyle.Font = mb.DefaultCellStyle.Font;
+            var setup = new MB_Setup { Lb_bt = "模板表", Lb_yj = "制表_审核" };
+            var print = new Print_MoBan { m_setup = setup, dgvPrint = mb, HeadText = "B1;项目;构件", PWidth = 827, PHeigh = 1169 };
+            print.HeadTextSplit();
+            print.ComputeTotalPage();
+            Assert.Equal(3, print.totalPage);
+
+            int pages = 0;
+            using (var bmp = new Bitmap(827, 1169))
+            using (var g = Graphics.FromImage(bmp))
+            {
+                PrintPageEventArgs e;
+                do
+                {
+                    g.Clear(Color.White);
+                    e = new PrintPageEventArgs(g, new Rectangle(0, 0, 827, 1169), new Rectangle(0, 0, 827, 1169), new PageSettings());
+                    print.dgvPrinter_PrintPage(null, e);
+                    pages++;
+                } while (e.HasMorePages && pages < 10);
+                Assert.NotEqual(Color.White.ToArgb(), bmp.GetPixel(print.PLeft, 300).ToArgb());
+            }
+            Assert.Equal(3, pages);
+            Assert.Equal(0, print.currentRow);   // reset for the next print job
+        }
+    }
+}

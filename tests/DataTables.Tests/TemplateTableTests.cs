@@ -1,0 +1,78 @@
+using System.IO;
+using DataTables;
+using Xunit;
+
+[assembly: CollectionBehavior(DisableTestParallelization = true)]   // grids and GDI+ are used from one thread at a time
+
+namespace DataTables.Tests
+{
+    // Job: template tables (MoBan) with their Table and MB_Setup XML files.
+    public class TemplateTableTests
+    {
+        internal static MoBan NewTemplate(params string[] names)
+        {
+            var mb = new MoBan { m_setup = new MB_Setup() };
+            mb.textBox_ldbh = new System.Windows.Forms.TextBox();
+            mb.textBox_xtcs = new System.Windows.Forms.TextBox();
+            mb.textBox_bqh = new System.Windows.Forms.TextBox();
+            mb.NewTable(names, names);
+            return mb;
+        }
+
+        [Fact]
+        public void SavedTemplateLoadsBackWithTheSameCells()
+        {
+            // The plain save names its file by hidden ids that differ between write and rename;
+            // the backup save ("bak") writes one file, under the hidden ids 74154/74172/74178/74198.
+            string user = Path.Combine(Path.GetTempPath(), "dt_tpl_" + Path.GetRandomFileName()) + "/";
+            Publics.EssInfo.userPath = user;
+            var mb = NewTemplate("a", "b", "c", "rp");   // a template keeps row properties in its last column
+            mb.Rows.Add("1", "梁", "2.5", "");
+            mb.Rows.Add("2", "板", "", "");
+            mb.textBox_ldbh.Text = "T-01";
+            TableSetup.bool_save = true;
+
+            mb.SaveTable(mb, "lib\\t1", "bak");
+
+            string saved = user + "74154lib" + "74172t1" + "74178" + "74198";
+            Assert.True(File.Exists(saved));
+            Assert.False(TableSetup.bool_save);
+            Table t = new Table().XmlDeserializeTable(saved);
+            Assert.Equal("T-01", t.Bianhao);
+            var back = NewTemplate("a", "b", "c", "rp");
+            back.JsonToDataGridView_mb(back, t.Biao);
+            Assert.Equal(2, back.RowCount - 1);
+            Assert.Equal("梁", back[1, 0].Value);
+            Assert.Equal("2.5", back[2, 0].Value);
+            Assert.Null(back[2, 1].Value);
+        }
+
+        [Fact]
+        public void SetupRoundTripsThroughXml()
+        {
+            string path = Path.GetTempFileName();
+            var s = new MB_Setup { Open_path = "lib\\t1", Lb_hg = 42, Myybt = false, Lb_ymzbj = 7, Hxdy = false, Lb_bt = "标题" };
+            s.XmlSerialize(path, s);
+            MB_Setup r = new MB_Setup().XmlDeserialize(path);
+            Assert.Equal("lib\\t1", r.Open_path);
+            Assert.Equal(42, r.Lb_hg);
+            Assert.False(r.Myybt);
+            Assert.Equal(7, r.Lb_ymzbj);
+            Assert.False(r.Hxdy);
+            Assert.Equal("标题", r.Lb_bt);
+        }
+
+        [Fact]
+        public void TableRoundTripsThroughXml()
+        {
+            string path = Path.GetTempFileName();
+            var t = new Table { Biao = "[[\"a\"],[\"1\"]]", Bianhao = "B7", Shouhang = 3, BQH = "" };
+            Assert.True(t.XmlSerializeTable(path, t));
+            Table r = new Table().XmlDeserializeTable(path);
+            Assert.Equal(t.Biao, r.Biao);
+            Assert.Equal("B7", r.Bianhao);
+            Assert.Equal(3, r.Shouhang);
+            Assert.Equal("一致", r.Xiangtong);
+        }
+    }
+}
