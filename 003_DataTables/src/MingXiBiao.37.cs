@@ -213,5 +213,26 @@ namespace DataTables
 
         /// <summary>The label text of a card in the exchange form: code, content, spec and size, comma-separated.</summary>
         public string ToGLDData(string code, string content, string spec, string size) => string.Join(",", code, content, spec, size);
+
+        /// <summary>
+        /// Imports the Excel table path + ".xls": every row below the three title rows the
+        /// exporter writes becomes a detail row, cell by cell.
+        /// </summary>
+        public void DaoRu(string path)
+        {
+            using (FileStream fs = File.OpenRead(path + ".xls"))
+            {
+                NPOI.SS.UserModel.ISheet sheet = new NPOI.HSSF.UserModel.HSSFWorkbook(fs).GetSheetAt(0);
+                for (int r = 3; r <= sheet.LastRowNum; r++)
+                {
+                    NPOI.SS.UserModel.IRow row = sheet.GetRow(r);
+                    if (row == null) continue;
+                    int n = Rows.Add();
+                    for (int c = 0; c < row.LastCellNum && c < ColumnCount; c++)
+                        this[c, n].Value = row.GetCell(c)?.ToString();
+                }
+            }
+            TableSetup.bool_save = true;
+        }
     }
 }

@@ -47,7 +47,7 @@ namespace DataTables
             {
                 // Accepted only when the text has at least one digit and its value is not above
                 // 0.29. Otherwise the box is reset to 0 and no row is filled.
-                bool valid = Regex.IsMatch(textBox.Text, @"\d+") && !(oeNLIH7IWF.ToDou(textBox.Text) > 0.29);
+                bool valid = Regex.IsMatch(textBox.Text, @"\d+") && !(MS.TextToNum(textBox.Text) > 0.29);
                 if (!valid)
                 {
                     MessageBox.Show(@"输入的百分比无效", @"提示：", MessageBoxButtons.OK, MessageBoxIcon.Hand);
@@ -61,11 +61,11 @@ namespace DataTables
                 column = 7;
             }
             // Stops at RowCount - 1, so the last row is never written.
-            for (int row = 0; row < k69JXANLPN.RowCount - 1; row++)
+            for (int row = 0; row < tongYongBiao1.RowCount - 1; row++)
             {
-                k69JXANLPN.getKJ(column, row).Text = textBox.Text;
+                tongYongBiao1.getKJ(column, row).Text = textBox.Text;
             }
-            ae8L0mM2Cr = true;
+            isChanged = true;
         }
 
         /// <summary>
@@ -74,7 +74,7 @@ namespace DataTables
         private void ResetColumnOrder(Object sender, EventArgs e)
         {
             GlobalSetup.Lb_lmpl.Clear();
-            for (int i = 0; i < JOoLTJXP8C.ColumnCount; i++)
+            for (int i = 0; i < dgv1.ColumnCount; i++)
             {
                 // Columns beyond the number of boxes are still reset, but have no box to show
                 // their number.
@@ -82,8 +82,8 @@ namespace DataTables
                 {
                     TvgL1wZs5C[i].Text = (i + 1).ToString();
                 }
-                JOoLTJXP8C.Columns[i].DisplayIndex = i;
-                GlobalSetup.Lb_lmpl.Add(JOoLTJXP8C.Columns[i].Name);
+                dgv1.Columns[i].DisplayIndex = i;
+                GlobalSetup.Lb_lmpl.Add(dgv1.Columns[i].Name);
             }
         }
 
@@ -94,7 +94,7 @@ namespace DataTables
         {
             for (int i = 0; i < TvgL1wZs5C.Length; i++)
             {
-                TvgL1wZs5C[i].Text = (JOoLTJXP8C.Columns[i].DisplayIndex + 1).ToString();
+                TvgL1wZs5C[i].Text = (dgv1.Columns[i].DisplayIndex + 1).ToString();
             }
             // Writes the current positions to the boxes, then rebuilds the list from them.
             ApplyColumnOrder(null, null);
@@ -140,9 +140,9 @@ namespace DataTables
                 }
                 // The list must hold at least ColumnCount names. Otherwise indexing throws and
                 // only some columns have moved.
-                for (int i = 0; i < JOoLTJXP8C.ColumnCount; i++)
+                for (int i = 0; i < dgv1.ColumnCount; i++)
                 {
-                    JOoLTJXP8C.Columns[GlobalSetup.Lb_lmpl[i]].DisplayIndex = i;
+                    dgv1.Columns[GlobalSetup.Lb_lmpl[i]].DisplayIndex = i;
                 }
             }
             catch (Exception ex)
@@ -156,7 +156,7 @@ namespace DataTables
         /// </summary>
         private void ImportTables(Object sender, EventArgs e)
         {
-            if (SKbLqfN397.Text.Trim() == "")
+            if (txtCddw.Text.Trim() == "")
             {
                 MessageBox.Show(@"请先选择类型", @"提示：", MessageBoxButtons.OK, MessageBoxIcon.Asterisk);
                 return;
@@ -165,21 +165,21 @@ namespace DataTables
             {
                 return;
             }
-            mFMLaHZxVL();
+            SaveSettings();
             List<string> files = new List<string>();
             // Uses the part of the category name before the first '》', or the whole name if it has
             // none.
-            oeNLIH7IWF.FindFiles(EssInfo.gjbPath + lbmc.Split(new char[] { '》' })[0], @"*.xls", files);
-            igBJQhnhYU.Maximum = files.Count;
-            igBJQhnhYU.Value = 0;
-            igBJQhnhYU.Visible = true;
+            MS.FindFiles(EssInfo.gjbPath + lbmc.Split(new char[] { '》' })[0], @"*.xls", files);
+            progressBar1.Maximum = files.Count;
+            progressBar1.Value = 0;
+            progressBar1.Visible = true;
             for (int i = 0; i < files.Count; i++)
             {
                 // Every ".xls" is removed from the path, not only the extension.
                 mingxibiao.DaoRu(files[i].Replace(@".xls", ""));
-                igBJQhnhYU.Value = igBJQhnhYU.Value + 1;
+                progressBar1.Value = progressBar1.Value + 1;
             }
-            igBJQhnhYU.Visible = false;
+            progressBar1.Visible = false;
         }
 
         /// <summary>
@@ -187,9 +187,9 @@ namespace DataTables
         /// </summary>
         private void DisplayComboBox_Changed(Object sender, EventArgs e)
         {
-            if (iQhLsZYRgl.Text == "" || iQhLsZYRgl.Text == @"无" || SKbLqfN397.Text == @"无")
+            if (txtJtcdqz.Text == "" || txtJtcdqz.Text == @"无" || txtCddw.Text == @"无")
             {
-                iQhLsZYRgl.Text = @"显示";
+                txtJtcdqz.Text = @"显示";
             }
         }
 
@@ -198,9 +198,9 @@ namespace DataTables
         /// </summary>
         private void TextFieldComboBox_Changed(Object sender, EventArgs e)
         {
-            if (TIcLb8cmWw.Text == "")
+            if (txtXlcdqz.Text == "")
             {
-                TIcLb8cmWw.Text = @"无";
+                txtXlcdqz.Text = @"无";
             }
         }
 
@@ -210,8 +210,8 @@ namespace DataTables
         private void ShowTabPage(Object sender, EventArgs e)
         {
             // The page must belong to the tab control before it can be selected.
-            i3ZJotXNrV.Parent = pleLO90hBS;
-            pleLO90hBS.SelectedTab = i3ZJotXNrV;
+            tabPage4.Parent = tabControl1;
+            tabControl1.SelectedTab = tabPage4;
         }
     }
 }

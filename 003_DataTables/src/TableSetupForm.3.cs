@@ -39,24 +39,24 @@ namespace DataTables
         {
             // Only these two category texts enable the button and get the six-entry list; every
             // other text disables it and gets two entries.
-            if (this.lcJJst7t5g.Text == nqpOtXOo470rCyblmb.qAu11ncqB4T8O9KPkm.Y1F3i8yoos(46744) || this.lcJJst7t5g.Text == nqpOtXOo470rCyblmb.qAu11ncqB4T8O9KPkm.Y1F3i8yoos(46754))
+            if (this.txtLpys.Text == nqpOtXOo470rCyblmb.qAu11ncqB4T8O9KPkm.Y1F3i8yoos(46744) || this.txtLpys.Text == nqpOtXOo470rCyblmb.qAu11ncqB4T8O9KPkm.Y1F3i8yoos(46754))
             {
                 this.lCBj1qsGYw.Enabled = true;
                 // Clearing first keeps entries from piling up across repeated selections.
-                this.kQ2jhUuhn4.Items.Clear();
-                this.kQ2jhUuhn4.Items.Add(nqpOtXOo470rCyblmb.qAu11ncqB4T8O9KPkm.Y1F3i8yoos(46766));
-                this.kQ2jhUuhn4.Items.Add(nqpOtXOo470rCyblmb.qAu11ncqB4T8O9KPkm.Y1F3i8yoos(46774));
-                this.kQ2jhUuhn4.Items.Add(nqpOtXOo470rCyblmb.qAu11ncqB4T8O9KPkm.Y1F3i8yoos(46788));
-                this.kQ2jhUuhn4.Items.Add(nqpOtXOo470rCyblmb.qAu11ncqB4T8O9KPkm.Y1F3i8yoos(46802));
-                this.kQ2jhUuhn4.Items.Add(nqpOtXOo470rCyblmb.qAu11ncqB4T8O9KPkm.Y1F3i8yoos(46816));
-                this.kQ2jhUuhn4.Items.Add(nqpOtXOo470rCyblmb.qAu11ncqB4T8O9KPkm.Y1F3i8yoos(46830));
+                this.txtLpbj.Items.Clear();
+                this.txtLpbj.Items.Add(nqpOtXOo470rCyblmb.qAu11ncqB4T8O9KPkm.Y1F3i8yoos(46766));
+                this.txtLpbj.Items.Add(nqpOtXOo470rCyblmb.qAu11ncqB4T8O9KPkm.Y1F3i8yoos(46774));
+                this.txtLpbj.Items.Add(nqpOtXOo470rCyblmb.qAu11ncqB4T8O9KPkm.Y1F3i8yoos(46788));
+                this.txtLpbj.Items.Add(nqpOtXOo470rCyblmb.qAu11ncqB4T8O9KPkm.Y1F3i8yoos(46802));
+                this.txtLpbj.Items.Add(nqpOtXOo470rCyblmb.qAu11ncqB4T8O9KPkm.Y1F3i8yoos(46816));
+                this.txtLpbj.Items.Add(nqpOtXOo470rCyblmb.qAu11ncqB4T8O9KPkm.Y1F3i8yoos(46830));
             }
             else
             {
                 this.lCBj1qsGYw.Enabled = false;
-                this.kQ2jhUuhn4.Items.Clear();
-                this.kQ2jhUuhn4.Items.Add(nqpOtXOo470rCyblmb.qAu11ncqB4T8O9KPkm.Y1F3i8yoos(46844));
-                this.kQ2jhUuhn4.Items.Add(nqpOtXOo470rCyblmb.qAu11ncqB4T8O9KPkm.Y1F3i8yoos(46852));
+                this.txtLpbj.Items.Clear();
+                this.txtLpbj.Items.Add(nqpOtXOo470rCyblmb.qAu11ncqB4T8O9KPkm.Y1F3i8yoos(46844));
+                this.txtLpbj.Items.Add(nqpOtXOo470rCyblmb.qAu11ncqB4T8O9KPkm.Y1F3i8yoos(46852));
             }
         }
         [MethodImpl(MethodImplOptions.NoInlining)]
@@ -102,13 +102,13 @@ namespace DataTables
         private void SizesTextBox_Leave(object sender, EventArgs e)
         {
             // A single character is left untouched.
-            if (this.iuUjnc0sKr.TextLength <= 1)
+            if (this.txtEwmnr.TextLength <= 1)
             {
                 return;
             }
             List<string> list = new List<string>();
             Regex regex = new Regex(nqpOtXOo470rCyblmb.qAu11ncqB4T8O9KPkm.Y1F3i8yoos(46892));
-            Match match = regex.Match(this.iuUjnc0sKr.Text);
+            Match match = regex.Match(this.txtEwmnr.Text);
             while (match.Success)
             {
                 list.Add(match.Value);
@@ -116,24 +116,24 @@ namespace DataTables
             }
             // The box is rewritten with only the matched pieces, joined by the separator; any text
             // that does not match is dropped, and with no match at all the box ends up empty.
-            this.iuUjnc0sKr.Text = string.Join(nqpOtXOo470rCyblmb.qAu11ncqB4T8O9KPkm.Y1F3i8yoos(46932), list);
+            this.txtEwmnr.Text = string.Join(nqpOtXOo470rCyblmb.qAu11ncqB4T8O9KPkm.Y1F3i8yoos(46932), list);
         }
         [MethodImpl(MethodImplOptions.NoInlining)]
         private void FirstOptionCheckBox_CheckedChanged(object sender, EventArgs e)
         {
-            if (this.aMXjS6LCrd.Checked)
+            if (this.chkTjstsl.Checked)
             {
                 // Unchecking the other box raises its handler, but that handler acts only when its
                 // own box is checked, so this does not loop. Both boxes may end up unchecked.
-                this.SL3jCBxsja.Checked = false;
+                this.chkTjtthst.Checked = false;
             }
         }
         [MethodImpl(MethodImplOptions.NoInlining)]
         private void SecondOptionCheckBox_CheckedChanged(object sender, EventArgs e)
         {
-            if (this.SL3jCBxsja.Checked)
+            if (this.chkTjtthst.Checked)
             {
-                this.aMXjS6LCrd.Checked = false;
+                this.chkTjstsl.Checked = false;
             }
         }
         [MethodImpl(MethodImplOptions.NoInlining)]
@@ -147,11 +147,11 @@ namespace DataTables
             // A length of exactly 15 matches neither branch, so the click does nothing.
             if (Publics.EssInfo.sh.Length < 15)
             {
-                esFiMhE2l60odrHaW3T(this.oeNLIH7IWF);
+                LoadInfo(this.MS);
             }
-            else if (Publics.EssInfo.sh.Length > 15 && H5lQ60E4oHnux5lkd7u())
+            else if (Publics.EssInfo.sh.Length > 15 && IsConnected())
             {
-                int num = sFeBDlEBI8Lsth8Zsno(Publics.EssInfo.ser, Publics.EssInfo.sh);
+                int num = CallServiceJmsxf(Publics.EssInfo.ser, Publics.EssInfo.sh);
                 // The label changes only for a positive result; zero or a negative value leaves
                 // its text as it was.
                 if (num > 0)

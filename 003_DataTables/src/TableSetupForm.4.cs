@@ -8,73 +8,73 @@ namespace DataTables
 {
 	public partial class TableSetupForm : Form
 	{
-		private void dh7SznESXJ()
+		private void LoadSettings()
 		{
-			a0rLwNC7vL.Text = TableSetup.Kzdj ?? "";
-			oTSLVesXDb.Text = TableSetup.Tqd;
-			WvNLtRsOX4.Text = TableSetup.Mgcs;
-			gpOLKkihSh.Text = Convert.ToString(TableSetup.Djxs);
-			SKbLqfN397.Text = TableSetup.Lb_cddw;
-			iQhLsZYRgl.Text = Convert.ToString(TableSetup.Lb_jtcdqz);
-			TIcLb8cmWw.Text = Convert.ToString(TableSetup.Lb_xlcdqz);
-			tcaLpkbTTK.Text = TableSetup.Gujin;
-			yBwLyNH1r4.Text = TableSetup.Yanshenlv;
-			Tj6L5D9Tn5.Checked = TableSetup.Kqyybb;
-			QhGLWOoCrx.Checked = TableSetup.Xszgs;
-			Hx8LPHVqoS.Checked = TableSetup.Xsxh;
-			PNcJ8lEqK7.Checked = TableSetup.Xszl;
-			yNLLRsAoWf.Checked = TableSetup.Xsjtbh;
-			uI7LiZppJ3.Checked = TableSetup.Myybt;
-			SbBL9PTDJH.Checked = TableSetup.Dyfm;
-			rTfjI6ZYeY.Checked = TableSetup.Dyhzfm;
-			VUhLNclbnA.Checked = TableSetup.Dygmz;
-			GvTjuCyxy6.Checked = TableSetup.Dycd;
-			WVSLFdTI6I.Checked = TableSetup.Dyzl;
-			nBlLf7Y342.Checked = TableSetup.Dysj;
-			IvjjF376tC.Checked = TableSetup.Sfhx;
-			iD5JEj0IuU.Checked = TableSetup.Spjz;
-			AWELQ6Trjx.Text = TableSetup.Lb_bt;
-			zjILDYqjhW.Text = TableSetup.Lb_yj;
-			MKJLX5iMV3.Text = Convert.ToString(TableSetup.Lb_ymsbj);
-			utxjagngjT.Text = Convert.ToString(TableSetup.Lb_ymxbj);
-			FlBj7ABY6L.Text = Convert.ToString(TableSetup.Lb_ymzbj);
-			lptJzh8t1q.Text = Convert.ToString(TableSetup.Lb_ymybj);
-			JdvJH2Nfv5.Checked = TableSetup.Fzblgg;
-			g7AJO9RhHR.Checked = TableSetup.Fzblgs;
-			E5fJBl0GuK.Checked = TableSetup.Blfmbz;
-			NpSJrIwQsU.Checked = TableSetup.Hbxtfd;
-			ROWJMZeLDi.Checked = TableSetup.Xhmcybz;
-			GDEJjfpphu.Checked = TableSetup.Dysjcsj;
-			vxJJJ43ndd.Text = Convert.ToString(TableSetup.Dgjzxzj);
-			cZ3JSgmduV.Text = Convert.ToString(TableSetup.Dgjzdcd);
-			S7XJlNTo0E.Text = Convert.ToString(TableSetup.Dgjzxcd);
-			K7PJapeaLk.Text = Convert.ToString(TableSetup.Dgjzdgs);
-			fUnJ7v4sfp.Text = Convert.ToString(TableSetup.Xgjzdgs);
-			iXtJycsVA3.Text = TableSetup.Jtxs;
-			zkZjRYUixK.Checked = TableSetup.Gjfhzh;
-			edIjqfQcQr.Text = TableSetup.GjfhzhStr;
-			EDNJPIK9G0.Text = TableSetup.Dyhfgx;
-			dH5Jx9rvWv.Checked = TableSetup.Crjgbjl;
-			MLUj6MM3Th.Checked = TableSetup.Arqjwjj;
-			J8mJiQGqHo.Checked = TableSetup.Ykhfghz;
-			BYEJfPyyCY.Text = TableSetup.Lb_lpyj;
-			lcJJst7t5g.Text = TableSetup.Lb_lpys;
-			kQ2jhUuhn4.Text = TableSetup.Lb_lpbj;
-			FCDJcHojVV.Checked = TableSetup.Lpxsfgzf;
-			LSUJAaRU4p.Checked = TableSetup.Lpxszl;
-			UMLj3HREfq.Checked = TableSetup.Hzllbblbz;
-			qgIJkKhC26.Checked = TableSetup.Tjbl2xs;
-			aMXjS6LCrd.Checked = TableSetup.Tjstsl;
-			SL3jCBxsja.Checked = TableSetup.Tjtthst;
-			QVsjLXuIdg.Checked = TableSetup.Szsdklbgb;
-			ODpjEmKJD0.Checked = TableSetup.Xlcdcycts;
+			txtKzdj.Text = TableSetup.Kzdj ?? "";
+			txtTqd.Text = TableSetup.Tqd;
+			txtMgcs.Text = TableSetup.Mgcs;
+			txtDjxs.Text = Convert.ToString(TableSetup.Djxs);
+			txtCddw.Text = TableSetup.Lb_cddw;
+			txtJtcdqz.Text = Convert.ToString(TableSetup.Lb_jtcdqz);
+			txtXlcdqz.Text = Convert.ToString(TableSetup.Lb_xlcdqz);
+			txtGujin.Text = TableSetup.Gujin;
+			txtYanshenlv.Text = TableSetup.Yanshenlv;
+			chkKqyybb.Checked = TableSetup.Kqyybb;
+			chkXszgs.Checked = TableSetup.Xszgs;
+			chkXsxh.Checked = TableSetup.Xsxh;
+			chkXszl.Checked = TableSetup.Xszl;
+			chkXsjtbh.Checked = TableSetup.Xsjtbh;
+			chkMyybt.Checked = TableSetup.Myybt;
+			chkDyfm.Checked = TableSetup.Dyfm;
+			chkDyhzfm.Checked = TableSetup.Dyhzfm;
+			chkDygmz.Checked = TableSetup.Dygmz;
+			chkDycd.Checked = TableSetup.Dycd;
+			chkDyzl.Checked = TableSetup.Dyzl;
+			chkDysj.Checked = TableSetup.Dysj;
+			chkSfhx.Checked = TableSetup.Sfhx;
+			chkSpjz.Checked = TableSetup.Spjz;
+			txtBt.Text = TableSetup.Lb_bt;
+			txtYj.Text = TableSetup.Lb_yj;
+			txtYmsbj.Text = Convert.ToString(TableSetup.Lb_ymsbj);
+			txtYmxbj.Text = Convert.ToString(TableSetup.Lb_ymxbj);
+			txtYmzbj.Text = Convert.ToString(TableSetup.Lb_ymzbj);
+			txtYmybj.Text = Convert.ToString(TableSetup.Lb_ymybj);
+			chkFzblgg.Checked = TableSetup.Fzblgg;
+			chkFzblgs.Checked = TableSetup.Fzblgs;
+			chkBlfmbz.Checked = TableSetup.Blfmbz;
+			chkHbxtfd.Checked = TableSetup.Hbxtfd;
+			chkXhmcybz.Checked = TableSetup.Xhmcybz;
+			chkDysjcsj.Checked = TableSetup.Dysjcsj;
+			txtDgjzxzj.Text = Convert.ToString(TableSetup.Dgjzxzj);
+			txtDgjzdcd.Text = Convert.ToString(TableSetup.Dgjzdcd);
+			txtDgjzxcd.Text = Convert.ToString(TableSetup.Dgjzxcd);
+			txtDgjzdgs.Text = Convert.ToString(TableSetup.Dgjzdgs);
+			txtXgjzdgs.Text = Convert.ToString(TableSetup.Xgjzdgs);
+			txtJtxs.Text = TableSetup.Jtxs;
+			chkGjfhzh.Checked = TableSetup.Gjfhzh;
+			txtGjfhzh.Text = TableSetup.GjfhzhStr;
+			txtDyhfgx.Text = TableSetup.Dyhfgx;
+			chkCrjgbjl.Checked = TableSetup.Crjgbjl;
+			chkArqjwjj.Checked = TableSetup.Arqjwjj;
+			chkYkhfghz.Checked = TableSetup.Ykhfghz;
+			txtLpyj.Text = TableSetup.Lb_lpyj;
+			txtLpys.Text = TableSetup.Lb_lpys;
+			txtLpbj.Text = TableSetup.Lb_lpbj;
+			chkLpxsfgzf.Checked = TableSetup.Lpxsfgzf;
+			chkLpxszl.Checked = TableSetup.Lpxszl;
+			chkHzllbblbz.Checked = TableSetup.Hzllbblbz;
+			chkTjbl2xs.Checked = TableSetup.Tjbl2xs;
+			chkTjstsl.Checked = TableSetup.Tjstsl;
+			chkTjtthst.Checked = TableSetup.Tjtthst;
+			chkSzsdklbgb.Checked = TableSetup.Szsdklbgb;
+			chkXlcdcycts.Checked = TableSetup.Xlcdcycts;
 			QQYjYZbCA3.Text = string.Concat(TableSetup.Yslxs1, qAu11ncqB4T8O9KPkm.Y1F3i8yoos(46938), TableSetup.Yslxs2, qAu11ncqB4T8O9KPkm.Y1F3i8yoos(46944), TableSetup.Yslxs3, qAu11ncqB4T8O9KPkm.Y1F3i8yoos(46950), TableSetup.Yslxs4);
-			EMejvYNfc9.Text = Convert.ToString(TableSetup.Xczdzj);
-			iuUjnc0sKr.Text = TableSetup.Ewmnr;
-			lD9SipCmi7(null, null);
+			txtXczdzj.Text = Convert.ToString(TableSetup.Xczdzj);
+			txtEwmnr.Text = TableSetup.Ewmnr;
+			DisplayComboBox_Changed(null, null);
 			// Column-order boxes are numbered only when the stored order has exactly one entry per
 			// grid row. Otherwise they keep their current text.
-			if (Publics.GlobalSetup.Lb_lmpl != null && Publics.GlobalSetup.Lb_lmpl.Count == JOoLTJXP8C.RowCount)
+			if (Publics.GlobalSetup.Lb_lmpl != null && Publics.GlobalSetup.Lb_lmpl.Count == dgv1.RowCount)
 			{
 				for (int index = 0; index < TvgL1wZs5C.Length; index++)
 				{
@@ -87,13 +87,13 @@ namespace DataTables
 			// This runs after the boxes set from Gujin and Yanshenlv, so their text is then
 			// replaced by the first grid row's values.
 			mbyL7JIyKE();
-			ae8L0mM2Cr = false;
+			isChanged = false;
 		}
 
 		private void mbyL7JIyKE()
 		{
 			// Clearing first keeps a reload from adding a second set of rows.
-			k69JXANLPN.Rows.Clear();
+			tongYongBiao1.Rows.Clear();
 			List<float> keys = new List<float>();
 			IDictionaryEnumerator enumerator = (IDictionaryEnumerator)TableSetup.Has_gjzl.GetEnumerator();
 			try
@@ -117,27 +117,27 @@ namespace DataTables
 			keys.Sort();
 			for (int row = 0; row < keys.Count; row++)
 			{
-				k69JXANLPN.Rows.Add();
+				tongYongBiao1.Rows.Add();
 				// The float is turned back into text to look up each table. A stored key such as
 				// "10.0" comes back as "10" and no longer matches its entry.
 				string key = Convert.ToString(keys[row]);
-				k69JXANLPN[qAu11ncqB4T8O9KPkm.Y1F3i8yoos(46956), row].Value = key;
-				k69JXANLPN[qAu11ncqB4T8O9KPkm.Y1F3i8yoos(46964), row].Value = TableSetup.Has_gjzl[key];
-				k69JXANLPN[qAu11ncqB4T8O9KPkm.Y1F3i8yoos(46972), row].Value = TableSetup.Has_gkcd[key];
-				k69JXANLPN[qAu11ncqB4T8O9KPkm.Y1F3i8yoos(46980), row].Value = TableSetup.Has_lgwg[key];
-				k69JXANLPN[qAu11ncqB4T8O9KPkm.Y1F3i8yoos(46988), row].Value = TableSetup.Has_bjwg[key];
-				k69JXANLPN[qAu11ncqB4T8O9KPkm.Y1F3i8yoos(46996), row].Value = TableSetup.Has_jsdkj[key];
-				k69JXANLPN[qAu11ncqB4T8O9KPkm.Y1F3i8yoos(47004), row].Value = TableSetup.Has_gjsh[key];
-				k69JXANLPN[qAu11ncqB4T8O9KPkm.Y1F3i8yoos(47012), row].Value = TableSetup.Has_yccd[key];
+				tongYongBiao1[qAu11ncqB4T8O9KPkm.Y1F3i8yoos(46956), row].Value = key;
+				tongYongBiao1[qAu11ncqB4T8O9KPkm.Y1F3i8yoos(46964), row].Value = TableSetup.Has_gjzl[key];
+				tongYongBiao1[qAu11ncqB4T8O9KPkm.Y1F3i8yoos(46972), row].Value = TableSetup.Has_gkcd[key];
+				tongYongBiao1[qAu11ncqB4T8O9KPkm.Y1F3i8yoos(46980), row].Value = TableSetup.Has_lgwg[key];
+				tongYongBiao1[qAu11ncqB4T8O9KPkm.Y1F3i8yoos(46988), row].Value = TableSetup.Has_bjwg[key];
+				tongYongBiao1[qAu11ncqB4T8O9KPkm.Y1F3i8yoos(46996), row].Value = TableSetup.Has_jsdkj[key];
+				tongYongBiao1[qAu11ncqB4T8O9KPkm.Y1F3i8yoos(47004), row].Value = TableSetup.Has_gjsh[key];
+				tongYongBiao1[qAu11ncqB4T8O9KPkm.Y1F3i8yoos(47012), row].Value = TableSetup.Has_yccd[key];
 			}
 			// Columns 2 to 7 of the first row are read by position. With no stored sizes the grid
 			// has no row 0, and this throws.
-			tcaLpkbTTK.Text = Convert.ToString(k69JXANLPN[2, 0].Value);
-			z6ZLBRj6Ur.Text = Convert.ToString(k69JXANLPN[3, 0].Value);
-			lKrLMXZDLF.Text = Convert.ToString(k69JXANLPN[4, 0].Value);
-			yBwLyNH1r4.Text = Convert.ToString(k69JXANLPN[5, 0].Value);
-			oXALAnFgKh.Text = Convert.ToString(k69JXANLPN[6, 0].Value);
-			mNijJ0iMmT.Text = Convert.ToString(k69JXANLPN[7, 0].Value);
+			txtGujin.Text = Convert.ToString(tongYongBiao1[2, 0].Value);
+			z6ZLBRj6Ur.Text = Convert.ToString(tongYongBiao1[3, 0].Value);
+			lKrLMXZDLF.Text = Convert.ToString(tongYongBiao1[4, 0].Value);
+			txtYanshenlv.Text = Convert.ToString(tongYongBiao1[5, 0].Value);
+			oXALAnFgKh.Text = Convert.ToString(tongYongBiao1[6, 0].Value);
+			mNijJ0iMmT.Text = Convert.ToString(tongYongBiao1[7, 0].Value);
 		}
 	}
 }

@@ -18,11 +18,11 @@ namespace DataTables
             }
             txtBt.Focus();
             // Handlers are called directly with null arguments, so they must not use sender or e.
-            OnOptionsChanged(null, null);
+            CoefficientsTextBox_Leave(null, null);
             TableSetup.Kzdj = txtKzdj.Text;
             TableSetup.Tqd = txtTqd.Text;
             TableSetup.Mgcs = txtMgcs.Text;
-            TableSetup.Djxs = Convert.ToDouble(txtDjxs.Text);
+            TableSetup.Djxs = Convert.ToSingle(txtDjxs.Text);
             if (xiangmu == null || xiangmu != StringTable.Get(47024))
             {
                 // The fields are joined with fixed separators and split again by settingsRegex. At
@@ -142,16 +142,16 @@ namespace DataTables
             TableSetup.Xlcdcycts = chkXlcdcycts.Checked;
             TableSetup.Xczdzj = Convert.ToInt32(txtXczdzj.Text);
             TableSetup.Ewmnr = txtEwmnr.Text;
-            // settingsLoaded turns true only at the end of the Load handler. A save before that
+            // stateFlag turns true only at the end of the Load handler. A save before that
             // never touches the grid.
-            if (settingsLoaded)
+            if (stateFlag)
             {
                 if (txtLlzl.TextLength > 0)
                 {
                     TableSetup.Llzl = txtLlzl.Text;
                     // Llzl is JSON text and is deserialized into a list of string arrays.
                     // Malformed text throws here.
-                    TableSetup.gangjinzhongliang(serializer.Deserialize<List<string[]>>(TableSetup.Llzl));
+                    TableSetup.gangjinzhongliang(JsonO.Deserialize<List<string[]>>(TableSetup.Llzl));
                 }
                 ApplyToTable();
             }
@@ -165,21 +165,21 @@ namespace DataTables
             {
                 TableSetup.Lb_xlcdqztz = 0;
             }
-            WriteSetupFile(Publics.EssInfo.dqszPath + StringTable.Get(47192));
+            XmlSerializeSetup(Publics.EssInfo.dqszPath + StringTable.Get(47192));
         }
 
         private void ApplyToTable()
         {
-            detailGrid.Columns[StringTable.Get(47222)].HeaderText = StringTable.Get(47254) + TableSetup.Lb_cddw + StringTable.Get(47266);
-            UpdateLengthUnit(TableSetup.Lb_cddwxs, TableSetup.Lb_jtcdqz, TableSetup.Lb_cddw == StringTable.Get(47272));
+            dgv1.Columns[StringTable.Get(47222)].HeaderText = StringTable.Get(47254) + TableSetup.Lb_cddw + StringTable.Get(47266);
+            SetUnit(TableSetup.Lb_cddwxs, TableSetup.Lb_jtcdqz, TableSetup.Lb_cddw == StringTable.Get(47272));
             // Row indexes run from 0 to Count - 2, so the last row is left out of the totals. With
             // 5 rows, rows 0 to 3 are computed.
-            mingxibiao.Length_WeightCompute(detailGrid, 0, detailGrid.Rows.Count - 2);
+            mingxibiao.Length_WeightCompute(dgv1, 0, dgv1.Rows.Count - 2);
             TableSetup.bool_save = true;
         }
 
         /// <summary>
-        /// If the check passes, the form stays uninitialized and settingsLoaded stays false, so
+        /// If the check passes, the form stays uninitialized and stateFlag stays false, so
         /// SaveSettings skips the grid.
         /// </summary>
         private void TableSetupForm_Load(object sender, System.EventArgs e)
@@ -188,7 +188,7 @@ namespace DataTables
             {
                 return;
             }
-            InitializeSetup();
+            SetTableValue();
             List<string> strs = new List<string>();
             strs.Add(StringTable.Get(47282));
             strs.Add(StringTable.Get(47318));
@@ -205,10 +205,10 @@ namespace DataTables
             strs.Add(StringTable.Get(47592));
             Publics.GlobalSetup.Lb_lmpl = strs;
             LoadSettings();
-            OnSelectionChanged(null, null);
-            OnCheckedChanged(null, null);
+            CategoryComboBox_SelectedIndexChanged(null, null);
+            FirstOptionCheckBox_CheckedChanged(null, null);
             // These flags are set only after all fields are filled in.
-            settingsLoaded = true;
+            stateFlag = true;
             formReady = true;
         }
 

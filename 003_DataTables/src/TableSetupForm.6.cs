@@ -14,24 +14,24 @@ namespace DataTables
 		private void ConfirmButton_Click(object e, EventArgs f)
 		{
 			// When false, the dialog closes without loading anything.
-			if (!this.CvULvQMQm8)
+			if (!this.formReady)
 			{
 				this.Close();
 				return;
 			}
 			TableSetup.ReadLlzl(Publics.EssInfo.dqszPath + TableSetup.Llzl);
-			List<string[]> list = this.gZeL3lUJFC.Deserialize<List<string[]>>(TableSetup.Llzl);
+			List<string[]> list = this.JsonO.Deserialize<List<string[]>>(TableSetup.Llzl);
 			TableSetup.gangjinzhongliang(list);
 			// Heights under 30 become 45; exactly 30 is kept.
 			if (TableSetup.Lb_hg < 30)
 			{
 				TableSetup.Lb_hg = 45;
 			}
-			this.gh1SfTSFtO(null, null);
-			bool flag = this.JOoLTJXP8C.Columns["今可交"].HeaderText == TableSetup.Lb_cddw;
+			this.ApplyColumnOrder(null, null);
+			bool flag = this.dgv1.Columns["今可交"].HeaderText == TableSetup.Lb_cddw;
 			if (!flag)
 			{
-				this.xYjLl9e3QK();
+				this.ApplyToTable();
 			}
 			this.Close();
 		}
@@ -39,16 +39,16 @@ namespace DataTables
 		private void SaveButton_Click(object e, EventArgs f)
 		{
 			List<string> list = new List<string>();
-			int num = this.k69JXANLPN.ColumnCount;
+			int num = this.tongYongBiao1.ColumnCount;
 			string[] array = new string[num];
 			// Skips the last grid row; with no rows the loop never runs and an empty file is
 			// written.
-			for (int num2 = 0; num2 < this.k69JXANLPN.RowCount - 1; num2++)
+			for (int num2 = 0; num2 < this.tongYongBiao1.RowCount - 1; num2++)
 			{
 				array = new string[num];
 				for (int i = 0; i < num; i++)
 				{
-					array[i] = Convert.ToString(this.k69JXANLPN[i, num2].Value);
+					array[i] = Convert.ToString(this.tongYongBiao1[i, num2].Value);
 				}
 				// Cells are joined with Mb's extension, dot included, so "x" and "y" with "a.txt"
 				// give "x.txty".
@@ -66,7 +66,7 @@ namespace DataTables
 		private void LimitWidthCheckBox_CheckedChanged(object e, EventArgs f)
 		{
 			// With fewer than 5 columns, toggling leaves Xswlsj unchanged.
-			bool flag = this.k69JXANLPN.ColumnCount >= 5;
+			bool flag = this.tongYongBiao1.ColumnCount >= 5;
 			if (!flag)
 			{
 				return;
@@ -86,9 +86,9 @@ namespace DataTables
 
 		protected override void Dispose(bool disposing)
 		{
-			if (disposing && this.hjNLgWWUOO != null)
+			if (disposing && this.components != null)
 			{
-				this.hjNLgWWUOO.Dispose();
+				this.components.Dispose();
 			}
 			base.Dispose(disposing);
 		}

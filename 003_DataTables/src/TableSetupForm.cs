@@ -170,7 +170,7 @@ namespace DataTables
             dgv1 = dgv;
             dgv2 = dgv_hz;
             InitializeComponent();
-            // Lifts the serializer's default length limit so large JSON payloads do not throw
+            // Lifts the JsonO's default length limit so large JSON payloads do not throw
             // during serialization or deserialization.
             JsonO.MaxJsonLength = int.MaxValue;
             tongYongBiao1.number = false;

@@ -102,5 +102,16 @@ namespace DataTables
                 this[i, rowidx].Value = "<default>";
             }
         }
+
+        /// <summary>The text of a cell, to be read and set like a text box's.</summary>
+        public class CellText
+        {
+            readonly DataGridViewCell cell;
+            public CellText(DataGridViewCell cell) { this.cell = cell; }
+            public string Text { get => Convert.ToString(cell.Value); set => cell.Value = value; }
+        }
+
+        /// <summary>The cell at column and row, as text.</summary>
+        public CellText getKJ(int column, int row) => new CellText(this[column, row]);
     }
 }
