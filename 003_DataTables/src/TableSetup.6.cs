@@ -32,7 +32,7 @@ namespace DataTables
         public static string Lb_kai = "宋体";
         /// <summary>The centred text alignment of a RowProp.</summary>
         public static string Lb_MBTJ = "居中";
-        /// <summary>Whether the column-sum command may run.</summary>
+        /// <summary>Whether copied rows may be pasted into a grid.</summary>
         public static bool statistical = true;
         /// <summary>Print-style file: Mb names the style (its extension joins the cells), Mbm the file it is saved to.</summary>
         public static string Mb = "样式.txt";

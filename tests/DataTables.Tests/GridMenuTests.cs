@@ -1,0 +1,87 @@
+using System.Windows.Forms;
+using DataTables;
+using Xunit;
+
+namespace DataTables.Tests
+{
+    // Job: grid editing through E_dgv's right-click menu, and the grid as JSON.
+    public class GridMenuTests
+    {
+        // A grid in a window, clicked the way the user clicks it.
+        class Grid : E_dgv
+        {
+            public Grid()
+            {
+                NewTable(new[] { "a", "b" }, new[] { "A", "B" }, new[] { 60, 60 });
+                new Form().Controls.Add(this);
+                CreateControl();
+            }
+            // What a click on a row header records (Mono's grid refuses a synthetic header click).
+            public void RowHeaderClicked(int row) { curRow = row; curCol = -1; }
+            // The menu texts are hidden ids; the handler reads the plain command texts.
+            public void Menu(string command)
+            {
+                var item = new ToolStripMenuItem(command);
+                contextMenuStrip1.Items.Add(item);
+                // what the strip does when one of its items is clicked
+                typeof(ToolStrip).GetMethod("OnItemClicked", System.Reflection.BindingFlags.Instance | System.Reflection.BindingFlags.NonPublic)
+                    .Invoke(contextMenuStrip1, new object[] { new ToolStripItemClickedEventArgs(item) });
+            }
+        }
+
+        static Grid Filled()
+        {
+            var g = new Grid();
+            g.Rows.Add("1", "梁");
+            g.Rows.Add("2", "板");
+            g.Rows.Add("3", "柱");
+            return g;
+        }
+
+        [Fact]
+        public void CopiedRowsPasteOverTheSelectedRows()
+        {
+            var g = Filled();
+            g.RowHeaderClicked(0);
+            g.ClearSelection();
+            g.Rows[0].Selected = true;
+            g.Menu("复制所选行");
+            Assert.Single(TableSetup.copyRow);
+
+            g.ClearSelection();
+            g.Rows[2].Selected = true;
+            g.Menu("粘贴所选行");
+            Assert.Equal("1", g[0, 2].Value);
+            Assert.Equal("梁", g[1, 2].Value);
+        }
+
+        [Fact]
+        public void DeleteRowsAndHideSelectedRows()
+        {
+            var g = Filled();
+            g.RowHeaderClicked(1);
+            g.ClearSelection();
+            g.Rows[1].Selected = true;
+            g.Menu("删除所选行");
+            Assert.Equal(2, g.RowCount - 1);
+            Assert.Equal("柱", g[1, 1].Value);
+
+            g.ClearSelection();
+            g.Rows[0].Selected = true;
+            g.Menu("显示选中行");               // as written, it hides the selected rows
+            Assert.False(g.Rows[0].Visible);
+            Assert.True(g.Rows[1].Visible);
+        }
+
+        [Fact]
+        public void GridRoundTripsThroughJson()
+        {
+            var g = Filled();
+            string json = E_dgv.DataGridViewToJson(g);
+            var back = new Grid();
+            back.JsonToDataGridView(back, json);
+            Assert.Equal(3, back.RowCount - 1);
+            Assert.Equal("板", back[1, 1].Value);
+        }
+    }
+}
