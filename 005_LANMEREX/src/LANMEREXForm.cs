@@ -530,6 +530,20 @@ namespace LANMEREX
             dataGridView表格.ColumnWidthChanged += new DataGridViewColumnEventHandler(dataGridView表格_ColumnWidthChanged);
         }
 
+        // The grid's columns, with the widths last saved.
+        private void KMrFq35dK()
+        {
+            string[] names = { "jh", "gjmc", "sl", "mbljss", "mbl", "tljss", "tl", "tyjss", "tyl", "kcmj", "bz" };
+            string[] texts = { "件号", "构件名称", "数量", "模板计算式", "模板面积", "砼计算式", "砼体积", "投影计算式", "投影面积", "扣除面积", "备注" };
+            int[] widths = { 40, 100, 50, 300, 70, 240, 70, 150, 70, 70, 100 };
+            dataGridView表格.NewTable_noSort(names, texts, widths, 24);
+            if (c_setup.colWidth != null && c_setup.colWidth.Count == names.Length)
+            {
+                for (int i = 0; i < names.Length; i++)
+                    dataGridView表格.Columns[i].Width = c_setup.colWidth[i];
+            }
+        }
+
         private void LANMEREXForm_FormClosing(object o, FormClosingEventArgs e)
         {
             if (!button它们.Enabled) return;
@@ -550,9 +564,9 @@ namespace LANMEREX
             int col = dataGridView表格.CurrentCell.ColumnIndex;
             int row = dataGridView表格.CurrentCell.RowIndex;
             string name = dataGridView表格.Columns[col].Name;
-            if (name == "长" || name == "宽" || name == "高" || name == "数量")
+            if (name == "mbljss" || name == "tljss" || name == "tyjss" || name == "sl")
             {
-                if (dataGridView表格["名称", row].Value != null)
+                if (dataGridView表格["gjmc", row].Value != null)
                 {
                     mu_ban.DataCompute(dataGridView表格, row);
                 }
@@ -724,8 +738,8 @@ namespace LANMEREX
             for (int y = 0; y < table_qty.Rows.Count; y++)
             {
                 dataGridView表格.Rows.Add();
-                dataGridView表格["名称", y + tb].Value = table_qty.Rows[y][0].ToString();
-                dataGridView表格["数量", y + tb].Value = table_qty.Rows[y][5].ToString();
+                dataGridView表格["gjmc", y + tb].Value = table_qty.Rows[y][0].ToString();
+                dataGridView表格["sl", y + tb].Value = table_qty.Rows[y][5].ToString();
             }
             a.SetWindow(1);
         }
@@ -794,19 +808,19 @@ namespace LANMEREX
                 try
                 {
                     dataGridView表格[0, y].Value = (y + 1);
-                    if (dataGridView表格["面积", y].Value != null && dataGridView表格["面积", y].Value.ToString() != "")
+                    if (dataGridView表格["mbl", y].Value != null && dataGridView表格["mbl", y].Value.ToString() != "")
                     {
-                        dataGridView表格["面积", y].Value = Math.Round(double.Parse(dataGridView表格["面积", y].Value.ToString()), 3);
-                        a = a + dataGridView表格.TextToNum(dataGridView表格["面积", y].Value.ToString());
+                        dataGridView表格["mbl", y].Value = Math.Round(double.Parse(dataGridView表格["mbl", y].Value.ToString()), 3);
+                        a = a + dataGridView表格.TextToNum(dataGridView表格["mbl", y].Value.ToString());
                     }
-                    if (dataGridView表格["体积", y].Value != null && dataGridView表格["体积", y].Value.ToString() != "")
+                    if (dataGridView表格["tl", y].Value != null && dataGridView表格["tl", y].Value.ToString() != "")
                     {
-                        dataGridView表格["体积", y].Value = Math.Round(double.Parse(dataGridView表格["体积", y].Value.ToString()), 3);
-                        b = b + dataGridView表格.TextToNum(dataGridView表格["体积", y].Value.ToString());
+                        dataGridView表格["tl", y].Value = Math.Round(double.Parse(dataGridView表格["tl", y].Value.ToString()), 3);
+                        b = b + dataGridView表格.TextToNum(dataGridView表格["tl", y].Value.ToString());
                     }
-                    if (dataGridView表格["长度", y].Value != null && dataGridView表格["长度", y].Value.ToString() != "")
+                    if (dataGridView表格["tyl", y].Value != null && dataGridView表格["tyl", y].Value.ToString() != "")
                     {
-                        dataGridView表格["长度", y].Value = Math.Round(double.Parse(dataGridView表格["长度", y].Value.ToString()), 3);
+                        dataGridView表格["tyl", y].Value = Math.Round(double.Parse(dataGridView表格["tyl", y].Value.ToString()), 3);
                     }
                 }
                 catch (Exception ex)
