@@ -4,7 +4,6 @@ using System.Drawing.Printing;
 using System.Windows.Forms;
 using Publics;
 using Ediagram;
-using Ediagram.DrawSet;
 using System.IO;
 using System.Xml.Serialization;
 using System.Drawing.Drawing2D;
