@@ -138,9 +138,8 @@ namespace DataTables
             ArrayList ar2;
             // The initial directory keeps the trailing backslash.
             sfd.InitialDirectory = path.Substring(0, path.LastIndexOf("\\") + 1);
-            // suffix is appended after each description, so the filter string is built from the
-            // two descriptions and whatever suffix supplies.
-            sfd.Filter = string.Concat("XML文件(*.xml)", suffix, "RTF文件(*.rtf)", suffix);
+            // Each description is followed by its pattern, as a dialog's filter needs.
+            sfd.Filter = "XML文件(*.xml)|*.xml|RTF文件(*.rtf)|*.rtf";
             sfd.Title = "保存为";
             sfd.FileName = name;
             enter = sfd.ShowDialog() == DialogResult.OK;
