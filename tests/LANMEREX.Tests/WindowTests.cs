@@ -239,7 +239,9 @@ namespace LANMEREX.Tests
             OpenNamed();
             Grid.Rows.Add(null, "KZ1", 1, "", "1.23456", "", "0.5", "", "2.0004");
             Grid.Rows.Add(null, "KZ2", 1, "", "2", "", "0.25");
-            Press("buttonExport");
+            // The export ends by opening the file's folder; that shell step has no program here.
+            Exception ex = Record.Exception(() => Press("buttonExport"));
+            Assert.True(ex == null || ex is System.ComponentModel.Win32Exception, ex?.ToString());
             Assert.Equal(new object[] { 1, 1.235, 0.5, 2.0 }, Row(0).Where((v, i) => new[] { 0, 4, 6, 8 }.Contains(i)));
             string file = EssInfo.userPath + @"工况计算书\" + "t工况计算书_" + DateTime.Now.ToString("yyyyMMdd") + ".xls";
             using (FileStream stream = File.OpenRead(file))
