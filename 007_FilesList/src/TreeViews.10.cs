@@ -77,7 +77,7 @@ namespace FilesList
             return MessageBox.Show((string)text, (string)caption, buttons, icon);
         }
 
-        internal static void SaveGridTable(object template, object grid, object xmlPath, object savePath) => ((TemplateTable)template).SaveTable((System.Windows.Forms.DataGridView)grid, (string)xmlPath, (string)savePath);
+        internal static void SaveGridTable(object template, object grid, object xmlPath, object savePath) => ((MoBan)template).SaveTable((System.Windows.Forms.DataGridView)grid, (string)xmlPath, (string)savePath);
 
         /// <summary>
         /// Root nodes are level 0, and their children are level 1.
@@ -378,9 +378,9 @@ namespace FilesList
 
         internal static void ExportMoBanToExcel(object excelHelp, object path, object list) => ((ExcelHelp)excelHelp).MoBanToExcel((string)path, (ArrayList)list);
 
-        internal static object ConvertXmlToDataTable(object template, object xmlPath) => ((TemplateTable)template).XmlToDataTable_mb((string)xmlPath);
+        internal static object ConvertXmlToDataTable(object template, object xmlPath) => ((MoBan)template).XmlToDataTable_mb((string)xmlPath);
 
-        internal static object ConvertXmlToNumber(object template, object xmlPath) => ((TemplateTable)template).XmlToNum((string)xmlPath);
+        internal static object ConvertXmlToNumber(object template, object xmlPath) => ((MoBan)template).XmlToNum((string)xmlPath);
 
         internal static object NewDataRow(object table) => ((DataTable)table).NewRow();
 

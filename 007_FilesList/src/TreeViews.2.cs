@@ -56,7 +56,7 @@ namespace FilesList
                     Table table = (Table)OpenTableView(TemplateGrid, TemplateGrid, BasePath + CachedText);
                     if (table != null)
                     {
-                        ShowTable(CachedText, table);
+                        OpenTable(CachedText, table);
                     }
                 }
             }

@@ -68,10 +68,10 @@ namespace FilesList
                                     }
                                     else
                                     {
-                                        // This item only acts while the second menu label is
-                                        // empty; otherwise the click falls through to the later
-                                        // comparisons.
-                                        if (e.ClickedItem.Text == AppStrings.StringLookup.N0PArKYgxN(1338) && this.MenuLabels[1] == "")
+                                        // This item only acts once a copy has filled the second
+                                        // menu label; otherwise the click falls through to the
+                                        // later comparisons.
+                                        if (e.ClickedItem.Text == AppStrings.StringLookup.N0PArKYgxN(1338) && this.MenuLabels[1] != "")
                                         {
                                             this.PopulateNode(this.SelectedNode);
                                         }
@@ -93,7 +93,7 @@ namespace FilesList
                                                     table = (Table)this.OpenTableView(this.TemplateGrid, this.TemplateGrid, this.BasePath + this.CachedText);
                                                     if (table != null)
                                                     {
-                                                        this.LoadTable(this.CachedText, table);
+                                                        this.OpenTable(this.CachedText, table);
                                                     }
                                                     this.m_setup.Open_path = this.CachedText;
                                                 }
@@ -183,7 +183,7 @@ namespace FilesList
             {
                 FileSystem.DeleteDirectory(this.BasePath + this.CachedText, UIOption.OnlyErrorDialogs, RecycleOption.SendToRecycleBin);
             }
-            this.Nodes.Remove(n);
+            n.Remove();
         }
         private bool CopyFolder(string sour_Path = "", string tag_Path = "", string new_name = "")
         {

@@ -33,7 +33,7 @@ namespace FilesList
             this.SelectedNode = n0;
         }
         /// <summary>
-        /// When edits are pending and the user answers Yes, the grid is loaded from the currently
+        /// When edits are pending and the user answers Yes, the grid is saved to the currently
         /// open path before a new numbered file is made; answering No drops those edits, since the
         /// save flag is cleared below either way.
         /// </summary>
@@ -44,7 +44,7 @@ namespace FilesList
                 DialogResult result = MessageBox.Show(label_lbmc.Text + AppStrings.StringLookup.N0PArKYgxN(1636), AppStrings.StringLookup.N0PArKYgxN(1662), MessageBoxButtons.YesNo, MessageBoxIcon.Asterisk);
                 if (result == DialogResult.Yes)
                 {
-                    TemplateGrid.LoadData(TemplateGrid, m_setup.Open_path, "");
+                    TemplateGrid.SaveTable(TemplateGrid, m_setup.Open_path, "");
                 }
             }
             // A node whose name matches this lookup value is not a folder, so the new file is
@@ -63,7 +63,7 @@ namespace FilesList
                 TemplateGrid.Rows.Clear();
             }
             textBox_xtcs.Text = AppStrings.StringLookup.N0PArKYgxN(1730);
-            TemplateGrid.LoadData(TemplateGrid, CachedText + AppStrings.StringLookup.N0PArKYgxN(1736) + number, "");
+            TemplateGrid.SaveTable(TemplateGrid, CachedText + AppStrings.StringLookup.N0PArKYgxN(1736) + number, "");
             TemplateGrid.Refresh();
             // The save flag and button are reset only after the new data is loaded, so the freshly
             // opened file starts with no pending edits.
@@ -218,7 +218,7 @@ namespace FilesList
         }
         /// <summary>
         /// Fills MenuLabels with level, full path, node text and a marker when the file exists;
-        /// pending edits are reloaded and the save state cleared.
+        /// pending edits are saved and the save state cleared.
         /// </summary>
         private void RefreshPathState(System.Windows.Forms.TreeNode n)
         {
@@ -232,7 +232,7 @@ namespace FilesList
             {
                 return;
             }
-            TemplateGrid.LoadData(TemplateGrid, m_setup.Open_path, "");
+            TemplateGrid.SaveTable(TemplateGrid, m_setup.Open_path, "");
             DataTables.TableSetup.bool_save = false;
             save.Enabled = false;
         }

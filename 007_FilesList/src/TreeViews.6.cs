@@ -146,7 +146,7 @@ namespace FilesList
 
                 CachedText = "";
                 AppendNodeText(this, n.Nodes[i]);
-                DataTable table = this.TemplateGrid.GetTableBuName(BasePath + CachedText + AppStrings.StringLookup.N0PArKYgxN(2330));
+                DataTable table = this.TemplateGrid.XmlToDataTable_mb(BasePath + CachedText + AppStrings.StringLookup.N0PArKYgxN(2330));
                 // Entries whose template table is empty add no row.
                 if (table.Rows.Count <= 0)
                 {
@@ -193,7 +193,7 @@ namespace FilesList
                 AppendNodeText(this, n.Nodes[i]);
                 // The sum array holds the quantity at index 0, the price at index 1, and a count
                 // at index 2.
-                float[] 统计 = this.TemplateGrid.GetSUMfromTable(BasePath + CachedText + AppStrings.StringLookup.N0PArKYgxN(2380));
+                float[] 统计 = this.TemplateGrid.XmlToNum(BasePath + CachedText + AppStrings.StringLookup.N0PArKYgxN(2380));
                 this.FirstTotal = this.FirstTotal + 统计[0];
                 this.OffsetY = this.OffsetY + 统计[1];
 

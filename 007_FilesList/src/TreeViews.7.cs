@@ -49,7 +49,7 @@ namespace FilesList
         {
             if (TableSetup.bool_save)
             {
-                TemplateGrid.SaveData(TemplateGrid, m_setup.Open_path, "");
+                TemplateGrid.SaveTable(TemplateGrid, m_setup.Open_path, "");
             }
             CollectNodeRows();
             // An empty table means no node was listed, so the user gets an error message instead

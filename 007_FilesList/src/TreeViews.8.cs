@@ -50,6 +50,7 @@ namespace FilesList
                         dr1[i_Level] = tn.Text;
                         if (i_Level > 0) { tn = tn.Parent; }
                     }
+                    dt.Rows.Add(dr1);
                 }
 
                 if (item.Nodes.Count > 0)

@@ -12,7 +12,7 @@ namespace FilesList
     public partial class TreeViews : TreeView
     {
         public MB_Setup m_setup;
-        public TemplateTable TemplateGrid;
+        public MoBan TemplateGrid;
         public Label label_lbmc;
         public TextBox textBox_xtcs;
         public ToolStripButton save;

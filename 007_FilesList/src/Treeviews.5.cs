@@ -16,10 +16,10 @@ namespace FilesList
         [MethodImpl(MethodImplOptions.NoInlining)]
         private void PopulateNode(TreeNode n)
         {
-            int level = GetLevel(n);
+            int level = GetTreeNodeLevel(n);
             // The count from the grid is expected to equal the node level or one more; anything
             // else only raises a message and the copy still proceeds.
-            int count = GetCount(TemplateGrid, MenuLabels[0]);
+            int count = TextToInt2(TemplateGrid, MenuLabels[0]);
             if (!(count >= level && count <= level + 1))
                 ShowMessage(AppStrings.StringLookup.GetString(1948));
 
@@ -29,47 +29,47 @@ namespace FilesList
             // before each call.
             CachedText = "";
 
-            if (!TextEquals(MenuLabels[3], ""))
+            if (!StringEquals(MenuLabels[3], ""))
             {
                 if (level < 1)
                     return;
                 // When the chosen node matches this key, the copy goes into its parent instead.
-                if (MatchesText(GetNodeKey(n), AppStrings.StringLookup.GetString(1976)))
-                    n = (TreeNode)GetParent(n);
+                if (StringEquals(GetTreeNodeName(n), AppStrings.StringLookup.GetString(1976)))
+                    n = (TreeNode)GetTreeNodeParent(n);
                 AppendNodeText(this, n);
-                name = ComposeFullPath((string)ConcatThreeStrings(BasePath, CachedText, AppStrings.StringLookup.GetString(1988)), MenuLabels[2], MenuLabels[3]);
+                name = ComposeFullPath((string)ConcatThreeObjects(BasePath, CachedText, AppStrings.StringLookup.GetString(1988)), MenuLabels[2], MenuLabels[3]);
                 string[] parts = new string[5];
                 parts[0] = BasePath;
                 parts[1] = CachedText;
                 parts[2] = AppStrings.StringLookup.GetString(1994);
                 parts[3] = name;
                 parts[4] = MenuLabels[3];
-                path = (string)ConcatStrings(parts);
-                CopyFile(ConcatTwoStrings(MenuLabels[1], MenuLabels[3]), path);
+                path = (string)ConcatStringArray(parts);
+                CopyFile(ConcatTwoObjects(MenuLabels[1], MenuLabels[3]), path);
             }
             else
             {
                 AppendNodeText(this, n);
                 if (count != level)
                 {
-                    CachedText = (string)ConcatTwoStrings(CachedText, AppStrings.StringLookup.GetString(1970));
+                    CachedText = (string)ConcatTwoObjects(CachedText, AppStrings.StringLookup.GetString(1970));
                 }
                 else
                 {
                     // Cuts CachedText just after the first separator; if none is found the index
                     // is -1 and the result is empty, which targets BasePath itself.
                     int separatorIndex = IndexOfText(CachedText, AppStrings.StringLookup.GetString(1964));
-                    CachedText = (string)SubstringOf(CachedText, 0, separatorIndex + 1);
+                    CachedText = (string)SubstringRange(CachedText, 0, separatorIndex + 1);
                 }
-                name = ExtractName((string)ConcatTwoStrings(BasePath, CachedText), MenuLabels[2]);
-                path = (string)ConcatThreeStrings(BasePath, CachedText, name);
+                name = ExtractName((string)ConcatTwoObjects(BasePath, CachedText), MenuLabels[2]);
+                path = (string)ConcatThreeObjects(BasePath, CachedText, name);
                 CopyFolder(MenuLabels[1], path, "");
             }
 
             TreeNode newNode = new TreeNode();
             SetNodeText(newNode, name);
             SetNodeName(newNode, path);
-            int imageLevel = GetLevel(n);
+            int imageLevel = GetTreeNodeLevel(n);
             // Folder copies always use image pair 3, so with index = level * 2 they get images 6
             // and 7.
             if (StringEquals(MenuLabels[3], ""))
@@ -81,16 +81,16 @@ namespace FilesList
             if (!StringEquals(MenuLabels[0], AppStrings.StringLookup.GetString(2000)))
                 keepParent = true;
             else
-                keepParent = !TextEquals(MenuLabels[3], "");
+                keepParent = !StringEquals(MenuLabels[3], "");
             if (!keepParent)
-                n = (TreeNode)GetParent(n);
+                n = (TreeNode)GetTreeNodeParent(n);
 
-            if (!TextEquals(MenuLabels[0], AppStrings.StringLookup.GetString(2006)))
+            if (!StringEquals(MenuLabels[0], AppStrings.StringLookup.GetString(2006)))
                 AddNode(GetChildNodes(n), newNode);
             else
                 AddNode(GetNodes(this), newNode);
 
-            if (TextEquals(MenuLabels[3], ""))
+            if (StringEquals(MenuLabels[3], ""))
                 AddDirectoryNodes(newNode, path);
             // Clearing the source path keeps a later call from repeating the same copy.
             MenuLabels[1] = "";
@@ -106,9 +106,9 @@ namespace FilesList
         {
             do
             {
-                o = (string)ConcatTwoStrings(o, AppStrings.StringLookup.GetString(2012));
+                o = (string)ConcatTwoObjects(o, AppStrings.StringLookup.GetString(2012));
             }
-            while (DirectoryExists(ConcatTwoStrings(n, o)));
+            while (DirectoryExists(ConcatTwoObjects(n, o)));
             return o;
         }
 
@@ -121,9 +121,9 @@ namespace FilesList
         {
             do
             {
-                o = (string)ConcatTwoStrings(o, AppStrings.StringLookup.GetString(2022));
+                o = (string)ConcatTwoObjects(o, AppStrings.StringLookup.GetString(2022));
             }
-            while (FileExists(ConcatThreeStrings(n, o, z)));
+            while (FileExists(ConcatThreeObjects(n, o, z)));
             return o;
         }
 
@@ -135,10 +135,10 @@ namespace FilesList
 
             DirectoryInfo z = new DirectoryInfo(o);
             // An empty directory adds no nodes and returns false.
-            if (((Array)GetSubDirectories(z)).Length + ((Array)GetFiles(z, AppStrings.StringLookup.GetString(2032))).Length == 0)
+            if (((Array)GetSubDirectories(z)).Length + ((Array)GetDirectoryFiles(z, AppStrings.StringLookup.GetString(2032))).Length == 0)
                 return false;
 
-            int level = GetLevel(n);
+            int level = GetTreeNodeLevel(n);
             int index = -1;
             DirectoryInfo[] directories = (DirectoryInfo[])GetSubDirectories(z);
             for (int i = 0; i < directories.Length; i++)
@@ -156,19 +156,19 @@ namespace FilesList
                 SetImageIndex(directoryNode, level * 2 + 2);
                 SetSelectedImageIndex(directoryNode, level * 2 + 3);
                 AddNode(GetChildNodes(n), directoryNode);
-                AddDirectoryNodes((TreeNode)GetNodeAt(GetChildNodes(n), index), (string)ConcatThreeStrings(o, AppStrings.StringLookup.GetString(2046), GetName(directory)));
+                AddDirectoryNodes((TreeNode)GetTreeNodeAt(GetChildNodes(n), index), (string)ConcatThreeObjects(o, AppStrings.StringLookup.GetString(2046), GetName(directory)));
             }
 
-            FileInfo[] files = (FileInfo[])GetFiles(z, AppStrings.StringLookup.GetString(2052));
+            FileInfo[] files = (FileInfo[])GetDirectoryFiles(z, AppStrings.StringLookup.GetString(2052));
             for (int i = 0; i < files.Length; i++)
             {
                 FileInfo file = files[i];
-                if (!SameText(GetExtension(GetName(file)), AppStrings.StringLookup.GetString(2066)))
+                if (!StringEquals(GetExtension(GetName(file)), AppStrings.StringLookup.GetString(2066)))
                     continue;
                 TreeNode fileNode = new TreeNode();
                 // Drops the last four characters, e.g. "report.xyz" becomes "report", so this
                 // assumes a three-letter extension with its dot.
-                SetNodeText(fileNode, SubstringOf(GetName(file), 0, GetLength(GetName(file)) - 4));
+                SetNodeText(fileNode, SubstringRange(GetName(file), 0, GetStringLength(GetName(file)) - 4));
                 SetNodeName(fileNode, ReplaceText(GetFullName(file), BasePath, ""));
                 SetToolTipText(fileNode, GetNodeText(fileNode));
                 PrepareFileNode(fileNode);
