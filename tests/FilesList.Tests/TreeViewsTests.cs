@@ -34,6 +34,7 @@ namespace FilesList.Tests
                 Assert.Equal(new[] { 0, 1 }, new[] { w.Node("A").ImageIndex, w.Node("A").SelectedImageIndex });
                 Assert.Equal(new[] { 2, 3 }, new[] { w.Node("A", "B").ImageIndex, w.Node("A", "B").SelectedImageIndex });
                 Assert.Equal("3", w.Grid[0, 1].Value);
+                Assert.Empty(w.Told);
                 Assert.Equal("A2090B", w.Label.Text);
                 Assert.False(TableSetup.bool_save);
                 Assert.False(w.Save.Enabled);

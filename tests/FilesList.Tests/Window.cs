@@ -39,6 +39,8 @@ namespace FilesList.Tests
             Grid.m_setup = Setup;
             Grid.Columns.Add("a", "a");
             Grid.Columns.Add("b", "b");
+            // The last column holds each row's properties; empty ones are skipped.
+            Grid.Columns.Add("c", "c");
             Tree.m_setup = Setup;
             Tree.TemplateGrid = Grid;
             Tree.label_lbmc = Label;
@@ -71,12 +73,12 @@ namespace FilesList.Tests
         }
 
         /// <summary>
-        /// Writes a template with the rows given (cells split on ','). MoBan.OpenTable tests,
+        /// Writes a template with the rows given (cells a,b split on ','). MoBan.OpenTable tests,
         /// reads and backs up the file under three hidden suffixes, here their ids.
         /// </summary>
         public static void Template(string path, params string[] rows)
         {
-            string json = "[[\"a\",\"b\"]" + string.Concat(rows.Select(r => ",[\"" + r.Replace(",", "\",\"") + "\"]")) + "]";
+            string json = "[[\"a\",\"b\",\"c\"]" + string.Concat(rows.Select(r => ",[\"" + r.Replace(",", "\",\"") + "\",\"\"]")) + "]";
             Table t = new Table { Biao = json, Bianhao = "B1" };
             foreach (string id in new[] { "73698", "73710", "73858" }) t.XmlSerializeTable(path + id, t);
         }
