@@ -28,7 +28,7 @@ namespace DataTables
             this.button1 = new Button();
             this.label3 = new Label();
             this.label4 = new Label();
-            this.tabControl = new TabControl();
+            this.tabControl1 = new TabControl();
             this.tabPage1 = new TabPage();
             this.button2 = new Button();
             this.textBox2 = new TextBox();
@@ -81,7 +81,7 @@ namespace DataTables
             this.label24 = new Label();
             this.label25 = new Label();
             this.label26 = new Label();
-            this.tabControl.SuspendLayout();
+            this.tabControl1.SuspendLayout();
             this.tabPage1.SuspendLayout();
             this.tabPage2.SuspendLayout();
             this.tabPage3.SuspendLayout();
@@ -169,7 +169,6 @@ namespace DataTables
             this.button1.TabIndex = 80;
             this.button1.Text = Strings.Get(948);
             this.button1.UseVisualStyleBackColor = true;
-            this.button1.Click += new EventHandler(this.button1_Click);
             this.label3.AutoSize = true;
             this.label3.Font = new Font(Strings.Get(960), 10.5f, FontStyle.Regular, GraphicsUnit.Point, 134);
             this.label3.ForeColor = Color.Blue;
@@ -188,16 +187,16 @@ namespace DataTables
             this.label4.Size = new Size(53, 18);
             this.label4.TabIndex = 61;
             this.label4.Text = Strings.Get(1018);
-            this.tabControl.Controls.Add(this.tabPage1);
-            this.tabControl.Controls.Add(this.tabPage2);
-            this.tabControl.Controls.Add(this.tabPage3);
-            this.tabControl.Controls.Add(this.tabPage4);
-            this.tabControl.Location = new Point(-2, 0);
-            this.tabControl.Margin = new Padding(4);
-            this.tabControl.Name = Strings.Get(1028);
-            this.tabControl.SelectedIndex = 0;
-            this.tabControl.Size = new Size(266, 352);
-            this.tabControl.TabIndex = 99;
+            this.tabControl1.Controls.Add(this.tabPage1);
+            this.tabControl1.Controls.Add(this.tabPage2);
+            this.tabControl1.Controls.Add(this.tabPage3);
+            this.tabControl1.Controls.Add(this.tabPage4);
+            this.tabControl1.Location = new Point(-2, 0);
+            this.tabControl1.Margin = new Padding(4);
+            this.tabControl1.Name = Strings.Get(1028);
+            this.tabControl1.SelectedIndex = 0;
+            this.tabControl1.Size = new Size(266, 352);
+            this.tabControl1.TabIndex = 99;
             this.tabPage1.BackColor = Color.White;
             this.tabPage1.Controls.Add(this.button2);
             this.tabPage1.Controls.Add(this.textBox2);
@@ -231,7 +230,7 @@ namespace DataTables
             this.button2.TabIndex = 91;
             this.button2.Text = Strings.Get(1108);
             this.button2.UseVisualStyleBackColor = true;
-            this.button2.Click += new EventHandler(this.button2_Click);
+            this.button2.Click += new EventHandler(this.ApplyButton_Click);
             this.textBox2.Font = new Font(Strings.Get(1124), 10.5f, FontStyle.Regular, GraphicsUnit.Point, 134);
             this.textBox2.Location = new Point(18, 253);
             this.textBox2.Margin = new Padding(4);
@@ -240,7 +239,7 @@ namespace DataTables
             this.textBox2.TabIndex = 90;
             this.textBox2.Text = Strings.Get(1164);
             this.textBox2.TextAlign = HorizontalAlignment.Center;
-            this.textBox2.Click += new EventHandler(this.textBox2_Click);
+            this.textBox2.Click += new EventHandler(this.ParseButton_Click);
             this.label5.AutoSize = true;
             this.label5.Font = new Font(Strings.Get(1216), 9f, FontStyle.Regular, GraphicsUnit.Point, 134);
             this.label5.ForeColor = Color.Red;
@@ -309,7 +308,7 @@ namespace DataTables
             this.comboBox4.Name = Strings.Get(1456);
             this.comboBox4.Size = new Size(85, 25);
             this.comboBox4.TabIndex = 93;
-            this.comboBox4.SelectedIndexChanged += new EventHandler(this.comboBox4_SelectedIndexChanged);
+            this.comboBox4.SelectedIndexChanged += new EventHandler(this.Selection_Changed);
             this.textBox6.Font = new Font(Strings.Get(1486), 10.5f, FontStyle.Regular, GraphicsUnit.Point, 0);
             this.textBox6.Location = new Point(133, 29);
             this.textBox6.Margin = new Padding(1);
@@ -317,7 +316,7 @@ namespace DataTables
             this.textBox6.Size = new Size(85, 28);
             this.textBox6.TabIndex = 93;
             this.textBox6.TextAlign = HorizontalAlignment.Center;
-            this.textBox6.TextChanged += new EventHandler(this.textBox6_TextChanged);
+            this.textBox6.TextChanged += new EventHandler(this.Partition_Changed);
             this.label6.AutoSize = true;
             this.label6.Font = new Font(Strings.Get(1526), 10.5f, FontStyle.Regular, GraphicsUnit.Point, 134);
             this.label6.Location = new Point(44, 70);
@@ -352,7 +351,7 @@ namespace DataTables
             this.comboBox6.Name = Strings.Get(1780);
             this.comboBox6.Size = new Size(85, 25);
             this.comboBox6.TabIndex = 100;
-            this.comboBox6.SelectedIndexChanged += new EventHandler(this.comboBox4_SelectedIndexChanged);
+            this.comboBox6.SelectedIndexChanged += new EventHandler(this.Selection_Changed);
             this.label8.AutoSize = true;
             this.label8.Font = new Font(Strings.Get(1808), 10.5f, FontStyle.Regular, GraphicsUnit.Point, 134);
             this.label8.Location = new Point(44, 142);
@@ -448,7 +447,7 @@ namespace DataTables
             this.comboBox7.Size = new Size(87, 23);
             this.comboBox7.TabIndex = 66;
             this.comboBox7.Text = Strings.Get(2160);
-            this.comboBox7.SelectedIndexChanged += new EventHandler(this.comboBox7_SelectedIndexChanged);
+            this.comboBox7.SelectedIndexChanged += new EventHandler(this.WidthStyle_Changed);
             this.label15.AutoSize = true;
             this.label15.Font = new Font(Strings.Get(2174), 10.5f, FontStyle.Regular, GraphicsUnit.Point, 134);
             this.label15.Location = new Point(52, 176);
@@ -480,7 +479,7 @@ namespace DataTables
             this.button3.TabIndex = 81;
             this.button3.Text = Strings.Get(2290);
             this.button3.UseVisualStyleBackColor = true;
-            this.button3.Click += new EventHandler(this.button3_Click);
+            this.button3.Click += new EventHandler(this.Update_Click);
             this.textBox9.Font = new Font(Strings.Get(2302), 9f, FontStyle.Regular, GraphicsUnit.Point, 134);
             this.textBox9.Location = new Point(125, 142);
             this.textBox9.Margin = new Padding(4);
@@ -534,7 +533,7 @@ namespace DataTables
             this.textBox12.Size = new Size(87, 25);
             this.textBox12.TabIndex = 70;
             this.textBox12.TextAlign = HorizontalAlignment.Center;
-            this.textBox12.TextChanged += new EventHandler(this.textBox12_TextChanged);
+            this.textBox12.TextChanged += new EventHandler(this.ColWidth_Changed);
             this.label19.AutoSize = true;
             this.label19.Font = new Font(Strings.Get(2540), 10.5f, FontStyle.Regular, GraphicsUnit.Point, 134);
             this.label19.Location = new Point(52, 239);
@@ -657,7 +656,7 @@ namespace DataTables
             this.button4.TabIndex = 85;
             this.button4.Text = Strings.Get(2984);
             this.button4.UseVisualStyleBackColor = true;
-            this.button4.Click += new EventHandler(this.button4_Click);
+            this.button4.Click += new EventHandler(this.ComputeTotal_Changed);
             this.label24.AutoSize = true;
             this.label24.Font = new Font(Strings.Get(2996), 10.5f, FontStyle.Regular, GraphicsUnit.Point, 134);
             this.label24.Location = new Point(60, 68);
@@ -688,7 +687,7 @@ namespace DataTables
             this.AutoScaleDimensions = new SizeF(8f, 15f);
             this.AutoScaleMode = AutoScaleMode.Font;
             this.ClientSize = new Size(263, 353);
-            this.Controls.Add(this.tabControl);
+            this.Controls.Add(this.tabControl1);
             this.Icon = (Icon)resources.GetObject(Strings.Get(3110));
             this.Margin = new Padding(4);
             this.MaximizeBox = false;
@@ -701,7 +700,7 @@ namespace DataTables
             this.TopMost = true;
             this.FormClosing += new FormClosingEventHandler(this.SimpleCompute_FormClosing);
             this.Load += new EventHandler(this.SimpleCompute_Load);
-            this.tabControl.ResumeLayout(false);
+            this.tabControl1.ResumeLayout(false);
             this.tabPage1.ResumeLayout(false);
             this.tabPage1.PerformLayout();
             this.tabPage2.ResumeLayout(false);

@@ -11,13 +11,13 @@ namespace DataTables
 		[System.Runtime.CompilerServices.MethodImpl(System.Runtime.CompilerServices.MethodImplOptions.NoInlining)]
 		public SimpleCompute( System.Windows.Forms.DataGridView dgv )
 		{
-			WWIwYc1zhHUONAc7poy();
-			Rm7blKcD1 = null;
-			VVaaFTHTUm = new Publics.Methods();
-			sG9aOdV96M = false;
-			Nc2arWd9Qg = null;
-			dfY3dykfl();
-			Nw8aHb7YI7 = dgv;
+			RunModuleInitializer();
+			components = null;
+			methods = new Publics.Methods();
+			initialized = false;
+			table = null;
+			InitializeComponent();
+			dataGridView = dgv;
 		}
 
 		#endregion
@@ -33,14 +33,31 @@ namespace DataTables
 
 			// The slot positions, not the order of these assignments, set the stored layout: slot
 			// 2 is filled last but is saved between slots 1 and 3.
-			szvals[0] = (string)RGFCiGIJZR4YElaLqR8( NSLO8CbAy );
-			szvals[1] = (string)RGFCiGIJZR4YElaLqR8( zZqeOBenH );
-			szvals[3] = (string)RGFCiGIJZR4YElaLqR8( w7aR2vXyY );
-			szvals[4] = (string)RGFCiGIJZR4YElaLqR8( gwraKvB4EI );
-			szvals[2] = (string)RGFCiGIJZR4YElaLqR8( WJSKEiPdX );
+			szvals[0] = (string)GetControlText( comboBox3 );
+			szvals[1] = (string)GetControlText( textBox1 );
+			szvals[3] = (string)GetControlText( comboBox1 );
+			szvals[4] = (string)GetControlText( textBox2 );
+			szvals[2] = (string)GetControlText( comboBox2 );
 
 
-			sNThiTIsTvMcoUaoQul( mxb, ImU3UOIX49U4GWB0lo8( Publics.EssInfo.szPath, qAu11ncqB4T8O9KPkm.Y1F3i8yoos( 3400 ) ), szvals );
+			DgvBinarySerialize( mxb, ConcatTwoStrings( Publics.EssInfo.szPath, qAu11ncqB4T8O9KPkm.Y1F3i8yoos( 3400 ) ), szvals );
+		}
+
+		/// <summary>
+		/// 加载时读回关闭时保存的设置，然后才允许计算
+		/// </summary>
+		private void SimpleCompute_Load( object e, EventArgs f )
+		{
+			string path = (string)ConcatTwoStrings( Publics.EssInfo.szPath, qAu11ncqB4T8O9KPkm.Y1F3i8yoos( 3400 ) );
+			if ( System.IO.File.Exists( path ) && DgvBinaryDeserialize( mxb, path ) is string[] szvals && szvals.Length == 5 )
+			{
+				comboBox3.Text = szvals[0];
+				textBox1.Text = szvals[1];
+				comboBox2.Text = szvals[2];
+				comboBox1.Text = szvals[3];
+				textBox2.Text = szvals[4];
+			}
+			initialized = true;
 		}
 
 		private void WidthStyle_Changed( object e, EventArgs f )
@@ -49,29 +66,29 @@ namespace DataTables
 			{
 				return;
 			}
-			if ( !NQMr2uId8NJHqNjPAJe( RGFCiGIJZR4YElaLqR8( WaQahnithv ), "" ) )
+			if ( !StringNotEquals( GetControlText( textBox12 ), "" ) )
 			{
 				return;
 			}
 
-			if ( nG07ssIC11GJPqlip5L( RGFCiGIJZR4YElaLqR8( ln5aaA7ihD ), qAu11ncqB4T8O9KPkm.Y1F3i8yoos( 3436 ) ) )
+			if ( StringEquals( GetControlText( comboBox7 ), qAu11ncqB4T8O9KPkm.Y1F3i8yoos( 3436 ) ) )
 			{
-				// The first field gets the entry scaled by 1.5 before uP3xgGI82pJ1FkVTleQ is
+				// The first field gets the entry scaled by 1.5 before RoundDouble is
 				// applied, so 20 becomes 30. The second field then copies it.
-				JEo4Jd1CZg9qsmaq6fS( gZAaIwEVNS, ( uP3xgGI82pJ1FkVTleQ( tOH9GfIrdYc49CCdjw5( RGFCiGIJZR4YElaLqR8( WaQahnithv ) )*1.5 ) ).ToString() );
-				JEo4Jd1CZg9qsmaq6fS( NUWa3RksmQ, RGFCiGIJZR4YElaLqR8( gZAaIwEVNS ) );
+				E_dgv.SetControlText( textBox8, ( RoundDouble( ParseInt( GetControlText( textBox12 ) )*1.5 ) ).ToString() );
+				E_dgv.SetControlText( textBox9, GetControlText( textBox8 ) );
 			}
-			else if ( nG07ssIC11GJPqlip5L( RGFCiGIJZR4YElaLqR8( ln5aaA7ihD ), qAu11ncqB4T8O9KPkm.Y1F3i8yoos( 3450 ) ) )
+			else if ( StringEquals( GetControlText( comboBox7 ), qAu11ncqB4T8O9KPkm.Y1F3i8yoos( 3450 ) ) )
 			{
-				JEo4Jd1CZg9qsmaq6fS( gZAaIwEVNS, ( tOH9GfIrdYc49CCdjw5( RGFCiGIJZR4YElaLqR8( WaQahnithv ) ) * 2 ).ToString() );
-				JEo4Jd1CZg9qsmaq6fS( NUWa3RksmQ, RGFCiGIJZR4YElaLqR8( gZAaIwEVNS ) );
+				E_dgv.SetControlText( textBox8, ( ParseInt( GetControlText( textBox12 ) ) * 2 ).ToString() );
+				E_dgv.SetControlText( textBox9, GetControlText( textBox8 ) );
 			}
-			else if ( nG07ssIC11GJPqlip5L( RGFCiGIJZR4YElaLqR8( ln5aaA7ihD ), qAu11ncqB4T8O9KPkm.Y1F3i8yoos( 3460 ) ) )
+			else if ( StringEquals( GetControlText( comboBox7 ), qAu11ncqB4T8O9KPkm.Y1F3i8yoos( 3460 ) ) )
 			{
 				// This choice clears the entry and both derived fields instead of computing them.
-				JEo4Jd1CZg9qsmaq6fS( WaQahnithv, "" );
-				JEo4Jd1CZg9qsmaq6fS( gZAaIwEVNS, "" );
-				JEo4Jd1CZg9qsmaq6fS( NUWa3RksmQ, "" );
+				E_dgv.SetControlText( textBox12, "" );
+				E_dgv.SetControlText( textBox8, "" );
+				E_dgv.SetControlText( textBox9, "" );
 			}
 
 		}
@@ -85,22 +102,22 @@ namespace DataTables
 			{
 				return;
 			}
-			if ( tmMHxmID3KJW4IdVOuE( WaQahnithv ) <= 1 )
+			if ( GetTextBoxTextLength( textBox12 ) <= 1 )
 			{
 				return;
 			}
 
-			if ( nG07ssIC11GJPqlip5L( RGFCiGIJZR4YElaLqR8( ln5aaA7ihD ), qAu11ncqB4T8O9KPkm.Y1F3i8yoos( 3470 ) ) )
+			if ( StringEquals( GetControlText( comboBox7 ), qAu11ncqB4T8O9KPkm.Y1F3i8yoos( 3470 ) ) )
 			{
 				// The scaling rule is the same as in WidthStyle_Changed: 1.5 times for this choice
 				// and 2 times for the next.
-				JEo4Jd1CZg9qsmaq6fS( gZAaIwEVNS, ( uP3xgGI82pJ1FkVTleQ( tOH9GfIrdYc49CCdjw5( RGFCiGIJZR4YElaLqR8( WaQahnithv ) )*1.5 ) ).ToString() );
-				JEo4Jd1CZg9qsmaq6fS( NUWa3RksmQ, RGFCiGIJZR4YElaLqR8( gZAaIwEVNS ) );
+				E_dgv.SetControlText( textBox8, ( RoundDouble( ParseInt( GetControlText( textBox12 ) )*1.5 ) ).ToString() );
+				E_dgv.SetControlText( textBox9, GetControlText( textBox8 ) );
 			}
-			else if ( nG07ssIC11GJPqlip5L( RGFCiGIJZR4YElaLqR8( ln5aaA7ihD ), qAu11ncqB4T8O9KPkm.Y1F3i8yoos( 3484 ) ) )
+			else if ( StringEquals( GetControlText( comboBox7 ), qAu11ncqB4T8O9KPkm.Y1F3i8yoos( 3484 ) ) )
 			{
-				JEo4Jd1CZg9qsmaq6fS( gZAaIwEVNS, ( tOH9GfIrdYc49CCdjw5( RGFCiGIJZR4YElaLqR8( WaQahnithv ) ) * 2 ).ToString() );
-				JEo4Jd1CZg9qsmaq6fS( NUWa3RksmQ, RGFCiGIJZR4YElaLqR8( gZAaIwEVNS ) );
+				E_dgv.SetControlText( textBox8, ( ParseInt( GetControlText( textBox12 ) ) * 2 ).ToString() );
+				E_dgv.SetControlText( textBox9, GetControlText( textBox8 ) );
 			}
 		}
 
@@ -127,60 +144,60 @@ namespace DataTables
 
 			// Both entries must be filled before anything is parsed. Otherwise a message is shown
 			// and nothing changes.
-			s = !nG07ssIC11GJPqlip5L( RGFCiGIJZR4YElaLqR8( i6Bajyoj60 ), "" ) && !nG07ssIC11GJPqlip5L( RGFCiGIJZR4YElaLqR8( cZJaT9fZnh ), "" );
+			s = !StringEquals( GetControlText( textBox11 ), "" ) && !StringEquals( GetControlText( textBox13 ), "" );
 			if ( !s )
 			{
-				kCFPyNI97ysyso4jDcA( qAu11ncqB4T8O9KPkm.Y1F3i8yoos( 3494 ), qAu11ncqB4T8O9KPkm.Y1F3i8yoos( 3522 ), MessageBoxButtons.OK, MessageBoxIcon.Asterisk );
+				ShowMessageBox( qAu11ncqB4T8O9KPkm.Y1F3i8yoos( 3494 ), qAu11ncqB4T8O9KPkm.Y1F3i8yoos( 3522 ), MessageBoxButtons.OK, MessageBoxIcon.Asterisk );
 				return;
 			}
 
 			// A single value sets g and leaves m at 0. "a/b" sets g and m, and any parts after the
 			// second are ignored.
-			r = (string[])HtI7kDIEqAysYmMkDmn( RGFCiGIJZR4YElaLqR8( i6Bajyoj60 ), new char[] { '/' } );
+			r = (string[])SplitString( GetControlText( textBox11 ), new char[] { '/' } );
 			s = r.Length <= 1;
 			if ( s )
 			{
-				g = tOH9GfIrdYc49CCdjw5( RGFCiGIJZR4YElaLqR8( i6Bajyoj60 ) );
+				g = ParseInt( GetControlText( textBox11 ) );
 			}
 			else
 			{
-				s = !nG07ssIC11GJPqlip5L( RGFCiGIJZR4YElaLqR8( gZAaIwEVNS ), "" ) && !nG07ssIC11GJPqlip5L( RGFCiGIJZR4YElaLqR8( NUWa3RksmQ ), "" );
+				s = !StringEquals( GetControlText( textBox8 ), "" ) && !StringEquals( GetControlText( textBox9 ), "" );
 				if ( !s )
 				{
-					kCFPyNI97ysyso4jDcA( qAu11ncqB4T8O9KPkm.Y1F3i8yoos( 3534 ), qAu11ncqB4T8O9KPkm.Y1F3i8yoos( 3562 ), MessageBoxButtons.OK, MessageBoxIcon.Asterisk );
+					ShowMessageBox( qAu11ncqB4T8O9KPkm.Y1F3i8yoos( 3534 ), qAu11ncqB4T8O9KPkm.Y1F3i8yoos( 3562 ), MessageBoxButtons.OK, MessageBoxIcon.Asterisk );
 					return;
 				}
 
-				g = tOH9GfIrdYc49CCdjw5( r[0] );
-				m = tOH9GfIrdYc49CCdjw5( r[1] );
+				g = ParseInt( r[0] );
+				m = ParseInt( r[1] );
 			}
 
 			// With a single value m stays 0, so only g ≥ 50 is checked.
 			s = g >= 50 && m <= 500;
 			if ( !s )
 			{
-				kCFPyNI97ysyso4jDcA( qAu11ncqB4T8O9KPkm.Y1F3i8yoos( 3574 ), qAu11ncqB4T8O9KPkm.Y1F3i8yoos( 3596 ), MessageBoxButtons.OK, MessageBoxIcon.Asterisk );
+				ShowMessageBox( qAu11ncqB4T8O9KPkm.Y1F3i8yoos( 3574 ), qAu11ncqB4T8O9KPkm.Y1F3i8yoos( 3596 ), MessageBoxButtons.OK, MessageBoxIcon.Asterisk );
 				return;
 			}
 
-			p = RUBmOYIKpPckBm2LQQl( mxb, RGFCiGIJZR4YElaLqR8( IB5aJdVF1q ) );
+			p = DgvIsNumeric( mxb, GetControlText( textBox10 ) );
 			s = r.Length <= 1;
 			if ( s )
 			{
 				// With total 1100 and g 50, (1100 − 100) / 50 + 1 = 21, before gssrsz and p are
 				// added.
-				JEo4Jd1CZg9qsmaq6fS( EnlalE7ADi, sVvuG9I09ZpUXrnB4vK( (object)( uP3xgGI82pJ1FkVTleQ( ( tOH9GfIrdYc49CCdjw5( RGFCiGIJZR4YElaLqR8( cZJaT9fZnh ) ) - 100 ) / g + 1 + Publics.GlobalSetup.gssrsz ) + p ) ) );
+				E_dgv.SetControlText( textBox7, ConcatSingleObject( (object)( RoundDouble( ( ParseInt( GetControlText( textBox13 ) ) - 100 ) / g + 1 + Publics.GlobalSetup.gssrsz ) + p ) ) );
 			}
 			else
 			{
 				// n and o are how many g-wide columns fit in each side field after 50 is taken
 				// off.
-				n = (int)uP3xgGI82pJ1FkVTleQ( (laXEHwIuuXHmgwDxanh( RGFCiGIJZR4YElaLqR8( gZAaIwEVNS ) )-50d )/ g );
-				o = (int)uP3xgGI82pJ1FkVTleQ( (laXEHwIuuXHmgwDxanh( RGFCiGIJZR4YElaLqR8( NUWa3RksmQ ) )-50d )/ g );
+				n = (int)RoundDouble( (ParseDouble( GetControlText( textBox8 ) )-50d )/ g );
+				o = (int)RoundDouble( (ParseDouble( GetControlText( textBox9 ) )-50d )/ g );
 				// The width left after both sides and 100 is divided into m-wide columns. With g
 				// 50, m 100, sides 300 and 300, and total 1100: n = o = 5, (1100 − 500 − 100) /
 				// 100 = 5, and the count is 16 + p.
-				JEo4Jd1CZg9qsmaq6fS( EnlalE7ADi, sVvuG9I09ZpUXrnB4vK( (object)( n + o + uP3xgGI82pJ1FkVTleQ( ( laXEHwIuuXHmgwDxanh( RGFCiGIJZR4YElaLqR8( cZJaT9fZnh ) ) - n * g - o * g - 100d ) / m ) + 1d + p ) ) );
+				E_dgv.SetControlText( textBox7, ConcatSingleObject( (object)( n + o + RoundDouble( ( ParseDouble( GetControlText( textBox13 ) ) - n * g - o * g - 100d ) / m ) + 1d + p ) ) );
 			}
 		}
 
@@ -198,38 +215,38 @@ namespace DataTables
 			{
 				return;
 			}
-			g = ITaHltIpuS5TnwQcNwq( RGFCiGIJZR4YElaLqR8( nqFathOEAe ) );
-			m = ITaHltIpuS5TnwQcNwq( RGFCiGIJZR4YElaLqR8( eLOanIfHyp ) );
-			n = zRoPA4IeQolhK9B1ZxQ( mxb, RGFCiGIJZR4YElaLqR8( nEQa2bMatG ) );
-			p = OOD7keIQSm2gBbQyjyB( mxb, RGFCiGIJZR4YElaLqR8( nEQa2bMatG ) );
-			o = zRoPA4IeQolhK9B1ZxQ( mxb, RGFCiGIJZR4YElaLqR8( QxsaY1QXyN ) );
-			r = ITaHltIpuS5TnwQcNwq( RGFCiGIJZR4YElaLqR8( AhBa4mNN72 ) );
+			g = ParseFloat( GetControlText( comboBox12 ) );
+			m = ParseFloat( GetControlText( comboBox11 ) );
+			n = DgvGjzj( mxb, GetControlText( comboBox10 ) );
+			p = DgvGjgs( mxb, GetControlText( comboBox10 ) );
+			o = DgvGjzj( mxb, GetControlText( comboBox9 ) );
+			r = ParseFloat( GetControlText( comboBox8 ) );
 			// With g 10, m 210, o 5, n 20, p 5 and r 3: (210 − 20 − 10 − 20) / 4 × 2 + 20 + 10 =
 			// 110.
 			s = ( m - g * 2 - o * 2 - n ) / ( p - 1 ) * ( r - 1 ) + n + o * 2;
-			JEo4Jd1CZg9qsmaq6fS( EfTaVU8PGE,
-				sVvuG9I09ZpUXrnB4vK(
-					(object)aP6Ur7I2G2KrZTag87Y( mxb, s, 5 )
+			E_dgv.SetControlText( textBox14,
+				ConcatSingleObject(
+					(object)DgvCeiling( mxb, s, 5 )
 				)
 			);
 		}
 
 		private void ComputeColumnCount()
 		{
-			// Runs only once sG9aOdV96M is true, which the constructor sets false, and only when
+			// Runs only once initialized is true, which the constructor sets false, and only when
 			// both inputs are filled.
-			bool m = sG9aOdV96M
-				&& !nG07ssIC11GJPqlip5L( RGFCiGIJZR4YElaLqR8( aIDZmPjTX ), "" )
-				&& !nG07ssIC11GJPqlip5L( RGFCiGIJZR4YElaLqR8( nyfXdsCOF ), "" );
+			bool m = initialized
+				&& !StringEquals( GetControlText( comboBox4 ), "" )
+				&& !StringEquals( GetControlText( comboBox6 ), "" );
 			if ( m )
 			{
-				JEo4Jd1CZg9qsmaq6fS(
-					HSh9cuNPv,
-					u5LmFJI4lYQXH9fg8j6(
-						VVaaFTHTUm,
+				E_dgv.SetControlText(
+					textBox5,
+					MethodsGetAnchorageParameters(
+						methods,
 						Publics.GlobalSetup.tjbb,
-						RGFCiGIJZR4YElaLqR8( aIDZmPjTX ),
-						RGFCiGIJZR4YElaLqR8( nyfXdsCOF )
+						GetControlText( comboBox4 ),
+						GetControlText( comboBox6 )
 					)
 				);
 			}
@@ -246,26 +263,26 @@ namespace DataTables
 			{
 				return;
 			}
-			if ( !NQMr2uId8NJHqNjPAJe( IgIHIfIB5sSGBm7cpB1( mxb, RGFCiGIJZR4YElaLqR8( iD5sxcvFE ) ), "" ) )
+			if ( !StringNotEquals( DgvGjjb( mxb, GetControlText( textBox6 ) ), "" ) )
 			{
 				return;
 			}
-			// Widths are computed only when HSh9cuNPv measures more than 6.
-			g = tmMHxmID3KJW4IdVOuE( HSh9cuNPv ) <= 6;
+			// Widths are computed only when textBox5 measures more than 6.
+			g = GetTextBoxTextLength( textBox5 ) <= 6;
 			if ( g )
 			{
 				return;
 			}
 
-			JEo4Jd1CZg9qsmaq6fS( j39fO1aIj, sVvuG9I09ZpUXrnB4vK( (object)sxj8LrInOmQ5SUkcYMR( VVaaFTHTUm, RGFCiGIJZR4YElaLqR8( iD5sxcvFE ), RGFCiGIJZR4YElaLqR8( HSh9cuNPv ), 200 ) ) );
+			E_dgv.SetControlText( textBox4, ConcatSingleObject( (object)MethodsGetAnchorageLength( methods, GetControlText( textBox6 ), GetControlText( textBox5 ), 200 ) ) );
 
-			g = !NQMr2uId8NJHqNjPAJe( RGFCiGIJZR4YElaLqR8( mO4GC0UFE ), "" );
+			g = !StringNotEquals( GetControlText( comboBox5 ), "" );
 			if ( g )
 			{
 				return;
 			}
-			// The second result is the first result times the mO4GC0UFE entry.
-			JEo4Jd1CZg9qsmaq6fS( VWUQ9gUub, ( uP3xgGI82pJ1FkVTleQ( laXEHwIuuXHmgwDxanh( RGFCiGIJZR4YElaLqR8( j39fO1aIj ) ) * laXEHwIuuXHmgwDxanh( RGFCiGIJZR4YElaLqR8( mO4GC0UFE ) ) ) ).ToString() );
+			// The second result is the first result times the comboBox5 entry.
+			E_dgv.SetControlText( textBox3, ( RoundDouble( ParseDouble( GetControlText( textBox4 ) ) * ParseDouble( GetControlText( comboBox5 ) ) ) ).ToString() );
 
 		}
 
@@ -276,7 +293,7 @@ namespace DataTables
 
 		private void Selection_Changed( object e, EventArgs f )
 		{
-			// This must run first, because ComputeWidths reads HSh9cuNPv, which this call writes.
+			// This must run first, because ComputeWidths reads textBox5, which this call writes.
 			ComputeColumnCount();
 			ComputeWidths();
 		}
@@ -289,18 +306,18 @@ namespace DataTables
 			{
 				bool g;
 
-				g = tmMHxmID3KJW4IdVOuE( iD5sxcvFE ) <= 1;
+				g = GetTextBoxTextLength( textBox6 ) <= 1;
 				if ( g )
 				{
 					return;
 				}
-				g = !nG07ssIC11GJPqlip5L( IgIHIfIB5sSGBm7cpB1( mxb, RGFCiGIJZR4YElaLqR8( iD5sxcvFE ) ), "" );
+				g = !StringEquals( DgvGjjb( mxb, GetControlText( textBox6 ) ), "" );
 				if ( g )
 				{
 					ComputeWidths();
 					return;
 				}
-				kCFPyNI97ysyso4jDcA( qAu11ncqB4T8O9KPkm.Y1F3i8yoos( 3608 ), qAu11ncqB4T8O9KPkm.Y1F3i8yoos( 3640 ), MessageBoxButtons.OK, MessageBoxIcon.Asterisk );
+				ShowMessageBox( qAu11ncqB4T8O9KPkm.Y1F3i8yoos( 3608 ), qAu11ncqB4T8O9KPkm.Y1F3i8yoos( 3640 ), MessageBoxButtons.OK, MessageBoxIcon.Asterisk );
 			}
 			catch ( Exception )
 			{

@@ -9,32 +9,32 @@ namespace DataTables
 	{
 		private void SelectNextVisibleRow(int rowIndex)
 		{
-			int row = Math.Min(rowIndex + 1, Nw8aHb7YI7.RowCount - 2);
-			while (!Nw8aHb7YI7[nqpOtXOo470rCyblmb.qAu11ncqB4T8O9KPkm.Y1F3i8yoos(5358), row].Visible)
+			int row = Math.Min(rowIndex + 1, dataGridView.RowCount - 2);
+			while (!dataGridView[nqpOtXOo470rCyblmb.qAu11ncqB4T8O9KPkm.Y1F3i8yoos(5358), row].Visible)
 			{
 				row++;
 			}
-			Nw8aHb7YI7.CurrentCell = Nw8aHb7YI7[nqpOtXOo470rCyblmb.qAu11ncqB4T8O9KPkm.Y1F3i8yoos(5374), row];
+			dataGridView.CurrentCell = dataGridView[nqpOtXOo470rCyblmb.qAu11ncqB4T8O9KPkm.Y1F3i8yoos(5374), row];
 		}
 
 		private void ParseButton_Click(object sender, EventArgs e)
 		{
-			if (gwraKvB4EI.Text.Length < 5)
+			if (textBox2.Text.Length < 5)
 			{
 				MessageBox.Show(nqpOtXOo470rCyblmb.qAu11ncqB4T8O9KPkm.Y1F3i8yoos(5390), nqpOtXOo470rCyblmb.qAu11ncqB4T8O9KPkm.Y1F3i8yoos(5426), MessageBoxButtons.OK, MessageBoxIcon.Asterisk);
 				return;
 			}
-			Nc2arWd9Qg = new Hashtable();
+			table = new Hashtable();
 			string term = nqpOtXOo470rCyblmb.qAu11ncqB4T8O9KPkm.Y1F3i8yoos(5438);
 			Regex regex = new Regex(string.Concat(term, nqpOtXOo470rCyblmb.qAu11ncqB4T8O9KPkm.Y1F3i8yoos(5540), term));
-			for (Match match = regex.Match(gwraKvB4EI.Text); match.Success; match = match.NextMatch())
+			for (Match match = regex.Match(textBox2.Text); match.Success; match = match.NextMatch())
 			{
 				// For "a=b=c" only "a" and "b" are kept.
 				string[] pair = match.Value.Split(new char[] { '=' });
 				if (pair.Length > 1)
 				{
 					// Hashtable.Add throws if the pasted text holds the same key twice.
-					Nc2arWd9Qg.Add(pair[0], pair[1]);
+					table.Add(pair[0], pair[1]);
 				}
 			}
 		}
@@ -43,42 +43,42 @@ namespace DataTables
 		{
 			while (true)
 			{
-				nKEaqR2pDV.Text = "";
-				int row = Nw8aHb7YI7.CurrentCell.RowIndex;
-				string key = Convert.ToString(Nw8aHb7YI7[nqpOtXOo470rCyblmb.qAu11ncqB4T8O9KPkm.Y1F3i8yoos(5546), row].Value);
+				label5.Text = "";
+				int row = dataGridView.CurrentCell.RowIndex;
+				string key = Convert.ToString(dataGridView[nqpOtXOo470rCyblmb.qAu11ncqB4T8O9KPkm.Y1F3i8yoos(5546), row].Value);
 				// Convert.ToString turns a missing key's null into an empty string, so "" means
 				// this row has no looked-up value.
-				string value = Convert.ToString(Nc2arWd9Qg[key]);
+				string value = Convert.ToString(table[key]);
 				if (value == "")
 				{
 					// Searches forward for the next row with a value, stopping before the grid's
 					// last row.
-					for (int next = row + 1; next < Nw8aHb7YI7.RowCount - 1; next++)
+					for (int next = row + 1; next < dataGridView.RowCount - 1; next++)
 					{
-						string nextKey = Convert.ToString(Nw8aHb7YI7[nqpOtXOo470rCyblmb.qAu11ncqB4T8O9KPkm.Y1F3i8yoos(5574), next].Value);
-						if (Convert.ToString(Nc2arWd9Qg[nextKey]) != "")
+						string nextKey = Convert.ToString(dataGridView[nqpOtXOo470rCyblmb.qAu11ncqB4T8O9KPkm.Y1F3i8yoos(5574), next].Value);
+						if (Convert.ToString(table[nextKey]) != "")
 						{
-							Nw8aHb7YI7.CurrentCell = Nw8aHb7YI7[0, next];
-							row = Nw8aHb7YI7.CurrentCell.RowIndex;
-							key = Convert.ToString(Nw8aHb7YI7[nqpOtXOo470rCyblmb.qAu11ncqB4T8O9KPkm.Y1F3i8yoos(5602), row].Value);
-							value = Convert.ToString(Nc2arWd9Qg[key]);
+							dataGridView.CurrentCell = dataGridView[0, next];
+							row = dataGridView.CurrentCell.RowIndex;
+							key = Convert.ToString(dataGridView[nqpOtXOo470rCyblmb.qAu11ncqB4T8O9KPkm.Y1F3i8yoos(5602), row].Value);
+							value = Convert.ToString(table[key]);
 							break;
 						}
 					}
 					if (value == "")
 					{
-						nKEaqR2pDV.Text = nqpOtXOo470rCyblmb.qAu11ncqB4T8O9KPkm.Y1F3i8yoos(5630);
+						label5.Text = nqpOtXOo470rCyblmb.qAu11ncqB4T8O9KPkm.Y1F3i8yoos(5630);
 						return;
 					}
 				}
 
-				Nw8aHb7YI7.Rows[row].Selected = true;
-				Nw8aHb7YI7.FirstDisplayedScrollingRowIndex = row;
+				dataGridView.Rows[row].Selected = true;
+				dataGridView.FirstDisplayedScrollingRowIndex = row;
 				DialogResult result = MessageBox.Show(string.Concat(nqpOtXOo470rCyblmb.qAu11ncqB4T8O9KPkm.Y1F3i8yoos(5652), row + 1, nqpOtXOo470rCyblmb.qAu11ncqB4T8O9KPkm.Y1F3i8yoos(5668)), nqpOtXOo470rCyblmb.qAu11ncqB4T8O9KPkm.Y1F3i8yoos(5694), MessageBoxButtons.OKCancel, MessageBoxIcon.Asterisk);
 				if (result == DialogResult.Cancel)
 				{
 					// Cancel leaves this row unchanged and moves the cursor past it.
-					Nw8aHb7YI7.CurrentCell = Nw8aHb7YI7[0, Math.Min(Nw8aHb7YI7.RowCount - 2, row + 1)];
+					dataGridView.CurrentCell = dataGridView[0, Math.Min(dataGridView.RowCount - 2, row + 1)];
 					return;
 				}
 
@@ -91,23 +91,23 @@ namespace DataTables
 					value = parts[1];
 				}
 
-				string[] values = (string[])ettJ7of7y4oHV2PuGga(mxb, Convert.ToString(Nw8aHb7YI7[nqpOtXOo470rCyblmb.qAu11ncqB4T8O9KPkm.Y1F3i8yoos(5712), row].Value));
-				TableSetup.copyRow = (ArrayList)tRWs5kf0NOP2C1LVnbF(mxb, Nw8aHb7YI7);
+				string[] values = (string[])DgvSplitNumber(mxb, Convert.ToString(dataGridView[nqpOtXOo470rCyblmb.qAu11ncqB4T8O9KPkm.Y1F3i8yoos(5712), row].Value));
+				TableSetup.copyRow = (ArrayList)DgvCopySelectedRows(mxb, dataGridView);
 				mxb.dgvInsertCopy(TableSetup.Lb_hg);
-				Nw8aHb7YI7[nqpOtXOo470rCyblmb.qAu11ncqB4T8O9KPkm.Y1F3i8yoos(5742), row].Value = key;
-				Nw8aHb7YI7[nqpOtXOo470rCyblmb.qAu11ncqB4T8O9KPkm.Y1F3i8yoos(5770), row].Value = values[0];
-				QUITpXfav6kOt5LTb7i(mxb, Nw8aHb7YI7, row);
+				dataGridView[nqpOtXOo470rCyblmb.qAu11ncqB4T8O9KPkm.Y1F3i8yoos(5742), row].Value = key;
+				dataGridView[nqpOtXOo470rCyblmb.qAu11ncqB4T8O9KPkm.Y1F3i8yoos(5770), row].Value = values[0];
+				DgvWeightCompute(mxb, dataGridView, row);
 				// After the copy is inserted, the original row and the one below it hold the pair.
-				Nw8aHb7YI7[nqpOtXOo470rCyblmb.qAu11ncqB4T8O9KPkm.Y1F3i8yoos(5800), row + 1].Value = values[1];
-				Nw8aHb7YI7[nqpOtXOo470rCyblmb.qAu11ncqB4T8O9KPkm.Y1F3i8yoos(5830), row + 1].Value = value;
-				Nw8aHb7YI7[nqpOtXOo470rCyblmb.qAu11ncqB4T8O9KPkm.Y1F3i8yoos(5858), row + 1].Value = "";
-				QUITpXfav6kOt5LTb7i(mxb, Nw8aHb7YI7, row + 1);
+				dataGridView[nqpOtXOo470rCyblmb.qAu11ncqB4T8O9KPkm.Y1F3i8yoos(5800), row + 1].Value = values[1];
+				dataGridView[nqpOtXOo470rCyblmb.qAu11ncqB4T8O9KPkm.Y1F3i8yoos(5830), row + 1].Value = value;
+				dataGridView[nqpOtXOo470rCyblmb.qAu11ncqB4T8O9KPkm.Y1F3i8yoos(5858), row + 1].Value = "";
+				DgvWeightCompute(mxb, dataGridView, row + 1);
 				// Skips both rows of the pair, for example from row 3 to row 5, clamped to the
 				// second-last row.
-				Nw8aHb7YI7.CurrentCell = Nw8aHb7YI7[0, Math.Min(Nw8aHb7YI7.RowCount - 2, row + 2)];
+				dataGridView.CurrentCell = dataGridView[0, Math.Min(dataGridView.RowCount - 2, row + 2)];
 				TableSetup.copyRow.Clear();
 
-				if (Nw8aHb7YI7.CurrentCell.RowIndex >= Nw8aHb7YI7.RowCount - 2)
+				if (dataGridView.CurrentCell.RowIndex >= dataGridView.RowCount - 2)
 				{
 					return;
 				}
