@@ -186,13 +186,13 @@ namespace DataTables
         {
 
             // Any value that is not a byte array is replaced by default settings.
-            if (!(dgv.Rows[row].Cells[Columns.Count - 1].Value is Byte[]))
+            if (!(dgv.Rows[row].Cells[dgv.Columns.Count - 1].Value is Byte[]))
             {
                 rowProp = new RowProp();
             }
             else
             {
-                rowProp = RowProp.Read_RowProp((Byte[])dgv.Rows[row].Cells[Columns.Count - 1].Value);
+                rowProp = RowProp.Read_RowProp((Byte[])dgv.Rows[row].Cells[dgv.Columns.Count - 1].Value);
             }
             if (MyString.YES(xm,"【在编人员】") == true)
             {

@@ -118,7 +118,8 @@ namespace DataTables
         /// <summary>The interval setting of a unit.</summary>
         public static string JG_TableSetup(this DataGridView dgv, string unit, string column) => unit + dgv.TX_TableSetup(column);
 
-        public static string ToBase64(this System.Drawing.Image image) => E_dgv.ImageToBase64(image);
+        /// <summary>The picture as Base64 image bytes, the form Base64ToBitmap and the merged-row painter read.</summary>
+        public static string ToBase64(this System.Drawing.Bitmap image) => E_dgv.BitmapToBase64(image);
     }
 }
 

@@ -15,6 +15,15 @@ namespace DataTables
 
         List_diagram diagram;
 
+        /// <summary>
+        /// Attaches the order grid's painting and menu handlers, which nothing else registers.
+        /// </summary>
+        public JiaGongDan()
+        {
+            CellPainting += dgv_本体_CellPainting;
+            contextMenuStrip1.ItemClicked += btnContextMenuStrip;
+        }
+
         #region 窗口重绘 =============================================================
         //DrawString绘制过程中要注意，它的背景色由Graphics的FillRectangle方法生成！当然，
         //FillRectangle方法必须放在DrawString方法的前面，否则，有色的方形区域会覆盖文字！**

@@ -14,6 +14,15 @@ namespace DataTables
         MingXiBiao mxb = new MingXiBiao();
         int bell = 0;
         string phtxt;
+
+        /// <summary>
+        /// Attaches the order grid's painting and edit handlers, which nothing else registers.
+        /// </summary>
+        public JiaGongDanX()
+        {
+            CellPainting += dataGridView_CellPainting;
+            CellValueChanged += Cell_ValueChanged;
+        }
         #region 【单元格样式】
         public void dataGridView_CellPainting(object sender, DataGridViewCellPaintingEventArgs e)
         {

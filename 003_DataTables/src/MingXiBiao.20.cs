@@ -153,7 +153,7 @@ namespace DataTables
             // last row is skipped.
             for (int hindex = dgv2.RowCount - 2; hindex >= 0; hindex--)
             {
-                if (dgv2[ENameE.件号.Ordinal(), hindex].Value.ToString() == ""
+                if (Convert.ToString(dgv2[ENameE.件号.Ordinal(), hindex].Value) == ""
                     || dgv2[ENameE.长度.Ordinal(), hindex].Value.ToString() == ""
                     || dgv2[ENameE.构件数量.Ordinal(), hindex].Value.ToString() == "")
                 {

@@ -1,4 +1,6 @@
 using System.Collections;
+using System.Collections.Generic;
+using System.Linq;
 using System.Data;
 using System.IO;
 using DataTables;
@@ -76,6 +78,36 @@ namespace DataTables.Tests
                 Assert.Equal("编号", s2.GetRow(2).GetCell(2).StringCellValue);
                 Assert.Equal("KL1", s2.GetRow(3).GetCell(2).StringCellValue);
                 Assert.Equal("3.5", s2.GetRow(3).GetCell(4).StringCellValue);
+            }
+        }
+
+        [Fact]
+        public void DetailTableExportDrawsEachShapeAsAPictureAndMergesTextRows()
+        {
+            string dir = Path.Combine(Path.GetTempPath(), "dt_xd_" + Path.GetRandomFileName()) + "/";
+            Directory.CreateDirectory(dir);
+            TableSetup.ExcelPath = dir;
+            // the exporter reads the shape, row-property, merged-text and shape-text columns by these names
+            var dt = new DataTable();
+            foreach (var c in new[] { "zhi", "jtqk2329ggkuyK", "Uobj_yz", "jtqk2329gesjLc", "bh", "gg" }) dt.Columns.Add(c, typeof(object));
+            var shape = new Ediagram.List_diagram { shuoming = "L形" };
+            shape.Cdu.AddRange(new[] { "3000", "250" });
+            dt.Rows.Add(Ediagram.List_diagram.ExWrite(shape), null, "", "", "1", "C12");
+            dt.Rows.Add("", RowProp.Write_RowProp(new RowProp { Merge = true }, ""), "一层梁", "", "", "");
+            var cols = new List<string> { "bh", "jtft4Dqcgef", "gg", "a", "b", "c" };
+            // the export ends by opening the output folder
+            Assert.IsType<System.ComponentModel.Win32Exception>(Record.Exception(() => new ExcelHelp().gangjinmingxibiao(
+                new List<DataTable> { dt }, new List<string> { "工程\\单元\\B1" }, cols, new List<string> { "编号", "图形", "规格", "A", "B", "C" }, new List<int> { 50, 182, 60, 40, 40, 40 })));
+            string file = Directory.GetFiles(dir).Single();
+            Assert.StartsWith(dir + "工程》单元-", file);
+            using (var fs = File.OpenRead(file))
+            {
+                var book = new HSSFWorkbook(fs);
+                ISheet s = book.GetSheet("B1");
+                Assert.Equal("1", s.GetRow(3).GetCell(0).StringCellValue);
+                Assert.Equal("C12", s.GetRow(3).GetCell(2).StringCellValue);
+                Assert.Equal("一层梁", s.GetRow(4).GetCell(0).StringCellValue);
+                Assert.Equal(1, book.GetAllPictures().Count);
             }
         }
     }

@@ -1,0 +1,65 @@
+using System.Collections;
+using System.Data;
+using System.Drawing;
+using System.Drawing.Printing;
+using System.Linq;
+using System.Windows.Forms;
+using DataTables;
+using Xunit;
+
+namespace DataTables.Tests
+{
+    // Jobs: the statistics table and the cover table of a detail table (MingXiBiao), and the
+    // printed cover (Print_Cover).
+    public class SummaryTests
+    {
+        static string[] Row(DataGridView g, int r) => Enumerable.Range(0, g.ColumnCount).Select(c => g[c, r].Value + "").ToArray();
+
+        [Fact]
+        public void StatisticsAddTheLossRateToWeightsAndCountPieces()
+        {
+            var dt = new DataTable();
+            foreach (var c in new[] { "Key", "Code", "Qty", "N1", "N2", "N3", "N4", "N5", "N6", "Unit" }) dt.Columns.Add(c);
+            dt.Rows.Add("一层", "C12", "1000", "4", "", "", "", "", "", "kg");
+            dt.Rows.Add("一层", "C20", "2000", "2", "", "", "", "", "", "kg");
+            dt.Rows.Add("二层", "C12", "500", "1", "", "", "", "", "", "kg");
+            TableSetup.Has_gjsh = new Hashtable { { "12", "0.05" }, { "20", "0" } };   // loss rates
+            var grid = new DataGridView();
+            new MingXiBiao().ToStatisticalTable(dt, grid, "");
+            Assert.Equal(new[] { "No", "Name", "Type", "Unit", "C12", "C20", "合计列" }, grid.Columns.Cast<DataGridViewColumn>().Select(c => c.HeaderText));
+            Assert.Equal(new[] { "1", "一层", "Count 1", "kg", "4", "2", "6" }, Row(grid, 0));
+            Assert.Equal(new[] { "3", "一层", "Weight", "kg", "1051", "2001", "3.052" }, Row(grid, 2));
+            Assert.Equal(new[] { "4", "二层", "Weight", "kg", "526", "", "0.526" }, Row(grid, 3));
+        }
+
+        [Fact]
+        public void CoverTablePricesEachItemAndPrintsOnOnePage()
+        {
+            var dt = new DataTable();
+            for (int c = 0; c < 11; c++) dt.Columns.Add("c" + c);
+            dt.Rows.Add("", "C12", "100", "4");
+            dt.Rows.Add("", "C20", "50", "2", "1");
+            TableSetup.Has_gjsh = new Hashtable { { "12", "0.05" }, { "20", "0" } };
+            var cover = new DataGridView();
+            new MingXiBiao().ToCover(dt, cover);
+            Assert.Equal(new[] { "序号", "洗衣类别", "C12", "C20", "合计" }, cover.Columns.Cast<DataGridViewColumn>().Select(c => c.HeaderText));
+            Assert.Equal(new[] { "标记", "单价", "106", "51", "0.2" }, Row(cover, 0));
+            Assert.Equal(new[] { "2", "否", "4", "2", "6" }, Row(cover, 1));
+
+            var print = new Print_Cover { dgv3 = cover, arrStr = new[] { "工程", "一层", "梁", "备注", "", "审核" }, PWidth = 827, PHeigh = 1169 };
+            TableSetup.Sfhx = false;      // portrait, no project line
+            TableSetup.Lb_xmmc = "";
+            print.HeadTextSplit();
+            using (var bmp = new Bitmap(827, 1169))
+            using (var g = Graphics.FromImage(bmp))
+            {
+                g.Clear(Color.White);
+                var e = new PrintPageEventArgs(g, new Rectangle(0, 0, 827, 1169), new Rectangle(0, 0, 827, 1169), new PageSettings());
+                print.dgvPrinter_PrintPage(null, e);
+                Assert.False(e.HasMorePages);
+                // the table's top rule, 400 below the title block
+                Assert.NotEqual(Color.White.ToArgb(), bmp.GetPixel(827 / 2, 100 + 400).ToArgb());
+            }
+        }
+    }
+}
