@@ -50,7 +50,7 @@ namespace E筋模板
                 {
                     // The splitter position is stored together with the grid so both are saved in
                     // one step.
-                    setup.Fgkkd = CgDc4Xcha9.SplitterDistance;
+                    setup.Fgkkd = splitContainer.SplitterDistance;
                     SaveGridTable(template, template, setup.Open_path, "");
                 }
             }

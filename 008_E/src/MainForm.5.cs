@@ -36,11 +36,11 @@ namespace E筋模板
                 }
                 if (string.Concat(template[CryptoHelper.DecodeString(3354), j].Value) != "")
                 {
-                    tongsl += template.getFloat(string.Concat(template[CryptoHelper.DecodeString(3364), j].Value), 3);
+                    tongsl += template.TextToNum(string.Concat(template[CryptoHelper.DecodeString(3364), j].Value), 3);
                 }
                 if (string.Concat(template[CryptoHelper.DecodeString(3374), j].Value) != "")
                 {
-                    bxlong += template.getFloat(string.Concat(template[CryptoHelper.DecodeString(3382), j].Value), 3);
+                    bxlong += template.TextToNum(string.Concat(template[CryptoHelper.DecodeString(3382), j].Value), 3);
                 }
                 max++;
             }

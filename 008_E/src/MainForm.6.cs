@@ -9,10 +9,6 @@ namespace E筋模板
 
     public partial class MainForm : Form
     {
-        private MB_Setup setup;
-        private IContainer components = null;
-        private Template template;
-
         private void FillTemplate(DataTable d)
         {
             // This changes the sort on the caller's table view as well. The sorted copy is what

@@ -38,7 +38,7 @@ namespace E筋模板
         private ImageList iconList;
         private TextBox paramTextBox;
         private TextBox nameTextBox;
-        private Template template;
+        private MoBan template;
         private Label titleLabel;
         private Label pathLabel;
         private Label sizeLabel;
@@ -66,7 +66,7 @@ namespace E筋模板
         /// </summary>
         public MainForm()
         {
-            RunStartup();
+            RunStartup2();
             InitializeComponent();
             LoadPluginAssembly();
             InitializeSetup();
@@ -156,7 +156,7 @@ namespace E筋模板
             template.textBox_xtcs = paramTextBox;
             template.textBox_bqh = inputBox;
             template.m_setup = setup;
-            ((GridDataHelper)template).number = false;
+            ((E_dgv)template).number = false;
             fileTree.m_setup = setup;
             fileTree.dgv1 = template;
             SetTreeImageList(fileTree, iconList);

@@ -22,7 +22,7 @@ namespace E筋模板
 			{
 				return;
 			}
-			float moren_kuandu=template.GetFloat((string)GetControlCaption(inputBox));
+			float moren_kuandu=template.TextToNum((string)GetControlCaption(inputBox));
 			float kuandu=moren_kuandu;
 			int n=1;
 			// Each pass asks for one group type, and 0 ends the session. The loop allows at most
@@ -46,7 +46,7 @@ namespace E筋模板
 					if(moren_kuandu==0f)
 					{
 						string kuandu_str=acad.GetString(CryptoHelper.DecodeString(2968),CryptoHelper.DecodeString(2986));
-						kuandu=template.GetFloat(kuandu_str);
+						kuandu=template.TextToNum(kuandu_str);
 					}
 					if(flag==1||flag==3)
 					{
@@ -77,7 +77,7 @@ namespace E筋模板
 									gongshi=(string)JoinFourStrings(gongshi.Substring(1),CryptoHelper.DecodeString(3064),bianhao.Substring(1),CryptoHelper.DecodeString(3072));
 								}
 								field=(string)JoinThreeStrings(CryptoHelper.DecodeString(3082),field.Substring(1),CryptoHelper.DecodeString(3090));
-								template.AddRow(false,fangshi,1,gongshi,field,"");
+								template.DataToDataGridView(false,fangshi,1,gongshi,field,"");
 								break;
 							}
 							gongshi=(string)JoinObjectArray(new object[]{gongshi,CryptoHelper.DecodeString(2996),user_bgs[1],CryptoHelper.DecodeString(3004),kuandu});
@@ -111,7 +111,7 @@ namespace E筋模板
 									gongshi=(string)JoinFourStrings(gongshi.Substring(1),CryptoHelper.DecodeString(3186),bianhao.Substring(1),CryptoHelper.DecodeString(3194));
 								}
 								field=(string)JoinThreeStrings(CryptoHelper.DecodeString(3204),field.Substring(1),CryptoHelper.DecodeString(3212));
-								template.AddRow(false,fangshi,1,gongshi,field,"");
+								template.DataToDataGridView(false,fangshi,1,gongshi,field,"");
 								break;
 							}
 							gongshi=(string)JoinObjectArray(new object[]{gongshi,CryptoHelper.DecodeString(3218),template.GetValue(dqbh,CryptoHelper.DecodeString(3226),0),

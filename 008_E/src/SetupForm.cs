@@ -49,7 +49,7 @@ namespace E筋模板
 
 		public DataGridView ResultGrid;
 
-		public Template moban;
+		public MoBan moban;
 
 		/// <summary>
 		/// Settings object this dialog reads on load and writes on close; it must be assigned
@@ -272,6 +272,13 @@ namespace E筋模板
 			this.Load += new EventHandler(SetupForm_Load);
 			this.ResumeLayout(false);
 			this.PerformLayout();
+		}
+
+		/// <summary>
+		/// The show button's handler; its body is lost, and nothing tells what it did.
+		/// </summary>
+		private void HLBwJW2Pb(object sender, System.EventArgs e)
+		{
 		}
 
 		/// <summary>

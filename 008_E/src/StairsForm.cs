@@ -9,7 +9,7 @@ namespace E筋模板
 {
     public class StairsForm : Form
     {
-        public Template moban;
+        public MoBan moban;
         private IContainer components = null;
         internal PictureBox picturePreview;
         internal TextBox projectBox;

@@ -73,24 +73,24 @@ namespace E筋模板.serv {
         
         /// <remarks/>
         public event cxjsgxsjCompletedEventHandler cxjsgxsjCompleted {
-            // Same compare-and-swap subscription, over the mH32octy08 field.
+            // Same compare-and-swap subscription, over the cxjsgxsjCompletedHandler field.
             add {
-                cxjsgxsjCompletedEventHandler current = mH32octy08;
+                cxjsgxsjCompletedEventHandler current = cxjsgxsjCompletedHandler;
                 cxjsgxsjCompletedEventHandler previous;
                 do {
                     previous = current;
                     cxjsgxsjCompletedEventHandler combined = (cxjsgxsjCompletedEventHandler)Delegate.Combine(previous, value);
-                    current = System.Threading.Interlocked.CompareExchange<cxjsgxsjCompletedEventHandler>(ref mH32octy08, combined, previous);
+                    current = System.Threading.Interlocked.CompareExchange<cxjsgxsjCompletedEventHandler>(ref cxjsgxsjCompletedHandler, combined, previous);
                 } while ((object)current != (object)previous);
             }
-            // Retries until no other thread changed mH32octy08 between the read and the swap.
+            // Retries until no other thread changed cxjsgxsjCompletedHandler between the read and the swap.
             remove {
-                cxjsgxsjCompletedEventHandler current = mH32octy08;
+                cxjsgxsjCompletedEventHandler current = cxjsgxsjCompletedHandler;
                 cxjsgxsjCompletedEventHandler previous;
                 do {
                     previous = current;
                     cxjsgxsjCompletedEventHandler reduced = (cxjsgxsjCompletedEventHandler)Delegate.Remove(previous, value);
-                    current = System.Threading.Interlocked.CompareExchange<cxjsgxsjCompletedEventHandler>(ref mH32octy08, reduced, previous);
+                    current = System.Threading.Interlocked.CompareExchange<cxjsgxsjCompletedEventHandler>(ref cxjsgxsjCompletedHandler, reduced, previous);
                 } while ((object)current != (object)previous);
             }
         }

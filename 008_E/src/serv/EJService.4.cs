@@ -49,37 +49,37 @@ namespace E筋模板.serv {
         
         public event jxh_dlxxCompletedEventHandler jxh_dlxxCompleted {
             add {
-                this.dlxxCompletedHandler = ((jxh_dlxxCompletedEventHandler)(System.Delegate.Combine(this.dlxxCompletedHandler, value)));
+                this.jxh_dlxxCompletedHandler = ((jxh_dlxxCompletedEventHandler)(System.Delegate.Combine(this.jxh_dlxxCompletedHandler, value)));
             }
             remove {
-                this.dlxxCompletedHandler = ((jxh_dlxxCompletedEventHandler)(System.Delegate.Remove(this.dlxxCompletedHandler, value)));
+                this.jxh_dlxxCompletedHandler = ((jxh_dlxxCompletedEventHandler)(System.Delegate.Remove(this.jxh_dlxxCompletedHandler, value)));
             }
         }
         
         public event jxh_sclbsjCompletedEventHandler jxh_sclbsjCompleted {
             add {
-                this.sclbsjCompletedHandler = ((jxh_sclbsjCompletedEventHandler)(System.Delegate.Combine(this.sclbsjCompletedHandler, value)));
+                this.jxh_sclbsjCompletedHandler = ((jxh_sclbsjCompletedEventHandler)(System.Delegate.Combine(this.jxh_sclbsjCompletedHandler, value)));
             }
             remove {
-                this.sclbsjCompletedHandler = ((jxh_sclbsjCompletedEventHandler)(System.Delegate.Remove(this.sclbsjCompletedHandler, value)));
+                this.jxh_sclbsjCompletedHandler = ((jxh_sclbsjCompletedEventHandler)(System.Delegate.Remove(this.jxh_sclbsjCompletedHandler, value)));
             }
         }
         
         public event jxh_scewmsjCompletedEventHandler jxh_scewmsjCompleted {
             add {
-                this.scewmsjCompletedHandler = ((jxh_scewmsjCompletedEventHandler)(System.Delegate.Combine(this.scewmsjCompletedHandler, value)));
+                this.jxh_scewmsjCompletedHandler = ((jxh_scewmsjCompletedEventHandler)(System.Delegate.Combine(this.jxh_scewmsjCompletedHandler, value)));
             }
             remove {
-                this.scewmsjCompletedHandler = ((jxh_scewmsjCompletedEventHandler)(System.Delegate.Remove(this.scewmsjCompletedHandler, value)));
+                this.jxh_scewmsjCompletedHandler = ((jxh_scewmsjCompletedEventHandler)(System.Delegate.Remove(this.jxh_scewmsjCompletedHandler, value)));
             }
         }
         
         public event jxh_jgjjtjCompletedEventHandler jxh_jgjjtjCompleted {
             add {
-                this.jgjjtjCompletedHandler = ((jxh_jgjjtjCompletedEventHandler)(System.Delegate.Combine(this.jgjjtjCompletedHandler, value)));
+                this.jxh_jgjjtjCompletedHandler = ((jxh_jgjjtjCompletedEventHandler)(System.Delegate.Combine(this.jxh_jgjjtjCompletedHandler, value)));
             }
             remove {
-                this.jgjjtjCompletedHandler = ((jxh_jgjjtjCompletedEventHandler)(System.Delegate.Remove(this.jgjjtjCompletedHandler, value)));
+                this.jxh_jgjjtjCompletedHandler = ((jxh_jgjjtjCompletedEventHandler)(System.Delegate.Remove(this.jxh_jgjjtjCompletedHandler, value)));
             }
         }
         
@@ -98,10 +98,10 @@ namespace E筋模板.serv {
         /// </summary>
         public event fwjl_85CompletedEventHandler fwjl_85Completed {
             add {
-                this.fwjl85CompletedHandler = ((fwjl_85CompletedEventHandler)(System.Delegate.Combine(this.fwjl85CompletedHandler, value)));
+                this.fwjl_85CompletedHandler = ((fwjl_85CompletedEventHandler)(System.Delegate.Combine(this.fwjl_85CompletedHandler, value)));
             }
             remove {
-                this.fwjl85CompletedHandler = ((fwjl_85CompletedEventHandler)(System.Delegate.Remove(this.fwjl85CompletedHandler, value)));
+                this.fwjl_85CompletedHandler = ((fwjl_85CompletedEventHandler)(System.Delegate.Remove(this.fwjl_85CompletedHandler, value)));
             }
         }
     }

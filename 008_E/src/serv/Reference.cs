@@ -7,8 +7,8 @@ namespace E筋模板.serv {
             [System.Runtime.CompilerServices.MethodImpl(System.Runtime.CompilerServices.MethodImplOptions.NoInlining)]
             private void Ongxjms_85OperationCompleted(object arg) {
                 System.Web.Services.Protocols.InvokeCompletedEventArgs invokeArgs = ((System.Web.Services.Protocols.InvokeCompletedEventArgs)(arg));
-                if ((this.eoC2TWG60L != null)) {
-                    this.eoC2TWG60L(this, new gxjms_85CompletedEventArgs(invokeArgs.Results, invokeArgs.Error, invokeArgs.Cancelled, invokeArgs.UserState));
+                if ((this.batch85Completed != null)) {
+                    this.batch85Completed(this, new gxjms_85CompletedEventArgs(invokeArgs.Results, invokeArgs.Error, invokeArgs.Cancelled, invokeArgs.UserState));
                 }
             }
             
