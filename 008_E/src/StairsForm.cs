@@ -41,7 +41,7 @@ namespace E筋模板
             heightBox.Text = "150";
             runBox.Text = "300";
             riseBox.Text = "20";
-            levelBox.Text = "30";
+            levelBox.Text = "|30";
         }
 
         //点击计算按钮之后
