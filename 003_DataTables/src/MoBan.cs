@@ -882,6 +882,32 @@ namespace DataTables
             TableSetup.bool_save = true;
         }
 
+        /// <summary>
+        /// A column of the row whose number (the first column) reads bianhao: with n = 0 the text
+        /// as it stands, with n = 1 its value (Eval, 3 places); "" when no row has that number.
+        /// </summary>
+        public string GetValue(string bianhao, string column, int n)
+        {
+            for (int r = 0; r < RowCount; r++)
+            {
+                if (string.Concat(this[0, r].Value) == bianhao)
+                {
+                    string text = string.Concat(this[column, r].Value);
+                    return n == 1 ? Eval(text, 3) : text;
+                }
+            }
+            return "";
+        }
+
+        /// <summary>
+        /// The number in a name's text (the first run of digits, 0 for none), by which imported
+        /// rows are ordered.
+        /// </summary>
+        public int getRowImages(string str)
+        {
+            return TextToInt(str);
+        }
+
         private static string Str(int id)
         {
             return nqpOtXOo470rCyblmb.qAu11ncqB4T8O9KPkm.Y1F3i8yoos(id);
