@@ -145,7 +145,7 @@ namespace E筋模板
 
         void OnStatusLabelClick(object sender, EventArgs e)
         {
-            this.fileTree.ItemSelect(((Label)sender).Text);
+            this.fileTree.FormAdds(((Label)sender).Text);
         }
 
         private void BuildTemplateTable()

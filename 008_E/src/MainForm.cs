@@ -158,7 +158,7 @@ namespace E筋模板
             template.m_setup = setup;
             ((E_dgv)template).number = false;
             fileTree.m_setup = setup;
-            fileTree.dgv1 = template;
+            fileTree.TemplateGrid = template;
             SetTreeImageList(fileTree, iconList);
             fileTree.label_lbmc = codeLabel;
             fileTree.textBox_xtcs = paramTextBox;
