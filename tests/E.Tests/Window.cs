@@ -19,7 +19,7 @@ namespace E.Tests
         public MoBan Grid;
         public readonly List<string> Shown = new List<string>();
         Timer timer;
-        public DialogResult Reply = DialogResult.OK;
+        public DialogResult Reply = DialogResult.OK, DialogReply = DialogResult.Cancel;
 
         public Window(params int[] columns)
         {
@@ -29,7 +29,7 @@ namespace E.Tests
                 foreach (Form f in Application.OpenForms.Cast<Form>().Where(f => f.Modal).ToArray())
                 {
                     Shown.Add(f.GetType().Name + ":" + Text(f));
-                    f.DialogResult = f.GetType().Name == "MessageBoxForm" ? Reply : DialogResult.Cancel;
+                    f.DialogResult = f.GetType().Name == "MessageBoxForm" ? Reply : DialogReply;
                 }
             };
             timer.Start();
@@ -75,15 +75,49 @@ namespace E.Tests
             else if (o is ToolStripItem tool) tool.PerformClick();
         }
 
+        public T Open<T>() where T : Form
+        {
+            return Application.OpenForms.OfType<T>().Single();
+        }
+
+        public static object Field(object o, string name)
+        {
+            return o.GetType().GetField(name, BindingFlags.NonPublic | BindingFlags.Public | BindingFlags.Instance).GetValue(o);
+        }
+
+        public void Rows(params string[] cells)
+        {
+            foreach (string row in cells)
+            {
+                int r = Grid.Rows.Add();
+                foreach (string c in row.Split(' ')) Grid[c.Split('=')[0], r].Value = c.Split('=')[1];
+            }
+        }
+
         public string Cell(int column, int row)
         {
             return string.Concat(Grid[column.ToString(), row].Value);
         }
 
+        /// <summary>
+        /// The program folder's path joined to ids: what the window wrote beside the folder.
+        /// </summary>
+        public static void Clean()
+        {
+            string start = Application.StartupPath;
+            foreach (string p in System.IO.Directory.GetFileSystemEntries(System.IO.Path.GetDirectoryName(start), System.IO.Path.GetFileName(start) + "*"))
+            {
+                if (p == start || !char.IsDigit(p[start.Length])) continue;
+                if (System.IO.Directory.Exists(p)) System.IO.Directory.Delete(p, true); else System.IO.File.Delete(p);
+            }
+        }
+
         public void Dispose()
         {
             timer.Dispose();
+            foreach (Form f in Application.OpenForms.Cast<Form>().ToArray()) f.Dispose();
             Form.Dispose();
+            Clean();
         }
     }
 }
