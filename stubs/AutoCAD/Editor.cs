@@ -153,26 +153,12 @@ namespace Autodesk.AutoCAD.EditorInput
         {
             switch (tv.TypeCode)
             {
-                case 0: return Wild((string)tv.Value, DxfName(e));
+                case 0: return Wild((string)tv.Value, e.C.DxfName);
                 case 8: return Wild((string)tv.Value, e.Layer);
                 case 100: return Wild((string)tv.Value, "AcDb" + (e is DBText && !(e is AttributeReference) ? "Text" : e is BlockReference ? "BlockReference" : e.GetType().Name)) || (e is Curve && Wild((string)tv.Value, "AcDbCurve")) || Wild((string)tv.Value, "AcDbEntity");
-                case 1001: return e.Xd.Keys.Any(k => Wild((string)tv.Value, k));
+                case 1001: return e.XItems.Any(x => x.Code == 1001 && Wild((string)tv.Value, (string)x.Value));
                 case 62: return e.ColorIndex == Convert.ToInt32(tv.Value);
                 default: return true;
-            }
-        }
-        internal static string DxfName(Entity e)
-        {
-            switch (e)
-            {
-                case Polyline _: return "LWPOLYLINE";
-                case AttributeReference _: return "ATTRIB";
-                case AttributeDefinition _: return "ATTDEF";
-                case DBText _: return "TEXT";
-                case BlockReference _: return "INSERT";
-                case Solid3d _: return "3DSOLID";
-                case Dimension _: return "DIMENSION";
-                default: return e.GetType().Name.ToUpperInvariant();
             }
         }
     }

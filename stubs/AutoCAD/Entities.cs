@@ -1,6 +1,7 @@
 // Stand-in of AutoCAD's entities (Autodesk.AutoCAD.DatabaseServices): lines, lightweight polylines,
-// texts, block references with attributes, hatches, regions, solids, dimensions; their own display
-// (recorded), grips, explode and transform, and the grip / explode overrules that replace them.
+// texts, block references with attributes, hatches, regions, solids, dimensions, each over an entity
+// of the CAD stand-in's drawing (CadCore); their own display (recorded), grips, explode and
+// transform, and the grip / explode overrules that replace them.
 using System;
 using System.Collections;
 using System.Collections.Generic;
@@ -9,6 +10,7 @@ using Autodesk.AutoCAD.Colors;
 using Autodesk.AutoCAD.Geometry;
 using Autodesk.AutoCAD.GraphicsInterface;
 using Autodesk.AutoCAD.Runtime;
+using CadCore;
 
 namespace Autodesk.AutoCAD.DatabaseServices
 {
@@ -23,31 +25,69 @@ namespace Autodesk.AutoCAD.DatabaseServices
     [Flags] public enum GetGripPointsFlags { GripPointsOnly = 1 }
     [Flags] public enum MoveGripPointsFlags { Polar = 1 }
 
+    /// <summary>An entity: its fields and xdata are those of one entity of the CAD stand-in's drawing (C); what CadCore doesn't keep (line type, normal...) is its own.</summary>
     public class Entity : DBObject
     {
-        string layer = "0";
+        internal CadEntity C;
+        internal Entity(CadEntity c) { C = c; }
+        internal override List<CadXItem> XItems => C.XData;
+        internal override bool Erased { get => C.Erased; set => C.Erase(value); }
         public string Layer
         {
-            get => layer;
-            set { var db = Database ?? HostApplicationServices.WorkingDatabase; if (db != null && db.Layer(value) == null) throw new Runtime.Exception(ErrorStatus.KeyNotFound); layer = value; }
+            get => C.Layer;
+            set { var db = Database ?? HostApplicationServices.WorkingDatabase; if (db != null && db.Layer(value) == null) throw new Runtime.Exception(ErrorStatus.KeyNotFound); C.Layer = value; }
         }
         public ObjectId LayerId
         {
-            get { var db = Database ?? HostApplicationServices.WorkingDatabase; return db?.Layer(layer)?.ObjectId ?? ObjectId.Null; }
-            set { layer = ((LayerTableRecord)value.Obj).Name; }
+            get { var db = Database ?? HostApplicationServices.WorkingDatabase; return db?.Layer(C.Layer)?.ObjectId ?? ObjectId.Null; }
+            set { C.Layer = ((LayerTableRecord)value.Obj).Name; }
         }
-        public Color Color { get; set; } = Color.FromColorIndex(ColorMethod.ByLayer, 256);
-        public short ColorIndex { get => Color.ColorIndex; set => Color = Color.FromColorIndex(ColorMethod.ByAci, value); }
+        /// <summary>The colour as the drawing keeps it, an index (a true colour becomes its nearest index).</summary>
+        public Color Color { get => Color.FromColorIndex(ColorMethod.ByAci, (short)C.Color); set => C.Color = value.ColorIndex; }
+        public short ColorIndex { get => (short)C.Color; set => C.Color = value; }
         public string Linetype { get; set; } = "ByLayer";
         public LineWeight LineWeight { get; set; } = LineWeight.ByLayer;
         public bool Visible { get; set; } = true;
         public ObjectId BlockId => OwnerId;
 
+        /// <summary>The object of this API for an entity of the drawing.</summary>
+        internal static Entity Of(CadEntity c)
+        {
+            switch (c)
+            {
+                case CadLine l: return new Line(l);
+                case CadArc a: return new Arc(a);
+                case CadCircle ci: return new Circle(ci);
+                case CadPolyline p: return new Polyline(p);
+                case CadAttributeDefinition d: return new AttributeDefinition(d);
+                case CadAttribute a: return new AttributeReference(a);
+                case CadText t: return new DBText(t);
+                case CadMText m: return new MText(m);
+                case CadInsert i: return new BlockReference(i);
+                case CadDimension d: return d.Aligned ? (Entity)new AlignedDimension(d) : new RotatedDimension(d);
+                case CadLoops s when s.Kind == "HATCH": return new Hatch(s);
+                case CadLoops s when s.Kind == "SOLID": return new Solid(s);
+                case CadLoops s when s.Kind == "3DSOLID": return new Solid3d(s);
+                case CadLoops s: return new Region(s);
+                default: throw new Runtime.Exception(ErrorStatus.NotApplicable);
+            }
+        }
+
         public void SetDatabaseDefaults()
         {
             var db = Database ?? HostApplicationServices.WorkingDatabase;
-            if (db != null && db.Clayer.Obj is LayerTableRecord l) layer = l.Name;
-            Color = Color.FromColorIndex(ColorMethod.ByLayer, 256);
+            if (db != null) C.Layer = db.Drawing.ActiveLayer;
+            C.Color = 256;
+        }
+
+        // An aborted transaction puts back the drawing entity's fields, xdata, erased flag and (a block reference's) attributes.
+        internal override object SaveState() { var c = C.Copy(); c.Erased = C.Erased; return Tuple.Create(c, (C as CadInsert)?.Attributes.ToList()); }
+        internal override void LoadState(object state)
+        {
+            var s = (Tuple<CadEntity, List<CadAttribute>>)state;
+            C.FromRecord(s.Item1.ToRecord());
+            if (C.Erased != s.Item1.Erased) C.Erase(s.Item1.Erased);
+            if (s.Item2 != null) { var a = ((CadInsert)C).Attributes; a.Clear(); a.AddRange(s.Item2); }
         }
 
         // Geometry every entity kind fills in.
@@ -63,10 +103,11 @@ namespace Autodesk.AutoCAD.DatabaseServices
         }
         public void TransformBy(Matrix3d m) { Database?.TransactionManager.Touch(this); Transform(m); }
         public Entity GetTransformedCopy(Matrix3d m) { var c = (Entity)Clone(); c.Transform(m); return c; }
+        /// <summary>A copy in no database, with a copy of the drawing entity.</summary>
         public virtual object Clone()
         {
-            var c = (Entity)Snapshot();
-            c.ObjectId = ObjectId.Null; c.OwnerId = ObjectId.Null; c.Database = null; c.Handle = default(Handle); c.IsErased = false;
+            var c = (Entity)MemberwiseClone();
+            c.C = C.Copy(); c.ObjectId = ObjectId.Null; c.OwnerId = ObjectId.Null; c.Database = null; c.Handle = default(Handle);
             return c;
         }
 
@@ -106,39 +147,43 @@ namespace Autodesk.AutoCAD.DatabaseServices
 
     public class Curve : Entity
     {
+        internal Curve(CadEntity c) : base(c) { }
         public virtual Point3d StartPoint { get; set; }
         public virtual Point3d EndPoint { get; set; }
         public virtual bool Closed { get; set; }
         public virtual double Area => 0;
         public virtual double Length => 0;
         public Vector3d Normal { get; set; } = Vector3d.ZAxis;
-        public double Thickness { get; set; }
+        public double Thickness { get => C.Thickness; set => C.Thickness = value; }
     }
 
     public class Line : Curve
     {
-        Point3d sp, ep;
-        public Line() { }
-        public Line(Point3d a, Point3d b) { sp = a; ep = b; }
-        public override Point3d StartPoint { get => sp; set => sp = value; }
-        public override Point3d EndPoint { get => ep; set => ep = value; }
-        public Vector3d Delta => ep - sp;
-        public double Angle { get { double a = Math.Atan2(ep.Y - sp.Y, ep.X - sp.X); return a < 0 ? a + 2 * Math.PI : a; } }
-        public override double Length => sp.DistanceTo(ep);
-        internal override IEnumerable<Point3d> Points => new[] { sp, ep };
-        internal override void Transform(Matrix3d m) { sp = m.Apply(sp); ep = m.Apply(ep); }
-        internal override List<Point3d> GripPoints => new List<Point3d> { sp, new Point3d((sp.X + ep.X) / 2, (sp.Y + ep.Y) / 2, (sp.Z + ep.Z) / 2), ep };
-        internal override void MoveGrip(int i, Vector3d o) { if (i == 0) sp += o; else if (i == 2) ep += o; else { sp += o; ep += o; } }
-        internal override IEnumerable<LineSegment3d> Segments => new[] { new LineSegment3d(sp, ep) };
-        internal override void Show(WorldDraw wd) => wd.Geometry.WorldLine(sp, ep);
+        CadLine L => (CadLine)C;
+        public Line() : base(new CadLine()) { }
+        public Line(Point3d a, Point3d b) : this() { L.Start = a.ToC(); L.End = b.ToC(); }
+        internal Line(CadLine l) : base(l) { }
+        public override Point3d StartPoint { get => L.Start.ToP(); set => L.Start = value.ToC(); }
+        public override Point3d EndPoint { get => L.End.ToP(); set => L.End = value.ToC(); }
+        public Vector3d Delta => EndPoint - StartPoint;
+        public double Angle => L.Angle;
+        public override double Length => L.Length;
+        internal override IEnumerable<Point3d> Points => new[] { StartPoint, EndPoint };
+        internal override void Transform(Matrix3d m) { StartPoint = m.Apply(StartPoint); EndPoint = m.Apply(EndPoint); }
+        internal override List<Point3d> GripPoints { get { Point3d sp = StartPoint, ep = EndPoint; return new List<Point3d> { sp, new Point3d((sp.X + ep.X) / 2, (sp.Y + ep.Y) / 2, (sp.Z + ep.Z) / 2), ep }; } }
+        internal override void MoveGrip(int i, Vector3d o) { if (i != 2) StartPoint += o; if (i != 0) EndPoint += o; }
+        internal override IEnumerable<LineSegment3d> Segments => new[] { new LineSegment3d(StartPoint, EndPoint) };
+        internal override void Show(WorldDraw wd) => wd.Geometry.WorldLine(StartPoint, EndPoint);
     }
 
     public class Circle : Curve
     {
-        public Point3d Center { get; set; }
-        public double Radius { get; set; }
-        public Circle() { }
-        public Circle(Point3d c, Vector3d n, double r) { Center = c; Normal = n; Radius = r; }
+        CadCircle Ci => (CadCircle)C;
+        public Point3d Center { get => Ci.Center.ToP(); set => Ci.Center = value.ToC(); }
+        public double Radius { get => Ci.Radius; set => Ci.Radius = value; }
+        public Circle() : base(new CadCircle()) { }
+        public Circle(Point3d c, Vector3d n, double r) : this() { Center = c; Normal = n; Radius = r; }
+        internal Circle(CadCircle c) : base(c) { }
         public override double Area => Math.PI * Radius * Radius;
         internal override IEnumerable<Point3d> Points => new[] { Center - new Vector3d(Radius, Radius, 0), Center + new Vector3d(Radius, Radius, 0) };
         internal override void Transform(Matrix3d m) { Center = m.Apply(Center); Radius *= m.Scale; }
@@ -147,12 +192,14 @@ namespace Autodesk.AutoCAD.DatabaseServices
 
     public class Arc : Curve
     {
-        public Point3d Center { get; set; }
-        public double Radius { get; set; }
-        public double StartAngle { get; set; }
-        public double EndAngle { get; set; }
-        public Arc() { }
-        public Arc(Point3d c, double r, double a1, double a2) { Center = c; Radius = r; StartAngle = a1; EndAngle = a2; }
+        CadArc A => (CadArc)C;
+        public Point3d Center { get => A.Center.ToP(); set => A.Center = value.ToC(); }
+        public double Radius { get => A.Radius; set => A.Radius = value; }
+        public double StartAngle { get => A.StartAngle; set => A.StartAngle = value; }
+        public double EndAngle { get => A.EndAngle; set => A.EndAngle = value; }
+        public Arc() : base(new CadArc()) { }
+        public Arc(Point3d c, double r, double a1, double a2) : this() { Center = c; Radius = r; StartAngle = a1; EndAngle = a2; }
+        internal Arc(CadArc a) : base(a) { }
         public override Point3d StartPoint { get => Center + new Vector3d(Radius * Math.Cos(StartAngle), Radius * Math.Sin(StartAngle), 0); set { } }
         public override Point3d EndPoint { get => Center + new Vector3d(Radius * Math.Cos(EndAngle), Radius * Math.Sin(EndAngle), 0); set { } }
         internal override IEnumerable<Point3d> Points => new[] { StartPoint, EndPoint };
@@ -163,91 +210,101 @@ namespace Autodesk.AutoCAD.DatabaseServices
     /// <summary>Lightweight polyline: 2D vertices with bulges and widths.</summary>
     public class Polyline : Curve
     {
-        internal class V { public Point2d P; public double Bulge, Sw, Ew; }
-        internal List<V> Vs = new List<V>();
-        public Polyline() { }
-        public Polyline(int vertices) { }
+        CadPolyline P => (CadPolyline)C;
+        List<CadVertex> Vs => P.Vertices;
+        public Polyline() : base(new CadPolyline()) { }
+        public Polyline(int vertices) : this() { }
+        internal Polyline(CadPolyline p) : base(p) { }
         public int NumberOfVertices => Vs.Count;
         public double Elevation { get; set; }
-        public override bool Closed { get; set; }
+        public override bool Closed { get => P.IsClosed; set => P.IsClosed = value; }
         public double ConstantWidth
         {
-            get => Vs.Count == 0 ? 0 : Vs[0].Sw;
-            set { foreach (var v in Vs) { v.Sw = value; v.Ew = value; } }
+            get => Vs.Count == 0 ? 0 : Vs[0].StartWidth;
+            set => P.ConstantWidth = value;
         }
-        V At(int i) { if (i < 0 || i >= Vs.Count) throw new Runtime.Exception(ErrorStatus.InvalidInput); return Vs[i]; }
+        CadVertex At(int i) { if (i < 0 || i >= Vs.Count) throw new Runtime.Exception(ErrorStatus.InvalidInput); return Vs[i]; }
         public void AddVertexAt(int i, Point2d p, double bulge, double startWidth, double endWidth)
         {
             if (i < 0 || i > Vs.Count) throw new Runtime.Exception(ErrorStatus.InvalidInput);
-            Vs.Insert(i, new V { P = p, Bulge = bulge, Sw = startWidth, Ew = endWidth });
+            Vs.Insert(i, new CadVertex { Point = new CadPoint(p.X, p.Y), Bulge = bulge, StartWidth = startWidth, EndWidth = endWidth });
         }
         public void RemoveVertexAt(int i) { At(i); Vs.RemoveAt(i); }
-        public Point2d GetPoint2dAt(int i) => At(i).P;
-        public Point3d GetPoint3dAt(int i) { var p = At(i).P; return new Point3d(p.X, p.Y, Elevation); }
-        public void SetPointAt(int i, Point2d p) => At(i).P = p;
+        public Point2d GetPoint2dAt(int i) { var p = At(i).Point; return new Point2d(p.X, p.Y); }
+        public Point3d GetPoint3dAt(int i) { var p = At(i).Point; return new Point3d(p.X, p.Y, Elevation); }
+        public void SetPointAt(int i, Point2d p) => At(i).Point = new CadPoint(p.X, p.Y);
         public double GetBulgeAt(int i) => At(i).Bulge;
         public void SetBulgeAt(int i, double b) => At(i).Bulge = b;
-        public double GetStartWidthAt(int i) => At(i).Sw;
-        public double GetEndWidthAt(int i) => At(i).Ew;
-        public void SetStartWidthAt(int i, double w) => At(i).Sw = w;
-        public void SetEndWidthAt(int i, double w) => At(i).Ew = w;
-        public LineSegment2d GetLineSegment2dAt(int i) => new LineSegment2d(At(i).P, Vs[(i + 1) % Vs.Count].P);
+        public double GetStartWidthAt(int i) => At(i).StartWidth;
+        public double GetEndWidthAt(int i) => At(i).EndWidth;
+        public void SetStartWidthAt(int i, double w) => At(i).StartWidth = w;
+        public void SetEndWidthAt(int i, double w) => At(i).EndWidth = w;
+        public LineSegment2d GetLineSegment2dAt(int i) => new LineSegment2d(GetPoint2dAt(i), GetPoint2dAt((i + 1) % Vs.Count));
         public LineSegment3d GetLineSegmentAt(int i) => new LineSegment3d(GetPoint3dAt(i), GetPoint3dAt((i + 1) % Vs.Count));
         public override Point3d StartPoint { get => Vs.Count == 0 ? Point3d.Origin : GetPoint3dAt(0); set { } }
         public override Point3d EndPoint { get => Vs.Count == 0 ? Point3d.Origin : GetPoint3dAt(Vs.Count - 1); set { } }
         /// <summary>Shoelace area of the vertex polygon (bulges taken as straight).</summary>
         public override double Area
         {
-            get { double a = 0; for (int i = 0; i < Vs.Count; i++) { var p = Vs[i].P; var q = Vs[(i + 1) % Vs.Count].P; a += p.X * q.Y - q.X * p.Y; } return Math.Abs(a) / 2; }
+            get { double a = 0; for (int i = 0; i < Vs.Count; i++) { var p = Vs[i].Point; var q = Vs[(i + 1) % Vs.Count].Point; a += p.X * q.Y - q.X * p.Y; } return Math.Abs(a) / 2; }
         }
         public override double Length
         {
-            get { double l = 0; int n = Closed ? Vs.Count : Vs.Count - 1; for (int i = 0; i < n; i++) l += Vs[i].P.GetDistanceTo(Vs[(i + 1) % Vs.Count].P); return l; }
+            get { double l = 0; int n = Closed ? Vs.Count : Vs.Count - 1; for (int i = 0; i < n; i++) l += GetPoint2dAt(i).GetDistanceTo(GetPoint2dAt((i + 1) % Vs.Count)); return l; }
         }
         internal override IEnumerable<Point3d> Points => Enumerable.Range(0, Vs.Count).Select(GetPoint3dAt);
         internal override IEnumerable<LineSegment3d> Segments => Enumerable.Range(0, Math.Max(0, Closed ? Vs.Count : Vs.Count - 1)).Select(GetLineSegmentAt);
-        internal override void Transform(Matrix3d m) { foreach (var v in Vs) { var p = m.Apply(new Point3d(v.P.X, v.P.Y, Elevation)); v.P = new Point2d(p.X, p.Y); } }
-        internal override void MoveGrip(int i, Vector3d o) { if (i < Vs.Count) Vs[i].P = Vs[i].P + new Vector2d(o.X, o.Y); }
+        internal override void Transform(Matrix3d m) { foreach (var v in Vs) { var p = m.Apply(new Point3d(v.Point.X, v.Point.Y, Elevation)); v.Point = new CadPoint(p.X, p.Y); } }
+        internal override void MoveGrip(int i, Vector3d o) { if (i < Vs.Count) SetPointAt(i, GetPoint2dAt(i) + new Vector2d(o.X, o.Y)); }
         internal override void DefaultExplode(DBObjectCollection set)
         {
             int n = Closed ? Vs.Count : Vs.Count - 1;
             for (int i = 0; i < n; i++) set.Add(new Line(GetPoint3dAt(i), GetPoint3dAt((i + 1) % Vs.Count)) { Layer = Layer, Color = Color });
         }
         internal override void Show(WorldDraw wd) { if (Vs.Count > 0) wd.Geometry.Polyline(this, 0, Closed ? Vs.Count : Vs.Count - 1); }
-        internal override DBObject Snapshot() { var s = (Polyline)base.Snapshot(); s.Vs = Vs.Select(v => new V { P = v.P, Bulge = v.Bulge, Sw = v.Sw, Ew = v.Ew }).ToList(); return s; }
-        internal string Widths => string.Join(" ", Vs.Select(v => Point2d.Fmt(v.Sw) + "/" + Point2d.Fmt(v.Ew)));
     }
 
-    /// <summary>Old-style 2D polyline: its vertices are objects of their own.</summary>
+    /// <summary>Old-style 2D polyline (the drawing keeps it as a lightweight one): its vertices are objects of their own.</summary>
     public class Polyline2d : Curve, IEnumerable<ObjectId>
     {
-        internal List<Vertex2d> Vertices = new List<Vertex2d>();
+        List<CadVertex> Vs => ((CadPolyline)C).Vertices;
+        public Polyline2d() : base(new CadPolyline()) { }
         public Point3d VertexPosition(Vertex2d v) => v.Position;
-        public IEnumerator<ObjectId> GetEnumerator() => Vertices.Select(v => v.ObjectId).ToList().GetEnumerator();
+        public IEnumerator<ObjectId> GetEnumerator() => Vs.Select(v => new Vertex2d(v).ObjectId).ToList().GetEnumerator();
         IEnumerator IEnumerable.GetEnumerator() => GetEnumerator();
-        internal override IEnumerable<Point3d> Points => Vertices.Select(v => v.Position);
-        internal override void Transform(Matrix3d m) { foreach (var v in Vertices) v.Position = m.Apply(v.Position); }
+        internal override IEnumerable<Point3d> Points => Vs.Select(v => v.Point.ToP());
+        internal override void Transform(Matrix3d m) { foreach (var v in Vs) v.Point = m.Apply(v.Point.ToP()).ToC(); }
     }
 
-    public class Vertex2d : Entity
+    public class Vertex2d : DBObject
     {
-        public Point3d Position { get; set; }
+        readonly CadVertex v;
+        internal Vertex2d(CadVertex vertex) { v = vertex; ObjectId = new ObjectId(this); }
+        public Point3d Position { get => v.Point.ToP(); set => v.Point = value.ToC(); }
     }
 
     public class DBText : Entity
     {
-        public string TextString { get; set; } = "";
-        public Point3d Position { get; set; }
-        public Point3d AlignmentPoint { get; set; }
-        public double Height { get; set; } = 2.5;
-        public double Rotation { get; set; }
-        public double WidthFactor { get; set; } = 1;
+        CadText T => (CadText)C;
+        public DBText() : this(new CadText()) { }
+        internal DBText(CadText t) : base(t) { }
+        public string TextString { get => T.Text; set => T.Text = value; }
+        public Point3d Position { get => T.Position.ToP(); set => T.Position = value.ToC(); }
+        public Point3d AlignmentPoint { get => T.AlignmentPoint.ToP(); set => T.AlignmentPoint = value.ToC(); }
+        public double Height { get => T.Height; set => T.Height = value; }
+        public double Rotation { get => T.Rotation; set => T.Rotation = value; }
+        public double WidthFactor { get => T.WidthFactor; set => T.WidthFactor = value; }
         public double Oblique { get; set; }
         public Vector3d Normal { get; set; } = Vector3d.ZAxis;
-        public TextHorizontalMode HorizontalMode { get; set; }
-        public TextVerticalMode VerticalMode { get; set; }
-        public ObjectId TextStyleId { get; set; }
-        public string TextStyleName => TextStyleId.Obj is SymbolTableRecord r ? r.Name : "Standard";
+        public TextHorizontalMode HorizontalMode { get => (TextHorizontalMode)T.HorizontalMode; set => T.HorizontalMode = (int)value; }
+        public TextVerticalMode VerticalMode { get => (TextVerticalMode)T.VerticalMode; set => T.VerticalMode = (int)value; }
+        public ObjectId TextStyleId { get => StyleId(Database, T.Style); set => T.Style = ((SymbolTableRecord)value.Obj).Name; }
+        internal static ObjectId StyleId(Database db, string name)
+        {
+            db = db ?? HostApplicationServices.WorkingDatabase;
+            var t = db?.Table<TextStyleTable>(db.TextStyleTableId);
+            return t != null && t.Has(name) ? t[name] : ObjectId.Null;
+        }
         /// <summary>Where the text sits: the alignment point unless it is left/base aligned.</summary>
         internal Point3d Anchor => HorizontalMode == TextHorizontalMode.TextLeft && VerticalMode == TextVerticalMode.TextBase ? Position : AlignmentPoint;
         internal override IEnumerable<Point3d> Points
@@ -273,7 +330,10 @@ namespace Autodesk.AutoCAD.DatabaseServices
 
     public class MText : Entity
     {
-        public string Contents { get; set; } = "";
+        CadMText M => (CadMText)C;
+        public MText() : this(new CadMText()) { }
+        internal MText(CadMText m) : base(m) { }
+        public string Contents { get => M.Text; set => M.Text = value; }
         /// <summary>The contents less format codes (\P paragraph breaks become line breaks, {\f..;} groups are dropped).</summary>
         public string Text
         {
@@ -283,12 +343,12 @@ namespace Autodesk.AutoCAD.DatabaseServices
                 return s.Replace("\\P", "\r\n").Replace("{", "").Replace("}", "");
             }
         }
-        public Point3d Location { get; set; }
-        public double TextHeight { get; set; } = 2.5;
-        public double Width { get; set; }
-        public double Rotation { get; set; }
+        public Point3d Location { get => M.Position.ToP(); set => M.Position = value.ToC(); }
+        public double TextHeight { get => M.Height; set => M.Height = value; }
+        public double Width { get => M.Width; set => M.Width = value; }
+        public double Rotation { get => M.Rotation; set => M.Rotation = value; }
         public AttachmentPoint Attachment { get; set; } = AttachmentPoint.TopLeft;
-        public ObjectId TextStyleId { get; set; }
+        public ObjectId TextStyleId { get => DBText.StyleId(Database, M.Style); set => M.Style = ((SymbolTableRecord)value.Obj).Name; }
         public Vector3d Normal { get; set; } = Vector3d.ZAxis;
         internal override IEnumerable<Point3d> Points
         {
@@ -310,16 +370,22 @@ namespace Autodesk.AutoCAD.DatabaseServices
 
     public class AttributeDefinition : DBText
     {
-        public string Tag { get; set; } = "";
+        CadAttributeDefinition D => (CadAttributeDefinition)C;
+        public AttributeDefinition() : this(new CadAttributeDefinition()) { }
+        internal AttributeDefinition(CadAttributeDefinition d) : base(d) { }
+        public string Tag { get => D.Tag; set => D.Tag = value; }
         public string Prompt { get; set; } = "";
-        public bool Invisible { get; set; }
+        public bool Invisible { get => D.Invisible; set => D.Invisible = value; }
         public bool Constant { get; set; }
     }
 
     public class AttributeReference : DBText
     {
-        public string Tag { get; set; } = "";
-        public bool Invisible { get; set; }
+        internal CadAttribute A => (CadAttribute)C;
+        public AttributeReference() : this(new CadAttribute()) { }
+        internal AttributeReference(CadAttribute a) : base(a) { }
+        public string Tag { get => A.Tag; set => A.Tag = value; }
+        public bool Invisible { get => A.Invisible; set => A.Invisible = value; }
         public void SetAttributeFromBlock(AttributeDefinition d, Matrix3d m)
         {
             Tag = d.Tag; Invisible = d.Invisible; TextString = d.TextString; Height = d.Height; Rotation = d.Rotation;
@@ -327,16 +393,22 @@ namespace Autodesk.AutoCAD.DatabaseServices
         }
     }
 
+    /// <summary>A block reference's attributes: the drawing's ATTRIB entities it owns.</summary>
     public class AttributeCollection : IEnumerable<ObjectId>
     {
-        internal readonly List<AttributeReference> Items = new List<AttributeReference>();
         internal BlockReference Owner;
-        public int Count => Items.Count;
+        internal IEnumerable<AttributeReference> Items => Owner.Database == null ? Enumerable.Empty<AttributeReference>()
+            : Owner.I.Attributes.Select(a => (AttributeReference)Owner.Database.Wrap(a, Owner));
+        public int Count => Owner.I.Attributes.Count;
+        /// <summary>Adds the attribute to the reference, which stands in the database already.</summary>
         public ObjectId AppendAttribute(AttributeReference a)
         {
-            Owner.Database?.Register(a, Owner);
-            Items.Add(a);
-            return a.ObjectId;
+            var db = Owner.Database ?? throw new Runtime.Exception(ErrorStatus.NotInDatabase);
+            db.TransactionManager.Touch(Owner);
+            Owner.I.Attributes.Add(a.A);
+            a.C.Owner = Owner.I;
+            db.Drawing.Append(a.C, ((BlockTableRecord)Owner.OwnerId.Obj).List);
+            return db.Register(a, Owner, a.C);
         }
         public IEnumerator<ObjectId> GetEnumerator() => Items.Select(a => a.ObjectId).ToList().GetEnumerator();
         IEnumerator IEnumerable.GetEnumerator() => GetEnumerator();
@@ -344,13 +416,25 @@ namespace Autodesk.AutoCAD.DatabaseServices
 
     public class BlockReference : Entity
     {
-        public Point3d Position { get; set; }
-        public ObjectId BlockTableRecord { get; set; }
-        public double Rotation { get; set; }
-        public Scale3d ScaleFactors { get; set; } = new Scale3d(1);
-        public AttributeCollection AttributeCollection { get; private set; }
-        public BlockReference(Point3d position, ObjectId block) { Position = position; BlockTableRecord = block; AttributeCollection = new AttributeCollection { Owner = this }; }
-        public string Name => BlockTableRecord.Obj is SymbolTableRecord r ? r.Name : "";
+        internal CadInsert I => (CadInsert)C;
+        public Point3d Position { get => I.Position.ToP(); set => I.Position = value.ToC(); }
+        /// <summary>The block by the name the drawing keeps.</summary>
+        public ObjectId BlockTableRecord
+        {
+            get
+            {
+                var db = Database ?? HostApplicationServices.WorkingDatabase;
+                var t = db?.Table<BlockTable>(db.BlockTableId);
+                return t != null && t.Has(I.BlockName) ? t[I.BlockName] : ObjectId.Null;
+            }
+            set => I.BlockName = ((SymbolTableRecord)value.Obj).Name;
+        }
+        public double Rotation { get => I.Rotation; set => I.Rotation = value; }
+        public Scale3d ScaleFactors { get => new Scale3d(I.Scale.X, I.Scale.Y, I.Scale.Z); set => I.Scale = new CadPoint(value.X, value.Y, value.Z); }
+        public AttributeCollection AttributeCollection => new AttributeCollection { Owner = this };
+        public BlockReference(Point3d position, ObjectId block) : this(new CadInsert()) { Position = position; BlockTableRecord = block; }
+        internal BlockReference(CadInsert i) : base(i) { }
+        public string Name => I.BlockName;
         public Matrix3d BlockTransform
         {
             get
@@ -383,13 +467,6 @@ namespace Autodesk.AutoCAD.DatabaseServices
             foreach (Entity e in set) e.Show(wd);
             foreach (var a in AttributeCollection.Items) if (!a.Invisible) a.Show(wd);
         }
-        internal override DBObject Snapshot()
-        {
-            var s = (BlockReference)base.Snapshot();
-            s.AttributeCollection = new AttributeCollection { Owner = this };
-            s.AttributeCollection.Items.AddRange(AttributeCollection.Items);
-            return s;
-        }
     }
 
     public struct Scale3d
@@ -399,75 +476,77 @@ namespace Autodesk.AutoCAD.DatabaseServices
         public Scale3d(double x, double y, double z) { X = x; Y = y; Z = z; }
     }
 
-    /// <summary>A pattern fill of closed boundaries (recorded, not rasterised).</summary>
+    /// <summary>A pattern fill of closed boundaries (recorded, not rasterised): the drawing keeps its loops, pattern and scale.</summary>
     public class Hatch : Entity
     {
-        readonly List<List<Point3d>> loops = new List<List<Point3d>>();
-        public string PatternName { get; private set; } = "";
+        CadLoops H => (CadLoops)C;
+        public Hatch() : this(new CadLoops { Kind = "HATCH" }) { }
+        internal Hatch(CadLoops h) : base(h) { }
+        public string PatternName => H.Pattern;
         public HatchPatternType PatternType { get; private set; }
-        public double PatternScale { get; set; } = 1;
-        public double PatternAngle { get; set; }
+        public double PatternScale { get => H.Scale; set => H.Scale = value; }
+        public double PatternAngle { get => H.Angle; set => H.Angle = value; }
         public Vector3d Normal { get; set; } = Vector3d.ZAxis;
-        public int NumberOfLoops => loops.Count;
-        public void SetHatchPattern(HatchPatternType t, string name) { PatternType = t; PatternName = name; }
+        public int NumberOfLoops => H.Loops.Count;
+        public void SetHatchPattern(HatchPatternType t, string name) { PatternType = t; H.Pattern = name; }
         public void AppendLoop(HatchLoopTypes t, ObjectIdCollection ids)
         {
             foreach (var id in ids)
             {
                 if (!(id.Obj is Entity e)) throw new Runtime.Exception(ErrorStatus.NullObjectId);
-                loops.Add(e.Points.ToList());
+                H.Loops.Add(e.Points.Select(p => p.ToC()).ToList());
             }
         }
         public void EvaluateHatch(bool underEstimate) { }
-        internal override IEnumerable<Point3d> Points => loops.SelectMany(l => l);
-        internal override void Show(WorldDraw wd) => wd.Lines.Add("hatch " + PatternName + " scale=" + Point2d.Fmt(PatternScale) + " loops=" + loops.Count);
+        internal override IEnumerable<Point3d> Points => H.Loops.SelectMany(l => l).Select(p => p.ToP());
+        internal override void Transform(Matrix3d m) { foreach (var l in H.Loops) for (int i = 0; i < l.Count; i++) l[i] = m.Apply(l[i].ToP()).ToC(); }
+        internal override void Show(WorldDraw wd) => wd.Lines.Add("hatch " + PatternName + " scale=" + Point2d.Fmt(PatternScale) + " loops=" + NumberOfLoops);
     }
 
-    /// <summary>2D solid (four-corner fill).</summary>
+    /// <summary>2D solid (four-corner fill): the drawing keeps its corners as one loop.</summary>
     public class Solid : Entity
     {
-        readonly Point3d[] pts = new Point3d[4];
-        public Solid() { }
-        public Solid(Point3d a, Point3d b, Point3d c) { pts[0] = a; pts[1] = b; pts[2] = pts[3] = c; }
-        public Solid(Point3d a, Point3d b, Point3d c, Point3d d) { pts[0] = a; pts[1] = b; pts[2] = c; pts[3] = d; }
-        public Point3d GetPointAt(short i) => pts[i];
-        internal override IEnumerable<Point3d> Points => pts;
-        internal override void Transform(Matrix3d m) { for (int i = 0; i < 4; i++) pts[i] = m.Apply(pts[i]); }
-        internal override void Show(WorldDraw wd) => wd.Lines.Add("solid " + string.Join(" ", pts.Select(Pt)));
+        List<CadPoint> Pts => ((CadLoops)C).Loops[0];
+        public Solid() : this(new CadLoops { Kind = "SOLID", Loops = { new List<CadPoint>(new CadPoint[4]) } }) { }
+        public Solid(Point3d a, Point3d b, Point3d c) : this(a, b, c, c) { }
+        public Solid(Point3d a, Point3d b, Point3d c, Point3d d) : this() { Pts[0] = a.ToC(); Pts[1] = b.ToC(); Pts[2] = c.ToC(); Pts[3] = d.ToC(); }
+        internal Solid(CadLoops s) : base(s) { }
+        public Point3d GetPointAt(short i) => Pts[i].ToP();
+        internal override IEnumerable<Point3d> Points => Pts.Select(p => p.ToP());
+        internal override void Transform(Matrix3d m) { for (int i = 0; i < 4; i++) Pts[i] = m.Apply(Pts[i].ToP()).ToC(); }
+        internal override void Show(WorldDraw wd) => wd.Lines.Add("solid " + string.Join(" ", Points.Select(Pt)));
     }
 
+    /// <summary>Linear dimension: the drawing's DIMENSION, aligned or rotated.</summary>
     public abstract class Dimension : Entity
     {
-        public Point3d TextPosition { get; set; }
-        public string DimensionText { get; set; } = "";
+        internal CadDimension D => (CadDimension)C;
+        internal Dimension(CadDimension d) : base(d) { }
+        public Point3d TextPosition { get => D.TextPosition.ToP(); set => D.TextPosition = value.ToC(); }
+        public string DimensionText { get => D.TextOverride; set => D.TextOverride = value; }
         public ObjectId DimensionStyle { get; set; }
-        public abstract double Measurement { get; }
+        public double Measurement => D.Measurement;
+        public Point3d XLine1Point { get => D.XLine1.ToP(); set => D.XLine1 = value.ToC(); }
+        public Point3d XLine2Point { get => D.XLine2.ToP(); set => D.XLine2 = value.ToC(); }
+        public Point3d DimLinePoint { get => D.DimLinePoint.ToP(); set => D.DimLinePoint = value.ToC(); }
+        internal override IEnumerable<Point3d> Points => new[] { XLine1Point, XLine2Point, DimLinePoint };
+        internal override void Transform(Matrix3d m) { XLine1Point = m.Apply(XLine1Point); XLine2Point = m.Apply(XLine2Point); DimLinePoint = m.Apply(DimLinePoint); TextPosition = m.Apply(TextPosition); }
         internal override void Show(WorldDraw wd) => wd.Lines.Add("dimension " + GetType().Name + " " + Point2d.Fmt(Measurement) + " \"" + DimensionText + "\" at " + Pt(TextPosition));
     }
 
     public class AlignedDimension : Dimension
     {
-        public Point3d XLine1Point { get; set; }
-        public Point3d XLine2Point { get; set; }
-        public Point3d DimLinePoint { get; set; }
-        public AlignedDimension() { }
-        public AlignedDimension(Point3d p1, Point3d p2, Point3d dimLine, string text, ObjectId style) { XLine1Point = p1; XLine2Point = p2; DimLinePoint = dimLine; DimensionText = text; DimensionStyle = style; TextPosition = dimLine; }
-        public override double Measurement => XLine1Point.DistanceTo(XLine2Point);
-        internal override IEnumerable<Point3d> Points => new[] { XLine1Point, XLine2Point, DimLinePoint };
-        internal override void Transform(Matrix3d m) { XLine1Point = m.Apply(XLine1Point); XLine2Point = m.Apply(XLine2Point); DimLinePoint = m.Apply(DimLinePoint); TextPosition = m.Apply(TextPosition); }
+        public AlignedDimension() : base(new CadDimension { Aligned = true }) { }
+        public AlignedDimension(Point3d p1, Point3d p2, Point3d dimLine, string text, ObjectId style) : this() { XLine1Point = p1; XLine2Point = p2; DimLinePoint = dimLine; DimensionText = text; DimensionStyle = style; TextPosition = dimLine; }
+        internal AlignedDimension(CadDimension d) : base(d) { }
     }
 
     public class RotatedDimension : Dimension
     {
-        public double Rotation { get; set; }
-        public Point3d XLine1Point { get; set; }
-        public Point3d XLine2Point { get; set; }
-        public Point3d DimLinePoint { get; set; }
-        public RotatedDimension() { }
-        public RotatedDimension(double rotation, Point3d p1, Point3d p2, Point3d dimLine, string text, ObjectId style) { Rotation = rotation; XLine1Point = p1; XLine2Point = p2; DimLinePoint = dimLine; DimensionText = text; DimensionStyle = style; TextPosition = dimLine; }
-        public override double Measurement => Math.Abs((XLine2Point - XLine1Point).DotProduct(new Vector3d(Math.Cos(Rotation), Math.Sin(Rotation), 0)));
-        internal override IEnumerable<Point3d> Points => new[] { XLine1Point, XLine2Point, DimLinePoint };
-        internal override void Transform(Matrix3d m) { XLine1Point = m.Apply(XLine1Point); XLine2Point = m.Apply(XLine2Point); DimLinePoint = m.Apply(DimLinePoint); TextPosition = m.Apply(TextPosition); }
+        public double Rotation { get => D.Rotation; set => D.Rotation = value; }
+        public RotatedDimension() : base(new CadDimension()) { }
+        public RotatedDimension(double rotation, Point3d p1, Point3d p2, Point3d dimLine, string text, ObjectId style) : this() { Rotation = rotation; XLine1Point = p1; XLine2Point = p2; DimLinePoint = dimLine; DimensionText = text; DimensionStyle = style; TextPosition = dimLine; }
+        internal RotatedDimension(CadDimension d) : base(d) { }
     }
 
     // ---- grips and the overrules of grips and explode ----

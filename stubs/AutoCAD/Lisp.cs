@@ -118,7 +118,7 @@ namespace Autodesk.AutoCAD
 
         static List<object> EntGet(Entity e) => new List<object>
         {
-            new Pair { Car = -1.0, Cdr = e.ObjectId }, new Pair { Car = 0.0, Cdr = EditorInput.SelectionFilter.DxfName(e) },
+            new Pair { Car = -1.0, Cdr = e.ObjectId }, new Pair { Car = 0.0, Cdr = e.C.DxfName },
             new Pair { Car = 8.0, Cdr = e.Layer }, new Pair { Car = 5.0, Cdr = e.Handle.ToString() },
         };
 

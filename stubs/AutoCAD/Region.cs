@@ -1,17 +1,27 @@
 // Stand-in of AutoCAD's Region and Solid3d: a region is a set of closed straight-edged loops
 // (outer loops counter-clockwise, holes clockwise); boolean operations split both outlines at their
 // crossings and keep the pieces that bound the result. A solid is a region extruded by a height.
+// The drawing (CadCore.CadLoops) keeps the loops and the height.
 using System;
 using System.Collections.Generic;
 using System.Linq;
 using Autodesk.AutoCAD.Geometry;
 using Autodesk.AutoCAD.GraphicsInterface;
+using CadCore;
 
 namespace Autodesk.AutoCAD.DatabaseServices
 {
     public class Region : Entity
     {
-        internal List<List<Point2d>> Loops = new List<List<Point2d>>();
+        internal CadLoops R => (CadLoops)C;
+        public Region() : this(new CadLoops { Kind = "REGION" }) { }
+        internal Region(CadLoops r) : base(r) { }
+        /// <summary>The loops in XY, as the drawing keeps them.</summary>
+        internal List<List<Point2d>> Loops
+        {
+            get => R.Loops.Select(l => l.Select(p => new Point2d(p.X, p.Y)).ToList()).ToList();
+            set { R.Loops.Clear(); R.Loops.AddRange(value.Select(l => l.Select(p => new CadPoint(p.X, p.Y)).ToList())); }
+        }
         const double Eps = 1e-6;
 
         public static DBObjectCollection CreateFromCurves(DBObjectCollection curves)
@@ -24,7 +34,7 @@ namespace Autodesk.AutoCAD.DatabaseServices
                 if (loop.Count > 1 && loop[0].GetDistanceTo(loop[loop.Count - 1]) < Eps) loop.RemoveAt(loop.Count - 1);
                 if (Signed(loop) < 0) loop.Reverse();
                 if (Math.Abs(Signed(loop)) < Eps) continue;
-                r.Add(new Region { Loops = { loop }, Layer = pl.Layer });
+                r.Add(new Region { Loops = new List<List<Point2d>> { loop }, Layer = pl.Layer });
             }
             if (r.Count == 0) throw new Runtime.Exception(Runtime.ErrorStatus.InvalidInput);
             return r;
@@ -121,17 +131,19 @@ namespace Autodesk.AutoCAD.DatabaseServices
         internal override void Transform(Matrix3d m) => Loops = Loops.Select(l => l.Select(p => { var q = m.Apply(new Point3d(p.X, p.Y, 0)); return new Point2d(q.X, q.Y); }).ToList()).ToList();
         internal override void DefaultExplode(DBObjectCollection set) { foreach (var s in Segments) set.Add(new Line(s.StartPoint, s.EndPoint) { Layer = Layer, Color = Color }); }
         internal override void Show(WorldDraw wd) { foreach (var l in Loops) wd.Lines.Add("loop " + string.Join(" ", l)); }
-        internal override DBObject Snapshot() { var s = (Region)base.Snapshot(); s.Loops = Loops.Select(l => l.ToList()).ToList(); return s; }
     }
 
     public class Solid3d : Entity
     {
-        internal Region Base;
-        internal double Height;
-        public void Extrude(Region region, double height, double taperAngle) { Base = (Region)region.Clone(); Height = height; }
-        public double Volume => Base == null ? 0 : Math.Abs(Base.Area * Height);
-        internal override IEnumerable<Point3d> Points => Base == null ? Enumerable.Empty<Point3d>() : Base.Points.Concat(Base.Points.Select(p => p + new Vector3d(0, 0, Height)));
-        internal override void Transform(Matrix3d m) => Base?.Transform(m);
-        internal override void Show(WorldDraw wd) { if (Base != null) { Base.Show(wd); wd.Lines.Add("extruded " + Point2d.Fmt(Height)); } }
+        CadLoops S => (CadLoops)C;
+        public Solid3d() : this(new CadLoops { Kind = "3DSOLID" }) { }
+        internal Solid3d(CadLoops s) : base(s) { }
+        /// <summary>The base region (over the same loops).</summary>
+        Region Base => new Region(S);
+        public void Extrude(Region region, double height, double taperAngle) { Base.Loops = region.Loops; S.Height = height; }
+        public double Volume => Math.Abs(Base.Area * S.Height);
+        internal override IEnumerable<Point3d> Points => Base.Points.Concat(Base.Points.Select(p => p + new Vector3d(0, 0, S.Height)));
+        internal override void Transform(Matrix3d m) => Base.Transform(m);
+        internal override void Show(WorldDraw wd) { if (S.Loops.Count > 0) { Base.Show(wd); wd.Lines.Add("extruded " + Point2d.Fmt(S.Height)); } }
     }
 }

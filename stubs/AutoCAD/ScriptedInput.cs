@@ -1,7 +1,7 @@
 // Stand-in of the AutoCAD user at the keyboard and mouse: the prompts of the .NET API take their
 // answers from the CAD stand-in's script (stubs/CAD, CadCore.CadScript: "point x,y", "int n",
-// "string s", "pick x,y" / "pick #id", "window x1,y1 x2,y2", "select id id", "cancel"), here with
-// ids as the database's handles; selections also take "crossing x1,y1 x2,y2", "all" and "last",
+// "string s", "pick x,y" / "pick #id", "window x1,y1 x2,y2", "select id id", "cancel"), ids being
+// the drawing's (an entity's handle); selections also take "crossing x1,y1 x2,y2", "all" and "last",
 // a point prompt a "string" keyword, and an integer prompt an empty "string" (Enter).
 using System;
 using System.Collections.Generic;

@@ -84,14 +84,25 @@ public class HostTests
     }
 
     [Fact]
-    public void CommandDrawsLineWithXDataAndDumpShowsIt()
+    public void CommandDrawsIntoTheCadDrawingThatToCadAndTheDumpShare()
     {
-        Start("point 0,0", "point 1000,0");
+        Start("point 0,0", "point 1000,0", "pick 500,0");
         Host.Run("_XLINE1 ");
+        var com = (Autodesk.AutoCAD.Interop.AcadDocument)Host.Document.AcadDocument;
+        var block = com.Blocks.Add(new double[] { 0, 0, 0 }, "W1");
+        block.AddLine(new double[] { 0, 0, 0 }, new double[] { 0, 300, 0 });
+        block.AddAttribute(100, 0, "length", new double[] { 0, 0, 0 }, "L", "300");
+        com.ModelSpace.InsertBlock(new double[] { 2000, 0, 0 }, "W1", 1, 1, 1, 0);
+        var picked = ToCAD.Utility.GetEntity("pick the line");
+        Assert.Equal(new object[] { (short)11, "C12@200" }, picked.GetXData("TESTAPP").ToArray());
+        ToCAD.Document.AddText("B1", new double[] { 0, 500, 0 }, 250);
+        Assert.Equal("B1", Host.Document.Database.ModelSpace.Cast<ObjectId>().Select(i => i.GetObject(OpenMode.ForRead)).OfType<DBText>().Single().TextString);
         var dump = Host.Dump();
-        Assert.Contains("LINE", dump);
-        Assert.Contains("(0,0,0) (1000,0,0)", dump);
-        Assert.Contains("xdata TESTAPP: (1070,11) (1000,C12@200)", dump);
+        Assert.Contains("LINE\tid=1\tlayer=0\tcolor=256\tstart=0,0,0\tend=1000,0,0\tx1001=TESTAPP\tx1070=11\tx1000=C12@200", dump);
+        var read = CadCore.Drawing.Read(new System.IO.StringReader(dump));
+        Assert.Equal(dump, read.ToString());
+        Assert.IsType<CadCore.CadLine>(read.Blocks.Single(b => b.Name == "W1").Entities[0]);
+        Assert.Equal("300", read.ModelSpace.OfType<CadCore.CadInsert>().Single().Attributes.Single(a => a.Tag == "L").Text);
     }
 
     [Fact]

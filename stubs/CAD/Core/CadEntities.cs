@@ -1,6 +1,7 @@
 // Stand-in of the CAD host (AutoCAD): the entity types of the in-memory drawing (line, arc,
 // circle, lightweight polyline, text, mtext, attribute definition, block reference with
-// attributes, dimension). Plain geometry only; not AutoCAD code.
+// attributes, dimension, and what is kept of hatches, 2D solids, regions and extruded solids).
+// Plain geometry only; not AutoCAD code.
 using System;
 using System.Collections.Generic;
 using System.Globalization;
@@ -208,6 +209,7 @@ namespace CadCore
         protected override void Read(CadRecord r)
         {
             IsClosed = r.Flag("closed", false);
+            Vertices.Clear();
             foreach (string v in r.Get("vertices", "").Split(new[] { ';' }, StringSplitOptions.RemoveEmptyEntries))
             {
                 double[] n = v.Split(',').Select(CadPoint.Num).Concat(new double[3]).ToArray();
@@ -425,6 +427,48 @@ namespace CadCore
             LinearScaleFactor = r.Num("scale", 1);
             Style = r.Get("style", Style);
             TextOverride = r.Get("override", "");
+        }
+    }
+
+    /// <summary>
+    /// Hatch, 2D solid, region or extruded solid (Kind: HATCH, SOLID, REGION, 3DSOLID): what the
+    /// stand-in keeps of them, their closed loops of points, a hatch's pattern, a solid's height.
+    /// </summary>
+    public sealed class CadLoops : CadEntity
+    {
+        public string Kind = "REGION", Pattern = "";
+        public readonly List<List<CadPoint>> Loops = new List<List<CadPoint>>();
+        public double Scale = 1, Angle, Height;
+
+        public override string DxfName => Kind;
+        public override string ClassName => Kind == "3DSOLID" ? "AcDb3dSolid" : "AcDb" + Kind.Substring(0, 1) + Kind.Substring(1).ToLowerInvariant();
+
+        public override CadExtents Extents
+        {
+            get { var e = CadExtents.Empty; foreach (var p in Loops.SelectMany(l => l)) e.Add(p); return e; }
+        }
+
+        public override void Transform(CadXform t)
+        {
+            foreach (var l in Loops) for (int i = 0; i < l.Count; i++) l[i] = t.Apply(l[i]);
+        }
+
+        protected override void Write(CadRecord r)
+        {
+            r.Add("loops", string.Join("|", Loops.Select(l => string.Join(";", l))));
+            if (Kind == "HATCH") r.Add("pattern", Pattern).Add("scale", Scale).Add("angle", Angle);
+            if (Kind == "3DSOLID") r.Add("height", Height);
+        }
+
+        protected override void Read(CadRecord r)
+        {
+            Loops.Clear();
+            foreach (string l in r.Get("loops", "").Split(new[] { '|' }, StringSplitOptions.RemoveEmptyEntries))
+                Loops.Add(l.Split(new[] { ';' }, StringSplitOptions.RemoveEmptyEntries).Select(CadPoint.Parse).ToList());
+            Pattern = r.Get("pattern", "");
+            Scale = r.Num("scale", 1);
+            Angle = r.Num("angle");
+            Height = r.Num("height");
         }
     }
 }

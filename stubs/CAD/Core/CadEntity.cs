@@ -21,7 +21,7 @@ namespace CadCore
 
         /// <summary>The value as the drawing file writes it.</summary>
         public string ValueText => Value is CadPoint p ? p.ToString()
-            : Value is double[] a ? CadPoint.From(a).ToString()
+            : Value is double[] a ? CadPoint.From(a).ToString() : Value is double d ? CadPoint.Text(d)
             : Convert.ToString(Value, CultureInfo.InvariantCulture);
 
         /// <summary>Reads a value written by <see cref="ValueText"/>; the code gives its type.</summary>
@@ -165,9 +165,10 @@ namespace CadCore
             return r;
         }
 
-        /// <summary>Reads what <see cref="ToRecord"/> wrote (the owner is joined by the drawing).</summary>
+        /// <summary>Reads what <see cref="ToRecord"/> wrote, in place of what the entity held (the owner is joined by the drawing).</summary>
         public void FromRecord(CadRecord r)
         {
+            XData.Clear();
             Layer = r.Get("layer", Layer);
             Color = (int)r.Num("color", Color);
             Thickness = r.Num("thickness");
@@ -175,6 +176,14 @@ namespace CadCore
             foreach (var f in r.Fields)
                 if (f.Key.Length > 1 && f.Key[0] == 'x' && int.TryParse(f.Key.Substring(1), out int code))
                     XData.Add(CadXItem.Parse(code, f.Value));
+        }
+
+        /// <summary>A copy of the entity's fields and xdata, in no drawing, without id, owner or attributes.</summary>
+        public CadEntity Copy()
+        {
+            var c = Drawing.New(DxfName);
+            c.FromRecord(ToRecord());
+            return c;
         }
 
         protected abstract void Write(CadRecord r);

@@ -1,7 +1,7 @@
-// Stand-in of the CAD host (AutoCAD): the one in-memory drawing that every surface (ToCAD, and
-// later the AutoCAD .NET stand-in) works on: entities, layers, text styles, registered
-// applications; reading a starting drawing, dumping it as text, window/point selection and
-// selection filters. Not AutoCAD code; written for the project's callers.
+// Stand-in of the CAD host (AutoCAD): the one in-memory drawing that every surface (ToCAD and the
+// AutoCAD .NET stand-in, stubs/AutoCAD) works on: entities, layers, text styles, registered
+// applications, block definitions; reading a starting drawing, dumping it as text, window/point
+// selection and selection filters. Not AutoCAD code; written for the project's callers.
 //
 // Drawing file (also the dump's format, so a dump can be read back): one record a line, the
 // record name, then tab-separated key=value fields; '#' starts a comment line. Records:
@@ -13,6 +13,8 @@
 //   MTEXT at= height= rotation= style= text= width=     INSERT block= at= scale= rotation=
 //   ATTRIB owner=<INSERT id> (TEXT's fields) tag= invisible=
 //   DIMENSION xline1= xline2= dimline= text_at= rotation= aligned= scale= style= override=
+//   HATCH/SOLID/REGION/3DSOLID loops=x,y,z;x,y,z|... [pattern= scale= angle=] [height=]
+//   BLOCK name= origin=  then the block's entities, then ENDBLK
 // Every entity also takes id= layer= color= (256 by layer) thickness= and xdata items as
 // x<code>=value in order (x1001=APP first, then x1000=text, x1040=real, x1070=short,
 // x1010=x,y,z...). Points are x,y[,z]; angles in radians; numbers invariant culture.
@@ -38,6 +40,14 @@ namespace CadCore
         public double Width = 1;
     }
 
+    /// <summary>A block definition: its name, base point and entities (not in model space).</summary>
+    public sealed class CadBlock
+    {
+        public string Name;
+        public CadPoint Origin;
+        public readonly List<CadEntity> Entities = new List<CadEntity>();
+    }
+
     public sealed class Drawing
     {
         /// <summary>Environment variable (or appSettings key) naming the starting drawing file.</summary>
@@ -52,6 +62,7 @@ namespace CadCore
         public readonly List<CadLayer> Layers = new List<CadLayer>();
         public readonly List<CadTextStyle> TextStyles = new List<CadTextStyle>();
         public readonly List<string> RegApps = new List<string>();
+        public readonly List<CadBlock> Blocks = new List<CadBlock>();
         public string ActiveLayer = "0", ActiveTextStyle = "Standard";
         /// <summary>How far (drawing units) a picked point may lie from the entity it picks.</summary>
         public double PickAperture = 10;
@@ -117,11 +128,17 @@ namespace CadCore
         /// <summary>Adds an entity on the active layer (texts in the active style) and gives it the next id.</summary>
         public T Add<T>(T e) where T : CadEntity
         {
-            e.Drawing = this;
-            e.Id = nextId++;
             e.Layer = ActiveLayer;
             if (e is CadTextBase t) t.Style = ActiveTextStyle;
-            Entities.Add(e);
+            return Append(e);
+        }
+
+        /// <summary>Adds an entity as it is (layer and style kept) to model space, or to a block's list, and gives it the next id.</summary>
+        public T Append<T>(T e, List<CadEntity> to = null) where T : CadEntity
+        {
+            e.Drawing = this;
+            e.Id = nextId++;
+            (to ?? Entities).Add(e);
             return e;
         }
 
@@ -166,7 +183,7 @@ namespace CadCore
         public static bool WildMatch(string patterns, params string[] names) =>
             patterns.Split(',').Any(p => names.Any(n => Wild(p, n)));
 
-        static readonly string[] TypeNames = { "LINE", "ARC", "CIRCLE", "LWPOLYLINE", "PLINE", "TEXT", "MTEXT", "ATTDEF", "INSERT", "DIMENSION" };
+        static readonly string[] TypeNames = { "LINE", "ARC", "CIRCLE", "LWPOLYLINE", "PLINE", "TEXT", "MTEXT", "ATTDEF", "INSERT", "DIMENSION", "HATCH", "SOLID", "REGION", "3DSOLID" };
 
         /// <summary>
         /// Selection filter, all items must hold: 0 type (DXF name or alias, comma list, wildcards;
@@ -207,37 +224,45 @@ namespace CadCore
         public static Drawing Read(TextReader reader)
         {
             var d = new Drawing();
+            CadBlock block = null;
             string line;
             int n = 0;
             while ((line = reader.ReadLine()) != null)
             {
                 n++;
                 if (line.Trim() == "" || line.TrimStart().StartsWith("#")) continue;
-                try { d.ReadRecord(CadRecord.Parse(line)); }
+                try { block = d.ReadRecord(CadRecord.Parse(line), block); }
                 catch (Exception ex) when (!(ex is InvalidDataException)) { throw new InvalidDataException("drawing line " + n + ": " + ex.Message, ex); }
             }
             return d;
         }
 
-        void ReadRecord(CadRecord r)
+        /// <summary>Reads one record; entities between BLOCK and ENDBLK go to that block. Returns the block being read.</summary>
+        CadBlock ReadRecord(CadRecord r, CadBlock block)
         {
             switch (r.Name)
             {
                 case "LAYER":
                     var l = AddLayer(r["name"]);
                     l.Color = (int)r.Num("color", 7); l.On = r.Flag("on", true); l.Locked = r.Flag("lock", false);
-                    return;
+                    return block;
                 case "STYLE":
                     var s = AddTextStyle(r["name"]);
                     s.FontFile = r.Get("font", s.FontFile); s.BigFontFile = r.Get("bigfont", ""); s.Width = r.Num("width", 1);
-                    return;
+                    return block;
                 case "APPID":
                     if (!RegApps.Contains(r["name"])) RegApps.Add(r["name"]);
-                    return;
+                    return block;
                 case "ACTIVE":
                     ActiveLayer = r.Get("layer", ActiveLayer); ActiveTextStyle = r.Get("style", ActiveTextStyle);
-                    return;
+                    return block;
+                case "BLOCK":
+                    Blocks.Add(block = new CadBlock { Name = r["name"], Origin = r.Point("origin") });
+                    return block;
+                case "ENDBLK":
+                    return null;
             }
+            var list = block?.Entities ?? Entities;
             CadEntity e = New(r.Name);
             e.FromRecord(r);
             e.Drawing = this;
@@ -248,14 +273,16 @@ namespace CadCore
             foreach (var x in e.XData.Where(x => x.Code == 1001 && !RegApps.Contains((string)x.Value))) RegApps.Add((string)x.Value);
             if (r["owner"] != null)
             {
-                var owner = (CadInsert)Find(long.Parse(r["owner"], CultureInfo.InvariantCulture));
-                e.Owner = owner;
-                owner.Attributes.Add((CadAttribute)e);
+                long owner = long.Parse(r["owner"], CultureInfo.InvariantCulture);
+                var insert = list.OfType<CadInsert>().First(i => i.Id == owner);
+                e.Owner = insert;
+                insert.Attributes.Add((CadAttribute)e);
             }
-            Entities.Add(e);
+            list.Add(e);
+            return block;
         }
 
-        static CadEntity New(string name)
+        internal static CadEntity New(string name)
         {
             switch (name)
             {
@@ -269,12 +296,16 @@ namespace CadCore
                 case "ATTRIB": return new CadAttribute();
                 case "INSERT": return new CadInsert();
                 case "DIMENSION": return new CadDimension();
+                case "HATCH": case "SOLID": case "REGION": case "3DSOLID": return new CadLoops { Kind = name };
                 default: throw new FormatException("unknown record " + name);
             }
         }
 
-        /// <summary>Writes the drawing in the drawing file format (erased entities left out).</summary>
-        public void Write(TextWriter w)
+        /// <summary>
+        /// Writes the drawing in the drawing file format (erased entities left out); <paramref name="notes"/>,
+        /// when given, adds comment lines ("#  " and the note) under each entity.
+        /// </summary>
+        public void Write(TextWriter w, Func<CadEntity, IEnumerable<string>> notes = null)
         {
             w.WriteLine("# drawing of the CAD stand-in");
             foreach (var l in Layers)
@@ -283,7 +314,21 @@ namespace CadCore
                 w.WriteLine(new CadRecord("STYLE").Add("name", s.Name).Add("font", s.FontFile).Add("bigfont", s.BigFontFile).Add("width", s.Width));
             foreach (var a in RegApps) w.WriteLine(new CadRecord("APPID").Add("name", a));
             w.WriteLine(new CadRecord("ACTIVE").Add("layer", ActiveLayer).Add("style", ActiveTextStyle));
-            foreach (var e in Entities.Where(e => !e.Erased)) w.WriteLine(e.ToRecord());
+            void Write(IEnumerable<CadEntity> list)
+            {
+                foreach (var e in list.Where(e => !e.Erased))
+                {
+                    w.WriteLine(e.ToRecord());
+                    foreach (var n in notes?.Invoke(e) ?? Enumerable.Empty<string>()) w.WriteLine("#  " + n.Replace("\r", "").Replace("\n", "\\n"));
+                }
+            }
+            foreach (var b in Blocks)
+            {
+                w.WriteLine(new CadRecord("BLOCK").Add("name", b.Name).Add("origin", b.Origin));
+                Write(b.Entities);
+                w.WriteLine("ENDBLK");
+            }
+            Write(Entities);
         }
 
         public override string ToString()
