@@ -22,6 +22,9 @@ namespace Publics
 
         private List<string> entries;
 
+        [DllImport("wininet.dll", EntryPoint = "InternetGetConnectedState")]
+        private static extern bool InternetGetConnectedState(out int Description, int ReservedValue);
+
         public Methods()
         {
             primaryType = null;

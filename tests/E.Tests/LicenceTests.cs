@@ -23,10 +23,11 @@ namespace E.Tests
                 Assert.Equal(-1, w.Form.Paral(1));
                 // Other sizes are clamped here, not in the module.
                 Assert.Equal(new double[] { 5, 6, 5, 6 }, w.Form.Set_WH(new double[] { 1, 2, 30, 40 }, 5, 6, 0));
-                // No connection: no update, and the announcement check gives up quietly.
+                // No connection (wininet, which Mono lacks, throws): the check's error box, no
+                // update, and the announcement check gives up quietly.
                 Assert.False(w.Form.Lian(false));
                 w.Form.UpNews("1");
-                Assert.Empty(w.Shown);
+                Assert.Contains("wininet.dll", Assert.Single(w.Shown));
             }
         }
 

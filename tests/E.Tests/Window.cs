@@ -34,6 +34,8 @@ namespace E.Tests
             };
             timer.Start();
             Form = new MainForm();
+            // The constructor's connection check calls wininet, which Mono lacks: its error box.
+            Shown.Clear();
             Grid = Get<MoBan>("template");
             Grid.NewTable(columns.Select(c => c.ToString()).ToArray(), columns.Select(c => c.ToString()).ToArray());
         }

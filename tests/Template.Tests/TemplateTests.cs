@@ -38,10 +38,10 @@ namespace Template.Tests
                 // host exe, which is not here.
                 Assert.Throws<System.ComponentModel.Win32Exception>(() => Call(t.Panel, "ETemlate_Load", t.Panel, EventArgs.Empty));
                 Assert.Contains("STemplate.dll", File.ReadAllText(url));
-                bool told = false;
-                Tried.Answer(f => told = f.GetType().Name.Contains("MessageBox"));
+                // MainForm's connection check (wininet, which Mono lacks) showed its error first.
+                Assert.Contains("wininet.dll", Assert.Single(t.Shown));
                 Assert.True((bool)Call(t.Panel, "getKey"));
-                Assert.True(told);
+                Assert.Equal("请插入模板加密锁!", t.Shown.Last());
             }
         }
 

@@ -13,16 +13,28 @@ namespace Template.Tests
     /// the panel's Load holds the licence check, and tests begin behind it. A registered command
     /// runs on its own thread, as the panel's buttons start it, and the answers feed its prompts
     /// in turn: "x,y" a point, "box x1,y1 x2,y2" a selection box, "pick x,y" one pick, "end" the
-    /// right button.
+    /// right button. Message boxes (a MainForm's wininet check shows one as it is built) are
+    /// answered OK from a timer and their texts kept in Shown.
     /// </summary>
     class Tried : IDisposable
     {
         public Host Host;
         public ETemlate Panel;
         public SnowDraw Draw { get { return Host.Draw; } }
+        public readonly System.Collections.Generic.List<string> Shown = new System.Collections.Generic.List<string>();
+        System.Windows.Forms.Timer boxes = new System.Windows.Forms.Timer { Interval = 50 };
 
         public Tried()
         {
+            boxes.Tick += delegate
+            {
+                foreach (Form f in Application.OpenForms.Cast<Form>().Where(f => f.Modal && f.GetType().Name == "MessageBoxForm").ToArray())
+                {
+                    Shown.Add((string)f.GetType().GetField("msgbox_text", BindingFlags.NonPublic | BindingFlags.Instance).GetValue(f));
+                    f.DialogResult = DialogResult.OK;
+                }
+            };
+            boxes.Start();
             Directory.CreateDirectory(Path.Combine(Application.StartupPath, "ConF"));
             Host = new Host(typeof(Host).Assembly);
             Panel = (ETemlate)Host.Panel;
@@ -114,6 +126,7 @@ namespace Template.Tests
 
         public void Dispose()
         {
+            boxes.Dispose();
             Host.Dispose();
         }
     }
