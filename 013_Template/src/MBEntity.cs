@@ -513,7 +513,7 @@ namespace Template
             // formula.
             this.MianJi = this.MianJi.TrimStart('+');
             //梁体积
-            this.TiJi = DiMian + "*" + YunSuan.YsMian(HouDu);
+            this.TiJi = "(" + DiMian + ")*" + YunSuan.YsMian(HouDu);
             if (otherTiJi != null)
                 this.TiJi += otherTiJi;
         }

@@ -1,5 +1,6 @@
 using System;
 using System.Collections.Generic;
+using System.Data;
 using System.IO;
 using System.Linq;
 using System.Reflection;
@@ -77,8 +78,10 @@ namespace Template.Tests
                 Assert.Equal("(4+0.3+4)*0.3-0.3*0.1*2-4*0.1*2", beam.MianJi);
                 Assert.Equal("1.2*0.3", beam.TiJi);
                 Assert.Equal("1.2", beam.DiMian);
-                // Slab bottom: 4.4 x 3 less the beam's 4 x 0.3.
+                // Slab bottom: 4.4 x 3 less the beam's 4 x 0.3; its volume, that area times the
+                // thickness, and the beam's share within the slab.
                 Assert.Equal("13.2-1.2", ban.DiMian);
+                Assert.Equal("(13.2-1.2)*0.1+1.2*0.1", ban.TiJi);
             }
         }
 
@@ -112,6 +115,15 @@ namespace Template.Tests
                 t.Run("MB_ZhuDong_Fun", "1000,100", "2000,100");
                 Hole hole = t.All<Hole>().Single();
                 Assert.Equal(EStep.GetModel().ZhuDongBG, hole.BiaoGao);
+                hole.BiaoGao = -200;
+                hole.Height = 1000;
+                // The quantities of what is on screen: the 1 m wide, 1 m high opening comes off
+                // the wall's volume and both faces, its four reveals go on.
+                t.Draw.ShowAll();
+                t.Run("MB_SBCalc_Fun", "box -100,-100 3100,300", "end");
+                MBZhu wall = t.All<MBZhu>().Single();
+                Assert.Equal("0.6*3-1*1*0.2", wall.TiJi);
+                Assert.Equal("(3+0.2+3+0.2)*3+(0.2+0.2)*1+(1+1)*0.2-1*1*2", wall.MianJi);
             }
         }
 
@@ -130,6 +142,15 @@ namespace Template.Tests
                 });
                 zhu.DoubleClickEdit();
                 Assert.Equal(3500, zhu.BiaoGao);
+                // Grips: a click selects the slab, a click on its corner grip and one above move
+                // the corner.
+                t.Draw.ClearSeleEntityS();
+                t.Click(0, 200);
+                t.Click(4400, 3000);
+                t.Click(4400, 3500);
+                Point2d corner = t.All<MBEntity>().Single().AreaList[0][2];
+                Assert.Equal(4400, corner.X, 0);
+                Assert.InRange(corner.Y, 3490, 3510);
             }
         }
 
@@ -153,6 +174,182 @@ namespace Template.Tests
                 Xuan.To3D();
                 _3DModel v = Application.OpenForms.OfType<_3DModel>().Single();
                 v.Close();
+            }
+        }
+
+        [Fact]
+        public void LinkBeamTable_PairsNamesWithSizes_ThroughTheDialog()
+        {
+            using (Tried t = new Tried())
+            {
+                t.Text("LL1", 0, 0);
+                t.Text("200x400", 1500, 0);
+                t.Draw.ShowAll();
+                Tried.Answer(f => f is LLiangShow);
+                t.Run("MB_MuLianLiang_Fun", "box -500,-500 4000,1000", "end");
+                Assert.Equal("LL1 200X400", t.Host.Values["MBLianLiang"]);
+            }
+        }
+
+        [Fact]
+        public void Analysis_ColumnsBeamsOneKeyAndBeamByPath_FromLinesAndLabels()
+        {
+            using (Tried t = new Tried())
+            {
+                t.Host.Values["MBZLine"] = "柱";
+                t.Host.Values["MBLLine"] = "梁";
+                t.Lines("柱", 0, 0, 400, 0, 400, 400, 0, 400);
+                t.Lines("柱", 4000, 0, 4400, 0, 4400, 400, 4000, 400);
+                t.Line("梁", 400, 50, 4000, 50);
+                t.Line("梁", 400, 350, 4000, 350);
+                t.Text("LL1 300x600", 1500, 400);
+                t.Draw.ShowAll();
+                ECommon.f = null;
+                t.Run("MB_MuBanZhuCalc_Fun", "box -100,-100 4500,500", "end");
+                Assert.Equal(2, t.All<MBZhu>().Length);
+                // Comparing column lines asks 008's window for the licence module's MainForm.Paral:
+                // the window is built (its connection check's box), the module refuses, and no
+                // two lines are merged.
+                Assert.Contains("wininet.dll", Assert.Single(t.Shown));
+                t.Draw.ClearSeleEntityS();
+                t.Run("MB_MuBanLiangCalc_Fun", "box -100,-100 4500,1000", "end");
+                BeamShape beam = t.All<BeamShape>().Single();
+                Assert.Equal("LL1", beam.BianHao);
+                Assert.Equal(new[] { 300, 600 }, new int[] { beam[0].W, beam[0].H });
+                // One-key analysis, as its button goes on behind the dongle check: old results go,
+                // the same columns and beam come back.
+                foreach (Entity e in t.Draw.ToList()) if (e is MBZhu || e is BeamShape) t.Draw.Remove(e);
+                Identify ide = new Identify(t.Draw, (List<object>)Call(t.Panel, "getTuZhiSet"));
+                ide.AllEnt.LLTxt = (List<IdenJM>)Call(t.Panel, "GetLLTxt");
+                ide.StartYiJian((string[])Call(t.Panel, "getShiBieSet"));
+                Assert.Equal(2, t.All<MBZhu>().Length);
+                Assert.Equal("LL1", t.All<BeamShape>().Single().BianHao);
+                // Beam by path: the label, then the path between the columns.
+                t.Draw.Remove(t.All<BeamShape>().Single());
+                t.Run("MB_SBLiang_Fun", "pick 1600,450", "end", "200,200", "4200,200", "end", "end", "end");
+                beam = t.All<BeamShape>().Single();
+                Assert.Equal("LL1", beam.BianHao);
+                Assert.Equal(600, beam[0].H);
+            }
+        }
+
+        [Fact]
+        public void Columns_ByRectangleAndFromEnclosedRegions()
+        {
+            using (Tried t = new Tried())
+            {
+                t.Run("MB_SBZhu_Fun", "0,0", "400,600", "end");
+                Assert.Equal(new Point2d(400, 600), t.All<MBZhu>().Single().Area[2]);
+                // Column lines enclosing two regions of a wall: two walls.
+                t.Host.Values["MBZLine"] = "柱";
+                t.Lines("柱", 1000, 0, 3000, 0, 3000, 200, 1000, 200);
+                t.Line("柱", 2000, 0, 2000, 200);
+                t.Draw.ShowAll();
+                t.Run("MB_SBZhuK_Fun", "box 900,-100 3100,300", "end");
+                Assert.Equal(new[] { 200000.0, 200000.0 }, t.All<MBZhu>().Skip(1).Select(z => z.Area.Area()));
+            }
+        }
+
+        [Fact]
+        public void Slabs_OneKeyWithHelperLineAndLabel_ThenByPoint()
+        {
+            using (Tried t = new Tried())
+            {
+                // Four walls around a 6 x 4 m room, a helper line across it, a thickness label.
+                t.Run("MB_SBZhuD_Fun", "0,0", "6000,0", "6000,200", "0,200", "end",
+                    "5800,200", "6000,200", "6000,4000", "5800,4000", "end",
+                    "0,3800", "5800,3800", "5800,4000", "0,4000", "end",
+                    "0,200", "200,200", "200,3800", "0,3800", "end", "end");
+                t.Run("MB_SBBanFuZhuD_Fun", "3000,200", "3000,3800", "end");
+                t.Text("H=150", 1000, 1000);
+                t.Draw.ShowAll();
+                TextBox num = (TextBox)typeof(ETemlate).GetField("Txt_Ban_BianHao", BindingFlags.NonPublic | BindingFlags.Instance).GetValue(t.Panel);
+                BuBan.Num = num;
+                t.Run("MB_SBBan_Fun");
+                // The room, split by the helper line: the labelled half 150 thick, the other at
+                // the set thickness, each less half the helper line's 2.4 band. (One more slab
+                // covers the walls' outline: 011's polygon difference hands the shell's hole back
+                // as a ring of positive area.)
+                MBEntity[] room = t.All<MBEntity>().Where(b => b.AreaList.Bound.X1 > 100).ToArray();
+                Assert.Equal(new[] { 150.0, 100.0 }, room.Select(b => b.HouDu));
+                Assert.All(room, b => Assert.Equal(2798.8 * 3600, b.AreaList.Area(), 0));
+                int n = t.All<MBEntity>().Length;
+                BuBan.Num = num;
+                t.Run("MB_SBBanD_Fun1", "1000,1000", "end");
+                Assert.Equal(n + 1, t.All<MBEntity>().Length);
+                Assert.Equal(150, t.All<MBEntity>().Last().HouDu);
+            }
+        }
+
+        [Fact]
+        public void ConnectBreakAndRelevel()
+        {
+            using (Tried t = new Tried())
+            {
+                t.Run("MB_SBZhuD_Fun", "0,0", "400,0", "400,400", "0,400", "end", "400,0", "800,0", "800,400", "400,400", "end", "end");
+                t.Run("MB_SBLiangD_Fun", "end", "0,1000", "2000,1000", "2000,1300", "0,1300", "end", "end");
+                t.Run("MB_SBLiangD_Fun", "end", "2000,1000", "4000,1000", "4000,1300", "2000,1300", "end", "end");
+                t.Draw.ShowAll();
+                t.Run("MB_ConnZhu_Fun", "pick 200,0", "pick 600,0", "end");
+                Assert.Equal(320000, t.All<MBZhu>().Single().Area.Area(), 0);
+                t.Run("MB_SBLiangCon_Fun", "pick 1000,1000", "pick 3000,1000");
+                BeamShape beam = t.All<BeamShape>().Single();
+                Assert.Equal(new[] { 0.0, 4000.0 }, new[] { beam[0].Point.X, beam[1].Point.X });
+                // Breaking at 2 m leaves a 200 gap in the beam.
+                t.Run("MB_SBLiangBreak_Fun", "pick 1000,1000", "2000,1150", "end");
+                Assert.Equal(new[] { 0.0, 1900, 2100, 4000 }, Enumerable.Range(0, beam.PointCount).Select(i => beam[i].Point.X));
+                Assert.Equal(new short[] { 300, 0, 300, 0 }, Enumerable.Range(0, beam.PointCount).Select(i => beam[i].W));
+                t.Draw.ClearSeleEntityS();
+                Tried.Answer(f =>
+                {
+                    if (!(f is BiaoGao_From)) return false;
+                    ((TextBox)typeof(BiaoGao_From).GetField("biaoGao", BindingFlags.NonPublic | BindingFlags.Instance).GetValue(f)).Text = "-500";
+                    return true;
+                });
+                t.Run("MB_UpdateBG_Fun", "box -100,-100 4100,1400", "end");
+                Assert.All(t.All<MBBase>(), e => Assert.Equal(-500, e.BiaoGao));
+            }
+        }
+
+        [Fact]
+        public void SplitLine_SplitsTheSlabAndBeamItCrosses()
+        {
+            using (Tried t = new Tried())
+            {
+                t.Layout();
+                t.Run("MB_SBPartLine_Fun", "2000,-200", "2000,3200", "end");
+                PartLine pl = t.All<PartLine>().Single();
+                // The compute button's work behind its dongle check: each template entity split.
+                foreach (MBBase e in t.All<MBBase>())
+                {
+                    List<Entity> parts = e.CalcPartLine(pl.GetLines(), pl.Bound);
+                    if (parts != null) t.Draw.AddEntityS(parts);
+                }
+                Assert.Equal(new[] { 2000 * 3000.0, 2400 * 3000.0 }, t.All<MBEntity>().Select(b => b.AreaList.Area()));
+                Assert.Equal(new[] { "400-2000", "2000-4400" }, t.All<BeamShape>().Select(b => b[0].Point.X + "-" + b[1].Point.X));
+                Assert.Single(t.All<MBZhu>());
+            }
+        }
+
+        [Fact]
+        public void QuantityTable_GoesTo008sWindow_WhichHasNoTableBehindItsGate()
+        {
+            using (Tried t = new Tried())
+            {
+                t.Layout();
+                DataTable dt = NewBianCalc.GetLiaoBiao(t.All<MBBase>().ToList(), new List<BELine2d>(), new List<CirZhu>());
+                Assert.Equal(new[] { "柱|Q1|(0.4+0.4+0.4+0.4)*3-0.4*0.1*2-0.3*0.3|0.16*3|", "梁|L1|1.2+(4+0.3+4)*0.3-0.3*0.1*2-4*0.1*2|1.2*0.3|" },
+                    dt.Rows.Cast<DataRow>().Take(2).Select(r => string.Join("|", r.ItemArray)));
+                Assert.StartsWith("板|B1|13.2-1.2+", string.Join("|", dt.Rows[2].ItemArray));
+                // As the button goes on behind its dongle check: the window is built (its
+                // connection check's box), then handed the table. Its grid is made by its Load,
+                // behind the licence gate (showing it in the host ends the program there), so
+                // SetData refuses with its message.
+                ECommon.f = null;
+                Call(t.Panel, "NewFrom");
+                ECommon.f.SetData(dt);
+                Assert.Equal(2, t.Shown.Count);
+                Assert.Equal("1372", t.Shown[1]);
             }
         }
 

@@ -110,6 +110,27 @@ namespace Template.Tests
             Draw.AddEntity(new DbLine(new Point3d(x1, y1, 0), new Point3d(x2, y2, 0)) { Layer = layer });
         }
 
+        /// <summary>A closed outline of lines on a layer, through the given x,y pairs.</summary>
+        public void Lines(string layer, params double[] xy)
+        {
+            for (int i = 0; i < xy.Length; i += 2)
+                Line(layer, xy[i], xy[i + 1], xy[(i + 2) % xy.Length], xy[(i + 3) % xy.Length]);
+        }
+
+        public void Text(string text, double x, double y)
+        {
+            Draw.AddEntity(new DbText(new Point3d(x, y, 0), text, 300, TextAlign.BottomLeft, 0, 1));
+        }
+
+        /// <summary>A left click of the canvas's own mouse handlers, outside any command.</summary>
+        public void Click(double x, double y)
+        {
+            System.Drawing.Point p = At(x + "," + y);
+            foreach (string n in new[] { "OnMouseMove", "OnMouseDown", "OnMouseUp" })
+                typeof(Control).GetMethod(n, BindingFlags.NonPublic | BindingFlags.Instance).Invoke(Draw,
+                    new object[] { new MouseEventArgs(n == "OnMouseMove" ? MouseButtons.None : MouseButtons.Left, 1, p.X, p.Y, 0) });
+        }
+
         /// <summary>A 400x400 column, a 4 m beam of 300 into its face and a 4.4 x 3 m slab.</summary>
         public void Layout()
         {
