@@ -9,7 +9,7 @@ namespace E筋模板
 {
     public class StairsForm : Form
     {
-        public Template moban;
+        public MoBan moban;
         private IContainer components = null;
         internal PictureBox picturePreview;
         internal TextBox projectBox;
@@ -41,7 +41,7 @@ namespace E筋模板
             heightBox.Text = "150";
             runBox.Text = "300";
             riseBox.Text = "20";
-            levelBox.Text = "30";
+            levelBox.Text = "|30";
         }
 
         //点击计算按钮之后

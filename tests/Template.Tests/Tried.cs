@@ -13,16 +13,28 @@ namespace Template.Tests
     /// the panel's Load holds the licence check, and tests begin behind it. A registered command
     /// runs on its own thread, as the panel's buttons start it, and the answers feed its prompts
     /// in turn: "x,y" a point, "box x1,y1 x2,y2" a selection box, "pick x,y" one pick, "end" the
-    /// right button.
+    /// right button. Message boxes (a MainForm's wininet check shows one as it is built) are
+    /// answered OK from a timer and their texts kept in Shown.
     /// </summary>
     class Tried : IDisposable
     {
         public Host Host;
         public ETemlate Panel;
         public SnowDraw Draw { get { return Host.Draw; } }
+        public readonly System.Collections.Generic.List<string> Shown = new System.Collections.Generic.List<string>();
+        System.Windows.Forms.Timer boxes = new System.Windows.Forms.Timer { Interval = 50 };
 
         public Tried()
         {
+            boxes.Tick += delegate
+            {
+                foreach (Form f in Application.OpenForms.Cast<Form>().Where(f => f.Modal && f.GetType().Name == "MessageBoxForm").ToArray())
+                {
+                    Shown.Add((string)f.GetType().GetField("msgbox_text", BindingFlags.NonPublic | BindingFlags.Instance).GetValue(f));
+                    f.DialogResult = DialogResult.OK;
+                }
+            };
+            boxes.Start();
             Directory.CreateDirectory(Path.Combine(Application.StartupPath, "ConF"));
             Host = new Host(typeof(Host).Assembly);
             Panel = (ETemlate)Host.Panel;
@@ -98,6 +110,27 @@ namespace Template.Tests
             Draw.AddEntity(new DbLine(new Point3d(x1, y1, 0), new Point3d(x2, y2, 0)) { Layer = layer });
         }
 
+        /// <summary>A closed outline of lines on a layer, through the given x,y pairs.</summary>
+        public void Lines(string layer, params double[] xy)
+        {
+            for (int i = 0; i < xy.Length; i += 2)
+                Line(layer, xy[i], xy[i + 1], xy[(i + 2) % xy.Length], xy[(i + 3) % xy.Length]);
+        }
+
+        public void Text(string text, double x, double y)
+        {
+            Draw.AddEntity(new DbText(new Point3d(x, y, 0), text, 300, TextAlign.BottomLeft, 0, 1));
+        }
+
+        /// <summary>A left click of the canvas's own mouse handlers, outside any command.</summary>
+        public void Click(double x, double y)
+        {
+            System.Drawing.Point p = At(x + "," + y);
+            foreach (string n in new[] { "OnMouseMove", "OnMouseDown", "OnMouseUp" })
+                typeof(Control).GetMethod(n, BindingFlags.NonPublic | BindingFlags.Instance).Invoke(Draw,
+                    new object[] { new MouseEventArgs(n == "OnMouseMove" ? MouseButtons.None : MouseButtons.Left, 1, p.X, p.Y, 0) });
+        }
+
         /// <summary>A 400x400 column, a 4 m beam of 300 into its face and a 4.4 x 3 m slab.</summary>
         public void Layout()
         {
@@ -114,6 +147,7 @@ namespace Template.Tests
 
         public void Dispose()
         {
+            boxes.Dispose();
             Host.Dispose();
         }
     }
