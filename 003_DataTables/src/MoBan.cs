@@ -5,7 +5,7 @@ using System.IO;
 using System.Windows.Forms;
 namespace DataTables
 {
-    public class MoBan : E_dgv
+    public partial class MoBan : E_dgv
     {        
         public TextBox textBox_ldbh = null, textBox_xtcs = null;
         public TextBox textBox_bqh = null;
@@ -859,7 +859,7 @@ namespace DataTables
                     {
                         m = TextToInt(string.Concat(dataGridView[Str(74792), n - 1].Value)) + 1;
                     }
-                    else if (string.Concat(dataGridView[Str(74800), n - 1].Value) != ""
+                    else if (string.Concat(dataGridView[Str(74800), n - 1].Value) != "" || n < 2
                         || TextToInt(string.Concat(dataGridView[Str(74808), n - 2].Value)) <= 0)
                     {
                         m = n + 1;
