@@ -6,7 +6,7 @@ namespace DataTables
     {
         /// <summary>
         /// The template grid's overlay edit box and the handlers of its painting, clicks, row
-        /// heights and menu, which no designer code in the tree attaches.
+        /// heights, column widths and menu, which no designer code in the tree attaches.
         /// </summary>
         public MoBan()
         {
@@ -17,6 +17,7 @@ namespace DataTables
             CellPainting += dataGridView_CellPainting;
             CellMouseDown += dataGridView_CellMouseDown;
             RowHeightChanged += dataGridView_RowHeightChanged;
+            ColumnWidthChanged += dataGridView_ColumnWidthChanged;
             contextMenuStrip1.ItemClicked += contextMenu_ItemClicked;
         }
     }

@@ -37,10 +37,11 @@ namespace FilesList.Tests
             Grid.textBox_xtcs = new TextBox();
             Grid.textBox_bqh = new TextBox();
             Grid.m_setup = Setup;
-            Grid.Columns.Add("a", "a");
+            // MoBan's paint handler reads a row's text and properties from the columns its hidden
+            // ids name. The last column holds each row's properties; empty ones are skipped.
+            Grid.Columns.Add("73234", "a");
             Grid.Columns.Add("b", "b");
-            // The last column holds each row's properties; empty ones are skipped.
-            Grid.Columns.Add("c", "c");
+            Grid.Columns.Add("73258", "c");
             Tree.m_setup = Setup;
             Tree.TemplateGrid = Grid;
             Tree.label_lbmc = Label;
