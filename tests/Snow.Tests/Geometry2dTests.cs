@@ -115,7 +115,8 @@ namespace Snow.Tests
             Assert.Single(t);
             Assert.Equal(200, t.Area(), 6);
             var holed = new PolygonList { Rect(0, 0, 30, 30) } - Rect(10, 10, 20, 20);
-            Assert.Equal(2, holed.Count);
+            // the outline comes back counter-clockwise, the hole clockwise: a negative area
+            Assert.Equal(new[] { 900.0, -100 }, holed.Select(p => p.Area()));
             Assert.Equal(800, holed.Area(), 6);
             // cutting everything away leaves nothing
             Assert.Empty(new PolygonList { b } - Rect(0, 0, 20, 20));

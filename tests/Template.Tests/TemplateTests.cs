@@ -267,10 +267,8 @@ namespace Template.Tests
                 BuBan.Num = num;
                 t.Run("MB_SBBan_Fun");
                 // The room, split by the helper line: the labelled half 150 thick, the other at
-                // the set thickness, each less half the helper line's 2.4 band. (One more slab
-                // covers the walls' outline: 011's polygon difference hands the shell's hole back
-                // as a ring of positive area.)
-                MBEntity[] room = t.All<MBEntity>().Where(b => b.AreaList.Bound.X1 > 100).ToArray();
+                // the set thickness, each less half the helper line's 2.4 band; none over the walls.
+                MBEntity[] room = t.All<MBEntity>();
                 Assert.Equal(new[] { 150.0, 100.0 }, room.Select(b => b.HouDu));
                 Assert.All(room, b => Assert.Equal(2798.8 * 3600, b.AreaList.Area(), 0));
                 int n = t.All<MBEntity>().Length;

@@ -48,10 +48,11 @@ namespace Snow
             get { return new Bound2d(this); }
         }
 
-        /// <summary>面积, positive whatever the winding</summary>
+        /// <summary>面积, signed by the winding: positive counter-clockwise (the outlines the booleans
+        /// give), negative clockwise (their holes)</summary>
         public double Area()
         {
-            return Math.Abs(Clipper.Area(ToPath()));
+            return Clipper.Area(ToPath());
         }
 
         /// <summary>1 inside, 0 outside, -1 on the edge</summary>
