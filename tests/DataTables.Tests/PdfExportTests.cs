@@ -17,6 +17,7 @@ namespace DataTables.Tests
             string file = Path.Combine(Path.GetTempPath(), "dt_pdf_" + Path.GetRandomFileName() + ".pdf");
             var detail = ProjectTableTests.NewDetail();
             detail.Rows.Add("1", null, "", "", "C12");
+            E_dgv.bool_up = false;        // a height set by code, not by the user's drag (no tool tip)
             detail.Rows[0].Height = 40;
             var messages = Dialogs.Answer(() =>
             {
