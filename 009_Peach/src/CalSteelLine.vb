@@ -1195,9 +1195,9 @@ Partial Public Class CalSteelLine
                                     Dim NewNV As ResultBuffer = CheckJetou(SetXDataAt(L1, 6, New TypedValue(1010, New Point3d(0, 0, 0))), GetDbLineLength(Lx))
                                     Lx.XData = SetXDataAt(NewNV.AsArray, 8, New TypedValue(1040, GetDbLineLength(Lx) / 2))
                                     LineB = New Line(New Point3d(SX, Sy, 0), Data.EP)
+                                    LineB.SetDatabaseDefaults()
                                     LineB.Layer = Lx.Layer
                                     LineB.Color = Lx.Color
-                                    LineB.SetDatabaseDefaults()
                                     ' A remainder of 100 or less is not created.
                                     If GetDbLineLength(LineB) > 100 Then
                                         Dim Rb As New ResultBuffer

@@ -572,7 +572,7 @@ Public Class CtForm_Tool
                 Next
 
                 ' Unlike CtFormToolA, the block is added only when drawing is on.
-                If Settings.isDraw = True Then
+                If Settings.isDraw Then
                     Dim er2 As ObjectId = BT.Add(btrNEW2)
                     tran1.AddNewlyCreatedDBObject(btrNEW2, True)
                     btrNEW = tran1.GetObject(er2, OpenMode.ForRead)

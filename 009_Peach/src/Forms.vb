@@ -53,12 +53,11 @@ Public Class 墙计算面板
     End Sub
 End Class
 
-''' <summary>Beams: the steel report of the selected beams.</summary>
+''' <summary>Beams: the anchorage setting and the steel report of the selected beams.</summary>
 Public Class LangForm
     Inherits ToolPage
     Public Sub New()
-        Grid.Visible = False
-        Buttons.Dock = DockStyle.Fill
+        Grid.SelectedObject = 梁分析.设置
         AddCommand("梁钢筋计算", "LangFengXIToolSelOut")
     End Sub
 End Class

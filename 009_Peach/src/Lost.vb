@@ -197,6 +197,21 @@ Partial Public Structure X_LineF
     End Function
 End Structure
 
+''' <summary>The beam page's setting, kept in the 梁 section of Settings_Default.</summary>
+Public Class 梁设置
+    ''' <summary>The anchorage in bar diameters (梁分析.ScaleFactor); 35, as the joint formula's 35*d, until set.</summary>
+    <System.ComponentModel.DisplayName("锚固长度(d)"), System.ComponentModel.Category("基本")>
+    Property ScaleFactor() As Integer
+        Get
+            Dim s = Settings_Default("梁", "锚固")
+            Return If(s = "", 35, Val(s))
+        End Get
+        Set(ByVal value As Integer)
+            Settings_Default("梁", "锚固") = value
+        End Set
+    End Property
+End Class
+
 Partial Public Class 梁分析
     ''' <summary>
     ''' Adds one beam's steel: the wide segments of its polyline are the spans, the narrow ones
@@ -276,7 +291,7 @@ End Class
 Partial Public Class 梁属性
     Public Sub New(ByVal pl As Polyline)
         InitializeComponent()
-        PL = pl
+        Me.PL = pl
         XData = New LangPolyline.LData(pl.GetXDataForApplication("fenvilix"))
         TextBox1.Text = XData.JiZong
     End Sub

@@ -15,7 +15,7 @@ Public Module NewModule
     End Property
 
     ''' <summary>
-    ''' A stored setting of a section (承台, 工具, 平板, 窗口, Toolbar); "" when it was never set. Setting
+    ''' A stored setting of a section (承台, 工具, 平板, 梁, 窗口, Toolbar); "" when it was never set. Setting
     ''' it writes the store at once.
     ''' </summary>
     Public Property Settings_Default(ByVal section As String, ByVal key As String) As String

@@ -179,21 +179,27 @@ Public Class GjingP
         End Get
     End Property
 
-    ''' <summary>Takes the first bar group of row i out of the set; Nothing when the row is empty.</summary>
+    ''' <summary>Takes one bar of the first group of row i out of the set (Count 1); Nothing when the row is empty.</summary>
     Public Function GetGjing(ByVal i As Integer) As Object
         If i >= List.Count OrElse List(i).List.Count = 0 Then Return Nothing
-        Dim g = List(i).List(0)
-        List(i).List.RemoveAt(0)
-        Return g
+        Return Take(i, 0)
     End Function
 
-    ''' <summary>Takes a group of the same grade and diameter out of row i; true when there was one.</summary>
+    ''' <summary>Takes one bar of the same grade and diameter out of row i; true when there was one.</summary>
     Public Function ClearGjin(ByVal G As LGjing, ByVal i As Integer) As Boolean
         If i >= List.Count Then Return False
         Dim k = List(i).List.FindIndex(Function(x) x.Kind = G.Kind AndAlso x.Value = G.Value)
         If k < 0 Then Return False
-        List(i).List.RemoveAt(k)
+        Take(i, k)
         Return True
+    End Function
+
+    Private Function Take(ByVal i As Integer, ByVal k As Integer) As LGjing
+        Dim g = List(i).List(k)
+        g.Count -= 1
+        If g.Count > 0 Then List(i).List(k) = g Else List(i).List.RemoveAt(k)
+        g.Count = 1
+        Return g
     End Function
 End Class
 

@@ -256,7 +256,12 @@ Partial Public Class 梁分析
             End If
         End Sub
     End Class
-    Public Shared ScaleFactor As Integer
+    Public Shared 设置 As New 梁设置
+    Public Shared ReadOnly Property ScaleFactor As Integer
+        Get
+            Return 设置.ScaleFactor
+        End Get
+    End Property
     Private Shared L_Jm As Jiemian
     Private Shared L_YJ As LGjing
     Private Shared L_GJ As Gujing

@@ -485,9 +485,9 @@ Partial Public Class 基础构件
         L.EndPoint = New Point3d(Pt1(0) + 缩进 * coss, Pt1(1) + 缩进 * sins, 0)
         L.XData = CalSteelLine.SetNewXData(X(1).Value, X(2).Value, X(4).Value, X(3).Value, X(5).Value, 弯钩2, GetDbLineLength(L) / 2, X(7).Value)
         line.XData = CalSteelLine.SetNewXData(X(1).Value, X(2).Value, X(4).Value, X(3).Value, 弯钩2, X(6).Value, GetDbLineLength(L) / 2, X(7).Value)
+        line.SetDatabaseDefaults()
         line.Color = L.Color
         line.Layer = L.Layer
-        line.SetDatabaseDefaults()
         acBlkTblRec.AppendEntity(line)
         acTrans.AddNewlyCreatedDBObject(line, True)
         L = line

@@ -1,6 +1,6 @@
 // Stand-in of the AutoCAD built-in commands that the plug-in sends to the command line or that
-// open its edit hooks: PLINE, LAYON/LAYOFF/LAYLCK, EXPLODE, ERASE, grip editing, and
-// select (the pick-first set), and
+// open its edit hooks: PLINE, LAYON/LAYOFF/LAYLCK, EXPLODE, ERASE, grip editing, BPOLY, AREA of an
+// object, select (the pick-first set), and
 // PROPERTIES/PEDIT/EATTEDIT (these run only the plug-in's handler of the lock event).
 using System;
 using System.Linq;
@@ -16,7 +16,7 @@ namespace Autodesk.AutoCAD
         static Editor Ed => Host.Document.Editor;
         static Database Db => Host.Document.Database;
 
-        internal static bool Known(string name) => new[] { "pline", "layon", "layoff", "laylck", "explode", "erase", "grip", "properties", "pedit", "eattedit", "regen", "select" }.Contains(name.ToLowerInvariant());
+        internal static bool Known(string name) => new[] { "pline", "layon", "layoff", "laylck", "explode", "erase", "grip", "properties", "pedit", "eattedit", "regen", "select", "bpoly", "area" }.Contains(name.ToLowerInvariant());
 
         internal static bool Run(string name)
         {
@@ -32,6 +32,8 @@ namespace Autodesk.AutoCAD
                 case "properties": case "pedit": case "eattedit": return true; // nothing vetoed it: the host's own editor would open here
                 case "regen": Ed.Regen(); return true;
                 case "select": Ed.GetSelection(); return true; // the pick-first selection a later PROPERTIES/PEDIT/EATTEDIT edits
+                case "bpoly": Bpoly(); return true;
+                case "area": Area(); return true;
                 default: return false;
             }
         }
@@ -49,6 +51,34 @@ namespace Autodesk.AutoCAD
                 pl.AddVertexAt(i, new Point2d(r.Value.X, r.Value.Y), 0, w, w);
             }
             if (pl.NumberOfVertices > 1) Db.ModelSpace.AppendEntity(pl);
+        }
+
+        /// <summary>BPOLY: for each internal point until Enter, a closed polyline on the current layer over the smallest
+        /// closed polyline of the drawing that holds the point.</summary>
+        static void Bpoly()
+        {
+            for (PromptPointResult r; (r = Ed.GetPoint("Pick internal point:")).Status == PromptStatus.OK;)
+            {
+                var around = Db.ModelSpace.Entities.OfType<Polyline>().Where(e => !e.IsErased && (e.Closed || e.NumberOfVertices > 2 && e.StartPoint == e.EndPoint)
+                    && ScriptedInput.Inside(e.Points.ToList(), r.Value)).OrderBy(e => e.Area).FirstOrDefault();
+                if (around == null) { Host.Log("Valid hatch boundary not found."); continue; }
+                var b = new Polyline { Closed = true }; b.SetDatabaseDefaults();
+                for (int i = 0; i < around.NumberOfVertices; i++) b.AddVertexAt(i, around.GetPoint2dAt(i), around.GetBulgeAt(i), 0, 0);
+                Db.ModelSpace.AppendEntity(b);
+                Host.Log("BPOLY created 1 polyline");
+            }
+        }
+
+        /// <summary>AREA, Object option: the area and perimeter of the picked curve, into the AREA and PERIMETER variables.</summary>
+        static void Area()
+        {
+            var k = Ed.GetPoint("Specify first corner point or [Object/Add/Subtract]:");
+            if (k.Status != PromptStatus.Keyword || !k.StringResult.StartsWith("o", StringComparison.OrdinalIgnoreCase)) return;
+            var r = Ed.GetEntity("Select objects:");
+            if (r.Status != PromptStatus.OK || !(r.ObjectId.GetObject(OpenMode.ForRead) is Curve c)) return;
+            Application.SetSystemVariable("AREA", c.Area);
+            Application.SetSystemVariable("PERIMETER", c.Length);
+            Host.Log("Area = " + Point2d.Fmt(c.Area) + ", Perimeter = " + Point2d.Fmt(c.Length));
         }
 
         static void LayerOf(Action<LayerTableRecord> act)

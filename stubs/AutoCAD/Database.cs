@@ -185,11 +185,16 @@ namespace Autodesk.AutoCAD.DatabaseServices
         }
         public bool Has(string name) => Records.Any(x => !x.IsErased && string.Equals(x.Name, name, StringComparison.OrdinalIgnoreCase));
         public bool Has(ObjectId id) => Records.Any(x => x.ObjectId == id);
+        /// <summary>Adds the record; a block named "*U" is numbered (*U1, *U2...), and what was appended to a new block becomes its entities.</summary>
         public ObjectId Add(SymbolTableRecord r)
         {
+            if (r is BlockTableRecord && r.Name.Equals("*U", StringComparison.OrdinalIgnoreCase))
+                for (int n = 1; Has(r.Name = "*U" + n); n++) { }
             if (Has(r.Name)) throw new Runtime.Exception(ErrorStatus.DuplicateRecordName);
             Insert(r);
-            return Database.Register(r, this, r.Key);
+            var id = Database.Register(r, this, r.Key);
+            (r as BlockTableRecord)?.AppendPending();
+            return id;
         }
         public IEnumerator<ObjectId> GetEnumerator() => Records.Where(r => !r.IsErased).Select(r => r.ObjectId).ToList().GetEnumerator();
         IEnumerator IEnumerable.GetEnumerator() => GetEnumerator();
@@ -273,12 +278,15 @@ namespace Autodesk.AutoCAD.DatabaseServices
         internal IEnumerable<Entity> Entities => Database == null ? Enumerable.Empty<Entity>() : List.Where(c => c.Owner == null).Select(c => (Entity)Database.Wrap(c, this));
         public bool IsAnonymous => Name.StartsWith("*U");
         public bool HasAttributeDefinitions => Entities.OfType<AttributeDefinition>().Any();
+        /// <summary>Entities appended to a new block definition before it is added to the block table.</summary>
+        readonly List<Entity> pending = new List<Entity>();
         public ObjectId AppendEntity(Entity e)
         {
-            if (Database == null) throw new Runtime.Exception(ErrorStatus.NotInDatabase);
+            if (Database == null) { if (B == null) throw new Runtime.Exception(ErrorStatus.NotInDatabase); pending.Add(e); return ObjectId.Null; }
             Database.Drawing.Append(e.C, List);
             return Database.Register(e, this, e.C);
         }
+        internal void AppendPending() { foreach (var e in pending) AppendEntity(e); pending.Clear(); }
         public ObjectId DrawOrderTableId
         {
             get

@@ -1,14 +1,17 @@
 // Stand-in of the host's AutoLISP evaluator, for the short scripts plug-ins send to the command
-// line: lists, setq, entget/entlast/entmod (layer and xdata groups), regapp, entdel, getvar,
-// arithmetic and strings, and command for the stand-in's built-ins. Anything else stops the script
+// line and the start-up file a drawing loads: lists, setq, defun, entget/entlast/entmod (layer and
+// xdata groups), entmake of a TEXT, regapp, entdel, getvar, arithmetic and strings, and command
+// for the stand-in's built-ins (its arguments answer their prompts). Anything else stops the script
 // with a note in the log, as an error stops it in the host.
 using System;
 using System.Collections.Generic;
 using System.Globalization;
+using System.IO;
 using System.Linq;
 using System.Text;
 using Autodesk.AutoCAD.ApplicationServices;
 using Autodesk.AutoCAD.DatabaseServices;
+using Autodesk.AutoCAD.Geometry;
 
 namespace Autodesk.AutoCAD
 {
@@ -18,9 +21,18 @@ namespace Autodesk.AutoCAD
         sealed class Pair { public object Car, Cdr; }
         sealed class LispError : System.Exception { public LispError(string m) : base(m) { } }
         static readonly Dictionary<string, object> vars = new Dictionary<string, object>(StringComparer.OrdinalIgnoreCase);
+        /// <summary>The defun'd functions: each its whole (defun name (args / locals) body...) form.</summary>
+        static readonly Dictionary<string, List<object>> funcs = new Dictionary<string, List<object>>(StringComparer.OrdinalIgnoreCase);
         static Database Db => Host.Document.Database;
 
-        internal static void Run(string text)
+        /// <summary>A new drawing's LISP: no variables, no functions.</summary>
+        internal static void Reset() { vars.Clear(); funcs.Clear(); }
+
+        /// <summary>Evaluates a LISP file (a drawing's start-up file).</summary>
+        internal static void Load(string path) => Run(File.ReadAllText(path), "lisp loaded " + path);
+
+        internal static void Run(string text) => Run(text, "lisp: " + Flat(text));
+        static void Run(string text, string done)
         {
             try
             {
@@ -31,7 +43,7 @@ namespace Autodesk.AutoCAD
                     if (i >= text.Length) break;
                     Eval(Read(text, ref i));
                 }
-                Host.Log("lisp: " + Flat(text));
+                Host.Log(done);
             }
             catch (System.Exception e) when (e is LispError || e is InvalidCastException || e is ArgumentException || e is Runtime.Exception)
             {
@@ -40,7 +52,12 @@ namespace Autodesk.AutoCAD
         }
         static string Flat(string s) => s.Replace("\r", " ").Replace("\n", " ");
 
-        static void Skip(string s, ref int i) { while (i < s.Length && char.IsWhiteSpace(s[i])) i++; }
+        /// <summary>Skips white space and ; comments.</summary>
+        static void Skip(string s, ref int i)
+        {
+            while (i < s.Length && (char.IsWhiteSpace(s[i]) || s[i] == ';'))
+                if (s[i++] == ';') while (i < s.Length && s[i] != '\n') i++;
+        }
         static object Read(string s, ref int i)
         {
             Skip(s, ref i);
@@ -81,6 +98,7 @@ namespace Autodesk.AutoCAD
                 case "progn": object p = null; foreach (var e in l.Skip(1)) p = Eval(e); return p;
                 case "and": foreach (var e in l.Skip(1)) if (!True(Eval(e))) return null; return true;
                 case "or": foreach (var e in l.Skip(1)) if (True(Eval(e))) return true; return null;
+                case "defun": funcs[((Sym)l[1]).Name] = l; return l[1];
             }
             var a = l.Skip(1).Select(Eval).ToList();
             switch (f)
@@ -112,8 +130,46 @@ namespace Autodesk.AutoCAD
                 case "entget": return a[0] == null ? null : EntGet((Entity)((ObjectId)a[0]).GetObject(OpenMode.ForRead));
                 case "entmod": EntMod((List<object>)a[0]); return a[0];
                 case "command": Command(a); return null;
-                default: throw new LispError("no function definition: " + f.ToUpperInvariant());
+                case "entmake": return EntMake((List<object>)a[0]);
+                default: return funcs.TryGetValue(f, out var fn) ? Call(fn, a) : throw new LispError("no function definition: " + f.ToUpperInvariant());
             }
+        }
+
+        /// <summary>Calls a defun'd function: its arguments and locals bound (locals to nil) while its body runs, then put back.</summary>
+        static object Call(List<object> fn, List<object> a)
+        {
+            var ps = ((fn[2] as List<object>) ?? new List<object>()).Select(p => ((Sym)p).Name).ToList();
+            int slash = ps.IndexOf("/");
+            var names = ps.Where(n => n != "/").ToList();
+            var saved = names.Select(n => vars.TryGetValue(n, out var v) ? v : null).ToList();
+            for (int k = 0; k < names.Count; k++) vars[names[k]] = (slash < 0 || k < slash) && k < a.Count ? a[k] : null;
+            try { object r = null; foreach (var e in fn.Skip(3)) r = Eval(e); return r; }
+            finally { for (int k = 0; k < names.Count; k++) vars[names[k]] = saved[k]; }
+        }
+
+        /// <summary>Makes a TEXT in model space from its groups: 1 text, 8 layer, 10 point, 11 alignment point, 40 height,
+        /// 50 rotation, 72/73 justification (the rest are the drawing's defaults).</summary>
+        static object EntMake(List<object> data)
+        {
+            object G(double code)
+            {
+                var g = data.FirstOrDefault(e => e is Pair p ? Num(p.Car) == code : e is List<object> m && m.Count > 0 && Num(m[0]) == code);
+                return g is Pair q ? q.Cdr : (g as List<object>)?.Skip(1).ToList();
+            }
+            Point3d Pt(object v) { var p = (List<object>)v; return new Point3d(Num(p[0]), Num(p[1]), p.Count > 2 ? Num(p[2]) : 0); }
+            if (!"TEXT".Equals(G(0) as string, StringComparison.OrdinalIgnoreCase)) throw new LispError("entmake of " + G(0) + " not run");
+            var t = new DBText();
+            t.SetDatabaseDefaults();
+            if (G(8) is string layer) t.Layer = layer;
+            t.TextString = (string)G(1);
+            t.Position = Pt(G(10));
+            t.AlignmentPoint = G(11) == null ? t.Position : Pt(G(11));
+            t.Height = Num(G(40));
+            t.Rotation = Num(G(50));
+            t.HorizontalMode = (TextHorizontalMode)(int)Num(G(72));
+            t.VerticalMode = (TextVerticalMode)(int)Num(G(73));
+            Db.ModelSpace.AppendEntity(t);
+            return data;
         }
 
         static List<object> EntGet(Entity e) => new List<object>
@@ -138,12 +194,17 @@ namespace Autodesk.AutoCAD
                 }
         }
 
-        /// <summary>(command "name" args...): runs a built-in of the stand-in with the arguments as its answers.</summary>
+        /// <summary>(command "name" args...): runs a built-in of the stand-in; the arguments answer its prompts first (a point
+        /// list a point, an entity name a pick, anything else typed text, "" Enter), then the script does.</summary>
         static void Command(List<object> a)
         {
             var name = ((string)a[0]).TrimStart('_', '.');
             if (!BuiltIns.Known(name)) throw new LispError("unknown command " + name.ToUpperInvariant());
-            Host.Run(name);
+            foreach (var x in a.Skip(1))
+                ScriptedInput.Given.Enqueue(x is List<object> p ? new CadCore.CadAnswer { Keyword = "point", Argument = string.Join(",", p.Select(v => Num(v).ToString(CultureInfo.InvariantCulture))) }
+                    : x is ObjectId id ? new CadCore.CadAnswer { Keyword = "pick", Argument = "#" + id.Handle.Value }
+                    : new CadCore.CadAnswer { Keyword = "string", Argument = Convert.ToString(x, CultureInfo.InvariantCulture) });
+            try { Host.Run(name); } finally { ScriptedInput.Given.Clear(); }
         }
     }
 }

@@ -2,7 +2,8 @@
 // answers from the CAD stand-in's script (stubs/CAD, CadCore.CadScript: "point x,y", "int n",
 // "string s", "pick x,y" / "pick #id", "window x1,y1 x2,y2", "select id id", "cancel"), ids being
 // the drawing's (an entity's handle); selections also take "crossing x1,y1 x2,y2", "all" and "last",
-// a point prompt a "string" keyword, and an integer prompt an empty "string" (Enter).
+// a point prompt a "string" keyword, and an integer prompt an empty "string" (Enter). The arguments of a
+// LISP (command ...) answer the prompts of the command it runs before the script does.
 using System;
 using System.Collections.Generic;
 using System.Globalization;
@@ -18,11 +19,17 @@ namespace Autodesk.AutoCAD
     {
         internal const double PickBox = 10;
 
-        /// <summary>The next answer of the given kinds from the CAD script; null for a cancel.</summary>
+        /// <summary>Answers that a LISP (command ...) hands to the command it runs, taken before the script's.</summary>
+        internal static readonly Queue<CadAnswer> Given = new Queue<CadAnswer>();
+
+        /// <summary>The next answer of the given kinds (a given one, else the CAD script's); null for a cancel.</summary>
         internal static CadAnswer Next(string prompt, params string[] kinds)
         {
-            var a = CadScript.Current.Next((prompt ?? "").Replace("\n", "").Trim(), kinds);
-            Host.Log("  " + (prompt ?? "").Replace("\n", "").Trim() + " <- " + a.Keyword + " " + a.Argument);
+            prompt = (prompt ?? "").Replace("\n", "").Trim();
+            CadAnswer a;
+            if (Given.Count == 0) a = CadScript.Current.Next(prompt, kinds);
+            else if (!kinds.Contains((a = Given.Dequeue()).Keyword)) throw new CadScriptException("(command) argument '" + a.Argument + "' answers no " + string.Join("/", kinds) + " prompt (" + prompt + ")");
+            Host.Log("  " + prompt + " <- " + a.Keyword + " " + a.Argument);
             return a.Cancelled ? null : a;
         }
 
@@ -70,7 +77,7 @@ namespace Autodesk.AutoCAD
             return pts.Count > 0;
         }
 
-        static bool Inside(Point3dCollection poly, Point3d p)
+        internal static bool Inside(IList<Point3d> poly, Point3d p)
         {
             bool c = false;
             for (int i = 0, j = poly.Count - 1; i < poly.Count; j = i++)
