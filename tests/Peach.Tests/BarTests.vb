@@ -83,6 +83,7 @@ Public Class BarTests
         Assert.Equal(New Point3d(0, 300, 0), XD(b(0))(5).Value)
         Assert.Equal(3000, b(0).EndPoint.X, 3)
         Assert.Equal(6500, b(1).EndPoint.X, 3)
+        Assert.All(b, Sub(x) Assert.Equal("E计算_自由钢筋", x.Layer))
         Dim hook As Point3d = XD(b(1))(6).Value
         Script("pick 6000,0", "int 0", "point 0,100")
         Host.Run("grip")

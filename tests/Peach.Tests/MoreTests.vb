@@ -67,6 +67,51 @@ Public Class MoreTests
         Assert.Contains("A8:", report)
     End Sub
 
+    ''' <summary>A beam polyline: spans (wide) of 6000 between supports (narrow) of 400, and its annotation.</summary>
+    Shared Function Beam(ByVal spans As Integer, ByVal d As LangPolyline.LData) As Polyline
+        Dim pl As New Polyline
+        pl.AddVertexAt(0, New Point2d(0, 0), 0, 0, 0)
+        For i = 0 To spans - 1
+            pl.AddVertexAt(2 * i + 1, New Point2d(400 + 6400 * i, 0), 0, 300, 300)
+            pl.AddVertexAt(2 * i + 2, New Point2d(6400 * (i + 1), 0), 0, 0, 0)
+        Next
+        pl.AddVertexAt(2 * spans + 1, New Point2d(6400 * spans + 400, 0), 0, 0, 0)
+        pl.XData = d.GetXData
+        Db.ModelSpace.AppendEntity(pl)
+        Return pl
+    End Function
+
+    <Fact>
+    Public Sub BeamReportAnchorsBarsAndTakesEachTopBarOverTheMiddleSupport()
+        Start("window -100,-500 14000,500")
+        Dim d As New LangPolyline.LData(2)
+        d.JiZong = "KL1(2) 300x600" & Microsoft.VisualBasic.vbCrLf & "C8@100/200(2)" & Microsoft.VisualBasic.vbCrLf & "2C25;3C25"
+        d.TopRightTexts(0) = "4C25" : d.TopLeftTexts(1) = "4C25"
+        Beam(2, d)
+        Dim report As String = Nothing
+        OnDialog = Sub(f) report = f.Controls.Cast(Of Control).Select(Function(c) c.Text).FirstOrDefault(Function(t) t.Contains("Kg"))
+        Host.Run("LangFengXIToolSelOut")
+        ' Anchorage 35d = 875, a third of a span 2000. Top: 2(875+2000) + 2000·2 + 4(2·2000+400) + 2(2000+875)
+        ' = 37100; bottom: 2 spans of 3(6000+875+875) = 46500; 83.6 m of C25 at 25²·0.0062 kg = 324 kg.
+        Assert.Contains("C25:324 Kg", report)
+    End Sub
+
+    <Fact>
+    Public Sub PeditOfABeamWritesItsEditedLabel()
+        Start("pick 3000,0")
+        Dim d As New LangPolyline.LData(1)
+        d.JiZong = "KL1(1) 300x600"
+        Dim b = Beam(1, d)
+        Host.Run("select")
+        OnDialog = Sub(f)
+                       f.Controls.Find("TextBox1", True)(0).Text = "KL2 300x700"
+                       CType(f.Controls.Find("OK_Button", True)(0), Button).PerformClick()
+                   End Sub
+        Host.Run("pedit")
+        Assert.Contains("梁属性", Dialogs)
+        Assert.Equal("KL2 300x700", XD(b)(2).Value)
+    End Sub
+
     <Fact>
     Public Sub PropertiesOfABarOpenItsDialogAndOkCommitsTheEdit()
         Start("point 0,0", "point 6000,0", "point 1000,-500", "point 1000,500", "cancel", "pick 3000,0")

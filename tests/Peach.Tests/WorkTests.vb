@@ -23,31 +23,43 @@ Public Class WorkTests
         Assert.Contains(lines, Function(x) x.StartsWith("Q1|1|C12|00|"))
     End Sub
 
-    <Fact>
-    Public Sub PileCapGetsBarBlockAndTable()
-        Start("point 0,0", "point 2000,1500", "cancel")
+    Shared Sub CapSettings()
         Host.Run("AddGangJingTooLForm")
         CtForm_Tool.Settings.XDirectionBar = "C16@150" : CtForm_Tool.Settings.YDirectionBar = "C16@150" : CtForm_Tool.Settings.CoverThickness = 50
+        CtForm_Tool.Settings.isDraw = 计算设置.DrBoolean.绘制
+    End Sub
+    ''' <summary>Bar lines in the block each cap reference inserts.</summary>
+    Shared Function CapLines() As List(Of Integer)
+        Return All(Of BlockReference).Select(Function(b) CType(b.BlockTableRecord.GetObject(OpenMode.ForRead), BlockTableRecord).Cast(Of ObjectId).Count).ToList
+    End Function
+
+    <Fact>
+    Public Sub PileCapsGetBarBlocksAndTables()
+        Start("point 0,0", "point 2000,1500", "cancel", "point 3000,0", "point 5000,1500", "cancel")
+        CapSettings()
         Host.Run("CtFormToolA")
-        Dim table = All(Of MText).Single
-        Assert.Equal(CShort(13), XD(table)(1).Value)
-        Assert.Contains("10C16 1900 [X@150]", table.Contents)
-        Assert.Single(All(Of BlockReference))
+        Dim tables = All(Of MText)()
+        Assert.Equal(CShort(13), XD(tables(0))(1).Value)
+        Assert.All(tables, Sub(t) Assert.Contains("10C16 1900 [X@150]", t.Contents))
+        Assert.Equal({10 + 14, 10 + 14}, CapLines)
     End Sub
 
     <Fact>
-    Public Sub IrregularPileCapFromPickedOutline()
-        Start("window -100,-100 2600,1600")
-        Host.Run("AddGangJingTooLForm")
-        CtForm_Tool.Settings.XDirectionBar = "C16@150" : CtForm_Tool.Settings.YDirectionBar = "C16@150" : CtForm_Tool.Settings.CoverThickness = 50
+    Public Sub IrregularPileCapsFromPickedOutlines()
+        Start("window -100,-100 2600,1600", "window -100,-100 2600,1600")
+        CapSettings()
         L(0, 0, 2500, 0) : L(2500, 0, 1500, 1500) : L(1500, 1500, 0, 1500) : L(0, 1500, 0, 0)
         Host.Run("CtFormToolB")
-        Assert.Contains("[X1@150]", All(Of MText).Single.Contents)
+        Host.Run("CtFormToolB")
+        Assert.All(All(Of MText), Sub(t) Assert.Contains("[X1@150]", t.Contents))
+        Dim lines = CapLines()
+        Assert.Equal(2, lines.Count)
+        Assert.All(lines, Sub(n) Assert.True(n > 10))
     End Sub
 
     <Fact>
     Public Sub LayersHideShowLockAndAreaBoundary()
-        Start("pick 50,0", "pick 50,0", "point 0,0", "point 1000,0", "point 1000,1000", "string ", "point 500,500")
+        Start("pick 50,0", "pick 50,0", "point 0,0", "point 1000,0", "point 1000,1000", "string ")
         AddLayer("A1") : AddLayer("B1")
         L(0, 0, 100, 0, "A1") : L(0, 500, 100, 500, "B1")
         Host.Run("SelectLayersHideAll")
@@ -63,8 +75,27 @@ Public Class WorkTests
         Dim pl = All(Of Polyline).Single
         Assert.Equal("E计算_面积边线", pl.Layer)
         Assert.Equal(50, pl.GetStartWidthAt(0))
-        Host.Run("LayersExplodeAreaPoint")
-        Assert.Contains(Host.Messages, Function(m) m.StartsWith("lisp not run (unknown command BPOLY)"))
+    End Sub
+
+    <Fact>
+    Public Sub AreaLabelsReadTheirOutlinesInSquareMetres()
+        Start("point 0,0", "point 2500,0", "point 2500,1000", "point 0,1000", "string c",
+              "point 3000,0", "point 6000,0", "point 6000,2000", "point 3000,2000", "string c", "point 1000,500", "point 4000,1000")
+        Host.Run("LayersExplodeArea") : Host.Run("LayersExplodeArea")
+        Host.Run("LayersExplodeAreaPoint") : Host.Run("LayersExplodeAreaPoint")
+        Assert.Equal({"2.50m\u+00B2", "6.00m\u+00B2"}, All(Of DBText).Select(Function(t) t.TextString))
+        Assert.Equal(2, All(Of Polyline).Count)
+    End Sub
+
+    <Fact>
+    Public Sub RaftOpeningLeavesBothPiecesOnTheBarsLayer()
+        Start("point 2000,-500", "point 3000,500", "cancel")
+        AddLayer("E计算_筏板X")
+        L(0, 0, 6000, 0, "E计算_筏板X").XData = CalSteelLine.SetNewXData(-11, "C12", "", "@200", Point3d.Origin, Point3d.Origin, 3000, New Point3d(250, 250, 250))
+        Host.Run("JiChuGangJingToolCoomD")
+        Dim pieces = All(Of Line)()
+        Assert.Equal({2000.0, 6000.0}, pieces.Select(Function(x) x.EndPoint.X))
+        Assert.All(pieces, Sub(x) Assert.Equal("E计算_筏板X", x.Layer))
     End Sub
 
     <Fact>
