@@ -275,10 +275,17 @@ namespace E筋模板
 		}
 
 		/// <summary>
-		/// The show button's handler; its body is lost, and nothing tells what it did.
+		/// Takes the on-screen values as closing does, then previews the template grid with them;
+		/// nothing is printed for fewer than two rows. The dialog holds no header parts.
 		/// </summary>
 		private void HLBwJW2Pb(object sender, System.EventArgs e)
 		{
+			SetupForm_FormClosing(sender, null);
+			if (moban.RowCount < 2)
+				return;
+			Print_MoBan printer = new Print_MoBan();
+			printer.m_setup = m_setup;
+			printer.PrintPriview(moban, ";;");
 		}
 
 		/// <summary>

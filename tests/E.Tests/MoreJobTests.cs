@@ -119,6 +119,29 @@ namespace E.Tests
         }
 
         [Fact]
+        public void SettingsShow_TakesTheValues_ThenPreviewsTheGrid()
+        {
+            using (Window w = new Window(1414, 1440))
+            {
+                w.DialogReply = DialogResult.OK;
+                w.Click("settingsMenuItem");
+                SetupForm setup = w.Open<SetupForm>();
+                Button show = (Button)Window.Field(setup, "showButton");
+                // Only the grid's new-row line: nothing is printed.
+                show.PerformClick();
+                Assert.Empty(w.Shown);
+                w.Rows("1414=a 1440=1");
+                ((TextBox)Window.Field(setup, "titleTextBox")).Text = "工程";
+                ((TextBox)Window.Field(setup, "marginTopTextBox")).Text = "20";
+                show.PerformClick();
+                Assert.Equal("工程", w.Get<MB_Setup>("setup").Lb_bt);
+                Assert.Equal(20, w.Get<MB_Setup>("setup").Lb_ymsbj);
+                // The print dialog, then the preview (here: Mono finds no printer and says so).
+                Assert.Equal("DialogForm:Print", w.Shown[0]);
+            }
+        }
+
+        [Fact]
         public void Stairs_AddsARowOfFormulas()
         {
             int[] added = { 74824, 74784, 74792, 74800, 74808, 74816, 74832, 74844, 74852, 74868, 74882 };
