@@ -451,7 +451,7 @@ namespace Earth
             }
 
             //连接信息
-            mJoins = JoinArray.ReadFiele(f);
+            mJoins = JoinArray.ReadFiele(f) ?? new JoinArray();
         }
 
         /// <summary>

@@ -180,6 +180,35 @@ namespace Earth.Tests
         }
 
         [Fact]
+        public void BarsReadBackWithOrWithoutSplicesTakeASplice()
+        {
+            SnowDraw.RegisterCommand("placejoin", Steel2D.PlaceJoin);
+            var f = new SnowFile();
+            using (var d = new Canvas())
+            {
+                var s = Bar();
+                s.AddJoin(68, 400, 1000);
+                d.AddEntity(s);
+                d.AddEntity(new Steel2D("2C25", new[] { new Point2d(0, 1000), new Point2d(2000, 1000) }));
+                d.RegisterType(typeof(Steel2D));
+                d.WriteFile(f);
+            }
+            using (var e = new Canvas())
+            {
+                e.RegisterType(typeof(Steel2D));
+                e.ReadFile(new SnowFile(f.ToArray()));
+                e.Shown();
+                var bars = e.ToList().Cast<Steel2D>().ToArray();
+                foreach (var p in new[] { e.At(2000, 0), e.At(1000, 1000) })
+                {
+                    e.Run("placejoin");
+                    e.Click(p);
+                }
+                Assert.Equal(new[] { 2, 1 }, bars.Select(b => b.JoinCount()));
+            }
+        }
+
+        [Fact]
         public void Bar3DDrawsAsATubeAndCuts()
         {
             var s = new Steel3D(new[] { new Point3d(0, 0, 0), new Point3d(1000, 0, 0), new Point3d(1000, 1000, 0), new Point3d(1000, 1000, 1000) }, Vector3d.ZAxis);

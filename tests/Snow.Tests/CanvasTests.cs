@@ -382,6 +382,37 @@ namespace Snow.Tests
         }
 
         [Fact]
+        public void ShowAllPutsWhatWasJustAddedOnTheScreen()
+        {
+            using (var d = new Canvas())
+            {
+                Canvas.Pump(() => false, 300);
+                d.AddEntity(new DbLine(new Point3d(0, 0, 0), new Point3d(5000, 3000, 0)));
+                d.AddEntity(new DbText(new Point3d(0, -500, 0), "Snow", 300, TextAlign.BottomLeft, 0, 1));
+                d.ShowAll();
+                // no paint, no mouse: what the window shows once the visible list is refilled
+                Func<double, double, double, double, bool> seen = (x1, y1, x2, y2) =>
+                {
+                    Point a = d.PointToScreen(d.At(x1, y2)), b = d.PointToScreen(d.At(x2, y1));
+                    using (var bmp = new Bitmap(b.X - a.X + 1, b.Y - a.Y + 1))
+                    {
+                        using (var g = Graphics.FromImage(bmp))
+                            g.CopyFromScreen(a, Point.Empty, bmp.Size);
+                        for (int i = 0; i < bmp.Width; i++)
+                            for (int j = 0; j < bmp.Height; j++)
+                                if (bmp.GetPixel(i, j).ToArgb() != Color.Black.ToArgb())
+                                    return true;
+                    }
+                    return false;
+                };
+                Canvas.Pump(() => seen(2400, 1400, 2600, 1600) && seen(0, -500, 1000, -200), 2000);
+                Assert.True(seen(2400, 1400, 2600, 1600));
+                Assert.True(seen(0, -500, 1000, -200));
+                Assert.False(seen(3500, -500, 5000, 500));
+            }
+        }
+
+        [Fact]
         public void SavedDrawingReadsBackTheSame()
         {
             using (var d = new Canvas())

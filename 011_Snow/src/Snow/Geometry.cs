@@ -132,7 +132,9 @@ namespace Snow
         static GraphicsPath TextPath(string txt)
         {
             GraphicsPath p = new GraphicsPath();
-            p.AddString(txt, TextFont, (int)FontStyle.Regular, EM, new PointF(0, 0), StringFormat.GenericTypographic);
+            // Commit2 lays texts out on a pool thread while the screen draws them: libgdiplus takes one at a time
+            lock (TextFont)
+                p.AddString(txt, TextFont, (int)FontStyle.Regular, EM, new PointF(0, 0), StringFormat.GenericTypographic);
             return p;
         }
 

@@ -277,6 +277,8 @@ namespace Snow
                 SetShowEntityS_Thread = null;
             }
             SetShowEntityS_Thread = null;
+            Created();
+            Draw();
         }
         internal void Revoke_AddEntity(Entity e, int i)
         {
