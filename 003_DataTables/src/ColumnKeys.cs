@@ -41,18 +41,23 @@ namespace DataTables
         public const string 长度图形 = "长度图形";
     }
 
-    /// <summary>Keys of the price-table columns.</summary>
+    /// <summary>
+    /// Keys of the detail-grid columns its key handler reads. Where the code shows the column, the
+    /// key is its name as E_Table.CreateDataTable gives it: the shape bytes (column 1), the weight
+    /// (column 8, saved as a float and totalled as the table's weight) and the RowProp bytes
+    /// (column 11).
+    /// </summary>
     public static class CBale
     {
-        public const string RowPrice = "RowPrice";
+        public static readonly string RowPrice = nqpOtXOo470rCyblmb.qAu11ncqB4T8O9KPkm.Y1F3i8yoos(81250);
         public const string Rowchai = "Rowchai";
-        public const string Rowieee = "Rowieee";
+        public static readonly string Rowieee = nqpOtXOo470rCyblmb.qAu11ncqB4T8O9KPkm.Y1F3i8yoos(81498);
         public const string Rowje = "Rowje";
         public const string Rowsh = "Rowsh";
         public const string Rowshuliang = "Rowshuliang";
         public const string Rowtf = "Rowtf";
         public const string Rowxuhao = "Rowxuhao";
-        public const string Rowzhongliang = "Rowzhongliang";
+        public static readonly string Rowzhongliang = nqpOtXOo470rCyblmb.qAu11ncqB4T8O9KPkm.Y1F3i8yoos(81426);
     }
 
     /// <summary>Keys of the cut-list columns.</summary>

@@ -6,8 +6,9 @@ namespace DataTables
 {
     public partial class TableSetup
     {
-        // Column keys of the detail and statistics grids that the code reads by name.
-        public static string Lb_SPBH = nameof(Lb_SPBH);
+        // Column keys of the detail and statistics grids that the code reads by name; the cell
+        // editor's RowProp column is named as E_Table.CreateDataTable names column 11.
+        public static string Lb_SPBH = nqpOtXOo470rCyblmb.qAu11ncqB4T8O9KPkm.Y1F3i8yoos(81498);
         public static string Lb_sl = nameof(Lb_sl);
         public static string Lb_SL = nameof(Lb_SL);
         public static string Lb_pjzl = nameof(Lb_pjzl);
