@@ -22,7 +22,8 @@ namespace DataTables.Tests
             shape.Cdu.AddRange(new[] { "3000", "250" });
             d[1, 1].Value = List_diagram.ExWrite(shape);
             d[11, 1].Value = RowProp.Write_RowProp(new RowProp { RowH = 30, FontSize = 9 }, "");
-            new Form().Controls.Add(d);  // the row height's tip needs the grid's form; not shown, as
+            var form = new Form();
+            form.Controls.Add(d);        // the row height's tip needs the grid's form; not shown, as
                                          // Mono closes a painted detail grid (README)
             // the cell editor reads the row's RowProp, then Alt+ enlarges the shape's text and
             // sets the row to the shape's height (40, rounded up by ceiling)
@@ -30,6 +31,7 @@ namespace DataTables.Tests
             Raise(d, "OnKeyDown", new KeyEventArgs(Keys.Alt | Keys.Add));
             Assert.Equal(41, d.Rows[1].Height);
             Assert.Equal(new[] { "3000", "250" }, List_diagram.GetAllCdu(d[1, 1].Value));
+            form.Dispose();              // with its tip, which would cancel a later save dialog
         }
     }
 }
