@@ -1446,6 +1446,7 @@ namespace Template
                         ent[0].C = GetTuDu(dArc);
                     }
                     CreatedEvent();
+                    ent.CreatedEvent();
                     return new List<Entity> { ent };
                 }
             }

@@ -245,6 +245,7 @@ namespace Template
         {
             //生成面
             base.CalcMian(null, null);//将外框线存入模板清单
+            otherTiJi = "";
             List<SegmentLine2d> LS = new List<SegmentLine2d>();
             this.AreaList.ForEach(F => LS.AddRange(ECommon.PtsToSL(F)));
             if (LS == null) return; 
