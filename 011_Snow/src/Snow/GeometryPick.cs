@@ -102,6 +102,15 @@ namespace Snow
             if (!isL && p.Count > 2 && p.PointInPolygon(new Point2d((X1 + X2) * 0.5, (Y1 + Y2) * 0.5)) != 0)
                 hit = true;
         }
+
+        /// <summary>Mode 0 strokes the outline; any other mode draws the polygon filled.</summary>
+        public override void DrawPolygon(Polygon ps, int mod)
+        {
+            if (mod == 0)
+                base.DrawPolygon(ps, mod);
+            else
+                FillPolyline(ps);
+        }
     }
 
     /// <summary>拾取名称: the StartName/EndName tags whose drawing touches the box.</summary>
