@@ -36,6 +36,9 @@ namespace Template
             addMenu("在线视频", about, new EventHandler(video_Click));
             addMenu("智能小E", about, new EventHandler(xiaoe_Click));
             addMenu("关于Vendorix", about, new EventHandler(about_Click));
+            ToolStripMenuItem pro = new ToolStripMenuItem("剖面");
+            ProMenu(pro);
+            menu.Items.Add(pro);
             menu.Items.Add(about);
             menu.Items.Add(about);
             EStep step = EStep.GetModel();
@@ -70,6 +73,32 @@ namespace Template
             ToolStripItem aboutItem = new ToolStripMenuItem(text);
             aboutItem.Click += new EventHandler(callback.Invoke);
             about.DropDownItems.Add(aboutItem);
+        }
+
+        /// <summary>
+        /// 剖面菜单: 剖面编辑 opens the section editor; each saved section is placed on the drawing
+        /// (MB_BELine2d_Fun) or edited. Saving in the editor builds the list again.
+        /// </summary>
+        private static void ProMenu(ToolStripMenuItem pro)
+        {
+            pro.DropDownItems.Clear();
+            addMenu("剖面编辑", pro, (s, e) => new Profile(() => ProMenu(pro)).Show());
+            foreach (ProModel m in Profile.GetProFiles() ?? new List<ProModel>())
+            {
+                ToolStripMenuItem item = new ToolStripMenuItem(m.FileName, m.Image);
+                addMenu("放置", item, (s, e) =>
+                {
+                    SnowDraw.RegisterCommand("MB_BELine2d_Fun", dc => BELine2d.DrawLine(dc, Profile.GetProFile(new FileInfo(m.FileUrl))));
+                    ((SnowDraw)SnowAttribute.Command("GetSnowDraw")).Command("MB_BELine2d_Fun");
+                });
+                addMenu("编辑", item, (s, e) =>
+                {
+                    Profile p = new Profile();
+                    p.ReLoad(Profile.GetProFile(new FileInfo(m.FileUrl)), () => ProMenu(pro));
+                    p.Show();
+                });
+                pro.DropDownItems.Add(item);
+            }
         }
 
         private static void about_Click(object sender, EventArgs e)

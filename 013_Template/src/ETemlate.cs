@@ -241,13 +241,13 @@ namespace Template
                 }
                 string Att_v = string.Join("\r", Layers.ToArray());
                 SnowAttribute.Command("addValue", attrName, Att_v);
-                // After a single column pick, only the picked layers are hidden and every other
-                // entity is made visible again.
+                // After a single column pick, only the picked layers are hidden (Visible true) and
+                // every other entity is made visible again.
                 if (!IsLianXu && layer == "拾取柱线")
                     t.ForEach(F =>
                     {
-                        if (Layers.Contains(F.Layer)) F.Visible = false;
-                        else F.Visible = true;
+                        if (Layers.Contains(F.Layer)) F.Visible = true;
+                        else F.Visible = false;
                     });
                 t.Created();
                 // Continuous mode chains straight into the beam-line pick after the column pick.

@@ -499,9 +499,10 @@ namespace Template
                     break;
                 }
                 var p = r.Value.To2d();
-                // Clicks within 5 units of the last vertex are ignored, to avoid zero-length
+                // Clicks within 5 units of the last fixed vertex (the one before the rubber-band
+                // vertex, which already follows the click) are ignored, to avoid zero-length
                 // segments.
-                if ((polyline._pts.Last() - p).Length() < 5) continue;
+                if ((polyline._pts[polyline._pts.Count - 2] - p).Length() < 5) continue;
                 else polyline._pts.Add(r.Value.To2d());
             }
             dcc.EndRecord();

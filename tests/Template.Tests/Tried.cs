@@ -20,7 +20,7 @@ namespace Template.Tests
     {
         public Host Host;
         public ETemlate Panel;
-        public SnowDraw Draw { get { return Host.Draw; } }
+        public SnowDraw Draw;
         public readonly System.Collections.Generic.List<string> Shown = new System.Collections.Generic.List<string>();
         System.Windows.Forms.Timer boxes = new System.Windows.Forms.Timer { Interval = 50 };
 
@@ -37,6 +37,7 @@ namespace Template.Tests
             boxes.Start();
             Directory.CreateDirectory(Path.Combine(Application.StartupPath, "ConF"));
             Host = new Host(typeof(Host).Assembly);
+            Draw = Host.Draw;
             Panel = (ETemlate)Host.Panel;
             Host.Controls.Remove(Panel);
             Host.Show();
@@ -69,9 +70,10 @@ namespace Template.Tests
             return Draw.FormPoint(new Point3d(v[0], v[1], 0));
         }
 
+        /// <summary>Runs cmd (null: the command a menu item has started) with these answers.</summary>
         public void Run(string cmd, params string[] answers)
         {
-            Draw.Command(cmd);
+            if (cmd != null) Draw.Command(cmd);
             foreach (string a in answers)
             {
                 Pump(() => Tool is ResultTool || !Running, 5000);

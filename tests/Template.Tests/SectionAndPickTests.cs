@@ -1,0 +1,95 @@
+using System.IO;
+using System.Linq;
+using System.Reflection;
+using System.Windows.Forms;
+using Snow;
+using Xunit;
+
+namespace Template.Tests
+{
+    public class SectionAndPickTests
+    {
+        static T Field<T>(object o, string name)
+        {
+            return (T)o.GetType().GetField(name, BindingFlags.NonPublic | BindingFlags.Instance).GetValue(o);
+        }
+
+        static ToolStripMenuItem Item(ToolStripMenuItem menu, string text)
+        {
+            return menu.DropDownItems.OfType<ToolStripMenuItem>().Single(i => i.Text == text);
+        }
+
+        /// <summary>Draws a closed outline on the editor's canvas and saves it under a name.</summary>
+        static void DrawAndSave(Tried t, Profile p, string name, params string[] points)
+        {
+            t.Draw = Field<SnowDraw>(p, "ProDraw");
+            t.Run("MB_ProFile_Fun", points.Concat(new[] { "end" }).ToArray());
+            Tried.Answer(f =>
+            {
+                if (!(f is proName)) return false;
+                Field<TextBox>(f, "txt").Text = name;
+                return true;
+            });
+            Field<ToolStripButton>(p, "toolStripButton1").PerformClick();
+        }
+
+        [Fact]
+        public void SectionEditor_SavedSectionsArePlacedAndEdited_QuantitiesFromTheSection()
+        {
+            string dir = Path.Combine(Application.StartupPath, "剖面图形");
+            if (Directory.Exists(dir)) Directory.Delete(dir, true);
+            using (Tried t = new Tried())
+            {
+                ToolStripMenuItem pro = t.Host.menuStrip.Items.OfType<ToolStripMenuItem>().Single(i => i.Text == "剖面");
+                Item(pro, "剖面编辑").PerformClick();
+                Profile p = Application.OpenForms.OfType<Profile>().Single();
+                Tried.Pump(() => p.Visible, 500);
+                DrawAndSave(t, p, "A", "0,0", "200,0", "200,500", "0,500");
+                DrawAndSave(t, p, "B", "0,0", "300,0", "300,300", "0,300");
+                p.Close();
+                t.Draw = t.Host.Draw;
+                Assert.Equal(new[] { "剖面编辑", "B", "A" }, pro.DropDownItems.Cast<ToolStripItem>().Select(i => i.Text));
+
+                // Placing starts its registered command; the run here answers its prompts.
+                foreach (string path in new[] { "0,0 3000,0", "0,2000 2000,2000" })
+                {
+                    Item(Item(pro, "A"), "放置").PerformClick();
+                    t.Run(null, path.Split(' ').Concat(new[] { "end" }).ToArray());
+                }
+                t.Draw.ShowAll();
+                t.Run("MB_SBCalc_Fun", "box -100,-100 3100,2300", "end");
+                BELine2d[] placed = t.All<BELine2d>();
+                Assert.Equal(new[] { "A", "A" }, placed.Select(b => b.BianHao));
+                // Section A, 200 x 500 (0.1 m2), along 3 m and 2 m: its four faces times each
+                // length, and its area (times the edge count, 0) last.
+                Assert.Equal("0.2*3*2+0.5*3*2+0.1*0", placed[0].MianJi);
+                Assert.Equal(0.3, placed[0].TiJi);
+                Assert.Equal("0.2*2*2+0.5*2*2+0.1*0", placed[1].MianJi);
+                Assert.Equal(0.2, placed[1].TiJi);
+
+                Item(Item(pro, "B"), "编辑").PerformClick();
+                Profile edit = Application.OpenForms.OfType<Profile>().Single();
+                Assert.EndsWith("--B", edit.Text);
+                Assert.Single(Field<SnowDraw>(edit, "ProDraw").ToList().OfType<BELine>());
+                edit.Close();
+            }
+        }
+
+        [Fact]
+        public void TagColumnsThenBeams_OneAtATime_StoresBothAndHidesOnlyTheColumns()
+        {
+            using (Tried t = new Tried())
+            {
+                t.Line("COL", 0, 0, 400, 0);
+                t.Line("BEAM", 400, 50, 6000, 50);
+                t.Draw.ShowAll();
+                t.Run("MB_SBZhuLine_Fun", "pick 200,0", "end");
+                // Visible true is hidden in Snow: the picked column layer, not the beams.
+                Assert.Equal(new[] { true, false }, t.All<DbLine>().Select(l => l.Visible));
+                t.Run("MB_SBLiangLine_Fun", "pick 3000,50", "end");
+                Assert.Equal("COL", t.Host.Values["MBZLine"]);
+                Assert.Equal("BEAM", t.Host.Values["MBLLine"]);
+            }
+        }
+    }
+}
