@@ -417,9 +417,9 @@ namespace Template
                 db = new DbRegion(ptts);
                 if (db == null) return;
                 var area = Math.Round(db.Area() * 0.000001, 4);
-                // Mid-line offset: from pts[0] back by half the span to pts.Last(). With pts
-                // sorted by the comparer, e.g. offsets 200 and 0 give 200 + (200 - 0) * 0.5 = 300.
-                var len = ELine.GetPtsLen(_pts, pts[0] + (pts[0] - pts.Last()) * 0.5); //中线长度
+                // Mid-line offset: halfway from pts[0] to pts.Last(). With pts sorted ascending,
+                // e.g. offsets 0 and 200 give 0 + (200 - 0) * 0.5 = 100.
+                var len = ELine.GetPtsLen(_pts, pts[0] + (pts.Last() - pts[0]) * 0.5); //中线长度
                 // Area is in m2 (mm2 * 0.000001) and length is converted mm to m and rounded to 2
                 // places before multiplying, so tiji is m3. Example: 1,500,000 mm2 gives 1.5 m2,
                 // and 12,345 mm gives 12.35 m, so tiji += 18.525.

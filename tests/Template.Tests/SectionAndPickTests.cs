@@ -76,6 +76,34 @@ namespace Template.Tests
         }
 
         [Fact]
+        public void PlacedSection_OnAnLPath_TakesTheVolumeOfItsCentreLine()
+        {
+            string dir = Path.Combine(Application.StartupPath, "剖面图形");
+            if (Directory.Exists(dir)) Directory.Delete(dir, true);
+            using (Tried t = new Tried())
+            {
+                ToolStripMenuItem pro = t.Host.menuStrip.Items.OfType<ToolStripMenuItem>().Single(i => i.Text == "剖面");
+                Item(pro, "剖面编辑").PerformClick();
+                Profile p = Application.OpenForms.OfType<Profile>().Single();
+                Tried.Pump(() => p.Visible, 500);
+                DrawAndSave(t, p, "A", "0,0", "200,0", "200,500", "0,500");
+                p.Close();
+                t.Draw = t.Host.Draw;
+                foreach (string path in new[] { "0,0 3000,0 3000,2000", "0,4000 4000,4000 4000,2500" })
+                {
+                    Item(Item(pro, "A"), "放置").PerformClick();
+                    t.Run(null, path.Split(' ').Concat(new[] { "end" }).ToArray());
+                }
+                t.Draw.ShowAll();
+                t.Run("MB_SBCalc_Fun", "box -1000,-1000 5000,5000", "end");
+                // 0.1 m2 times the centre line, halfway between the faces: 4.8 m and 5.7 m.
+                BELine2d[] placed = t.All<BELine2d>();
+                Assert.Equal("0.2*4.8*2+0.5*4.6+0.5*5+0.1*0", placed[0].MianJi);
+                Assert.Equal(new[] { 0.48, 0.57 }, placed.Select(b => b.TiJi));
+            }
+        }
+
+        [Fact]
         public void TagColumnsThenBeams_OneAtATime_StoresBothAndHidesOnlyTheColumns()
         {
             using (Tried t = new Tried())

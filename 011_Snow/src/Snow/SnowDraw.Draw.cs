@@ -197,6 +197,9 @@ namespace Snow
                 g.SmoothingMode = SmoothingMode.AntiAlias;
             }
 
+            // The screen draws in every mode, as WorldGeometry does; only printing hides modes 2 and 3.
+            public override void SetMode(int v) { }
+
             public override void SetColor(byte r, byte g, byte b)
             {
                 if (!isPrinting)

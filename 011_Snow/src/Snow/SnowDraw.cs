@@ -253,6 +253,7 @@ namespace Snow
             int i;
             GeometryPick draw = null;
             SetShowEntityS_Thread = Thread.CurrentThread;
+            using (new Lock(ShowEntityS))
             try
             {
                 ShowEntityS.Clear();
