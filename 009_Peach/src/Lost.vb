@@ -100,7 +100,7 @@ End Class
 Partial Public Class CtForm_Tool
     ''' <summary>
     ''' The outline from the picked lines' ends (two points a line, shared corners twice), in order
-    ''' around it, each corner once.
+    ''' around it, each corner once, turning clockwise as Pianyi needs to move the corners inward.
     ''' </summary>
     Private Shared Function MToBao(ByVal PP As List(Of Double())) As List(Of Double())
         Dim Same = Function(a As Double(), b As Double()) Math.Abs(a(0) - b(0)) < 1 AndAlso Math.Abs(a(1) - b(1)) < 1
@@ -119,6 +119,7 @@ Partial Public Class CtForm_Tool
             If Same(nxt, ring(0)) Then Exit Do
             ring.Add(nxt)
         Loop
+        If Enumerable.Range(0, ring.Count).Sum(Function(i) ring(i)(0) * ring((i + 1) Mod ring.Count)(1) - ring((i + 1) Mod ring.Count)(0) * ring(i)(1)) > 0 Then ring.Reverse()
         Return ring
     End Function
 

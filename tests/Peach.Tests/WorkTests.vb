@@ -58,6 +58,18 @@ Public Class WorkTests
     End Sub
 
     <Fact>
+    Public Sub PileCapCoverIsInwardWhicheverWayItsOutlineRuns()
+        Start("window -100,-100 2500,1700", "window 2900,-100 5500,1700")
+        CapSettings()
+        L(0, 1600, 2400, 1600) : L(2400, 1600, 2400, 0) : L(2400, 0, 0, 0) : L(0, 0, 0, 1600)
+        L(5400, 1600, 3000, 1600) : L(3000, 1600, 3000, 0) : L(3000, 0, 5400, 0) : L(5400, 0, 5400, 1600)
+        Host.Run("CtFormToolB") : Host.Run("CtFormToolB")
+        Dim labels = All(Of MText).Select(Function(t) t.Contents).ToList
+        Assert.Equal(labels(0), labels(1))
+        Assert.Contains(" 2300[X1@150]\P", labels(0)) : Assert.Contains(" 1500[Y1@150]", labels(0))
+    End Sub
+
+    <Fact>
     Public Sub LayersHideShowLockAndAreaBoundary()
         Start("pick 50,0", "pick 50,0", "point 0,0", "point 1000,0", "point 1000,1000", "string ")
         AddLayer("A1") : AddLayer("B1")
