@@ -113,7 +113,7 @@ namespace DataTables
 
             this.RowPostPaint += new DataGridViewRowPostPaintEventHandler(this.RowPostPaintNumber);
             this.CellMouseDown += new System.Windows.Forms.DataGridViewCellMouseEventHandler(this.dataGridView1_CellMouseClick);
-            this.CellMouseClick += new System.Windows.Forms.DataGridViewCellMouseEventHandler(this.E_dgv_ColumnHeaderMouseClick);
+            this.ColumnHeaderMouseClick += new System.Windows.Forms.DataGridViewCellMouseEventHandler(this.E_dgv_ColumnHeaderMouseClick);
             this.contextMenuStrip1.ItemClicked += new ToolStripItemClickedEventHandler(this.E_dgv_MouseClick);
 
             // The temp-save worker starts as soon as the grid is built, before any columns exist.

@@ -62,7 +62,7 @@ namespace DataTables
                 // running sum w += widArray[i] gives the left edge of column i. For example, with
                 // PLeft 40 and widths 100 and 80, the edges are 40 and 140, and totalWid is 220.
                 widArray[i + 1] = met.ceiling(dgvPrint.Columns[printColumns[i]].Width / MB_Setup.xtxsbl, 1);
-                fontArray[i] = (Font)dgvPrint.Columns[printColumns[i]].InheritedStyle.Font;
+                fontArray[i] = (Font)dgvPrint.Columns[printColumns[i]].InheritedStyle.Font ?? dgvPrint.DefaultCellStyle.Font;
                 lastWid += widArray[i + 1];
             }
             if (m_setup.Spjz)

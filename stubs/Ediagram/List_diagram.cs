@@ -1,7 +1,8 @@
 // Stand-in of the outside rebar-shape diagram library (Ediagram.List_diagram) that 003_DataTables
 // calls. A small working replacement: a bar shape is a name (shuoming), a list of segment lengths
-// (Cdu) and a list of joint marks (Jtou); it is stored as UTF-8 text "name|BGName|l1;l2;…|j1;j2;…"
-// in a byte array and drawn as a bent polyline with each length written beside its segment.
+// (Cdu), a list of joint marks (Jtou) and the lengths' font size; it is stored as UTF-8 text
+// "name|BGName|l1;l2;…|j1;j2;…|size" in a byte array and drawn as a bent polyline with each length
+// written beside its segment in that size.
 // Files of the original library can't be read by it.
 using System;
 using System.Collections.Generic;
@@ -32,6 +33,7 @@ namespace Ediagram
             if (parts.Length > 1) BGName = parts[1];
             if (parts.Length > 2 && parts[2] != "") Cdu.AddRange(parts[2].Split(';'));
             if (parts.Length > 3 && parts[3] != "") Jtou.AddRange(parts[3].Split(';'));
+            if (parts.Length > 4) fontSize = float.Parse(parts[4], System.Globalization.CultureInfo.InvariantCulture);
         }
 
         public int diaHeight => (int)Math.Ceiling((Cdu.Count > 1 ? 40 : 20) * bili * Scale);
@@ -40,7 +42,7 @@ namespace Ediagram
         public static List_diagram ExRead(object data) => data as List_diagram ?? new List_diagram(data is DBNull ? null : data);
         public static object Deserialize(object data) => ExRead(data);
         public static byte[] ExWrite(List_diagram d) =>
-            Encoding.UTF8.GetBytes(d.shuoming + "|" + d.BGName + "|" + string.Join(";", d.Cdu) + "|" + string.Join(";", d.Jtou));
+            Encoding.UTF8.GetBytes(d.shuoming + "|" + d.BGName + "|" + string.Join(";", d.Cdu) + "|" + string.Join(";", d.Jtou) + "|" + d.fontSize.ToString(System.Globalization.CultureInfo.InvariantCulture));
 
         public static string[] GetAllCdu(object data) => ExRead(data).Cdu.ToArray();
         public static List<string> GetAllJtou(object data) => new List<string>(ExRead(data).Jtou);

@@ -33,5 +33,32 @@ namespace DataTables.Tests
             Assert.Equal(new[] { "3000", "250" }, List_diagram.GetAllCdu(d[1, 1].Value));
             form.Dispose();              // with its tip, which would cancel a later save dialog
         }
+
+        [Fact]
+        public void AltPlusTwiceAltMinusOnceResizeTheLengthsTextAndItIsKept()
+        {
+            foreach (string[] lengths in new[] { new[] { "250", "3000", "250" }, new[] { "6000" } })
+            {
+                var d = ProjectTableTests.NewDetail();
+                d.Rows.Add();
+                var shape = new List_diagram();
+                shape.Cdu.AddRange(lengths);
+                d[1, 0].Value = List_diagram.ExWrite(shape);
+                d[11, 0].Value = RowProp.Write_RowProp(new RowProp { RowH = 30, FontSize = 9 }, "");
+                var form = new Form();
+                form.Controls.Add(d);
+                Raise(d, "OnCellMouseDown", new DataGridViewCellMouseEventArgs(1, 0, 5, 5, new MouseEventArgs(MouseButtons.Left, 1, 5, 5, 0)));
+                var text = new System.Collections.Generic.List<int>();
+                foreach (Keys k in new[] { Keys.Add, Keys.Add, Keys.Subtract })
+                {
+                    Raise(d, "OnKeyDown", new KeyEventArgs(Keys.Alt | k));
+                    List_diagram back = List_diagram.ExRead(d[1, 0].Value);   // as saved and reopened
+                    text.Add(back.textHeight);
+                    Assert.Equal(d.ceiling(System.Math.Max(back.diaHeight, back.textHeight), 1), d.Rows[0].Height);
+                }
+                Assert.Equal(new[] { 15, 17, 15 }, text);   // 9 pt: 14
+                form.Dispose();
+            }
+        }
     }
 }

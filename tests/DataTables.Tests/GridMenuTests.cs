@@ -18,6 +18,14 @@ namespace DataTables.Tests
             }
             // What a click on a row header records (Mono's grid refuses a synthetic header click).
             public void RowHeaderClicked(int row) { curRow = row; curCol = -1; }
+            // A left click inside a cell (row -1: its column header), as the mouse gives it.
+            public void ClickAt(int col, int row)
+            {
+                System.Drawing.Rectangle r = GetCellDisplayRectangle(col, row, false);
+                var m = new MouseEventArgs(MouseButtons.Left, 1, r.X + 5, r.Y + 5, 0);
+                OnMouseDown(m); OnMouseUp(m); OnMouseClick(m);
+            }
+            public ComboBox Filter => comboBox1;
             // The menu texts are hidden ids; the handler reads the plain command texts.
             public void Menu(string command)
             {
@@ -71,6 +79,20 @@ namespace DataTables.Tests
             g.Menu("显示选中行");               // as written, it hides the selected rows
             Assert.False(g.Rows[0].Visible);
             Assert.True(g.Rows[1].Visible);
+        }
+
+        [Fact]
+        public void ADataCellClickSelectsTheCell_AHeaderClickOpensTheFilter()
+        {
+            var g = Filled();
+            g.FindForm().Show();
+            g.ClickAt(1, 1);
+            Assert.Same(g[1, 1], g.CurrentCell);
+            Assert.False(g.Filter.Visible);
+            g.ClickAt(1, -1);
+            Assert.True(g.Filter.Visible);
+            Assert.True(g.Filter.Items.Contains("板"));
+            g.FindForm().Dispose();
         }
 
         [Fact]

@@ -15,8 +15,6 @@ namespace DataTables.Tests
             var mb = TemplateTableTests.NewTemplate("c0", "c1", "81834", "81860");
             for (int i = 0; i < 60; i++) mb.Rows.Add((i + 1).ToString(), "构件" + i, "", "");
             foreach (System.Windows.Forms.DataGridViewRow r in mb.Rows) r.Height = 30;
-            // Mono leaves a column's inherited font empty, so each column carries its own.
-            foreach (System.Windows.Forms.DataGridViewColumn c in mb.Columns) c.DefaultCellStyle.Font = mb.DefaultCellStyle.Font;
             var setup = new MB_Setup { Lb_bt = "模板表", Lb_yj = "制表_审核" };
             var print = new Print_MoBan { m_setup = setup, dgvPrint = mb, HeadText = "B1;项目;构件", PWidth = 827, PHeigh = 1169 };
             print.HeadTextSplit();
@@ -39,6 +37,35 @@ namespace DataTables.Tests
             }
             Assert.Equal(3, pages);
             Assert.Equal(0, print.currentRow);   // reset for the next print job
+        }
+
+        // Mono leaves a column's inherited font empty: the page takes the grid's cell font.
+        [Fact]
+        public void ThreeRowsPrintTheTitleAndTheirText()
+        {
+            int[] page = Ink("模板表", "构件"), bare = Ink("", "");
+            Assert.True(page[0] > bare[0]);   // the title block, above the header row
+            Assert.True(page[1] > bare[1]);   // the rows' text, from the header row down
+        }
+
+        static int[] Ink(string title, string text)
+        {
+            var mb = TemplateTableTests.NewTemplate("c0", "c1", "81834", "81860");
+            for (int i = 0; i < 3; i++) mb.Rows.Add(text, text, "", "");
+            var print = new Print_MoBan { m_setup = new MB_Setup { Lb_bt = title, Lb_yj = "制表" }, dgvPrint = mb, HeadText = "B1;项目;构件", PWidth = 827, PHeigh = 1169 };
+            print.HeadTextSplit();
+            print.ComputeTotalPage();
+            var ink = new int[2];
+            using (var bmp = new Bitmap(827, 1169))
+            using (var g = Graphics.FromImage(bmp))
+            {
+                g.Clear(Color.White);
+                print.dgvPrinter_PrintPage(null, new PrintPageEventArgs(g, new Rectangle(0, 0, 827, 1169), new Rectangle(0, 0, 827, 1169), new PageSettings()));
+                for (int y = 0; y < 1169; y += 2)
+                    for (int x = 0; x < 827; x += 2)
+                        if (bmp.GetPixel(x, y).GetBrightness() < 0.5f) ink[y < print.PTop + 85 ? 0 : 1]++;
+            }
+            return ink;
         }
     }
 }
