@@ -16,11 +16,10 @@ Namespace Global.AcadLib
             Return New Autodesk.AutoCAD.Geometry.Point2d(c.X + dx * cos - dy * sin, c.Y + dx * sin + dy * cos)
         End Function
 
-        ''' <summary>The angle at b between the edges to a and to c (0..π), points as {x, y}.</summary>
+        ''' <summary>The angle at b turned counter-clockwise from the edge to a to the edge to c (0..2π), points as {x, y}.</summary>
         Public Shared Function Vamgle(ByVal a As Double(), ByVal b As Double(), ByVal c As Double()) As Double
-            Dim v1 As New Autodesk.AutoCAD.Geometry.Vector2d(a(0) - b(0), a(1) - b(1))
-            Dim v2 As New Autodesk.AutoCAD.Geometry.Vector2d(c(0) - b(0), c(1) - b(1))
-            Return v1.GetAngleTo(v2)
+            Dim r = Math.Atan2(c(1) - b(1), c(0) - b(0)) - Math.Atan2(a(1) - b(1), a(0) - b(0))
+            Return If(r < 0, r + 2 * Math.PI, r)
         End Function
     End Class
 

@@ -61,12 +61,13 @@ Public Class WorkTests
     Public Sub PileCapCoverIsInwardWhicheverWayItsOutlineRuns()
         Start("window -100,-100 2500,1700", "window 2900,-100 5500,1700")
         CapSettings()
-        L(0, 1600, 2400, 1600) : L(2400, 1600, 2400, 0) : L(2400, 0, 0, 0) : L(0, 0, 0, 1600)
-        L(5400, 1600, 3000, 1600) : L(3000, 1600, 3000, 0) : L(3000, 0, 5400, 0) : L(5400, 0, 5400, 1600)
+        ' an L, its inner corner at (1200,1200): clockwise, then counter-clockwise
+        L(0, 1600, 1200, 1600) : L(1200, 1600, 1200, 1200) : L(1200, 1200, 2400, 1200) : L(2400, 1200, 2400, 0) : L(2400, 0, 0, 0) : L(0, 0, 0, 1600)
+        L(3000, 0, 5400, 0) : L(5400, 0, 5400, 1200) : L(5400, 1200, 4200, 1200) : L(4200, 1200, 4200, 1600) : L(4200, 1600, 3000, 1600) : L(3000, 1600, 3000, 0)
         Host.Run("CtFormToolB") : Host.Run("CtFormToolB")
         Dim labels = All(Of MText).Select(Function(t) t.Contents).ToList
-        Assert.Equal(labels(0), labels(1))
-        Assert.Contains(" 2300[X1@150]\P", labels(0)) : Assert.Contains(" 1500[Y1@150]", labels(0))
+        Assert.Equal(labels(0), labels(1))      ' 50 cover inside every edge, the inner corner's too
+        Assert.EndsWith("8C16 2300[X1@150]\P4C16 1100[X2]\P8C16 1500[Y1@150]\P8C16 1100[Y2]", labels(0))
     End Sub
 
     <Fact>
