@@ -2,7 +2,7 @@
 // calls. A small working replacement: a bar shape is a name (shuoming), a list of segment lengths
 // (Cdu), a list of joint marks (Jtou) and the lengths' font size; it is stored as UTF-8 text
 // "name|BGName|l1;l2;…|j1;j2;…|size" in a byte array and drawn as a bent polyline with each length
-// written beside its segment in that size.
+// written beside its segment in that size; the picture grows with the size beyond 9 pt.
 // Files of the original library can't be read by it.
 using System;
 using System.Collections.Generic;
@@ -36,7 +36,7 @@ namespace Ediagram
             if (parts.Length > 4) fontSize = float.Parse(parts[4], System.Globalization.CultureInfo.InvariantCulture);
         }
 
-        public int diaHeight => (int)Math.Ceiling((Cdu.Count > 1 ? 40 : 20) * bili * Scale);
+        public int diaHeight => (int)Math.Ceiling(((Cdu.Count > 1 ? 40 : 20) * Scale + (fontSize - 9f) * 1.5f) * bili);
         public int textHeight => (int)Math.Ceiling(fontSize * 1.5f * bili);
 
         public static List_diagram ExRead(object data) => data as List_diagram ?? new List_diagram(data is DBNull ? null : data);

@@ -26,10 +26,10 @@ namespace DataTables.Tests
             form.Controls.Add(d);        // the row height's tip needs the grid's form; not shown, as
                                          // Mono closes a painted detail grid (README)
             // the cell editor reads the row's RowProp, then Alt+ enlarges the shape's text and
-            // sets the row to the shape's height (40, rounded up by ceiling)
+            // sets the row to the shape's height (40, and 1.5 for the larger text, rounded up by ceiling)
             Raise(d, "OnCellMouseDown", new DataGridViewCellMouseEventArgs(1, 1, 5, 5, new MouseEventArgs(MouseButtons.Left, 1, 5, 5, 0)));
             Raise(d, "OnKeyDown", new KeyEventArgs(Keys.Alt | Keys.Add));
-            Assert.Equal(41, d.Rows[1].Height);
+            Assert.Equal(43, d.Rows[1].Height);
             Assert.Equal(new[] { "3000", "250" }, List_diagram.GetAllCdu(d[1, 1].Value));
             form.Dispose();              // with its tip, which would cancel a later save dialog
         }
@@ -49,14 +49,17 @@ namespace DataTables.Tests
                 form.Controls.Add(d);
                 Raise(d, "OnCellMouseDown", new DataGridViewCellMouseEventArgs(1, 0, 5, 5, new MouseEventArgs(MouseButtons.Left, 1, 5, 5, 0)));
                 var text = new System.Collections.Generic.List<int>();
+                var rows = new System.Collections.Generic.List<int>();
                 foreach (Keys k in new[] { Keys.Add, Keys.Add, Keys.Subtract })
                 {
                     Raise(d, "OnKeyDown", new KeyEventArgs(Keys.Alt | k));
                     List_diagram back = List_diagram.ExRead(d[1, 0].Value);   // as saved and reopened
                     text.Add(back.textHeight);
                     Assert.Equal(d.ceiling(System.Math.Max(back.diaHeight, back.textHeight), 1), d.Rows[0].Height);
+                    rows.Add(d.Rows[0].Height);
                 }
                 Assert.Equal(new[] { 15, 17, 15 }, text);   // 9 pt: 14
+                Assert.True(rows[0] < rows[1] && rows[2] == rows[0]);
                 form.Dispose();
             }
         }
