@@ -58,6 +58,19 @@ Public Class WorkTests
     End Sub
 
     <Fact>
+    Public Sub PileCapCoverIsInwardWhicheverWayItsOutlineRuns()
+        Start("window -100,-100 2500,1700", "window 2900,-100 5500,1700")
+        CapSettings()
+        ' an L, its inner corner at (1200,1200): clockwise, then counter-clockwise
+        L(0, 1600, 1200, 1600) : L(1200, 1600, 1200, 1200) : L(1200, 1200, 2400, 1200) : L(2400, 1200, 2400, 0) : L(2400, 0, 0, 0) : L(0, 0, 0, 1600)
+        L(3000, 0, 5400, 0) : L(5400, 0, 5400, 1200) : L(5400, 1200, 4200, 1200) : L(4200, 1200, 4200, 1600) : L(4200, 1600, 3000, 1600) : L(3000, 1600, 3000, 0)
+        Host.Run("CtFormToolB") : Host.Run("CtFormToolB")
+        Dim labels = All(Of MText).Select(Function(t) t.Contents).ToList
+        Assert.Equal(labels(0), labels(1))      ' 50 cover inside every edge, the inner corner's too
+        Assert.EndsWith("8C16 2300[X1@150]\P4C16 1100[X2]\P8C16 1500[Y1@150]\P8C16 1100[Y2]", labels(0))
+    End Sub
+
+    <Fact>
     Public Sub LayersHideShowLockAndAreaBoundary()
         Start("pick 50,0", "pick 50,0", "point 0,0", "point 1000,0", "point 1000,1000", "string ")
         AddLayer("A1") : AddLayer("B1")
