@@ -33,6 +33,30 @@ namespace Template.Tests
             Field<ToolStripButton>(p, "toolStripButton1").PerformClick();
         }
 
+        /// <summary>Opens the section editor from the host's 剖面 menu.</summary>
+        static Profile OpenEditor(Tried t, out ToolStripMenuItem pro)
+        {
+            pro = t.Host.menuStrip.Items.OfType<ToolStripMenuItem>().Single(i => i.Text == "剖面");
+            Item(pro, "剖面编辑").PerformClick();
+            Profile p = Application.OpenForms.OfType<Profile>().Single();
+            Tried.Pump(() => p.Visible, 500);
+            return p;
+        }
+
+        /// <summary>Places section A along each path, then counts the quantities inside the box.</summary>
+        static BELine2d[] PlaceAndCount(Tried t, ToolStripMenuItem pro, string box, params string[] paths)
+        {
+            // Placing starts its registered command; the run here answers its prompts.
+            foreach (string path in paths)
+            {
+                Item(Item(pro, "A"), "放置").PerformClick();
+                t.Run(null, path.Split(' ').Concat(new[] { "end" }).ToArray());
+            }
+            t.Draw.ShowAll();
+            t.Run("MB_SBCalc_Fun", box, "end");
+            return t.All<BELine2d>();
+        }
+
         [Fact]
         public void SectionEditor_SavedSectionsArePlacedAndEdited_QuantitiesFromTheSection()
         {
@@ -40,25 +64,15 @@ namespace Template.Tests
             if (Directory.Exists(dir)) Directory.Delete(dir, true);
             using (Tried t = new Tried())
             {
-                ToolStripMenuItem pro = t.Host.menuStrip.Items.OfType<ToolStripMenuItem>().Single(i => i.Text == "剖面");
-                Item(pro, "剖面编辑").PerformClick();
-                Profile p = Application.OpenForms.OfType<Profile>().Single();
-                Tried.Pump(() => p.Visible, 500);
+                ToolStripMenuItem pro;
+                Profile p = OpenEditor(t, out pro);
                 DrawAndSave(t, p, "A", "0,0", "200,0", "200,500", "0,500");
                 DrawAndSave(t, p, "B", "0,0", "300,0", "300,300", "0,300");
                 p.Close();
                 t.Draw = t.Host.Draw;
                 Assert.Equal(new[] { "剖面编辑", "B", "A" }, pro.DropDownItems.Cast<ToolStripItem>().Select(i => i.Text));
 
-                // Placing starts its registered command; the run here answers its prompts.
-                foreach (string path in new[] { "0,0 3000,0", "0,2000 2000,2000" })
-                {
-                    Item(Item(pro, "A"), "放置").PerformClick();
-                    t.Run(null, path.Split(' ').Concat(new[] { "end" }).ToArray());
-                }
-                t.Draw.ShowAll();
-                t.Run("MB_SBCalc_Fun", "box -100,-100 3100,2300", "end");
-                BELine2d[] placed = t.All<BELine2d>();
+                BELine2d[] placed = PlaceAndCount(t, pro, "box -100,-100 3100,2300", "0,0 3000,0", "0,2000 2000,2000");
                 Assert.Equal(new[] { "A", "A" }, placed.Select(b => b.BianHao));
                 // Section A, 200 x 500 (0.1 m2), along 3 m and 2 m: its four faces times each
                 // length, and its area (times the edge count, 0) last.
@@ -82,22 +96,13 @@ namespace Template.Tests
             if (Directory.Exists(dir)) Directory.Delete(dir, true);
             using (Tried t = new Tried())
             {
-                ToolStripMenuItem pro = t.Host.menuStrip.Items.OfType<ToolStripMenuItem>().Single(i => i.Text == "剖面");
-                Item(pro, "剖面编辑").PerformClick();
-                Profile p = Application.OpenForms.OfType<Profile>().Single();
-                Tried.Pump(() => p.Visible, 500);
+                ToolStripMenuItem pro;
+                Profile p = OpenEditor(t, out pro);
                 DrawAndSave(t, p, "A", "0,0", "200,0", "200,500", "0,500");
                 p.Close();
                 t.Draw = t.Host.Draw;
-                foreach (string path in new[] { "0,0 3000,0 3000,2000", "0,4000 4000,4000 4000,2500" })
-                {
-                    Item(Item(pro, "A"), "放置").PerformClick();
-                    t.Run(null, path.Split(' ').Concat(new[] { "end" }).ToArray());
-                }
-                t.Draw.ShowAll();
-                t.Run("MB_SBCalc_Fun", "box -1000,-1000 5000,5000", "end");
                 // 0.1 m2 times the centre line, halfway between the faces: 4.8 m and 5.7 m.
-                BELine2d[] placed = t.All<BELine2d>();
+                BELine2d[] placed = PlaceAndCount(t, pro, "box -1000,-1000 5000,5000", "0,0 3000,0 3000,2000", "0,4000 4000,4000 4000,2500");
                 Assert.Equal("0.2*4.8*2+0.5*4.6+0.5*5+0.1*0", placed[0].MianJi);
                 Assert.Equal(new[] { 0.48, 0.57 }, placed.Select(b => b.TiJi));
             }
