@@ -245,8 +245,10 @@ namespace Template.Tests
                 ide.StartYiJian((string[])Call(t.Panel, "getShiBieSet"));
                 Assert.Equal(2, t.All<MBZhu>().Length);
                 Assert.Equal("LL1", t.All<BeamShape>().Single().BianHao);
-                // Beam by path: the label, then the path between the columns.
+                // Beam by path: the label, then the path between the columns (picked once the
+                // canvas shows what is left).
                 t.Draw.Remove(t.All<BeamShape>().Single());
+                t.ShowAllAndWait();
                 t.Run("MB_SBLiang_Fun", "pick 1600,450", "end", "200,200", "4200,200", "end", "end", "end");
                 beam = t.All<BeamShape>().Single();
                 Assert.Equal("LL1", beam.BianHao);

@@ -61,6 +61,13 @@ namespace Template.Tests
             return typeof(SnowDraw).GetField(name, BindingFlags.NonPublic | BindingFlags.Instance).GetValue(o);
         }
 
+        /// <summary>Shows all, then waits until the visible list is refilled with every shown entity.</summary>
+        public void ShowAllAndWait()
+        {
+            Draw.ShowAll();
+            Pump(() => Field(Draw, "SetShowEntityS_Thread") == null && ((System.Collections.Generic.List<Entity>)Field(Draw, "ShowEntityS")).Count == Draw.ToList().Count(e => !e.Visible), 2000);
+        }
+
         ToolBase Tool { get { return (ToolBase)Field(Draw, "tool"); } }
         bool Running { get { Thread t = (Thread)Field(Draw, "Command_Thread"); return t != null && t.IsAlive; } }
 
