@@ -67,7 +67,9 @@ namespace Snow
                 return;
             if (InvokeRequired)
             {
-                Invoke(new Action(Draw));
+                // From a refill's pool thread: the canvas may close between the check above and
+                // the call, and then there is nothing to draw.
+                try { Invoke(new Action(Draw)); } catch (InvalidOperationException) { }
                 return;
             }
             if (ClientRectangle.Width <= 0 || ClientRectangle.Height <= 0)
