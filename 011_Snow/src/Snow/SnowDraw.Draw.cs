@@ -197,6 +197,8 @@ namespace Snow
             {
                 worldMatrax = model;
                 g.SmoothingMode = SmoothingMode.AntiAlias;
+                // The screen starts in white, as the OpenGL renderer did; paper keeps black.
+                mColor = Color.White;
             }
 
             // The screen draws in every mode, as WorldGeometry does; only printing hides modes 2 and 3.
