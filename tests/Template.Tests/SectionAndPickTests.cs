@@ -67,10 +67,8 @@ namespace Template.Tests
                 ToolStripMenuItem pro;
                 Profile p = OpenEditor(t, out pro);
                 // The grid's line x = 500 shows on the black canvas.
-                SnowDraw pd = Field<SnowDraw>(p, "ProDraw");
-                System.Drawing.Point gp = pd.FormPoint(new Point3d(500, 250, 0));
-                using (var b = (System.Drawing.Bitmap)typeof(SnowDraw).GetMethod("Render", BindingFlags.NonPublic | BindingFlags.Instance).Invoke(pd, null))
-                    Assert.NotEqual(System.Drawing.Color.Black.ToArgb(), b.GetPixel(gp.X, gp.Y).ToArgb());
+                t.Draw = Field<SnowDraw>(p, "ProDraw");
+                Assert.True(t.Lit(500, 250));
                 DrawAndSave(t, p, "A", "0,0", "200,0", "200,500", "0,500");
                 DrawAndSave(t, p, "B", "0,0", "300,0", "300,300", "0,300");
                 p.Close();

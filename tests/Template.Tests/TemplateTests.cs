@@ -136,15 +136,9 @@ namespace Template.Tests
                 t.Line("L", 0, 1000, 3000, 1000);
                 t.Draw.ShowAll();
                 // The wall's Draw sets mode 3 and leaves it: its outline and the line after it still show.
-                Func<double, double, bool> lit = (x, y) =>
-                {
-                    System.Drawing.Point p = t.Draw.FormPoint(new Point3d(x, y, 0));
-                    using (var b = (System.Drawing.Bitmap)Call(t.Draw, "Render"))
-                        return b.GetPixel(p.X, p.Y).ToArgb() != System.Drawing.Color.Black.ToArgb();
-                };
-                Tried.Pump(() => lit(500, 0) && lit(1500, 1000), 3000);
-                Assert.True(lit(500, 0));
-                Assert.True(lit(1500, 1000));
+                Tried.Pump(() => t.Lit(500, 0) && t.Lit(1500, 1000), 3000);
+                Assert.True(t.Lit(500, 0));
+                Assert.True(t.Lit(1500, 1000));
             }
         }
 

@@ -149,6 +149,14 @@ namespace Template.Tests
             Run("MB_SBCalc_Fun", "box -100,-100 5000,3100", "end");
         }
 
+        /// <summary>Whether the canvas's rendered pixel at a world point is other than black.</summary>
+        public bool Lit(double x, double y)
+        {
+            System.Drawing.Point p = Draw.FormPoint(new Point3d(x, y, 0));
+            using (var b = (System.Drawing.Bitmap)typeof(SnowDraw).GetMethod("Render", BindingFlags.NonPublic | BindingFlags.Instance).Invoke(Draw, null))
+                return b.GetPixel(p.X, p.Y).ToArgb() != System.Drawing.Color.Black.ToArgb();
+        }
+
         public T[] All<T>() where T : Entity
         {
             return Draw.ToList().OfType<T>().ToArray();
