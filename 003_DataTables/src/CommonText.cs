@@ -44,11 +44,12 @@ namespace DataTables
             chkMoveLabel.Checked = true;
             chkMoveRow.Checked = true;
             txtOffset.Text = "";
+            gv5.UserDeletedRow += (s, ev) => Changed = true;
         }
 
         private void CommonText_FormClosing(object sender, FormClosingEventArgs e)
         {
-            // Changed is set only by cell edits, so an untouched list is not rewritten.
+            // Changed is set by cell edits and row deletions, so an untouched list is not rewritten.
             if (!Changed) return;
             DB = vb.DataGridViewToDataTable(dgvTexts) as DataTable;
             vb.BinarySerialize(ConFile, DB);
@@ -72,8 +73,8 @@ namespace DataTables
             // label box is checked.
             if (chkMoveText.Checked)
             {
-                int rx = gv.CurrentRow.Index;
-                int cmindex = gv.CurrentCell.ColumnIndex;
+                int rx = gv.CurrentCell == null ? -1 : gv.CurrentCell.RowIndex;
+                int cmindex = gv.CurrentCell == null ? -1 : gv.CurrentCell.ColumnIndex;
                 if (rx > -1)
                 {
                     // With row moving off or an empty cell the phrase replaces the value;
@@ -86,7 +87,7 @@ namespace DataTables
                     {
                         gv[cmindex, rx].Value = gv[cmindex, rx].Value.ToString() + "@" + cmv;
                     }
-                    gv.CurrentCell = gv[cmindex, rx + 1];
+                    if (rx + 1 < gv.RowCount) gv.CurrentCell = gv[cmindex, rx + 1];
                 }
             }
             else
@@ -101,8 +102,8 @@ namespace DataTables
             if (Mv.Count <= 0) return;
             try
             {
-                // Blank or non-numeric text throws here before the dialog closes; the empty catch
-                // swallows it, and the queue is still cleared below.
+                // Blank or non-numeric text throws here before the dialog closes; the catch
+                // reports it, and the queue is still cleared below.
                 int offst = int.Parse(txtOffset.Text);
                 // Closing runs CommonText_FormClosing, so edited phrases are saved before the
                 // point is picked.
@@ -118,7 +119,7 @@ namespace DataTables
                     Cad.DimensionText("", Mv[i], picpt, offst, 0d);
                 }
             }
-            catch { }
+            catch (Exception ex) { MessageBox.Show(ex.Message); }
             Mv.Clear();
         }
     }
