@@ -326,7 +326,7 @@ namespace DataTables
         {
             int num = value / m.Name;
             int num2 = value % m.Name;
-            int num3 = m.Num % num;
+            int num3 = num > 0 ? m.Num % num : 0;
             List<string> list = new List<string>();
             if (num3 > 0)
             {
@@ -469,7 +469,7 @@ namespace DataTables
         {
             int num = value / m.Name;
             int num2 = value % m.Name;
-            int num3 = m.Num / num;
+            int num3 = num > 0 ? m.Num / num : 0;
             List<string> list = new List<string>();
             if (num3 > 0)
             {
