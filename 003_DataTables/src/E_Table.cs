@@ -338,7 +338,7 @@ namespace DataTables
 
                 if (t.Length < 3)
                 {
-                    TableSetup.wtlb = table2.Biaoming.Substring(5, 10);
+                    TableSetup.wtlb = table2.Biaoming.Length > 5 ? table2.Biaoming.Substring(5, Math.Min(10, table2.Biaoming.Length - 5)) : table2.Biaoming;
                     MessageBox.Show(string.Concat(TableSetup.wtlb, nqpOtXOo470rCyblmb.qAu11ncqB4T8O9KPkm.Y1F3i8yoos(81140)));
                     return null;
                 }
