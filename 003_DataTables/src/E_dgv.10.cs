@@ -254,7 +254,7 @@ namespace DataTables
                 if (zj < TextToInt(m.ToString()))
                 {
                     //处理文字
-                    Match tz = Regex.Match(m.ToString(), "<bt>.+?>");
+                    Match tz = Regex.Match(m.ToString(), @"<(bt)>.+?bl=(.*?)/>.+?</\1>");
                     outs = tz.Groups[2].ToString();
                     break;
                 }
