@@ -48,7 +48,7 @@ namespace DataTables
             Match m = Regex.Match(pj, strReplace);
             jb = m.Groups[2].Value;
             gs = IsNumeric(m.Groups[1].Value);
-            zj = TextToNum(m.Groups[3].Value);
+            zj = TextToNum(m.Groups[5].Value);
         }
 
         /// <summary>
@@ -119,7 +119,7 @@ namespace DataTables
                 string[] cd;
                 // A range such as "3000~3600" uses its midpoint, 3300; a single line is evaluated
                 // as an expression; a multi-line list is summed line by line.
-                if (!length.Contains("~") && (length.Contains("+") || !length.Contains("\n")))
+                if (!length.Contains("~") || length.Contains("\n"))
                 {
                     if (!length.Contains("\n"))
                     {
