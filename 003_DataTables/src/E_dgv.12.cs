@@ -109,8 +109,8 @@ namespace DataTables
             javaScriptSerializer.MaxJsonLength = Int32.MaxValue;
 
             List<String[]> list = javaScriptSerializer.Deserialize<List<String[]>>(json);
-            // Zero or one row fills nothing.
-            if (list.Count <= 1) return;
+            // An empty list fills nothing.
+            if (list.Count < 1) return;
 
             // The first row decides the column count, capped at the grid's columns; extra values
             // are dropped.
