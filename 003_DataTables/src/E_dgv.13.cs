@@ -35,8 +35,8 @@ namespace DataTables
             string[] header = rows[0];
             for (int p = 0; p < header.Length; p++)
             {
-                // Columns 1 and 11 are typed as byte[]; every other column defaults to string.
-                if (p == 1 || p == 11)
+                // Column 1 is typed as byte[]; every other column defaults to string.
+                if (p == 1)
                 {
                     table.Columns.Add(header[p], typeof(byte[]));
                 }
