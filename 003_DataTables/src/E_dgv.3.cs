@@ -62,21 +62,21 @@ namespace DataTables
             // them, unsorted, in set order.
             if (bb)
             {
-                List<float> li1 = new List<float>();
+                List<string> li1 = new List<string>();
                 List<string> li2 = new List<string>();
                 for (int i = 0; i < c.Length; i++)
                 {
                     if (Regex.IsMatch(c[i], nqpOtXOo470rCyblmb.qAu11ncqB4T8O9KPkm.Y1F3i8yoos(8558)))
                     {
-                        li1.Add(float.Parse(c[i]));
+                        li1.Add(c[i]);
                     }
                     else
                     {
                         li2.Add(c[i]);
                     }
                 }
-                li1.Sort();
-                foreach (float li in li1)
+                li1.Sort((x, y) => float.Parse(x).CompareTo(float.Parse(y)));
+                foreach (string li in li1)
                 {
                     comboBox1.Items.Add(li);
                 }
