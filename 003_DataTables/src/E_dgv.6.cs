@@ -156,11 +156,10 @@ namespace DataTables
 
                 List<int> u = new List<int>();
                 int index = -1;
-                // Only back-to-back repeats of a row index are skipped, so u can hold the same row
-                // more than once.
+                // Repeats of a row index are skipped, so u holds each row only once.
                 for (int row_index = 0; row_index < this.SelectedCells.Count; row_index++)
                 {
-                    if (index == this.SelectedCells[row_index].RowIndex)
+                    if (u.Contains(this.SelectedCells[row_index].RowIndex))
                         continue;
                     u.Add(this.SelectedCells[row_index].RowIndex);
                     index = this.SelectedCells[row_index].RowIndex;
