@@ -20,9 +20,9 @@ namespace DataTables
         {
             if (!Protection.Check(176)) return;
             int row; int i; ArrayList rowarray; int j; bool boo;
+            if (TableSetup.copyRow.Count == 0) return;
             // bool_up is cleared while cells are being filled and set back to true at the end.
             bool_up = false;
-            if (TableSetup.copyRow.Count == 0) return;
             row = this.CurrentRow.Index;
             // The copied rows are inserted at the current row, pushing it and the rows below it
             // down, so copied row i lands at grid row row + i.
@@ -36,6 +36,11 @@ namespace DataTables
                 #region 复制位置与该表单项目类型不符合，退出
                 if (boo)
                 {
+                    for (i = 0; i < TableSetup.copyRow.Count; i++)
+                    {
+                        this.Rows.RemoveAt(row);
+                    }
+                    bool_up = true;
                     return;
                 }
                 #endregion
@@ -126,9 +131,9 @@ namespace DataTables
                      {
                          rowstr = row[0].Split(new string[1] { Protection.GetString(9816) }, StringSplitOptions.RemoveEmptyEntries);
                          // New columns are added only when the first pasted line has more fields
-                         // than the grid has columns, counted from column 0. For example, 3
-                         // columns and 5 fields add columns 3 and 4.
-                         for (int n = this.ColumnCount; n < rowstr.Length; n++)
+                         // than the grid has columns, counted from the current column. For example,
+                         // pasting at column 0 with 3 columns and 5 fields adds columns 3 and 4.
+                         for (int n = this.ColumnCount; n < j0 + rowstr.Length; n++)
                          {
                              newCol = new DataGridViewTextBoxColumn();
                              newCol.HeaderText = Protection.GetString(9822) + n;
@@ -149,10 +154,9 @@ namespace DataTables
                              this.Rows.Add();
                          }
                          rowstr = row[i].Split(new string[1] { Protection.GetString(9840) }, StringSplitOptions.RemoveEmptyEntries);
-                         for (int j = 0; j < rowstr.Length; j++)
+                         for (int j = 0; j < rowstr.Length && j0 + j < this.ColumnCount; j++)
                          {
-                             // A field past the last column throws and stops the rest of the
-                             // paste.
+                             // Fields past the last column are skipped.
                              this[j0 + j, i0].Value = rowstr[j];
                          }
                          i0++;
