@@ -122,8 +122,8 @@ namespace DataTables
             th.IsBackground = true;
             th.Start();
 
-            // The scale is read once, here in the constructor. Setting goujian afterwards does not
-            // change xtxsbl, so set it before calling NewTable if the width scale matters.
+            // The scale set here is a default. NewTable reads it again from goujian, so set goujian
+            // before calling NewTable if the width scale matters.
             bool isSiXiang = !goujian.Equals("tbl_PipingMaterialAnalysis");
             if (isSiXiang)
             {
@@ -142,6 +142,7 @@ namespace DataTables
         public void NewTable(string[] names, string[] H_text, int[] widths,int sort=1)
         {
             DataGridViewTextBoxColumn dgvt;
+            xtxsbl = "tbl_PipingMaterialAnalysis".Equals(goujian) ? MB_Setup.xtxsbl : Publics.EssInfo.xtxsbl;
             for (int i = 0; i < names.Length; i++)
             {
                 dgvt = new DataGridViewTextBoxColumn();
