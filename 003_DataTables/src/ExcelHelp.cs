@@ -193,7 +193,7 @@ namespace DataTables
                         else if (mergeText.Length > 1)
                         {
                             dataRow.Height = 660 * 1;
-                            cell2.SetCellValue(string.Concat(drow["Uobj_yz"]));
+                            cell2.SetCellValue(mergeText);
                         }
                         // The last cell of the merge range is created with the bordered style so
                         // the merged row keeps its right-hand border.
@@ -326,7 +326,7 @@ namespace DataTables
                     string ziti = (string)arrL[2];
                     // An empty file name makes DataGridViewToExcel only add its sheet, so it is
                     // saved below together with the tables.
-                    DataGridViewToExcel("", DGV, biaoti, "打印时间 " + DateTime.Now.ToString("yyyy-MM-dd HH:mm"), ziti, "", "msysyWouYrvrtl", true);
+                    DataGridViewToExcel("", DGV, biaoti, "打印时间 " + DateTime.Now.ToString("yyyy-MM-dd HH:mm"), "", "msysyWouYrvrtl", ziti, true);
                 }
             }
             // The timestamp makes names unique per second. File.OpenWrite does not truncate an
@@ -1085,9 +1085,10 @@ namespace DataTables
                     colCount++;
             }
 
-            // A workbook left in the field is reused, and this sheet is added to it. That is how
-            // sDataGridViewToExcel and gangjinmingxibiao collect several sheets in one file.
-            if (hssfworkbook == null)
+            // Without a file name, a workbook left in the field is reused, and this sheet is added
+            // to it. That is how sDataGridViewToExcel and gangjinmingxibiao collect several sheets
+            // in one file.
+            if (hssfworkbook == null || fileName != "")
                 hssfworkbook = new HSSFWorkbook();
             setFileBase(hssfworkbook);
             setCellStyle(hssfworkbook);
