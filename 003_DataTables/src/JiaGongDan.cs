@@ -73,7 +73,7 @@ namespace DataTables
                         // and Lb_hg. For example, row height 40, diaHeight 20 and Lb_hg 24 give
                         // (40-24)/2 = 8.
                         int cY = (this.Rows[i].Height - Math.Max(diagram.diaHeight, TableSetup.Lb_hg)) / 2;
-                        diagram.DiagramPaint(buffer.Graphics, 0, cY, false);
+                        diagram.DiagramPaint(buffer.Graphics, f.CellBounds.X, f.CellBounds.Y + cY, false);
                         // 将指缓冲区图片显示到相应的控件上
                         buffer.Render(f.Graphics);
                         //释放资源
