@@ -163,6 +163,10 @@ namespace DataTables
 				drawImage = new Bitmap(EssInfo.userPath + "db_png\\aItemImage\\" + ".png");
 			}
 			g.DrawImage(drawImage, Spoint.X * z, Spoint.Y * z, Width * z, Heigth * z);
+			if (drawImage != Image)
+			{
+				drawImage.Dispose();
+			}
 			if (Sele)
 			{
 				drawBox(g, z, false);
