@@ -378,12 +378,12 @@ namespace DataTables
         
         public void OpenFile(string path)
         {
-            MemberS = new List<LaPaiMember>();
+            List<LaPaiMember> members = new List<LaPaiMember>();
             
             FileStream file = new FileStream(path, FileMode.Open);
             
             inFile.ReadInt32(file);
-            CRegBox = new CRegBox(file);
+            CRegBox box = new CRegBox(file);
             
             int type, count = inFile.ReadInt32(file);
             for (int i = 0; i < count;i++ )
@@ -394,22 +394,24 @@ namespace DataTables
                 switch (type)
                 {
                     case (int)LaPaiType.Rectangle:
-                        MemberS.Add(new LaPai_Rectangle(file));
+                        members.Add(new LaPai_Rectangle(file));
                         break;
                     case (int)LaPaiType.Line:
-                        MemberS.Add(new LaPai_Line(file));
+                        members.Add(new LaPai_Line(file));
                         break;
                     case (int)LaPaiType.String:
-                        MemberS.Add(new LaPai_String(file));
+                        members.Add(new LaPai_String(file));
                         break;
                     case (int)LaPaiType.Image:
-                        MemberS.Add(new LaPai_Image(file));
+                        members.Add(new LaPai_Image(file));
                         break;
                 }
             }
             inFile.ReadString(file);
             file.Close();
             
+            MemberS = members;
+            CRegBox = box;
             SelectObj = null;
             showmember = null;
             // Loading resets the view to fit the new page size.
@@ -448,6 +450,9 @@ namespace DataTables
             if (selectObj == null) return;
             
             MemberS.Remove(selectObj);
+            selectObj.Sele = false;
+            actionfun = null;
+            SelectObj = null;
             
             Draw();
         }
