@@ -169,7 +169,7 @@ namespace DataTables
                         {
                             setup.Spjz = Boolean.Parse(node.InnerText);
                         }
-                        else if (node.Name == "Lb_lk")
+                        else if (node.Name == "Lb_lk_str")
                         {
                             setup.Lb_lk_str = (node.InnerText);
                             // Writes the shared static list, so it affects every instance, not
