@@ -162,7 +162,7 @@ namespace DataTables
                     int countA = TextToInt(partsA[0]);
                     int countB = TextToInt(partsB[0]);
 
-                    if (code != null || (partsC.Length == 1 && countA < 20 && countB < 20
+                    if (code != null || (partsC != null && partsC.Length == 1 && countA < 20 && countB < 20
                         && !TextContains(spec, nqpOtXOo470rCyblmb.qAu11ncqB4T8O9KPkm.Y1F3i8yoos(22066))))
                     {
                         // An explicit code wins; otherwise the key is the two counts formatted and
@@ -200,7 +200,7 @@ namespace DataTables
                     {
                         if (Publics.GlobalSetup.ygdbwg
                             && TextContains(spec, nqpOtXOo470rCyblmb.qAu11ncqB4T8O9KPkm.Y1F3i8yoos(22114))
-                            && partsA.Length < 3 && partsB.Length < 3 && partsC.Length == 1)
+                            && partsA.Length < 3 && partsB.Length < 3 && partsC != null && partsC.Length == 1)
                             result = chaxunJiantu(partsA, partsB, partsC[0]);
                         else
                             result = (object[])zuheJisuan(partsA, partsB, partsC, partsD, TableSetup.Hbxtfd, false);
