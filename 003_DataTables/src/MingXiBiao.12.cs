@@ -65,7 +65,7 @@ namespace DataTables
 						int[] table_xpb = (int[])arrL_2[1];
 						String[] table_wkw = (String[])arrL_2[2];
 						String[] table_kj = (String[])arrL_2[3];
-						objarr = (Object[])BuildDragValues(table_xpb, table_wkw, table_kj, qmm != "dragOff");
+						objarr = (Object[])BuildDragValues(table_xpb, table_wkw, table_kj, qmm == "drag");
 					}
 					else if (qmm == "part")
 					{
