@@ -161,10 +161,10 @@ namespace DataTables
                     // Prefixes are compared from the second character. The red mark uses fixed
                     // points that are not offset by the cell bounds.
                     if (yHJSEuLLkL != "" && Publics.Safe.ToInt(yHJSEuLLkL) > 10
-                        && (yHJSEuLLkL.Substring(1, 6) == nqpOtXOo470rCyblmb.qAu11ncqB4T8O9KPkm.Y1F3i8yoos(17450)
-                            || yHJSEuLLkL.Substring(1, 4) == nqpOtXOo470rCyblmb.qAu11ncqB4T8O9KPkm.Y1F3i8yoos(17466)
-                            || yHJSEuLLkL.Substring(1, 3) == nqpOtXOo470rCyblmb.qAu11ncqB4T8O9KPkm.Y1F3i8yoos(17478)
-                            || yHJSEuLLkL.Substring(1, 2) == nqpOtXOo470rCyblmb.qAu11ncqB4T8O9KPkm.Y1F3i8yoos(17488)))
+                        && ((yHJSEuLLkL.Length > 6 && yHJSEuLLkL.Substring(1, 6) == nqpOtXOo470rCyblmb.qAu11ncqB4T8O9KPkm.Y1F3i8yoos(17450))
+                            || (yHJSEuLLkL.Length > 4 && yHJSEuLLkL.Substring(1, 4) == nqpOtXOo470rCyblmb.qAu11ncqB4T8O9KPkm.Y1F3i8yoos(17466))
+                            || (yHJSEuLLkL.Length > 3 && yHJSEuLLkL.Substring(1, 3) == nqpOtXOo470rCyblmb.qAu11ncqB4T8O9KPkm.Y1F3i8yoos(17478))
+                            || (yHJSEuLLkL.Length > 2 && yHJSEuLLkL.Substring(1, 2) == nqpOtXOo470rCyblmb.qAu11ncqB4T8O9KPkm.Y1F3i8yoos(17488))))
                     {
                         myBuffer.Graphics.DrawLines(new Pen(Color.Red, 6.0f),
                             new Point[] { new Point(6, -3), new Point(-3, 6) });
