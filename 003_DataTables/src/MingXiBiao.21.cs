@@ -115,7 +115,7 @@ namespace DataTables
                 {
                     // The entry must split on '/' into at least two parts. Part 1 is combined with
                     // the formula column and part 0 with the row value.
-                    fenduan = hone[jianma].ToString().Split('/');
+                    fenduan = Convert.ToString(hone[jianma]).Split('/');
                     if (fenduan.Length < 2)
                     {
                         MessageBox.Show(jianma + nqpOtXOo470rCyblmb.qAu11ncqB4T8O9KPkm.Y1F3i8yoos(31664), nqpOtXOo470rCyblmb.qAu11ncqB4T8O9KPkm.Y1F3i8yoos(31698),
@@ -135,7 +135,7 @@ namespace DataTables
                 }
                 else if (dc.shuoming == nqpOtXOo470rCyblmb.qAu11ncqB4T8O9KPkm.Y1F3i8yoos(31732))
                 {
-                    fenduan = htwo[jianma].ToString().Split('/');
+                    fenduan = Convert.ToString(htwo[jianma]).Split('/');
                     if (fenduan.Length < 2)
                     {
                         MessageBox.Show(jianma + nqpOtXOo470rCyblmb.qAu11ncqB4T8O9KPkm.Y1F3i8yoos(31738), nqpOtXOo470rCyblmb.qAu11ncqB4T8O9KPkm.Y1F3i8yoos(31772),
@@ -153,7 +153,7 @@ namespace DataTables
                 }
                 else if (dc.shuoming == nqpOtXOo470rCyblmb.qAu11ncqB4T8O9KPkm.Y1F3i8yoos(31806))
                 {
-                    fenduan = hzzbhao[jianma].ToString().Split('/');
+                    fenduan = Convert.ToString(hzzbhao[jianma]).Split('/');
                     if (fenduan.Length < 2)
                     {
                         MessageBox.Show(jianma + nqpOtXOo470rCyblmb.qAu11ncqB4T8O9KPkm.Y1F3i8yoos(31812), nqpOtXOo470rCyblmb.qAu11ncqB4T8O9KPkm.Y1F3i8yoos(31846),
