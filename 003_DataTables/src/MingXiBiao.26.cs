@@ -58,7 +58,7 @@ namespace DataTables
             {
                 for (int j = 0; j < ZBG.Length; j++)
                 {
-                    if (string.Equals(ZBG[j], Convert.ToString(dgv[2, i].Value)))
+                    if (string.Equals(ZBG[j], Convert.ToString(dgv[2, i].Value)) && Convert.ToString(dgv[dgv.Columns.Count - 1, i].Value) != "")
                     {
                         Total_zzl[j] += Convert.ToSingle(Convert.ToString(dgv[dgv.Columns.Count - 1, i].Value));
                     }
