@@ -114,7 +114,7 @@ namespace DataTables
 					// Per-size step is (end − start) / (num − 1), so the first new row gets the
 					// start and the last gets the end; e.g. range 10~20 with num 3 gives step 5
 					// and sizes 10, 15, 20.
-					array4[i] = (Convert.ToSingle(array5[1]) - Convert.ToSingle(array5[0])) / (float)(num - 1);
+					array4[i] = (Convert.ToSingle(array5[1]) - Convert.ToSingle(array5[0])) / (float)Math.Max(num - 1, 1);
 					array3[i] = Convert.ToInt32(array5[0]);
 				}
 			}
