@@ -98,6 +98,10 @@ namespace DataTables
                     dtYDDYRW.Rows.RemoveAt(i);
                 }
             }
+            if (dtYDDYRW.Rows.Count > 0 && TextToInt(dtYDDYRW.Rows[0][2].ToString()) == 0)
+            {
+                dtYDDYRW.Rows.RemoveAt(0);
+            }
 
             // If f fails this check, allocation is skipped, but defaults and the reload still run.
             if (f.ColumnCount != 7 || f.RowCount <= 1 || f.Columns[0].HeaderText != nqpOtXOo470rCyblmb.qAu11ncqB4T8O9KPkm.Y1F3i8yoos(35830))
