@@ -36,7 +36,7 @@ namespace DataTables
                 List<string> cs1 = Ediagram.List_diagram.GetAllJtou(dgv.Rows[i].Cells["JiTouZuo"].Value);
                 string col6 = string.Join("/", cs1);
                 // Only the part before the first '*' is kept, so "100*200" gives "100".
-                string col8 = dgv.Rows[i].Cells["TF2"].Value.ToString().Split('*')[0];
+                string col8 = Convert.ToString(dgv.Rows[i].Cells["TF2"].Value).Split('*')[0];
                 string col9 = Convert.ToString(dgv.Rows[i].Cells["JuLi"].Value);
                 string col3 = "";
                 if (col6 != "" || col9 != "")
