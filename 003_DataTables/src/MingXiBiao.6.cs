@@ -192,7 +192,7 @@ namespace DataTables
                     int st = (int)fl;
                     // This looks back over up to five positions for a break mark. '[' stays at the
                     // end of the current line, while "－,_-]." moves to the next line.
-                    for (int y = st; y > st - 5; y--)
+                    for (int y = st; y > st - 5 && y >= 0; y--)
                     {
                         string bh = vv.Substring(y, 1);
                         if ("[".Contains(bh))
