@@ -60,7 +60,7 @@ namespace DataTables
             try
             {
                 E_Table tabletemp = null;
-                if (File.Exists(path + Constants.中间文件名))
+                if (File.Exists(path + Constants.计算数据文件名))
                 {
                     try
                     {
