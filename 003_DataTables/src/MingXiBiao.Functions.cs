@@ -59,7 +59,7 @@ namespace DataTables
                     string[] Ab = rows[hangshu].Split('*');
                     dgv[ColIndex.Tzm, row + 1 + hangshu].Value = Ab[0];
                     // A "name*n" line gets the parent's value divided by n.
-                    dgv[ColIndex.Xz, row + 1 + hangshu].Value = Eval(bzz + "/" + Ab[1], -1);
+                    dgv[ColIndex.Bz, row + 1 + hangshu].Value = Eval(bzz + "/" + Ab[1], -1);
                 }
                 else
                 {
@@ -79,8 +79,8 @@ namespace DataTables
             string ycc = GlobalSetup.img_ZhuanRen;
             try
             {
-                if (has_yccd[Convert.ToString(dgv[ColIndex.Teje, row].Value)] != null)
-                    ycc = Convert.ToString(has_yccd[Convert.ToString(dgv[ColIndex.Teje, row].Value)]);
+                if (has_yccd[Convert.ToString(dgv[ColIndex.Ycc, row].Value)] != null)
+                    ycc = Convert.ToString(has_yccd[Convert.ToString(dgv[ColIndex.Ycc, row].Value)]);
             }
             catch
             {
