@@ -186,6 +186,7 @@ namespace DataTables
             {
                 XuanDingFanWei(); //确定打印页面范围
             }
+            printDocument.PrintPage -= new PrintPageEventHandler(dgvPrinter_PrintPage);
             printDocument.PrintPage += new PrintPageEventHandler(dgvPrinter_PrintPage);
             printDocument.DocumentName = HeadText;
             return printDocument;
@@ -423,18 +424,18 @@ namespace DataTables
         {
             // A FromPage of 0 means no start page was given, so printing starts at page 1. The end
             // page is clamped to totalPage, so ComputeTotalPage must have run first.
-            if (staPage == 0)
+            if (endPage > totalPage)
             {
-                staPage = 1;
+                endPage = totalPage;
             }
             //如果开始页大于最后一页，则从最后一页开始打印
             if (staPage > endPage)
             {
                 staPage = endPage;
             }
-            if (endPage > totalPage)
+            if (staPage == 0)
             {
-                endPage = totalPage;
+                staPage = 1;
             }
             int starLeakPage = (staPage - 1) * geshu;
             // The last grid row is excluded through RowCount - 2. For example, staPage 2, endPage
