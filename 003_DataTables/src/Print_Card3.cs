@@ -358,7 +358,7 @@ namespace DataTables
                     }
                     else if (SeStr.Text == nqpOtXOo470rCyblmb.qAu11ncqB4T8O9KPkm.Y1F3i8yoos(57230))
                     {
-                        met.DrawCode39(e.Graphics, tiaoma, (int)SeStr.Spoint.X, (int)SeStr.Spoint.Y, 30);
+                        met.DrawCode39(e.Graphics, tiaoma, x + (int)SeStr.Spoint.X, y + (int)SeStr.Spoint.Y, 30);
                     }
                     else
                     {
