@@ -120,7 +120,8 @@ namespace DataTables
                 // height.
                 if (dgvPrint.Rows[i].Height > 910)
                     dgvPrint.Rows[i].Height = 910; //限制单行最大高度
-                while (drawTop + dgvPrint.Rows[i].Height <= PHeigh - PBottom && i < this.dgvPrint.RowCount - 1)
+                int pageStart = i;
+                while ((drawTop + met.ceiling(dgvPrint.Rows[i].Height / MB_Setup.xtxsbl * 1.15, 1) <= PHeigh - PBottom || i == pageStart) && i < this.dgvPrint.RowCount - 1)
                 {
                     // This uses the same scaled height (÷ xtxsbl × 1.15) as dgvPrinter_PrintPage,
                     // so the page count follows the rows that are actually drawn.
@@ -143,28 +144,29 @@ namespace DataTables
             int row = 0;
             while (row < this.dgvPrint.RowCount - 1)
             {
-                drawTop = (row != 0 && !m_setup.Myybt) ? PTop + 44 : PTop + 132;
-                while (drawTop <= PHeigh - PBottom && row < this.dgvPrint.RowCount)
+                drawTop = (row != 0 && !m_setup.Myybt) ? PTop + 44 : PTop + 129;
+                int pageStart = row;
+                while ((drawTop + met.ceiling(dgvPrint.Rows[row].Height / MB_Setup.xtxsbl * 1.15, 1) <= PHeigh - PBottom || row == pageStart) && row < this.dgvPrint.RowCount - 1)
                 {
                     drawTop += met.ceiling(dgvPrint.Rows[row].Height / MB_Setup.xtxsbl * 1.15, 1);
                     row++;
                 }
-                // The inner loop stops only after adding the row that crossed the limit, so row -
-                // 2 is the last row that fits. For example, if rows 0 to 5 were added, row is 6
-                // and row 4 is stored. The following row++ makes the next page start at row 5.
-                row -= 2;
+                // The inner loop stops at the first row that does not fit, so row - 1 is the last
+                // row that fits. For example, if rows 0 to 4 fit, row is 5 and row 4 is stored.
+                // The following row++ makes the next page start at row 5.
+                row -= 1;
                 pages++;
                 pagesCount.Add(pages, row);
                 row++;
             }
-            // The clamping runs in this order: a start of 0 becomes 1, a start beyond the end is
-            // pulled down to the end, and then the end is limited to the page count.
+            // The clamping runs in this order: a start of 0 becomes 1, the end is limited to the
+            // page count, and then a start beyond the end is pulled down to the end.
             if (staPage == 0)
                 staPage = 1;
-            if (staPage > endPage)
-                staPage = endPage;
             if (endPage > pagesCount.Count)
                 endPage = pagesCount.Count;
+            if (staPage > endPage)
+                staPage = endPage;
             int firstRow = 0;
             if (staPage > 1)
                 firstRow = (int)pagesCount[staPage - 1] + 1;
@@ -244,8 +246,9 @@ namespace DataTables
             m += n;
             e.Graphics.DrawLine(p, PLeft, m, totalWid, m);
             // Rows are added until the next row's scaled height would pass the bottom margin or
-            // the rows run out.
-            while (m + met.ceiling(dgvPrint.Rows[currentRow].Height / MB_Setup.xtxsbl * 1.15, 1) <= PHeigh - PBottom && currentRow < this.dgvPrint.RowCount - 1)
+            // the rows run out; the first row of a page is always added.
+            int pageStart = currentRow;
+            while ((m + met.ceiling(dgvPrint.Rows[currentRow].Height / MB_Setup.xtxsbl * 1.15, 1) <= PHeigh - PBottom || currentRow == pageStart) && currentRow < this.dgvPrint.RowCount - 1)
             {
                 string propText = dgvPrint[nqpOtXOo470rCyblmb.qAu11ncqB4T8O9KPkm.Y1F3i8yoos(81834), currentRow].Value + "";
                 // Property text of 10 characters or fewer counts as no row properties.
