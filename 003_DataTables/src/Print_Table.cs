@@ -142,6 +142,7 @@ namespace DataTables
             // One font per printed column, indexed like listColCode; maxWidth is offset by one
             // because slot 0 is the margin.
             columFontCollection = new Font[listColCode.Count];//定义列标题字体集合
+            SumWidth = 0;
 
             for (int i = 0; i < listColCode.Count; i++)
             {
@@ -235,7 +236,8 @@ namespace DataTables
                 }
 
                 //安排表体至当前页
-                while (height + dgvPrint.Rows[row].Height <= PHeigh - PBottom && row < dgvPrint.RowCount - 1)
+                int pageStart = row;
+                while ((height + met.ceiling(dgvPrint.Rows[row].Height / EssInfo.xtxsbl, 1) <= PHeigh - PBottom || row == pageStart) && row < dgvPrint.RowCount - 1)
                 {
                     height += met.ceiling(dgvPrint.Rows[row].Height / EssInfo.xtxsbl, 1);
                     row++;
@@ -302,22 +304,25 @@ namespace DataTables
 
             for (int row = 0; row < dgvPrint.RowCount - 1; row++)
             {
-                if (row != 0 && !TableSetup.Myybt)
+                if (page != 0 && !TableSetup.Myybt)
                     height = PTop + 44;
                 else
-                    height = PTop + 132;
+                    height = PTop + 129;
 
-                while (height <= PHeigh - PBottom && row < dgvPrint.RowCount)
+                int pageStart = row;
+                while ((height + met.ceiling(dgvPrint.Rows[row].Height / EssInfo.xtxsbl, 1) <= PHeigh - PBottom || row == pageStart) && row < dgvPrint.RowCount - 1)
                 {
                     height += met.ceiling(dgvPrint.Rows[row].Height / EssInfo.xtxsbl, 1);
                     row++;
+
+                    if (NeedNewPage(row, height))
+                        break;
                 }
 
-                // The inner loop leaves row one past the first row that overflowed, so stepping
-                // back two stores the last row that fit. For example, if rows 0–4 fit and row 5
-                // overflows, row ends at 6 and 4 is stored; the for increment then starts the next
-                // page at row 5.
-                row -= 2;
+                // The inner loop leaves row one past the last row that fit, so stepping back one
+                // stores it. For example, if rows 0–4 fit, row ends at 5 and 4 is stored; the for
+                // increment then starts the next page at row 5.
+                row -= 1;
                 page++;
                 ht.Add(page, row);
             }
@@ -326,11 +331,11 @@ namespace DataTables
             if (staPage == 0)
                 staPage = 1;
 
-            if (staPage > endPage)
-                staPage = endPage;
-
             if (endPage > ht.Count)
                 endPage = ht.Count;
+
+            if (staPage > endPage)
+                staPage = endPage;
 
             int startRow = 0;
             int endRow = 0;
@@ -472,7 +477,8 @@ namespace DataTables
             #region 表体
             // currentRow is kept across PrintPage calls, so each page resumes where the last one
             // stopped. The height test matches ComputeTotalPage.
-            while (top + met.ceiling(dgvPrint.Rows[currentRow].Height / EssInfo.xtxsbl, 1) <= PHeigh - PBottom && currentRow < dgvPrint.RowCount - 1)
+            int pageStart = currentRow;
+            while ((top + met.ceiling(dgvPrint.Rows[currentRow].Height / EssInfo.xtxsbl, 1) <= PHeigh - PBottom || currentRow == pageStart) && currentRow < dgvPrint.RowCount - 1)
             {
                 //行显示标记
                 if (dgvPrint["", currentRow].Value is byte[])
