@@ -124,6 +124,7 @@ namespace DataTables
             RowHeight = dgv.ColumnHeadersHeight;
             getPageCount();
 
+            printDocument1.PrintPage -= new PrintPageEventHandler(printDocument1_PrintPage);
             printDocument1.PrintPage += new PrintPageEventHandler(printDocument1_PrintPage);
             printDocument1.DocumentName = title;
             return printDocument1;
