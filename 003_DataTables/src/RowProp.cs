@@ -141,7 +141,7 @@ namespace DataTables
             // EStream string data with the same layout as Read_RowProp.
             if (str.Contains(Key.String_82018))
             {
-                System.IO.Stream m = new MemoryStream(Encoding.Default.GetBytes(str));
+                System.IO.Stream m = new MemoryStream(Encoding.UTF8.GetBytes(str));
                 try
                 {
                     XmlDocument doc = new XmlDocument();
