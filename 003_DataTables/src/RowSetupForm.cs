@@ -284,7 +284,7 @@ namespace DataTables
 			for (Int32 i = 0;i<m_dgv.RowCount - 1;i++) {
 				text = Convert.ToString(m_dgv[3, i].Value);
 				text1 = Convert.ToString(m_dgv[3, i].Value);
-				if (text.Length <= 20 && text1.Length >= 200){continue;}
+				if (text.Length <= 20 || text1.Length >= 200){continue;}
 				m_dgv.Rows[i].Visible = c;
 			}
 		}
@@ -297,7 +297,7 @@ namespace DataTables
 			for (Int32 i = 0; i < m_dgv.RowCount - 1;i++) {
 				text = Convert.ToString(m_dgv[3, i].Value);
 				text1 = Convert.ToString(m_dgv[3, i].Value);
-				if (text.Length >= 20 || text1.Length <= 200){continue;}
+				if (text.Length >= 20 && text1.Length <= 200){continue;}
 				m_dgv.Rows[i].Visible = c;
 			}
 		}
