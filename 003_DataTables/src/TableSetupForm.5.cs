@@ -22,7 +22,11 @@ namespace DataTables
             TableSetup.Kzdj = txtKzdj.Text;
             TableSetup.Tqd = txtTqd.Text;
             TableSetup.Mgcs = txtMgcs.Text;
-            TableSetup.Djxs = Convert.ToSingle(txtDjxs.Text);
+            float djxs;
+            if (float.TryParse(txtDjxs.Text, out djxs))
+            {
+                TableSetup.Djxs = djxs;
+            }
             if (xiangmu == null || xiangmu != StringTable.Get(47024))
             {
                 // The fields are joined with fixed separators and split again by settingsRegex. At
@@ -48,10 +52,8 @@ namespace DataTables
                 {
                     TableSetup.Lb_cddwxs = 1;
                 }
-                // Convert.ToInt32 throws FormatException on text that is not a whole number, and
-                // the save stops partway through.
-                TableSetup.Lb_jtcdqz = Convert.ToInt32(strs[1]);
-                TableSetup.Lb_xlcdqz = Convert.ToInt32(strs[2]);
+                TableSetup.Lb_jtcdqz = ToInt(strs[1], TableSetup.Lb_jtcdqz);
+                TableSetup.Lb_xlcdqz = ToInt(strs[2], TableSetup.Lb_xlcdqz);
                 TableSetup.Lb_yj = strs[3];
             }
             else
@@ -65,8 +67,8 @@ namespace DataTables
                 {
                     TableSetup.Lb_cddwxs = 1;
                 }
-                TableSetup.Lb_jtcdqz = Convert.ToInt32(txtJtcdqz.Text);
-                TableSetup.Lb_xlcdqz = Convert.ToInt32(txtXlcdqz.Text);
+                TableSetup.Lb_jtcdqz = ToInt(txtJtcdqz.Text, TableSetup.Lb_jtcdqz);
+                TableSetup.Lb_xlcdqz = ToInt(txtXlcdqz.Text, TableSetup.Lb_xlcdqz);
                 TableSetup.Lb_yj = txtYj.Text;
             }
             TableSetup.Gujin = txtGujin.Text;
@@ -86,21 +88,21 @@ namespace DataTables
             TableSetup.Sfhx = chkSfhx.Checked;
             TableSetup.Spjz = chkSpjz.Checked;
             TableSetup.Lb_bt = txtBt.Text;
-            TableSetup.Lb_ymsbj = Convert.ToInt32(txtYmsbj.Text);
-            TableSetup.Lb_ymxbj = Convert.ToInt32(txtYmxbj.Text);
-            TableSetup.Lb_ymzbj = Convert.ToInt32(txtYmzbj.Text);
-            TableSetup.Lb_ymybj = Convert.ToInt32(txtYmybj.Text);
+            TableSetup.Lb_ymsbj = ToInt(txtYmsbj.Text, TableSetup.Lb_ymsbj);
+            TableSetup.Lb_ymxbj = ToInt(txtYmxbj.Text, TableSetup.Lb_ymxbj);
+            TableSetup.Lb_ymzbj = ToInt(txtYmzbj.Text, TableSetup.Lb_ymzbj);
+            TableSetup.Lb_ymybj = ToInt(txtYmybj.Text, TableSetup.Lb_ymybj);
             TableSetup.Fzblgg = chkFzblgg.Checked;
             TableSetup.Fzblgs = chkFzblgs.Checked;
             TableSetup.Blfmbz = chkBlfmbz.Checked;
             TableSetup.Hbxtfd = chkHbxtfd.Checked;
             TableSetup.Xhmcybz = chkXhmcybz.Checked;
             TableSetup.Dysjcsj = chkDysjcsj.Checked;
-            TableSetup.Dgjzxzj = Convert.ToInt32(txtDgjzxzj.Text);
-            TableSetup.Dgjzdcd = Convert.ToInt32(txtDgjzdcd.Text);
-            TableSetup.Dgjzxcd = Convert.ToInt32(txtDgjzxcd.Text);
-            TableSetup.Dgjzdgs = Convert.ToInt32(txtDgjzdgs.Text);
-            TableSetup.Xgjzdgs = Convert.ToInt32(txtXgjzdgs.Text);
+            TableSetup.Dgjzxzj = ToInt(txtDgjzxzj.Text, TableSetup.Dgjzxzj);
+            TableSetup.Dgjzdcd = ToInt(txtDgjzdcd.Text, TableSetup.Dgjzdcd);
+            TableSetup.Dgjzxcd = ToInt(txtDgjzxcd.Text, TableSetup.Dgjzxcd);
+            TableSetup.Dgjzdgs = ToInt(txtDgjzdgs.Text, TableSetup.Dgjzdgs);
+            TableSetup.Xgjzdgs = ToInt(txtXgjzdgs.Text, TableSetup.Xgjzdgs);
             TableSetup.Jtxs = txtJtxs.Text;
             TableSetup.Gjfhzh = chkGjfhzh.Checked;
             TableSetup.GjfhzhStr = txtGjfhzh.Text;
@@ -140,7 +142,7 @@ namespace DataTables
             TableSetup.Tjtthst = chkTjtthst.Checked;
             TableSetup.Szsdklbgb = chkSzsdklbgb.Checked;
             TableSetup.Xlcdcycts = chkXlcdcycts.Checked;
-            TableSetup.Xczdzj = Convert.ToInt32(txtXczdzj.Text);
+            TableSetup.Xczdzj = ToInt(txtXczdzj.Text, TableSetup.Xczdzj);
             TableSetup.Ewmnr = txtEwmnr.Text;
             // stateFlag turns true only at the end of the Load handler. A save before that
             // never touches the grid.
@@ -166,6 +168,16 @@ namespace DataTables
                 TableSetup.Lb_xlcdqztz = 0;
             }
             XmlSerializeSetup(Publics.EssInfo.dqszPath + StringTable.Get(47192));
+        }
+
+        /// <summary>
+        /// Text that is not a whole number keeps the previous value, so the rest of the save
+        /// carries on.
+        /// </summary>
+        private static int ToInt(string text, int previous)
+        {
+            int value;
+            return int.TryParse(text, out value) ? value : previous;
         }
 
         private void ApplyToTable()
