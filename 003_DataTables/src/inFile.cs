@@ -163,11 +163,12 @@ namespace DataTables
             try
             {
                 eg.Write((byte[])e, 0, ((Array)e).Length);
+                eg.Position = 0;
                 img = Image.FromStream(eg, true);
             }
             finally
             {
-                if (eg != null)
+                if (eg != null && img == null)
                     eg.Dispose();
             }
             return img;
