@@ -253,16 +253,19 @@ namespace LANMEREX
         private void btnGZ_JS_Click(object sender, EventArgs e)
         {
             // Inputs are entered in millimetres and divided by 1000 below, so the figures in the
-            // grid are in metres. double.Parse throws on empty or non-numeric text, and the load
-            // handler clears every box, so clicking before all boxes are filled raises an
-            // exception.
-            double treadDepth = double.Parse(MiddleInputBox.Text);
-            double riserHeight = double.Parse(TopInputBox.Text);
-            double stairWidth = double.Parse(ThirdInputBox.Text);
-            double slabThickness = double.Parse(ResultBox.Text);
+            // grid are in metres. The load handler clears every box, so nothing is calculated
+            // until every box holds a number.
+            double treadDepth, riserHeight, stairWidth, slabThickness;
+            int stepCount, secondValue;
             // The step count comes from the TitleBox text through TextSplit and must parse as an
-            // integer, or int.Parse throws.
-            int stepCount = int.Parse((string)methods.TextSplit(TitleBox.Text, ",", 1));
+            // integer.
+            if (!double.TryParse(MiddleInputBox.Text, out treadDepth) || !double.TryParse(TopInputBox.Text, out riserHeight)
+                || !double.TryParse(ThirdInputBox.Text, out stairWidth) || !double.TryParse(ResultBox.Text, out slabThickness)
+                || !int.TryParse((string)methods.TextSplit(TitleBox.Text, ",", 1), out stepCount)
+                || !int.TryParse(SecondInputBox.Text, out secondValue))
+            {
+                return;
+            }
             // This is the slant length of one step, the hypotenuse of tread and riser, in metres.
             // For example, a 300 tread and 150 riser give sqrt(112500) = 335.41, which becomes
             // 0.335.
@@ -275,11 +278,11 @@ namespace LANMEREX
             // The slant-to-riser ratio scales the slab thickness.
             string ratioText = string.Concat(new object[] { Math.Round(stepSlantLength / (riserHeight / 1000) * (slabThickness / 1000), 3), "", stairWidth / 1000, "" });
             string volumeText = string.Concat(new object[] { stairWidth / 1000, "", stepSlantLength * stepCount, "", slabThickness / 1000 });
-            string stepVolumeText = string.Concat(Math.Round(treadDepth / 1000 * riserHeight / 1000 * stairWidth / 1000, 3), "", stepCount);
+            string stepVolumeText = string.Concat(Math.Round(treadDepth / 1000 * riserHeight / 1000 / 2 * stairWidth / 1000, 3), "", stepCount);
 
             CadQuantityExporter exporter = new CadQuantityExporter();
             // SecondInputBox must also hold an integer.
-            exporter.DataToDataGridView(this.dgvJishu, false, FirstInputBox.Text, int.Parse(SecondInputBox.Text), string.Concat(new string[] { slabText, "", stepText, "", ratioText }), string.Concat(volumeText, "", stepVolumeText), "", "");
+            exporter.DataToDataGridView(this.dgvJishu, false, FirstInputBox.Text, secondValue, string.Concat(new string[] { slabText, "", stepText, "", ratioText }), string.Concat(volumeText, "", stepVolumeText), "", "");
         }
 
         private void TitleBox_Validating(object sender, System.ComponentModel.CancelEventArgs e)
