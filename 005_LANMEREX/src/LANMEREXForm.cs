@@ -500,7 +500,7 @@ namespace LANMEREX
             }
             else
             {
-                timer1.Interval = (dataGridView表格.TextToInt(GlobalSetup.dszdbc) - 1) * 60000;
+                timer1.Interval = dataGridView表格.TextToInt(GlobalSetup.dszdbc) * 60000;
             }
             object buffer = dataGridView表格.BinaryDeserialize(Publics.EssInfo.dqszPath + "LANMEREX.ess");
             if (buffer == null)
@@ -556,6 +556,7 @@ namespace LANMEREX
             if (result == DialogResult.Yes)
             {
                 buttonSave_Click(null, null);
+                e.Cancel = button它们.Enabled;
             }
         }
 
@@ -830,7 +831,7 @@ namespace LANMEREX
             }
             int len = c_setup.Caption.LastIndexOf(@"\");
             string names_1 = c_setup.Caption.Substring(len + 1);
-            string title_1 = names_1.Substring(0, names_1.Length - 4) + "工况计算书";
+            string title_1 = (names_1.Length >= 4 ? names_1.Substring(0, names_1.Length - 4) : names_1) + "工况计算书";
             string date_1 = "日期：" + DateTime.Now.ToString("yyyy-MM-dd");
             DataTables.ExcelHelp excel = new DataTables.ExcelHelp();
             string save_path_1 = Publics.EssInfo.userPath + @"工况计算书\";
