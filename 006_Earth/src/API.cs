@@ -26,9 +26,10 @@ namespace Earth
             // under a conflicting share mode.
             IntPtr vHandle = _lopen(filename, OF_READWRITE | OF_SHARE_DENY_NONE);
             // Any open failure, including a missing path, counts as occupied.
-            if (vHandle == HFILE_ERROR)
+            int vFile = unchecked((int)vHandle.ToInt64());
+            if (vFile == HFILE_ERROR.ToInt32())
                 return true;
-            CloseHandle(vHandle);
+            CloseHandle(new IntPtr(vFile));
             return false;
         }
     }
