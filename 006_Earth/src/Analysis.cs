@@ -114,10 +114,10 @@ namespace Earth
         [MethodImpl(MethodImplOptions.NoInlining)]
         private static Object ReadAlpha(LBuilder n)
         {
-            // A word runs until a space, a bracket or the end of the text.
+            // A word runs until a space, a line break, a bracket or the end of the text.
             var r = new StringBuilder(5);
             r.Append(n.ReadChar());
-            for (; n.GetChar() > '\0' && n.GetChar() != ' ' && n.GetChar() != '(' && n.GetChar() != ')'; )
+            for (; n.GetChar() > '\0' && n.GetChar() != ' ' && n.GetChar() != '\r' && n.GetChar() != '\n' && n.GetChar() != '(' && n.GetChar() != ')'; )
                 r.Append(n.ReadChar());
             var name = r.ToString();
             return name;
