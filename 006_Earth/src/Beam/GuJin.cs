@@ -24,9 +24,9 @@ namespace Earth.Beam
 		public GuJin(int jb, float zj, int jj1, int jj2, int zi)
 		{
 			eubSsbdK97gmqXthiQ.eUc9bjVI2hakELayvm.mxikRfZzCsitX();
-			// This constructor stores zi unshifted, while the ZI getter adds 2, so passing 5 here
-			// reads back as 7.
-			this.m_jb = (byte)(jb & 15 | (zi & 15) << 4);
+			// This constructor stores zi minus 2, clamped as the ZI setter does, so passing 5 here
+			// reads back as 5.
+			this.m_jb = (byte)(jb & 15 | System.Math.Min(System.Math.Max(zi - 2, 0), 15) << 4);
 			this.m_zj = (ZJ)zj;
 			this.m_jj = unchecked((uint)(jj1 & 65535 | (jj2 & 65535) << 16));
 		}
@@ -36,7 +36,7 @@ namespace Earth.Beam
 		{
 			eubSsbdK97gmqXthiQ.eUc9bjVI2hakELayvm.mxikRfZzCsitX();
 			int num = (int)jb;
-			this.m_jb = (byte)(num & 15 | (zi & 15) << 4);
+			this.m_jb = (byte)(num & 15 | System.Math.Min(System.Math.Max(zi - 2, 0), 15) << 4);
 			this.m_zj = zj;
 			this.m_jj = unchecked((uint)(jj1 & 65535 | (jj2 & 65535) << 16));
 		}
