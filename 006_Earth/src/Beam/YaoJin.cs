@@ -31,12 +31,12 @@ namespace Earth.Beam
 			n <<= 1;
 			var b = (ushort)Text.Val(t["jj"].Value);
 			
-			// Bit 14 is set when the jj group parsed to zero, and then the number is taken from
-			// the J group instead; ToString then prints it as a count rather than in parentheses.
-			n |= (ushort)(b == 0?1:0);
+			// Bit 14 is set when the jj group parsed to a non-zero spacing, which ToString prints in
+			// parentheses; otherwise the number is taken from the J group and printed as a count.
+			n |= (ushort)(b != 0?1:0);
 			if(b == 0) b = (ushort)Text.Val(t["J"].Value);
 			// Masking before the final shift keeps the number from spilling into the two flag
-			// bits, e.g. n set, jj 200 gives 0x8000 | 200.
+			// bits, e.g. n set, jj 200 gives 0xC000 | 200.
 			b &= (0x3fff);
 			n <<= 14;
 			n |= b;
