@@ -282,7 +282,10 @@ namespace Earth.IO
                 //m_bit==7的情况只在位于最后一个字节！！
                 //因为程序决定的。
                 m_buffer[m_position] = (byte)((vv & 0xFE) | (valoro >> 1));
-                // Past the end of the array the second bit is dropped silently.
+                // The next byte is made part of the stream first so the second bit is kept.
+                m_position++;
+                Ensure();
+                m_position--;
                 if (m_position < m_capacity - 1)
                 {
                     vv = m_buffer[m_position + 1];
@@ -329,6 +332,9 @@ namespace Earth.IO
 
                 m_buffer[m_position]
                      = (byte)(mask | (uint)((int)valoro >> m_bit));
+                m_position++;
+                Ensure();
+                m_position--;
                 if (m_position < m_capacity - 1)
                 {
                     // Keeps the trailing bits of the next byte that this value does not cover.
