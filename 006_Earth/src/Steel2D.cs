@@ -726,10 +726,12 @@ namespace Earth
                     {
                         RemoveJoin(i--);
                     }
-                    fst = p1; end = p2;
+                    else
+                    {
+                        fst = p1; end = p2;
+                        plast = index;
+                    }
                 }
-
-                plast = index;
             }
 
         }
