@@ -90,7 +90,7 @@ namespace Earth
         {
             if (v == null || v.Length == 0) return null;
             List<int> l = new List<int>(5);
-            for (; Regex.IsMatch(v, @"-\d+"); v = new Regex(@"-\d*\d*?").Replace(v, "", 1))
+            for (; Regex.IsMatch(v, @"-\d+"); v = new Regex(@"-\d+").Replace(v, "", 1))
             {
                 Match n = Regex.Match(v, @"-\d+");
                 l.Add((int)n.Value.Val());
