@@ -152,10 +152,10 @@ namespace Earth
                 var n = (Steel3D)old;
                 n.mPoints = newpts;
                 n.mNormal = mNormal;
-                // Each piece gets its own copy of both end hooks, so every piece carries the
-                // original left and right hooks.
-                if (mLHook != null) n.mLHook = mLHook.Clone();
-                if (mRHook != null) n.mRHook = mRHook.Clone();
+                // Only the first piece gets a copy of the left hook and only the last piece a copy
+                // of the right hook.
+                if (mLHook != null && st == 0) n.mLHook = mLHook.Clone();
+                if (mRHook != null && et == mPoints.Length - 1) n.mRHook = mRHook.Clone();
                 // Each piece takes the same size value as the original bar.
                 n.mJBZJ = mJBZJ;
                 return (T)old;
@@ -215,11 +215,13 @@ namespace Earth
         public override void Transform(Matrax3d m)
         {
             if (mPoints == null || mPoints.Length == 0) return;
+            var nt = m * (mPoints[0] + mNormal);
             for (int i = 0; i < mPoints.Length; i++)
             {
-                // Only the points are transformed; the normal is left as it was.
+                // The points are transformed, and the normal follows them below.
                 mPoints[i] = m * mPoints[i];
             }
+            mNormal = (nt - mPoints[0]).Normal();
         }
 
         [MethodImpl(MethodImplOptions.NoInlining)]
