@@ -193,14 +193,15 @@ namespace FilesList
             {
                 if (Directory.Exists(tag_Path))
                 {
-                    Directory.CreateDirectory(Path.GetFullPath(tag_Path + new_name));
+                    tag_Path = tag_Path + new_name;
+                    Directory.CreateDirectory(Path.GetFullPath(tag_Path));
                 }
                 else
                 {
                     Directory.CreateDirectory(Path.GetFullPath(tag_Path));
                 }
-                // Files and subfolders are copied into tag_Path itself, not into tag_Path plus
-                // new_name.
+                // Files and subfolders are copied into tag_Path, which includes new_name when the
+                // target folder already existed.
                 string[] t_l = Directory.GetFileSystemEntries(sour_Path);
                 for (int j = 0; j < t_l.Length; j++)
                 {
