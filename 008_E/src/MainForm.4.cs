@@ -26,7 +26,7 @@ namespace E筋模板
             // path.
             int first = IndexOfText(setup.Open_path, CryptoHelper.DecodeString(2606));
             int last = LastIndexOfText(setup.Open_path, CryptoHelper.DecodeString(2612));
-            string prefix = (string)SubstringRange(setup.Open_path, 0, first);
+            string prefix = (string)(first < 0 ? setup.Open_path : SubstringRange(setup.Open_path, 0, first));
             string middle = (string)SubstringFrom(setup.Open_path, first + 1);
             string excelName = (string)SubstringFrom(setup.Open_path, last + 1);
 
