@@ -19,6 +19,7 @@ namespace E筋模板
         private int CalculateColumnTotal(int i, int end)
         {
             int max = 0;
+            int last = i;
             float tongsl = 0f;
             float bxlong = 0f;
             // This scans the rows after i up to, but not including, end. A row whose first checked
@@ -43,6 +44,7 @@ namespace E筋模板
                     bxlong += template.TextToNum(string.Concat(template[CryptoHelper.DecodeString(3382), j].Value), 3);
                 }
                 max++;
+                last = j;
             }
             // Totals are written to row i only when the group has at least two counted rows. A
             // single row keeps its own values.
@@ -54,7 +56,7 @@ namespace E筋模板
             }
             // Returns the index of the group's last counted row, so the caller can resume after
             // it. For example, with i = 10 and three counted rows, it returns 13.
-            return i + max;
+            return last;
         }
 
         void OnImportClick(object sender, EventArgs e)
