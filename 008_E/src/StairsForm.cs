@@ -48,7 +48,7 @@ namespace E筋模板
         private void calculateButton_Click(object d, EventArgs e)
         {
             double 踏步高, 踏步宽, 宽, 高, 斜长;
-            int 踏步数量;
+            int 踏步数量, 数量;
             string 板detail;
             string 踏步detail;
             string 合计detail;
@@ -56,15 +56,16 @@ namespace E筋模板
             string 下踏步配筋;
             object[] strings;
 
-            // double.Parse and int.Parse throw FormatException on empty or non-numeric text, so
-            // every box must hold a plain number before the formulas are built.
-            踏步高 = double.Parse(riseBox.Text);
-            踏步宽 = double.Parse(runBox.Text);
-            宽 = double.Parse(widthBox.Text);
-            高 = double.Parse(heightBox.Text);
-            // The step count is whatever TextSplit returns for index 1 of the "|"-separated level
-            // text, so that part must be a bare integer.
-            踏步数量 = int.Parse(moban.TextSplit(levelBox.Text, "|", 1));
+            // Empty or non-numeric text in any box shows a message and stops before the formulas
+            // are built. The step count is whatever TextSplit returns for index 1 of the
+            // "|"-separated level text, so that part must be a bare integer.
+            if (!double.TryParse(riseBox.Text, out 踏步高) || !double.TryParse(runBox.Text, out 踏步宽)
+                || !double.TryParse(widthBox.Text, out 宽) || !double.TryParse(heightBox.Text, out 高)
+                || !int.TryParse(moban.TextSplit(levelBox.Text, "|", 1), out 踏步数量) || !int.TryParse(countBox.Text, out 数量))
+            {
+                MessageBox.Show("请输入数字", "提示", MessageBoxButtons.OK, MessageBoxIcon.Information);
+                return;
+            }
             // Slant length of one step in metres, rounded to 3 places. For example, rise 200 and
             // run 300 give sqrt(130000)/1000 = 0.361.
             斜长 = Math.Round(Math.Sqrt(踏步高 * 踏步高 + 踏步宽 * 踏步宽) / 1000, 3);
@@ -106,11 +107,11 @@ namespace E筋模板
             strings[4] = 高 / 1000;
             上踏步配筋 = string.Concat(strings);
 
-            下踏步配筋 = Math.Round(踏步高 / 1000 * 踏步宽 / 1000 * 宽 / 1000, 3) + "*" + 踏步数量;
+            下踏步配筋 = Math.Round(踏步高 / 1000 * 踏步宽 / 1000 / 2 * 宽 / 1000, 3) + "*" + 踏步数量;
 
             // The quantity expressions are written as text joined by "*" and "C" and added as one
             // new grid row.
-            moban.DataToDataGridView(false, projectBox.Text, int.Parse(countBox.Text),
+            moban.DataToDataGridView(false, projectBox.Text, 数量,
                 板detail + "" + 踏步detail + "" + 合计detail,
                 上踏步配筋 + "\r\n下:" + 下踏步配筋, "");
         }
