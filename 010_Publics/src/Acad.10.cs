@@ -11,7 +11,7 @@ namespace Publics
         /// <summary>
         /// Fills five result slots: slots 0 to 4 come from the first selection, in pick order, and
         /// slots 3 and 4 are then overwritten by the two totals below. A first selection of six or
-        /// more objects runs past the array.
+        /// more objects has its extra picks ignored.
         /// </summary>
         public string[] shiquchengtaishuju()
         {
@@ -19,7 +19,7 @@ namespace Publics
             PlayFile(StringTable.StringLookup.pIFxCpRCA9(16248));
             SelectionSet Select = (SelectionSet)InvokeSelectionMethod(StringTable.StringLookup.pIFxCpRCA9(16266), "");
             int Length = GetSelectionCount(Select);
-            for (int i = 0; i < Length; i++)
+            for (int i = 0; i < MinValue(Length, 5); i++)
             {
                 string str = "";
                 // Objects whose type matches the looked-up name carry ';'-separated text, and only
