@@ -84,14 +84,13 @@ namespace Publics
                {
                    // With two lines more than 300 apart, add one position 100 inside each end,
                    // e.g. [0, 1000] becomes [0, 100, 900, 1000]. If the gap is 300 or less, the
-                   // else branch reads index 2, which throws, and the catch returns the partial
-                   // list.
+                   // two positions are kept as they are.
                    if (ZZB.Count == 2 && ZZB[1] - ZZB[0] > 300)
                    {
                        ZZB.Insert(1, ZZB[1] - 100);
                        ZZB.Insert(1, ZZB[0] + 100);
                    }
-                   else
+                   else if (ZZB.Count == 3)
                    {
                        // Three values here. Pad the wider of the two gaps with a position 100 in
                        // from its outer line, so e.g. [0, 500, 600] becomes [0, 100, 500, 600].
@@ -127,7 +126,7 @@ namespace Publics
                        KNB.Insert(1, KNB[1] - 100);
                        KNB.Insert(1, KNB[0] + 100);
                    }
-                   else
+                   else if (KNB.Count == 3)
                    {
                        if (KNB[1] - KNB[0] > KNB[2] - KNB[1])
                        {
@@ -272,7 +271,7 @@ namespace Publics
                    }
                }
                // Same padding as in shuangxiangbanzhizuoxian. The two-position case with a gap of
-               // 300 or less throws here too.
+               // 300 or less is kept as is here too.
                if (ZBXZY.Count < 4 && ZBXZY.Count > 1)
                {
                    if (ZBXZY.Count == 2 && ZBXZY[1] - ZBXZY[0] > 300)
@@ -280,7 +279,7 @@ namespace Publics
                        ZBXZY.Insert(1, ZBXZY[1] - 100);
                        ZBXZY.Insert(1, ZBXZY[0] + 100);
                    }
-                   else
+                   else if (ZBXZY.Count == 3)
                    {
                        if (ZBXZY[1] - ZBXZY[0] > ZBXZY[2] - ZBXZY[1])
                        {
@@ -314,7 +313,7 @@ namespace Publics
                        ZBXZZ.Insert(1, ZBXZZ[1] - 100);
                        ZBXZZ.Insert(1, ZBXZZ[0] + 100);
                    }
-                   else
+                   else if (ZBXZZ.Count == 3)
                    {
                        if (ZBXZZ[1] - ZBXZZ[0] > ZBXZZ[2] - ZBXZZ[1])
                        {
