@@ -56,8 +56,8 @@ namespace Publics
                                 // The direction value selects the offset axis: with 0 the point
                                 // moves 150 plus the entity height along Y; with 1 it moves back
                                 // along X.
-                                points[0] = coordinates[0] - (GetEntityHeight(currentEntity) + 150d) * direction;
-                                points[1] = coordinates[1] + (GetEntityHeight(currentEntity) + 150d) * (1 - direction);
+                                points[0] = coordinates[0] - (GetEntityHeight((Entity)item) + 150d) * direction;
+                                points[1] = coordinates[1] + (GetEntityHeight((Entity)item) + 150d) * (1 - direction);
                             }
                         }
                         else
@@ -65,8 +65,8 @@ namespace Publics
                             secondSize = ceiling(coordinates[2], 5);
                             if (mode == 10)
                             {
-                                points[2] = coordinates[0] - (GetEntityHeight(currentEntity) + 150d) * direction;
-                                points[3] = coordinates[1] + (GetEntityHeight(currentEntity) + 150d) * (1 - direction);
+                                points[2] = coordinates[0] - (GetEntityHeight((Entity)item) + 150d) * direction;
+                                points[3] = coordinates[1] + (GetEntityHeight((Entity)item) + 150d) * (1 - direction);
                             }
                         }
 
