@@ -33,7 +33,7 @@ namespace Publics
             // division, so height 5.8 gives 5 / 2 = 2. This one size is used as the overlap box
             // for every text.
             int cx = (int)GetEntityHeight(currentEntity) / 2;//长宽值
-            SetViewSort(GetDefaultView(文字数据列表), "");
+            SetViewSort(GetDefaultView(文字数据列表), "Handle");
             DataTable newdt = (DataTable)ConvertViewToTable(GetDefaultView(文字数据列表));
             // Walks backwards and compares each row only with the row just before it, so a repeat
             // counts only when the two equal texts sit next to each other in the view order. Row 0
