@@ -36,6 +36,7 @@ namespace Publics
                 {
                     key = t.Rows[i][0].ToString();
                     t.Rows[i][6] = 10000;
+                    t.Rows[i][7] = 1;
                     count = 1;
                 }
                 else
