@@ -69,14 +69,13 @@ namespace Publics
                     ToCAD.Entity _entity;
                     _entity = new ToCAD.Entity(arrZ[i]);
                     double height = GetEntityHeight(_entity);
-                    // Rotation is truncated to an int, so partners only need to agree after
-                    // truncation, not exactly.
-                    int angle = (int)GetRotation(_entity);
+                    // Rotation is kept as a double, so partners must agree exactly.
+                    double angle = GetRotation(_entity);
                     double[] point = (double[])GetInsertionPoint(_entity);
                     for (int j = 0; j < arrY.Count; j++)
                     {
                         ToCAD.Entity other = (ToCAD.Entity)arrY[j];
-                        int otherAngle = (int)GetRotation(other);
+                        double otherAngle = GetRotation(other);
                         if (otherAngle != angle)
                         {
                             continue;
@@ -89,18 +88,18 @@ namespace Publics
                             {
                                 // Coordinates and sizes are cut to whole drawing units. For
                                 // example, with height 2.5 and point (10.7, 4.2) this gives X=8,
-                                // Y=4, Width=6, Height=4; note (int)height*3 truncates before
-                                // multiplying.
+                                // Y=4, Width=7, Height=5; the height is multiplied before
+                                // truncating.
                                 rect.X = (int)(point[0] - height * 1d);
                                 rect.Y = (int)point[1];
-                                rect.Width = (int)height * 3;
-                                rect.Height = (int)height * 2;
+                                rect.Width = (int)(height * 3d);
+                                rect.Height = (int)(height * 2d);
                             }
                             else if (AreStringsEqual2(juxing, StringTable.StringLookup.pIFxCpRCA9(15604)))
                             {
                                 rect.X = (int)point[0];
                                 rect.Y = (int)(point[1] - height / 2d);
-                                rect.Width = (int)height * 2;
+                                rect.Width = (int)(height * 2d);
                                 rect.Height = (int)height;
                             }
                             else if (AreStringsEqual2(juxing, StringTable.StringLookup.pIFxCpRCA9(15620)))
@@ -117,8 +116,8 @@ namespace Publics
                             {
                                 rect.X = (int)(point[0] - height * 2d);
                                 rect.Y = (int)(point[1] - height * 1d);
-                                rect.Width = (int)height * 2;
-                                rect.Height = (int)height * 3;
+                                rect.Width = (int)(height * 2d);
+                                rect.Height = (int)(height * 3d);
                             }
                             else if (AreStringsEqual2(juxing, StringTable.StringLookup.pIFxCpRCA9(15652)))
                             {
