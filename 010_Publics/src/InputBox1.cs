@@ -99,6 +99,7 @@ namespace Publics
 
         private void OkClick(object e, EventArgs i)
         {
+            this.DialogResult = DialogResult.OK;
             this.Close();
         }
 
@@ -132,7 +133,10 @@ namespace Publics
             inputBox.StartPosition = FormStartPosition.Manual;
             inputBox.Left = Left;
             inputBox.Top = Top;
-            inputBox.ShowDialog();
+            if (inputBox.ShowDialog() != DialogResult.OK)
+            {
+                return string.Empty;
+            }
             // The text is read after ShowDialog returns. This works because a modal form is hidden
             // on Close, not disposed, so the controls still hold their values. Cancel and Escape
             // both yield an empty string, which a caller cannot tell apart from an accepted empty
@@ -156,7 +160,10 @@ namespace Publics
             {
                 inputBox.txtInput.Text = DefaultResponse;
             }
-            inputBox.ShowDialog();
+            if (inputBox.ShowDialog() != DialogResult.OK)
+            {
+                return string.Empty;
+            }
             return inputBox.txtInput.Text;
         }
 
