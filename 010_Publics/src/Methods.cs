@@ -156,7 +156,7 @@ namespace Publics
                 newversionarr[Ecs] = newversionarr[Ecs].PadLeft(2, '0');
                 Eversionarr[Ecs] = Eversionarr[Ecs].PadLeft(2, '0');
             }
-            bool xg1 = Convert.ToInt32(string.Join("", newversionarr)) < Convert.ToInt32(string.Join("", Eversionarr));
+            bool xg1 = Convert.ToInt64(string.Join("", newversionarr)) < Convert.ToInt64(string.Join("", Eversionarr));
             if (!xg1)
             {
                 xg = "";
