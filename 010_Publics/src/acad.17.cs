@@ -15,7 +15,7 @@ namespace Publics
             if (boo)
             {
                 // All three start null so a cancelled pick is detected below; if the first or
-                // second pick fails, wz or wz2 stays null and the else branch dereferences it.
+                // second pick fails, wz or wz2 stays null and both sides stay zero.
                 double[] wz = null, wz2 = null, wz3 = null;
                 try
                 {
@@ -40,7 +40,7 @@ namespace Publics
                     dy = ceiling(AbsoluteValue(wz3[1] - wz2[1]) * dybl, 5);
                     by = MaxValue(dx, dy);
                 }
-                else
+                else if (wz != null && wz2 != null)
                 {
                     // With only two points the X and Y spans of the diagonal are taken as the two
                     // sides.
