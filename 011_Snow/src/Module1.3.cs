@@ -137,6 +137,10 @@ internal partial class Module1
 		// freed on its own.
 		GCHandle handle = (GCHandle)new IntPtr(*(int*)_Right);
 		IntPtr ptr = (IntPtr)GCHandle.Alloc(handle.Target);
+		if (*(int*)_This != 0)
+		{
+			((GCHandle)new IntPtr(*(int*)_This)).Free();
+		}
 		*(int*)_This = (int)ptr;
 		return _This;
 	}
@@ -196,6 +200,10 @@ internal partial class Module1
 	{
 		GCHandle handle = (GCHandle)new IntPtr(*(int*)_Right);
 		IntPtr ptr = (IntPtr)GCHandle.Alloc(handle.Target);
+		if (*(int*)_This != 0)
+		{
+			((GCHandle)new IntPtr(*(int*)_This)).Free();
+		}
 		*(int*)_This = (int)ptr;
 		return _This;
 	}
