@@ -356,12 +356,12 @@ namespace Snow
 
             double w;
             PointF bp = ToScreenPoint(pt);
-            // The radius uses only the smaller page scale. Scaling in worldMatrax affects the
-            // centre but not the radius.
+            // The radius uses the smaller page scale and the average scale of worldMatrax, so a
+            // non-uniform scale still does not give an ellipse.
             if (ScaleX < ScaleY) w = ScaleX;
             else w = ScaleY;
 
-            r *= w;
+            r *= w * worldMatrax.Zoom();
 
             Graphics.DrawArc(new Pen(mColor, 1), (float)(bp.X - r), (float)(bp.Y - r), (float)(r * 2.0), (float)(r * 2.0), 0.0f, 360.0f);
         }
@@ -375,15 +375,18 @@ namespace Snow
             if (ScaleX < ScaleY) w = ScaleX;
             else w = ScaleY;
 
-            r *= w;
+            r *= w * worldMatrax.Zoom();
             RectangleF rect = new RectangleF((float)(bp.X - r), (float)(bp.Y - r), (float)(r * 2.0), (float)(r * 2.0));
             Graphics.FillEllipse(new SolidBrush(mColor), rect);
         }
         /// <summary>
-        /// Unlike the other draw methods, this one does not check isPrinting.
+        /// Like the other draw methods, this one checks isPrinting first.
         /// </summary>
         public override void DrawArc(Point3d circle, double r, double startangle, double endangle)
         {
+            if (isPrinting == false)
+                return;
+
             PointF[] ps = null;
             
             // 要画的角度
@@ -468,7 +471,7 @@ namespace Snow
             if (ScaleX < ScaleY) w = ScaleX;
             else w = ScaleY;
 
-            wide = w;
+            wide *= w;
             if (wide < 1.0)
                 wide = 1.0;
 
