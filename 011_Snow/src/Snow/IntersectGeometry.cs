@@ -295,9 +295,9 @@ namespace Snow
         {
             Point2d tmp = this.TransformPoint(pt);
 
-            // A full circle is a 0 to 2π arc. The radius is not scaled by the transform, so only
-            // translation and rotation keep the circle correct.
-            this.AddPoint(new Arc2d(tmp,0,2*Math.PI,r));
+            // A full circle is a 0 to 2π arc. The radius is scaled by the transform's average
+            // scale, so a non-uniform scale still does not give an ellipse.
+            this.AddPoint(new Arc2d(tmp,0,2*Math.PI,r * worldMatrax.Zoom()));
         }
 
         public override void FillCircle(Point3d pt, double r)
@@ -308,9 +308,9 @@ namespace Snow
         public override void DrawArc(Point3d circle, double r, double startangle, double endangle)
         {
             Point2d tmp = this.TransformPoint(circle);
-            // Start and end angles and the radius are passed through without the transform. Only
-            // the centre moves.
-            this.AddPoint(new Arc2d(tmp, startangle, endangle, r));
+            // Start and end angles are turned by the transform's rotation, and the radius is scaled
+            // like the circle's.
+            this.AddPoint(new Arc2d(tmp, worldMatrax.TAngle(startangle), worldMatrax.TAngle(endangle), r * worldMatrax.Zoom()));
         }
 
         public override void DrawArc(Point2d sp, Point2d ep, double tu, double wide)
