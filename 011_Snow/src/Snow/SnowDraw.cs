@@ -177,7 +177,6 @@ namespace Snow
             }
             if (EntityS.Count > 0)
             {
-                Module1.wglCreateContext(contextDC);
                 Module1.wglMakeCurrent(contextDC, hrenderRC);
                 ShowEntityS.Clear();
             }
@@ -389,7 +388,6 @@ namespace Snow
         unsafe public void PushRecord()
         {
             RevokeList re = null;
-            Module1.wglCreateContext(contextDC);
             Module1.wglMakeCurrent(contextDC, hrenderRC);
             re = null;
             if (CurrentRevoke != null && CurrentRevoke.Count > 0)
@@ -423,7 +421,6 @@ namespace Snow
         unsafe public void PopRecord()
         {
             RevokeList re = null;
-            Module1.wglCreateContext(contextDC);
             Module1.wglMakeCurrent(contextDC, hrenderRC);
             re = null;
             if (CurrentRevoke != null && CurrentRevoke.Count > 0)
@@ -661,7 +658,6 @@ namespace Snow
         {
             if (DrawID == 0)
                 return;
-            Module1.wglCreateContext(contextDC);
             Module1.wglMakeCurrent(contextDC, hrenderRC);
             Module1.glDeleteLists(DrawID, 1);
             DrawID = 0;
@@ -1672,7 +1668,6 @@ namespace Snow
         {
             if (DrawID != 0)
             {
-                Module1.wglCreateContext(contextDC);
                 Module1.wglMakeCurrent(contextDC, hrenderRC);
                 Module1.glDeleteLists(DrawID, 1);
                 DrawID = 0;
