@@ -209,7 +209,7 @@ namespace Snow
             double a = Length() * v.Length();
             // Acos returns a value in [0, PI], so the sign of rotation is lost. Example: (1,0,0)
             // against (0,-1,0) gives PI/2.
-            return Math.Acos((X * v.X + Y * v.Y + Z * v.Z) / a);
+            return Math.Acos(Math.Max(-1.0, Math.Min(1.0, (X * v.X + Y * v.Y + Z * v.Z) / a)));
         }
 
         /// <summary>
