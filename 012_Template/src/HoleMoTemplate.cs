@@ -138,14 +138,15 @@ namespace Template
         public override bool ReceiveInput(string txt, object data)
         {
             string key = (string)((object[])data)[0];
+            int v;
             switch (key)
             {
                 case "BG":
-                    // int.Parse throws on non-numeric text, and that exception is not caught here.
-                    this.BiaoGao = int.Parse(txt);
+                    // Non-numeric text keeps the previous value.
+                    if (int.TryParse(txt, out v)) this.BiaoGao = v;
                     break;
                 case "GD":
-                    this.Height = int.Parse(txt); 
+                    if (int.TryParse(txt, out v)) this.Height = v;
                     break;
             }
             return true;
@@ -247,8 +248,14 @@ namespace Template
 
         public override void Transform(Matrax3d m)
         {
-            this.InPt = this.InPt.Transform(m);
+            List<Point2d> pts = this.getPoints().Select(F => F.Transform(m)).ToList();
             this.mpt = this.mpt.Transform(m);
+            Vector2d v = pts[1] - pts[0];
+            this.W = v.Length();
+            this.H = (pts[3] - pts[0]).Length();
+            if (v.Rotate90() * (pts[3] - pts[0]) < 0) { this.InPt = pts[1]; v = pts[0] - pts[1]; }
+            else this.InPt = pts[0];
+            this.Angle = v.Angle();
         }
 
         #region 三维数据内容
@@ -426,9 +433,9 @@ namespace Template
             SegmentLine2d SL1 = new SegmentLine2d(this.Sp, this.Ep);
             if (!ECommon.IsInSL(SL1, p1, 5)) return false;
             d3 = nn90 * (sp - Line.Ep);
-            // The line's end is shifted by the same dd as the start, so p1 and p2 both fall on
+            // The line's end is shifted by its own offset d3, so p1 and p2 both fall on
             // this edge's own line.
-            Point2d p2 = Line.Ep + nn90 * dd;
+            Point2d p2 = Line.Ep + nn90 * d3;
             if (!ECommon.IsInSL(SL1, p2, 5)) return false;
 
             // Tag holds (signed offset, foot of line start, foot of line end). calcHole reads it,
