@@ -916,6 +916,9 @@ namespace Template
                             // index.
                             i--;
                             down = null;
+                            if (i + 1 != Data.Count - 1)
+                                continue;
+                            up = Data[i + 1];
                         }
                     }
                     else if ((up.Item2 == 3 || up.Item2 == 4) && (down.Item2 == 1 || down.Item2 == 2))
@@ -1207,7 +1210,7 @@ namespace Template
                         Line2[0].SP = p1 - Line2[0].N * dataV;
                     }
                 }
-                else if (pts2 != null && pts2.Length > 1)
+                if (pts2 != null && pts2.Length > 1)
                 {
                     var p2 = Math.Abs((pts2[0] - Line2[1].EP) * Line2[1].N) > Math.Abs((pts2[1] - Line2[1].EP) * Line2[1].N) ? pts2[1] : pts2[0];
                     var __l1 = Line2[1].GetPtLen(p2, true);
@@ -1309,8 +1312,8 @@ namespace Template
                     }
                 }
                 // The second edge is trimmed even when the first one was. A single tangent hit
-                // here also reaches pts[1].
-                if (pts2 != null)
+                // here is not used.
+                if (pts2 != null && pts2.Length > 1)
                 {
                     var p2 = Math.Abs((pts2[0] - Line2[1].SP) * Line2[1].N) > Math.Abs((pts2[1] - Line2[1].SP) * Line2[1].N) ? pts2[1] : pts2[0];
                     var __l1 = Line2[1].GetPtLen(p2, false);
