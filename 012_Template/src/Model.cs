@@ -58,10 +58,10 @@ namespace Template
             double len2 = N * ( v2);
             double Length = N * (Ep - Sp);
             // The projection of pl is clipped to this line's span [0, Length]. An empty clipped
-            // range means the two lines do not overlap along their direction. The clipping assumes
-            // pl runs the same way as this line.
-            double v1z = Math.Max(0, len1);
-            double v2z = Math.Min(len2, Length);
+            // range means the two lines do not overlap along their direction. The projection is
+            // sorted first, so pl may run either way.
+            double v1z = Math.Max(0, Math.Min(len1, len2));
+            double v2z = Math.Min(Math.Max(len1, len2), Length);
             if (v1z > v2z) return false;
 
             // This is the signed perpendicular offset of pl's start point. Lines closer than 50
@@ -353,7 +353,7 @@ namespace Template
                     if (lbs[x].IsDel(lbs[j]))
                     {
                         lbs.RemoveAt(j--);
-                        if (j > x)
+                        if (j + 1 < x)
                         {
                             x--;
                         }
@@ -438,7 +438,7 @@ namespace Template
                         // The rebuilt YunSuan keeps the original Use and sign.
                         eb.YS = new YunSuan(eb.N * (eb.Ep - eb.Sp), Math.Abs(eb.EY - eb.SY), eb.YS.Use, eb.YS.fh);
                     }
-                    else if (d1 < -1 && d2 < sizez && d2 > 1)
+                    else if (size1 < -1 && d2 < sizez && d2 > 1)
                     {
                         //分开
                         eb.Sp = p1;
@@ -661,7 +661,6 @@ namespace Template
             if (h > ys.h + 5) return -1;
             if (h < ys.h - 5) return -1;
 
-            if (w > ys.w + 5) return -1;
             // The larger width absorbs the smaller: 3000 against 1200 leaves 1800 on this item and
             // returns 0.
             if (Math.Abs(w) >= Math.Abs(ys.w))
