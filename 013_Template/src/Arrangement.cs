@@ -12,6 +12,7 @@ namespace Template
         public static void Arrangement_Fun(object obj)
         {
             Editor draw = (Editor)obj;
+            maxZhuLen = -1;
             Arrangement arr = new Arrangement();
             arr.draw = draw;
             draw.ForEach(F => arr.Add(F));
@@ -168,6 +169,7 @@ namespace Template
                 }
             }
             SPs = sbeam.GetEnd();
+            if (SPs == null) return 0;
             ILine sr = new ILine(SPs[1], SPs[0]);
             Point2d[] er = ebeam.GetEnd();
             if (er != null)
