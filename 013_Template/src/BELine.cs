@@ -179,7 +179,7 @@ namespace Template
                         _pts.RemoveAt(0);
                         i--;
                     }
-                    else if (!_pts[_pts.Count - 1].PP)
+                    else if (i == _pts.Count - 2 && !_pts[_pts.Count - 1].PP)
                     {
                         _pts.RemoveAt(_pts.Count - 1);
                         i--;
