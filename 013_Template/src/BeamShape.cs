@@ -212,10 +212,10 @@ namespace Template
                 TiJi = f.TiJi;
                 BeiZhu = f.BeiZhu;
                 double i = BiaoGao;
-                // If parsing fails, TryParse sets i to 0, so invalid elevation text resets BiaoGao
-                // to 0 rather than keeping the old value.
-                double.TryParse(f.BiaoGao, out i);
-                BiaoGao = i;
+                // BiaoGao is assigned only when parsing succeeds, so invalid elevation text keeps
+                // the old value.
+                if (double.TryParse(f.BiaoGao, out i))
+                    BiaoGao = i;
             }
             f.Dispose();
             return true;
@@ -341,7 +341,7 @@ namespace Template
                             var p = li1.IntersectPoint(li2);
                             // Central angle between the endpoints. The bulge stored in C is
                             // tan(angle/4). For example, a semicircle of π gives tan(π/4) = 1.
-                            var sh = Math.Acos((ep - p).Normal() * (sp - p).Normal());
+                            var sh = Math.Acos(Math.Max(-1.0, Math.Min(1.0, (ep - p).Normal() * (sp - p).Normal())));
                             sh /= 4;
                             m_points[d.B].C = Math.Tan(sh);
                             // Sign of the cross product picks the bulge direction, depending on
@@ -1155,8 +1155,8 @@ namespace Template
                 if (!(DATS[i] is PDT)) continue;
                 PDT lm = (PDT)DATS[i];
                 if (!b.Intersect(lm.PLs.Bound)) continue;
-                // The slab bottom is measured from this beam's elevation, not the slab's own.
-                double minSy = Math.Min(Sy, Ban.BiaoGao), maxEy = Math.Max(Ey, -Ban.HouDu + BiaoGao);
+                // The slab bottom is measured from the slab's own elevation.
+                double minSy = Math.Min(Sy, Ban.BiaoGao), maxEy = Math.Max(Ey, -Ban.HouDu + Ban.BiaoGao);
                 // 高度不够
                 if (maxEy > minSy) continue;
                 if (pllist == null) pllist = new PolygonList();
@@ -1186,7 +1186,7 @@ namespace Template
                         double Ey = BiaoGao + this[f].BiaoGao - this[f].H;
                         var lm = (PDT)DATS[f];
 
-                        double minSy = Math.Min(Sy, Ban.BiaoGao), maxEy = Math.Max(Ey, -Ban.HouDu + BiaoGao);
+                        double minSy = Math.Min(Sy, Ban.BiaoGao), maxEy = Math.Max(Ey, -Ban.HouDu + Ban.BiaoGao);
 
                         Area1 = new PolygonList();
                         Area1.AddRange(Ban.AreaList.ToList());
@@ -1442,8 +1442,10 @@ namespace Template
                         // The arc is split in two and each half gets its own bulge from its chord
                         // and sagitta.
                         arc.SetEndPoint(ip.Point); dArc.SetStartPoint(ip.Point);
-                        this[PointCount - 2].C = GetTuDu(arc);
-                        ent[0].C = GetTuDu(dArc);
+                        // A negative bulge's arc runs from the end point back, so its halves swap.
+                        if (this[PointCount - 2].C < 0) { Arc2d a = arc; arc = dArc; dArc = a; }
+                        this[PointCount - 2].C = Math.Sign(this[PointCount - 2].C) * GetTuDu(arc);
+                        ent[0].C = Math.Sign(ent[0].C) * GetTuDu(dArc);
                     }
                     CreatedEvent();
                     ent.CreatedEvent();
@@ -1612,11 +1614,12 @@ namespace Template
         }
         void end_BreakTiao(BeamShape Liang)
         {
-            PDT pdt = (PDT)DATS[PointCount - 2];
+            PDT pdt = DATS[DATS.Length - 1] as PDT;
+            if (pdt == null) return;
             Bound2d pdtbox = pdt.PLs.Bound;
             pdtbox.X2 += 5; pdtbox.Y2 += 5; pdtbox.X1 -= 5; pdtbox.Y1 -= 5;
             List<Linear2d> ls = new List<Linear2d>();
-            pdt.Ls[0].GetLines(ls);
+            pdt.Ls[pdt.Ls.Length - 1].GetLines(ls);
             if (ls.Count != 2) return;
             if (ls[0] is Arc2d) return;
             SegmentLine2d l1 = (SegmentLine2d)ls[0];
@@ -1914,6 +1917,10 @@ namespace Template
                     e.Remove(eMB);
                 }
                 else eMB.CreatedEvent();
+                e.EndRecord();
+                e.Created(null);
+                e.Draw();
+                e.Commit();
             }
         }
         /// <summary>
@@ -1990,7 +1997,7 @@ namespace Template
 
                 var pt1 = new List<Linear2d>();
                 var pt2 = new List<Linear2d>();
-                ((PDT)DATS[PointCount - 2]).Ls[0].GetLines(pt1);
+                ((PDT)DATS[DATS.Length - 1]).Ls.Last().GetLines(pt1);
                 ((PDT)eBeam.DATS[0]).Ls[0].GetLines(pt2);
                 var l1 = (SegmentLine2d)pt1[0];
                 var l2 = (SegmentLine2d)pt1[1];
@@ -2073,29 +2080,27 @@ namespace Template
                 // Any DATS index past the point count is removed as well.
                 if (i >= PointCount)
                 {
-                    RemoveAt(i);
-                    DelDATS.Add(i);
+                    DelDATS.Add(lm.Ls[0].ID);
                 }
                 else if (lp == null)
                 {
-                    RemoveAt(i);
-                    DelDATS.Add(i);
+                    DelDATS.Add(lm.Ls[0].ID);
                 }
                 else if (lp.Area() < 51 + this[i].W)
                 {
-                    RemoveAt(i);
-                    DelDATS.Add(i);
+                    DelDATS.Add(lm.Ls[0].ID);
                 }
             }
-            if (DelDATS.Count > 0)
-            {
-                CreatedEvent();
-            }
+            bool changed = DelDATS.Count > 0;
             while (DelDATS.Count > 0)
             {
-                // Removes one point per queued deletion from the tail.
-                RemoveAt(DelDATS.Count - 1);
+                // Removes the queued points from the highest index down.
+                RemoveAt(DelDATS[DelDATS.Count - 1]);
                 DelDATS.RemoveAt(DelDATS.Count - 1);
+            }
+            if (changed)
+            {
+                CreatedEvent();
             }
         }
 
@@ -2336,8 +2341,7 @@ namespace Template
             }
             public IPoint Copy()
             {
-                // PT is shared with the source, so changing one copy's position can move the
-                // other.
+                // PT is a struct, so the copy's position is independent of the source.
                 return new IPoint(PT.X, PT.Y) { PT = this.PT, W = this.W, H = this.H, A = this.A,BiaoGao = this.BiaoGao };
             }
         }
