@@ -547,6 +547,7 @@ namespace Template
                     NL.Separate();
                     Lines[i] = new NLine(NL.SP, pos);
                     Lines.Add(new NLine(pos, NL.EP));
+                    nl.SetDit();
                 }
             }
             // Lines lying on the new one are merged. All their endpoints are de-duplicated, sorted
@@ -993,10 +994,10 @@ namespace Template
             // runs once more along that line's direction. isXh false stops a second retry.
             if (isXh)//很多时候首线并不是我们想要的线
             {
-                NLine NrMax = (from F in NLpan orderby F.Len descending select F).ToList()[0];
+                NLine NrMax = (from F in NLpan orderby F.Len descending select F).FirstOrDefault();
                 var nls = (from F in NLpan where F.Len > NrMax.Len select F).ToList();
                 if (nls.Count > 0) NrMax = nls[0];
-                if (!(NrMax.N * Vec > 0.998))
+                if (NrMax != null && !(NrMax.N * Vec > 0.998))
                     return getMust(P, NrMax.N, Pts, edit, isXh: false);
             }
             List<NLine> mustNL = new List<NLine>();
