@@ -70,9 +70,8 @@ namespace Template
         {
             get
             {
-                Vector3d StartVe = (new Vector3d(1, 0, 0)).Rotate(new Vector3d(0, 0, 1), StartAngle);
-                Vector3d EndVe = (new Vector3d(1, 0, 0)).Rotate(new Vector3d(0, 0, 1), EndAngle);
-                return StartVe.Angle(EndVe);
+                double a = (EndAngle - StartAngle) % (Math.PI * 2);
+                return a < 0 ? a + Math.PI * 2 : a;
             }
         }
 
@@ -598,7 +597,7 @@ namespace Template
                 if (i == Num - 2)
                     line.Point = iLine.EP;
                 else
-                    line.Point = iLine.SP + iLine.N * (100 * i);
+                    line.Point = iLine.SP + iLine.N * (100 * (i + 1));
 
             }
 
@@ -633,9 +632,9 @@ namespace Template
             if (tempJM == null)
                 return null;
 
-            // For a negative PxJL, any value from -2×TH up to -0.5×TH counts as too far, as does
-            // anything below -0.5×TH.
-            if (-tempJM.TH * 2 <= tempJM.PxJL || tempJM.PxJL <= -tempJM.TH * 0.5)
+            // A label from 2 up to 0.5 text heights on the negative side, or on the positive side,
+            // is removed from JMS; any other label is checked against the text.
+            if (-tempJM.TH * 2 <= tempJM.PxJL && tempJM.PxJL <= -tempJM.TH * 0.5)
             {//距离考虑
                 JMS.Remove(tempJM);
             }
