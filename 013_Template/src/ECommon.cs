@@ -96,9 +96,9 @@ namespace Template
             if (PT.X > v || PT.X < v1) return false;
             v = Math.Max(l.StartPoint.Y, l.EndPoint.Y) + wc;
             v1 = Math.Min(l.StartPoint.Y, l.EndPoint.Y) - wc;
-            // The lower Y bound is strict while the X bounds are inclusive, so a point exactly on
-            // the lower Y edge counts as outside.
-            return PT.Y <= v && PT.Y > v1;
+            // The Y bounds are inclusive like the X bounds, so a point exactly on either Y edge
+            // counts as inside.
+            return PT.Y <= v && PT.Y >= v1;
         }
 
         public static bool IsSame(this SegmentLine2d L, SegmentLine2d L1, double wc = 0d)
