@@ -273,9 +273,9 @@ namespace Template
                     string fileName = Path.GetFileName(zipEntry.Name);
                     if (dir != " ")
                     {
-                        if (!Directory.Exists(fileDir + "\\" + dir))
+                        rootDir = fileDir + "\\" + dir;
+                        if (!Directory.Exists(rootDir))
                         {
-                            rootDir = fileDir + "\\" + dir;
                             Directory.CreateDirectory(rootDir);
                         }
                     }
