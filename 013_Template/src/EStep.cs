@@ -117,15 +117,15 @@ namespace Template
         {
             string _path = Application.StartupPath + "\\文件备份\\";
             if (!Directory.Exists(_path)) return;
-            // The first yyyy-MM-dd found anywhere in the full path decides the age, so a date
-            // inside the startup folder path would be matched before the one in the file name.
+            // The last yyyy-MM-dd in the file name decides the age; the folder path is not
+            // searched.
             string Pattern = @"\d{4}-\d{2}-\d{2}";
             string[] files = Directory.GetFiles(_path);
             foreach (var fname in files)
             {
-                if (fname != "" && Regex.IsMatch(fname, Pattern))
+                if (fname != "" && Regex.IsMatch(Path.GetFileName(fname), Pattern))
                 {
-                    var temp = Regex.Match(fname, Pattern);
+                    var temp = Regex.Match(Path.GetFileName(fname), Pattern, RegexOptions.RightToLeft);
                     // Throws on a digit run that matches the pattern but is not a real date, such
                     // as 2016-13-40, which stops the sweep.
                     DateTime strdate1 = DateTime.Parse(temp.Value);
