@@ -637,7 +637,7 @@ namespace Template
                     PolyPoint p2 = poly.P_Point(1);
                     // Only polylines whose first two vertices both have C equal to 0 are split
                     // into segments. Others are left out of the region search.
-                    if (p1.C == 0 || p2.C == 0)
+                    if (p1.C == 0 && p2.C == 0)
                     {
                         List<Point2d> pts = poly.GetPoints().ToList();
                         bool close = false;
@@ -722,7 +722,7 @@ namespace Template
                 {
                     // Stops scanning the picked texts once both a name and a positive width are
                     // known. Later texts cannot override them.
-                    if (btxt != "" && lw > 0) break;
+                    if (!string.IsNullOrEmpty(btxt) && lw > 0) break;
                     IdenJM jm = IdenJM.CEJieMian(item as DbText);
                     if (jm == null) continue;
                     if (jm.W > 0 && jm.H > 0)
@@ -797,7 +797,7 @@ namespace Template
                     shape1.W = (short)wide;
                     shape1.H = (short)lh;
                     Vector2d nor = center.N.Rotate90();
-                    shape1.A = (float)Math.Acos(nor * ca1.N);
+                    shape1.A = (float)Math.Acos(Math.Max(-1.0, Math.Min(1.0, nor * ca1.N)));
                     beam.AddPoint(shape1);
                     // Only the last pair adds a closing point, with width 0. This marks where the
                     // beam centre line ends.
@@ -805,12 +805,12 @@ namespace Template
                     {
                         BeamShape.IPoint shape2 = new BeamShape.IPoint(mid2.X, mid2.Y);
                         shape2.W = 0;
-                        shape2.A = (float)Math.Acos(nor * ca2.N);
+                        shape2.A = (float)Math.Acos(Math.Max(-1.0, Math.Min(1.0, nor * ca2.N)));
                         beam.AddPoint(shape2);
                     }
                 }
             }
-            if (!NotTextString)
+            if (NotTextString)
                 TxtLiangNum.Text = IncreaseFilling(TxtLiangNum.Text);
             Add(t, beam);
         }
