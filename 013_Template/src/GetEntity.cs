@@ -545,6 +545,7 @@ namespace Template
                 }
                 else
                 {
+                    ZhuLine.RemoveAt(i--);
                     ListLLZhu.AddRange(lss1);
                     continue;
                 }
