@@ -83,16 +83,17 @@ namespace Template
         }
         public override bool ReceiveInput(string txt, object data)
         {
-            // The tags "GD" and "BG" come from the EditText calls in Draw. int.Parse throws on
-            // non-integer text. Unknown tags are ignored but still return true.
+            // The tags "GD" and "BG" come from the EditText calls in Draw. Text that is not an
+            // integer keeps the previous value. Unknown tags are ignored but still return true.
             string name = (string)((object[])data)[0];
+            int v;
             switch (name)
             {
                 case "BG":
-                    BiaoGao = int.Parse(txt);
+                    if (int.TryParse(txt, out v)) BiaoGao = v;
                     break;
                 case "GD":
-                    Height = int.Parse(txt);
+                    if (int.TryParse(txt, out v)) Height = v;
                     break;
             }
             return true;
@@ -192,7 +193,22 @@ namespace Template
         }
         public override void Transform(Matrax3d m)
         {
-            InPt = InPt.Transform(m);
+            List<Point2d> pts = getPoints();
+            Point2d p0 = pts[0].Transform(m);
+            Point2d p1 = pts[1].Transform(m);
+            Point2d p3 = pts[3].Transform(m);
+            W = (p1 - p0).Length();
+            H = (p3 - p0).Length();
+            if ((p1 - p0).Rotate90() * (p3 - p0) >= 0)
+            {
+                InPt = p0;
+                Angle = (p1 - p0).Angle();
+            }
+            else
+            {
+                InPt = p1;
+                Angle = (p0 - p1).Angle();
+            }
             mpt = mpt.Transform(m);
         }
         public Bound2d To3DData(Bound2d box, ref double Max, ref double Min)
