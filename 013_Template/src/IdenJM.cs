@@ -337,9 +337,8 @@ namespace Template
 				L1 = vw(pts); L2 = vw(pts1);
 				if (L1 > -1) sPt = pts;
 				// Both sides are checked: a cut within 40% of the extended line's length of either
-				// end counts, and the second side wins whenever it qualifies, even if farther than
-				// the first.
-				if (L2 > -1) { sPt = pts1; if (L2 < L1) sPt = pts1; }
+				// end counts, and when both qualify the nearer cut wins.
+				if (L2 > -1) { if (sPt == null || L2 < L1) sPt = pts1; }
 				if (sPt == null) return false;
 			}
 			// PxJL becomes the cut point's offset from kpt along vn, used as this label's position
