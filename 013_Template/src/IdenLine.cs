@@ -70,10 +70,10 @@ namespace Template
             double t = Math.Min(0, t1);
             double t4 = Math.Max(t3, t2);
             p1 = SP;
-            // The endpoints are set directly and ReSet is not called, so Len and Box keep their
-            // old values.
+            // The endpoints are set directly, then ReSet refreshes Len and Box.
             SL.StartPoint = p1 + N * t;
             SL.EndPoint = p1 + N * t4;
+            ReSet();
             return true;
         }
 
@@ -156,8 +156,8 @@ namespace Template
             double t3 = Math.Min(Len, t2);
             Point2d dp2 = SP;
             Point2d dp3 = EP;
-            Point2d dp4 = Line.SP;
-            Point2d dp5 = Line.EP;
+            Point2d dp4 = p1;
+            Point2d dp5 = p2;
 
             p1 = SP;
             SL.StartPoint = p1 + N * t;
