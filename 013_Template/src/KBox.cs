@@ -252,9 +252,9 @@ namespace Template
         {
             IdenJM jm = getJM(JMS,Text);
             if (jm == null) return;
-            // A mark that lies from 0.5 to 2 text heights inside is neither removed nor checked
-            // against the text; any mark outside that range is removed from JMS.
-            if (-jm.TH * 2 <= jm.PxJL || jm.PxJL <= -jm.TH * 0.5){
+            // A mark that lies from 0.5 to 2 text heights inside, or on the positive side, is
+            // removed from JMS; any other mark is checked against the text.
+            if (-jm.TH * 2 <= jm.PxJL && jm.PxJL <= -jm.TH * 0.5){
                 JMS.Remove(jm);
             }
             else if (jm.PxJL > 0){
