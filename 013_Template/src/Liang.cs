@@ -174,7 +174,7 @@ namespace Template
 
             double[] uw = getBianW();
             Line2d l1 = new Line2d(this.PT + lv * uw[0], sLine.Vector);
-            Line2d l2 = new Line2d(this.PT - lv * (this.Width - uw[1]), sLine.Vector);
+            Line2d l2 = new Line2d(this.PT - lv * uw[1], sLine.Vector);
 
             Point2d Pt1 = l1.IntersectPoint(UpLine);
             Point2d Pt2 = l1.IntersectPoint(NextLine);
@@ -218,7 +218,7 @@ namespace Template
             double[] bian = getBianW();
 
             Line2d l1 = new Line2d(this.PT + lv * bian[0], sLine.Vector);
-            Line2d l2 = new Line2d(this.PT - lv * (this.Width - bian[1]), sLine.Vector);
+            Line2d l2 = new Line2d(this.PT - lv * bian[1], sLine.Vector);
 
             Line2d l3 = new Line2d(this.PT, NextLine.Point);
             // The end cuts are tilted by each vertex's own Angle, this vertex at the start and the
