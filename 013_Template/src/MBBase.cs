@@ -88,6 +88,7 @@ namespace Template
                 double a = value * Math.PI / 180.0;
                 Zvn = new Vector2d(Math.Sin(a), Math.Cos(a));
                 Zvn = Zvn.Rotate90();
+                Zpt.Z = Math.Atan2(Zvn.X, Zvn.Y);
             }
         }
         [Category("模板信息"), Editor("System.ComponentModel.Design.MultilineStringEditor, System.Design, Version=4.0.0.0, Culture=neutral, PublicKeyToken=b03f5f7f11d50a3a", typeof(System.Drawing.Design.UITypeEditor)), DisplayName("备注")]
@@ -172,7 +173,7 @@ namespace Template
         {
             Zvn = Zvn.Transform(m);
             // Stores the transformed direction as an angle in Zpt.Z so it survives saving.
-            Zpt.Z = Math.Asin(Zvn.X);
+            Zpt.Z = Math.Atan2(Zvn.X, Zvn.Y);
         }
 
         public virtual void CalcMian(List<Snow.Entity> Ents1, List<BeamShape> Ents3 = null)
@@ -423,10 +424,13 @@ namespace Template
         {
             string retn;
 
-            // A single term is used as it is. Otherwise only Use == 0 terms are grouped, and they
-            // are removed from the caller's list.
+            // A single term is used as it is. Otherwise only Use == 0 terms are grouped. Used
+            // terms are removed from the caller's list.
             if (listYS.Count == 1)
+            {
                 retn = listYS[0].MJStr;
+                listYS.RemoveAt(0);
+            }
             else
             {
                 List<Tuple<List<double>, double>> data = new List<Tuple<List<double>, double>>();
