@@ -108,8 +108,8 @@ namespace Template
             {
                 // A lone "?" clears the number, so the label can be emptied in place.
                 case "BH": { txt = txt.Trim(); if (txt == "?") txt = ""; BianHao = txt; } break;
-                // Thickness text must parse as a number; otherwise double.Parse throws here.
-                case "GD": HouDu = double.Parse(txt); break;                 
+                // Thickness text must parse as a number; otherwise the previous thickness is kept.
+                case "GD": { double hd; if (double.TryParse(txt, out hd)) HouDu = hd; } break;                 
                 default: break;
             }
             return true;
@@ -228,10 +228,10 @@ namespace Template
                 this.TiJi = fx.TiJi;
                 this.BeiZhu = fx.BeiZhu;
                 double biaogao = BiaoGao;
-                // An unparsable elevation leaves the previous value, since TryParse writes the
-                // default into biaogao on failure and it is only assigned after.
-                double.TryParse(fx.BiaoGao, out biaogao);
-                this.BiaoGao = biaogao;
+                // An unparsable elevation leaves the previous value, since BiaoGao is only
+                // assigned when TryParse succeeds.
+                if (double.TryParse(fx.BiaoGao, out biaogao))
+                    this.BiaoGao = biaogao;
             }
             fx.Dispose();
             return true;
