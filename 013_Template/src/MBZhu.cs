@@ -154,11 +154,11 @@ namespace Template
                 this.TiJi = sTxt.TiJi;
                 this.BeiZhu = sTxt.BeiZhu;
                 double output;
-                // A field that fails to parse is stored as 0.
-                double.TryParse(sTxt.BiaoGao, out output);
-                this.BiaoGao = output;
-                double.TryParse(sTxt.GaoDu, out output);
-                this.GaoDu = output;
+                // A field that fails to parse keeps its previous value.
+                if (double.TryParse(sTxt.BiaoGao, out output))
+                    this.BiaoGao = output;
+                if (double.TryParse(sTxt.GaoDu, out output))
+                    this.GaoDu = output;
             }
             sTxt.Dispose();
             return true;
@@ -496,13 +496,15 @@ namespace Template
             if (P1 == P2) return false;
             Vector2d Vr = item.Item1.N.Rotate90();
             var MLen = item.Item3;
-            // Each call moves the edge's two vertices along the edge normal by 10*xK + MLen. The
-            // offsets add up, so a second call starts from the already shifted shape. For example,
-            // with MLen = 30, the first call moves 40 and a retry with xK = -1 moves a further 20.
+            var sp1 = this.Area.At(P1 != -1 ? P1 : 0);
+            var sp2 = this.Area.At(P2 != -1 ? P2 : 0);
+            // Each call moves the edge's two vertices along the edge normal by 10*xK + MLen. Every
+            // call starts from the original shape. For example, with MLen = 30, the first call
+            // moves 40 and a retry with xK = -1 moves 20 from the original position.
             Func<int, PolygonList> fFun = xK =>
             {
-                if (P1 != -1) this.Area.SetAt(P1, this.Area.At(P1) + Vr * ((10 * xK) + MLen));
-                if (P2 != -1) this.Area.SetAt(P2, this.Area.At(P2) + Vr * ((10 * xK) + MLen));
+                if (P1 != -1) this.Area.SetAt(P1, sp1 + Vr * ((10 * xK) + MLen));
+                if (P2 != -1) this.Area.SetAt(P2, sp2 + Vr * ((10 * xK) + MLen));
 
                 var cfAss1 = ECommon.PolCopy(this.Area) + zhu.Area;
                 cfAss1 = cfAss1.Correction();
@@ -514,10 +516,12 @@ namespace Template
             var rrr = MLen > 0 ? 1 : -1;
             var res = fFun(rrr);
             if (res.Count > 1) res = fFun(-rrr);
-            // On this failure path the vertices of Area are left shifted, because fFun edits them
+            // On this failure path the vertices of Area are put back, because fFun edits them
             // in place.
             if (res.Count > 1)
             {
+                if (P1 != -1) this.Area.SetAt(P1, sp1);
+                if (P2 != -1) this.Area.SetAt(P2, sp2);
                 return false;
             }
             Area = res[0];
