@@ -320,7 +320,7 @@ namespace Template
             p1 = P + VN * (VN * v1);
             p2 = P + VN * (VN * v2);
             Vector2d v3 = VN.Rotate90();
-            double dd1 = v3 * (p1 - P), dd2 = v3 * (p2 - P);
+            double dd1 = v3 * v1, dd2 = v3 * v2;
             if (Math.Abs(dd1) > 5 || Math.Abs(dd2) > 5) return null;
             return new Point2d[] { p1, p2 };
         }
@@ -339,10 +339,10 @@ namespace Template
             Vector2d v3 = VN.Rotate90();
             double dd1 = v3 * (p1 - ML.SP), dd2 = v3 * (p2 - ML.SP);
             if (Math.Abs(dd1) > 5 || Math.Abs(dd2) > 5) return null;
-            // The result is clamped to this line's start and length, so its points are expressed
-            // from SP along VN.
-            dd1 = Math.Min(0, dd1);
-            dd2 = Math.Min(Len, dd2);
+            // The result covers this line's start and length and the projected ends, so its points
+            // are expressed from SP along VN.
+            dd1 = Math.Min(0, VN * v1);
+            dd2 = Math.Max(Len, VN * v2);
             return new Point2d[] { SP + VN * dd1, SP + VN * dd2 };
         }
         public override string ToString()
