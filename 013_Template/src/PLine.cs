@@ -61,12 +61,12 @@ namespace Template
             Vector2d vec2 = pl.Ep - Sp;
 
             // Both endpoints of pl are projected onto this segment's direction, measured from Sp.
-            // The shared span is [max(0, d1), min(d2, own length)], and it is empty when d3 > d4.
+            // The shared span is [max(0, min(d1, d2)), min(max(d1, d2), own length)], and it is empty when d3 > d4.
             double d1 = N * Vec1;
             double d2 = N * vec2;
             double v3= N*(Ep-Sp);
-            double d3 = Math.Max(0, d1);
-            double d4 = Math.Min(d2,v3);
+            double d3 = Math.Max(0, Math.Min(d1, d2));
+            double d4 = Math.Min(Math.Max(d1, d2),v3);
 
             if (d3 > d4)
                 return false;
