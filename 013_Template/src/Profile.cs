@@ -207,7 +207,8 @@ namespace Template
             ProDraw.Show();
             ProDraw.ShowAll();
             // TxtNum_Leave keeps the text to one character; an empty box counts as 0.
-            FileNet.count = string.IsNullOrEmpty(TxtNum.Text) ? 0 : Int32.Parse(TxtNum.Text.Trim());
+            int num;
+            FileNet.count = Int32.TryParse(TxtNum.Text.Trim(), out num) ? num : 0;
             if (saveUrl != null)
             {
                 // An opened file is overwritten in place, then the callback runs and the dialog
@@ -290,11 +291,16 @@ namespace Template
             string fileName = Name;
             if (isSave)
             {
+                if (bmp == null)
+                {
+                    MessageBox.Show("保存失败!未绘制对象!");
+                    return;
+                }
             }
             else
             {
                 // A null image means there are no BELine entities; a new file is then not created.
-                // An overwrite of an existing file skips this check.
+                // An overwrite of an existing file makes the same check above.
                 if (bmp == null)
                 {
                     MessageBox.Show("保存失败!未绘制对象!");
