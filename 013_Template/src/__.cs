@@ -290,7 +290,7 @@ namespace Template
             // and t1 1000. Lens becomes [0,800, 0,0,-200,0, 800,1000,0,0]: NL's part from -200 to
             // 0 on the offset side, and this line's part from 800 to 1000.
             double t1 = Math.Max(ditb, le);
-            double t2 = Math.Min(dita, 0);
+            double t2 = dita;
 
             List<double> ds = new List<double>() { sp, ep };
             if (t2 < -5)
@@ -482,9 +482,9 @@ namespace Template
         /// <returns></returns>
         public bool Coincide(NLine lx)
         {
-            // Only same-direction lines count, with no reversal. This call writes Dit on lx's
-            // endpoints, so it changes shared NPoint state despite the summary.
-            if (N * lx.N <= 0.9999)
+            // Lines of either direction count. This call writes Dit on lx's endpoints, so it
+            // changes shared NPoint state despite the summary.
+            if (Math.Abs(N * lx.N) <= 0.9999)
                 return false;
             lx.SP.Dit = N * (lx.SP.Point - SP.Point);
             double t1 = lx.SP.Dit;
