@@ -223,6 +223,7 @@ namespace Template
                     l.Separate();
                     Lines[i] = new ColLine(l.SP, tpt);
                     Lines.Add(new ColLine(tpt, l.EP));
+                    lx.SetDit();
                 }
 
             }
@@ -305,7 +306,7 @@ namespace Template
         static public List<List<Point2d>> MergeZhu(List<List<Point2d>> PS)
         {
             var Pol = new PolygonList();
-            PS.ForEach(F => Pol.Add(new Polygon(F.ToArray())));
+            PS.ForEach(F => Pol += new Polygon(F.ToArray()));
             PolygonList pols = new PolygonList();
             foreach (var v in Pol)
             {
@@ -476,9 +477,8 @@ namespace Template
         /// <summary>判断是否共线重叠</summary>
         public bool Coincide(ColLine lx)
         {
-            // Only the same direction counts; antiparallel lines give a negative dot product and
-            // are rejected.
-            if (N * lx.N <= 0.9999) return false;
+            // Both directions count; parallel and antiparallel lines are accepted alike.
+            if (Math.Abs(N * lx.N) <= 0.9999) return false;
             double a, b, c;
             a = lx.SP.Dit = N * (lx.SP.Point - SP.Point);
             b = lx.EP.Dit = N * (lx.EP.Point - SP.Point);
