@@ -100,6 +100,7 @@ namespace DataTables
 
 		private void OkButton_Click(object sender, EventArgs e)
 		{
+			DialogResult = DialogResult.OK;
 			Close();
 		}
 
@@ -132,7 +133,10 @@ namespace DataTables
 			box.StartPosition = FormStartPosition.Manual;
 			box.Left = Left;
 			box.Top = Top;
-			box.ShowDialog();
+			if (box.ShowDialog() != DialogResult.OK)
+			{
+				return string.Empty;
+			}
 			// Closing a modally shown form hides it without disposing it, so the text box can
 			// still be read after ShowDialog returns.
 			return box.inputTextBox.Text;
@@ -154,7 +158,10 @@ namespace DataTables
 			{
 				box.inputTextBox.Text = DefaultResponse;
 			}
-			box.ShowDialog();
+			if (box.ShowDialog() != DialogResult.OK)
+			{
+				return string.Empty;
+			}
 			return box.inputTextBox.Text;
 		}
 
