@@ -83,7 +83,7 @@ namespace Template
             if (!ECommon.IsInSL(stt, pP, 5)) return false;
 
             //左侧直线偏移的另一个端点
-            Point2d pN = Line.Ep + s * y0;
+            Point2d pN = Line.Ep + s * (s * (sp - Line.Ep));
             //检查是否与左侧直线的当前法线方向居中
             if (!ECommon.IsInSL(stt, pN, 5)) return false;
             // Tag is left unchanged on every false return, so a stale value from an earlier match
