@@ -62,5 +62,19 @@ namespace Template.Tests
                 Assert.Equal(new[] { 1000.0, 200.0 }, new[] { hole.W, hole.H });
             }
         }
+
+        [Fact]
+        public void WallOpening_DrawnAslant_MakesAHoleAcrossTheWall()
+        {
+            using (Tried t = new Tried())
+            {
+                t.Run("MB_SBZhuD_Fun", "0,0", "4000,0", "4000,200", "0,200", "end", "end");
+                t.Run("MB_ZhuDong_Fun", "300,50", "1300,150");
+                Hole hole = t.All<Hole>().Single();
+                // The corners lie on the wall's faces, across the wall from x 300 to 1300.
+                Bound2d b = hole.Bound;
+                Assert.Equal(new[] { 300.0, 0, 1300, 200 }, new[] { b.X1, b.Y1, b.X2, b.Y2 }.Select(v => Math.Round(v, 6)));
+            }
+        }
     }
 }
