@@ -70,7 +70,9 @@ namespace Publics.Tests
         [Fact]
         public void InputBoxReturnsTheTypedTextOrEmptyOnCancel()
         {
-            Assert.Equal("C25", Answer(box => box.Close(), "C25"));
+            Assert.Equal("C25", Answer(box => box.Controls.OfType<Button>().Single(b => b.TabIndex == 3).PerformClick(), "C25"));
+            // Closing by the title bar is no answer either.
+            Assert.Equal("", Answer(box => box.Close(), "C25"));
             Assert.Equal("", Answer(box => box.Controls.OfType<Button>().Single(b => b.TabIndex == 4).PerformClick(), "C25"));
         }
 
