@@ -62,6 +62,17 @@ namespace Publics.Tests
         }
 
         [Fact]
+        public void ColumnSizeByPointsWithThePicksCancelledIsZero()
+        {
+            Acad acad = Start("point 0,0\ncancel\n");
+            string warning = "", size = "";
+            acad.PickEmbeddedColumnSize_wg(ref warning, ref size, true, 1f);
+            // Both sides stay zero: the size reads 0, the separator, 0.
+            Assert.StartsWith("0", size);
+            Assert.EndsWith("0", size);
+        }
+
+        [Fact]
         public void DrawsPolylinesLinesAndTexts()
         {
             Acad acad = Start("");
