@@ -377,6 +377,16 @@ namespace Template.Tests
         }
 
         [Fact]
+        public void FaceStrips_OneStartingBeforeAnotherOfTheSameHeight_IsCutAtItsStart()
+        {
+            EBian strip = new EBian(new Point2d(0, 0), new Point2d(1000, 0), 3000, 0, 1, false);
+            EBian other = new EBian(new Point2d(-500, 0), new Point2d(500, 0), 3000, 0, 1, false);
+            Assert.False(strip.IsDelRepeat(other));
+            // Only the part before the strip stays, so the overlap is not deducted twice.
+            Assert.Equal(new[] { -500.0, 0, 500 }, new[] { other.Sp.X, other.Ep.X, other.YS.w });
+        }
+
+        [Fact]
         public void Settings_RoundTripThroughConfigFile()
         {
             Directory.CreateDirectory(Path.Combine(Application.StartupPath, "ConF"));
