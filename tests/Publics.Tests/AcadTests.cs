@@ -146,5 +146,15 @@ namespace Publics.Tests
             Assert.Equal(1, acad.ShanChuChongDieWenZi());
             Assert.Equal(new long[] { 1, 3 }, Drawing.Current.ModelSpace.Select(e => e.Id).ToArray());
         }
+
+        [Fact]
+        public void DeletesOverlappingTextsNotPickedInARow()
+        {
+            Acad acad = Start("select 1 2 3\n", "TEXT\tid=1\tat=100,100\theight=10\ttext=A1\n"
+                + "TEXT\tid=2\tat=500,500\theight=10\ttext=B2\n"
+                + "TEXT\tid=3\tat=102,101\theight=10\ttext=A1\n");
+            Assert.Equal(1, acad.ShanChuChongDieWenZi());
+            Assert.Equal(2, Drawing.Current.ModelSpace.Count());
+        }
     }
 }
