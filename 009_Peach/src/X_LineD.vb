@@ -549,7 +549,7 @@ Imports Autodesk.AutoCAD.DatabaseServices
         ' A zero-length line on either side returns 0. Otherwise the result is the unsigned angle
         ' between the directions, from 0 to π.
         If B = 0 Then Return 0
-        Return Math.Acos(A / B)
+        Return Math.Acos(Math.Max(-1.0, Math.Min(1.0, A / B)))
 
     End Function
 End Structure
