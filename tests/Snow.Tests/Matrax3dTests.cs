@@ -42,6 +42,14 @@ namespace Snow.Tests
             Assert.Equal(-7, q.Y, 9);
             Assert.Equal(0.7 + 0.2, m.TAngle(0.2), 9);
         }
+
+        [Fact]
+        public void ParallelVectorsMeetAtZeroOrPi()
+        {
+            var v = new Vector3d(1, 1, 1);
+            Assert.Equal(0, v.Angle(new Vector3d(2, 2, 2)));
+            Assert.Equal(Math.PI, v.Angle(new Vector3d(-2, -2, -2)));
+        }
     }
 
     public class SnowMemoryStreamTests
