@@ -327,6 +327,49 @@ namespace Template.Tests
         }
 
         [Fact]
+        public void SlabBelowTheBeamTop_OverlapsTheBeamFromItsOwnElevation()
+        {
+            using (Tried t = new Tried())
+            {
+                t.Layout();
+                MBEntity ban = t.All<MBEntity>().Single();
+                ban.BiaoGao = -100;
+                t.Draw.ClearSeleEntityS();
+                t.Run("MB_SBCalc_Fun", "box -100,-100 5000,3100", "end");
+                // The slab, -100 to -200, still lies within the beam's 300 depth.
+                Assert.Equal("(13.2-1.2)*0.1+1.2*0.1", ban.TiJi);
+                Assert.Equal("(4+0.3+4)*0.3-0.3*0.1*2-4*0.1*2", t.All<BeamShape>().Single().MianJi);
+            }
+        }
+
+        [Fact]
+        public void ConnectBeams_WhenTheFirstHasTwoSegments()
+        {
+            using (Tried t = new Tried())
+            {
+                t.Run("MB_SBLiangD_Fun", "end", "0,1000", "1000,1000", "2000,1000", "2000,1300", "1000,1300", "0,1300", "end", "end");
+                t.Run("MB_SBLiangD_Fun", "end", "2000,1000", "4000,1000", "4000,1300", "2000,1300", "end", "end");
+                t.ShowAllAndWait();
+                t.Run("MB_SBLiangCon_Fun", "pick 1000,1000", "pick 3000,1000");
+                BeamShape beam = t.All<BeamShape>().Single();
+                Assert.Equal(new[] { 0.0, 1000, 4000 }, Enumerable.Range(0, beam.PointCount).Select(i => beam[i].Point.X));
+            }
+        }
+
+        [Fact]
+        public void Backup_OfAFileWithADateInItsName_IsKeptByTheCleanup()
+        {
+            string src = Path.Combine(Path.GetTempPath(), "plan-2016-01-01.egc");
+            File.WriteAllText(src, "");
+            EStep.SaveBack(src);
+            string backup = Directory.GetFiles(Application.StartupPath + "\\文件备份\\", "plan-2016-01-01-*").Single();
+            EStep.DeleteBackup();
+            Assert.True(File.Exists(backup));
+            File.Delete(backup);
+            File.Delete(src);
+        }
+
+        [Fact]
         public void SplitLine_SplitsTheSlabAndBeamItCrosses()
         {
             using (Tried t = new Tried())
