@@ -51,6 +51,21 @@ namespace Template.Tests
         }
 
         [Fact]
+        public void SplitLine_ACurvedBeamsPiecesKeepItsCurve()
+        {
+            // A 300 wide half circle from (0,0) to (4000,0) bulging up (bulge -1), split at x=1000:
+            // 60 degrees of it before the split, 120 after.
+            BeamShape beam = new BeamShape();
+            beam.AddPoint(new BeamShape.IPoint(0, 0, -1, 300));
+            beam.AddPoint(new BeamShape.IPoint(4000, 0, 0, 0));
+            beam.CreatedEvent();
+            List<PLine> split = new List<PLine> { new PLine(new Point2d(1000, -500), new Point2d(1000, 2500)) };
+            BeamShape after = (BeamShape)beam.CalcPartLine(split, new Bound2d(new Point2d(1000, -500), new Point2d(1000, 2500))).Single();
+            Assert.Equal(-Math.Tan(Math.PI / 12), beam[0].C, 6);
+            Assert.Equal(-Math.Tan(Math.PI / 6), after[0].C, 6);
+        }
+
+        [Fact]
         public void WallOpening_OffTheWallsMiddle_MakesAHole()
         {
             using (Tried t = new Tried())
