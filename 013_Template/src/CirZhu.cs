@@ -189,14 +189,13 @@ namespace Template
 				mianji = f.MianJi;
 				TiJi = f.TiJi;
 				BeiZhu = f.BeiZhu;
-				// TryParse writes 0 to result when the text fails to parse, so bad input sets the
-				// field to 0, not its old value.
+				// A field is assigned only when its text parses, so bad input keeps its old value.
 				double result = BiaoGao;
-				double.TryParse(f.BiaoGao, out result);
-				BiaoGao = result;
+				if (double.TryParse(f.BiaoGao, out result))
+					BiaoGao = result;
 				result = GaoDu;
-				double.TryParse(f.GaoDu, out result);
-				GaoDu = result;
+				if (double.TryParse(f.GaoDu, out result))
+					GaoDu = result;
 			}
 			f.Dispose();
 			return true;
