@@ -430,6 +430,15 @@ namespace Template.Tests
         }
 
         [Fact]
+        public void FormulaText_OfASingleFace_CountsItOnce()
+        {
+            YunSuan.MiJiWeiShu = 2;
+            MBZhu zhu = new MBZhu { listMian = new List<EBian> { new EBian(new Point2d(0, 0), new Point2d(2500, 0), 0, 3000) } };
+            zhu.SuanShiHeBing();
+            Assert.Equal("2.5*3", zhu.MianJi);
+        }
+
+        [Fact]
         public void Settings_RoundTripThroughConfigFile()
         {
             Directory.CreateDirectory(Path.Combine(Application.StartupPath, "ConF"));
