@@ -63,7 +63,7 @@ namespace DataTables
                             // Centres the diagram vertically, treating it as at least 45 high.
                             // Example: row height 85 with diaHeight 30 gives (85 - 45) / 2 = 20.
                             height = (this.Rows[row].Height - Math.Max(dia.diaHeight, 45)) / 2;
-                            dia.DiagramPaint(mybuffer.Graphics, 0, height, false);
+                            dia.DiagramPaint(mybuffer.Graphics, e.CellBounds.X, e.CellBounds.Y + height, false);
 
                             mybuffer.Render(e.Graphics);
                             mybuffer.Dispose();
