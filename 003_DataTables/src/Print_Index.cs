@@ -60,6 +60,7 @@ namespace DataTables
 				pagewith = this.PrintDoc.DefaultPageSettings.Bounds.Width;      //打印页的宽度            
 				pagehigh = this.PrintDoc.DefaultPageSettings.Bounds.Height;     //打印页的高度 
 				//绑定打印页事件函数               
+				PrintDoc.PrintPage -= new PrintPageEventHandler(this.PrintDoc_PrintPage);
 				PrintDoc.PrintPage += new PrintPageEventHandler(this.PrintDoc_PrintPage);           
 				PrintDoc.DocumentName = "DataPrinter";     //设置要打印的文档名称 
                 //绑定窗口鼠标事件
