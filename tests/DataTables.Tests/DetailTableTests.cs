@@ -45,7 +45,7 @@ namespace DataTables.Tests
             // length are the host's settings
             var g = Grid("Mchj", "Fen", "Djsl", "Jdfb", "Bz", "Flfa", "Tzm", "Oth", "Xz", "Ycc", "Qz", "Teje", "Scfh", "Zlbh");
             GlobalSetup.img_XiaZhuang = "缩";
-            GlobalSetup.has_yccd = new Hashtable { { "C12", "9000" } };
+            GlobalSetup.has_yccd = new Hashtable { { "HRB", "9000" } };
             g.Rows.Add("缩", "3*2", "1", "100~300", "B");                          // 3 pieces of 2, 100 to 300
             g.Rows.Add("", "", "", "", "5", "", "KL1\nKL2*5");                     // one row per line
             g.Rows.Add("", "", "4", "", "", "", "", "", "", "HRB", "15000", "C12"); // over the 9000 bar
@@ -55,7 +55,7 @@ namespace DataTables.Tests
             Assert.Equal(new[] { "100", "200", "300" }, new[] { 1, 2, 3 }.Select(r => Cell("Flfa", r)));
             Assert.Equal(new[] { "0", "2", "2", "2" }, new[] { 0, 1, 2, 3 }.Select(r => Cell("Djsl", r)));
             Assert.Equal(new[] { "KL1", "KL2" }, new[] { 5, 6 }.Select(r => Cell("Tzm", r)));
-            Assert.Equal("5/5", Cell("Xz", 6));                  // Eval's operators are hidden
+            Assert.Equal("5/5", Cell("Bz", 6));                  // Eval's operators are hidden
             Assert.Equal(new[] { "0", "4", "4" }, new[] { 7, 8, 9 }.Select(r => Cell("Djsl", r)));
             Assert.Equal(new[] { "9000", "6000" }, new[] { 8, 9 }.Select(r => Cell("Scfh", r)));
         }
