@@ -50,6 +50,15 @@ namespace DataTables.Tests
         }
 
         [Fact]
+        public void AFileThatCannotBeOpenedKeepsTheDrawing()
+        {
+            var panel = new LaPaiPanel();
+            panel.MemberS.Add(new LaPai_Line(new PointF(1, 2), new PointF(30, 2)));
+            Assert.ThrowsAny<IOException>(() => panel.OpenFile(Path.GetTempFileName() + ".missing"));
+            Assert.Single(panel.MemberS);
+        }
+
+        [Fact]
         public void CardQrCodeIsDrawnAsABlackAndWhiteSquare()
         {
             var matrix = new com.google.zxing.MultiFormatWriter().encode("KL1*3", com.google.zxing.BarcodeFormat.QR_CODE, 60, 60);
