@@ -51,7 +51,7 @@ namespace DataTables.Tests
         public void SetupRoundTripsThroughXml()
         {
             string path = Path.GetTempFileName();
-            var s = new MB_Setup { Open_path = "lib\\t1", Lb_hg = 42, Myybt = false, Lb_ymzbj = 7, Hxdy = false, Lb_bt = "标题" };
+            var s = new MB_Setup { Open_path = "lib\\t1", Lb_hg = 42, Myybt = false, Lb_ymzbj = 7, Hxdy = false, Lb_bt = "标题", Lb_lk_str = "[120,80]" };
             s.XmlSerialize(path, s);
             MB_Setup r = new MB_Setup().XmlDeserialize(path);
             Assert.Equal("lib\\t1", r.Open_path);
@@ -60,6 +60,9 @@ namespace DataTables.Tests
             Assert.Equal(7, r.Lb_ymzbj);
             Assert.False(r.Hxdy);
             Assert.Equal("标题", r.Lb_bt);
+            Assert.Equal("[120,80]", r.Lb_lk_str);         // the column widths
+            Assert.Equal(new[] { 120, 80 }, MB_Setup.Lb_lk);
+            MB_Setup.Lb_lk = null;
         }
 
         [Fact]
