@@ -39,6 +39,34 @@ namespace DataTables.Tests
             Assert.Equal(0, print.currentRow);   // reset for the next print job
         }
 
+        [Fact]
+        public void PagesAreCountedWithThePrintedRowHeight()
+        {
+            var mb = TemplateTableTests.NewTemplate("c0", "c1", "81834", "81860");
+            for (int i = 0; i < 51; i++) mb.Rows.Add((i + 1).ToString(), "", "", "");
+            foreach (System.Windows.Forms.DataGridViewRow r in mb.Rows) r.Height = 32;   // 37 printed: 25 rows a page
+            var print = new Print_MoBan { m_setup = new MB_Setup(), dgvPrint = mb, HeadText = "B1;项目;构件", PWidth = 827, PHeigh = 1169 };
+            print.HeadTextSplit();
+            print.ComputeTotalPage();
+            Assert.Equal(3, print.totalPage);
+        }
+
+        [Fact]
+        public void APageRangePastTheLastPagePrintsTheLastPage()
+        {
+            string[] names = { "c0", "c1", "81834", "81860" };
+            var mb = TemplateTableTests.NewTemplate(names);
+            for (int i = 0; i < 60; i++) mb.Rows.Add((i + 1).ToString(), "构件" + i, "", "");
+            foreach (System.Windows.Forms.DataGridViewRow r in mb.Rows) r.Height = 30;
+            var print = new Print_MoBan { m_setup = new MB_Setup(), dgvPrint = mb, HeadText = "B1;项目;构件", PWidth = 827, PHeigh = 1169, names = names, H_text = names };
+            print.HeadTextSplit();
+            print.staPage = 5;
+            print.endPage = 6;
+            print.YeMaFanWei();
+            Assert.Equal(3, print.currentPage);
+            Assert.Equal("60", print.dgvPrint[0, print.dgvPrint.RowCount - 2].Value);
+        }
+
         // Mono leaves a column's inherited font empty: the page takes the grid's cell font.
         [Fact]
         public void ThreeRowsPrintTheTitleAndTheirText()
