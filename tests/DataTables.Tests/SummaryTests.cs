@@ -33,6 +33,18 @@ namespace DataTables.Tests
         }
 
         [Fact]
+        public void WeightTotalSkipsARowWithoutWeight()
+        {
+            var g = new DataGridView();
+            for (int c = 0; c < 6; c++) g.Columns.Add("c" + c, "c" + c);
+            g.Rows.Add("1", "", "33848", "", "", "1.5");   // 33848 stands for the first grade's hidden name
+            g.Rows.Add("2", "", "33848", "", "", "");
+            var label = new Label();
+            new MingXiBiao().SumData(g, label);
+            Assert.StartsWith("总重量:", label.Text);
+        }
+
+        [Fact]
         public void CoverTablePricesEachItemAndPrintsOnOnePage()
         {
             var dt = new DataTable();
