@@ -25,5 +25,15 @@ namespace DataTables.Tests
 
             Assert.Equal("LI10012*LI*电力*7(50/A/B)" + "ST307*ST*通信", text);
         }
+
+        [Fact]
+        public void ARowWithoutSizeStillBecomesACommand()
+        {
+            var g = new TongYongBiao();
+            string[] cols = { "JieDianGuiGe", "Duan_Zhu", "TF201", "TF", "TF3", "TF001", "JiTouZuo", "TF2", "JuLi", "TF4", "TF5" };
+            g.NewTable_noSort(cols, cols, Enumerable.Repeat(50, cols.Length).ToArray(), 25);
+            g.Rows.Add("G1", "Z1", "x", "S", "7", "通信", null, null, "", "", "");
+            Assert.Equal("ST7*ST*通信", new MingXiBiao().TableToCAD(g, 0));
+        }
     }
 }
