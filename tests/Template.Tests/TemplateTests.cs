@@ -128,6 +128,22 @@ namespace Template.Tests
         }
 
         [Fact]
+        public void WallOpening_TurnedWithTheWall_StillComesOffTheWall()
+        {
+            using (Tried t = new Tried())
+            {
+                t.Run("MB_SBZhuD_Fun", "0,0", "3000,0", "3000,200", "0,200", "end", "end");
+                t.Run("MB_ZhuDong_Fun", "1000,100", "2000,100");
+                t.All<Hole>().Single().Height = 1000;
+                // A quarter turn about the origin, as the rotate command applies it.
+                foreach (Entity e in t.Draw.ToList()) e.Transform(Matrax3d.CreateRotateZ(Math.PI / 2));
+                t.Draw.ShowAll();
+                t.Run("MB_SBCalc_Fun", "box -300,-100 100,3100", "end");
+                Assert.Equal("0.6*3-1*1*0.2", t.All<MBZhu>().Single().TiJi);
+            }
+        }
+
+        [Fact]
         public void Screen_AWallThenALine_ShowsBoth()
         {
             using (Tried t = new Tried())
