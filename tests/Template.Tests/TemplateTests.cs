@@ -186,6 +186,28 @@ namespace Template.Tests
         }
 
         [Fact]
+        public void SlabEdit_TextThatIsNoNumber_KeepsElevationAndThickness()
+        {
+            using (Tried t = new Tried())
+            {
+                t.Run("MB_SBBanD_Fun", "0,0", "4400,0", "4400,3000", "0,3000", "end", "end");
+                MBEntity ban = t.All<MBEntity>().Single();
+                ban.BiaoGao = -50;
+                Tried.Answer(f =>
+                {
+                    if (!(f is ShowTxt)) return false;
+                    ((TextBox)typeof(ShowTxt).GetField("biaoGao", BindingFlags.NonPublic | BindingFlags.Instance).GetValue(f)).Text = "";
+                    return true;
+                });
+                ban.DoubleClickEdit();
+                Assert.Equal(-50, ban.BiaoGao);
+                // The thickness label edited in place and left empty.
+                ban.ReceiveInput("", new object[] { "GD", ban.BianHao });
+                Assert.Equal(100, ban.HouDu);
+            }
+        }
+
+        [Fact]
         public void HideToggle_HidesPickedTemplateEntities()
         {
             using (Tried t = new Tried())
