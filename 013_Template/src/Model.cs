@@ -273,10 +273,11 @@ namespace Template
             if (result == DialogResult.OK)
             {
                 JsStr = st.MianJi;
-                // double.Parse throws if the dialog returns non-numeric text for TiJi or BiaoGao.
-                TiJi = double.Parse(st.TiJi);
+                // Non-numeric text for TiJi or BiaoGao keeps the old value.
+                double v;
+                if (double.TryParse(st.TiJi, out v)) TiJi = v;
                 BeiZhu = st.BeiZhu;
-                BiaoGao = double.Parse(st.BiaoGao);
+                if (double.TryParse(st.BiaoGao, out v)) BiaoGao = v;
             }
             st.Dispose();
             return true;
