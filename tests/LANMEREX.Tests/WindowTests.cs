@@ -121,7 +121,7 @@ namespace LANMEREX.Tests
             Edit("sl", 0, "5");
             Timer autoSave = (Timer)typeof(LANMEREXForm).GetField("timer1", BindingFlags.NonPublic | BindingFlags.Instance).GetValue(form);
             Assert.True(autoSave.Enabled);
-            Assert.Equal(60000, autoSave.Interval);
+            Assert.Equal(120000, autoSave.Interval);
             typeof(Timer).GetMethod("OnTick", BindingFlags.NonPublic | BindingFlags.Instance).Invoke(autoSave, new object[] { EventArgs.Empty });
             Assert.False(Find<Button>("button它们").Enabled);
 
