@@ -138,6 +138,18 @@ namespace LANMEREX.Tests
             Assert.Equal("6", Grid["sl", 0].Value);
         }
 
+        [Fact]
+        public void OneMinuteAutoSaveAndCancelledSaveAsOnCloseKeepTheWindow()
+        {
+            GlobalSetup.dszdbc = "1";
+            Open();
+            Assert.Equal(60000, ((Timer)typeof(LANMEREXForm).GetField("timer1", BindingFlags.NonPublic | BindingFlags.Instance).GetValue(form)).Interval);
+            Grid.Rows.Add(1, "KZ1", 2);
+            // Yes to saving the unnamed project, then Cancel in the name dialog: nothing was saved.
+            Answering(form.Close, Click("Yes"), Click("Cancel"));
+            Assert.False(form.IsDisposed);
+        }
+
         // Opens the window on a named project, so that the take-offs save without asking.
         void OpenNamed()
         {
