@@ -158,6 +158,23 @@ namespace E.Tests
         }
 
         [Fact]
+        public void Stairs_HalvesTheStepVolumeAndAsksForNumbers()
+        {
+            int[] added = { 74824, 74784, 74792, 74800, 74808, 74816, 74832, 74844, 74852, 74868, 74882 };
+            using (Window w = new Window(added.Concat(Computed).ToArray()))
+            {
+                w.Click("editMenuItem");
+                StairsForm stairs = w.Open<StairsForm>();
+                ((Button)Window.Field(stairs, "calculateButton")).PerformClick();
+                // Each step is a triangle: 0.02 * 0.3 / 2 * 2.9 = 0.0087 m³.
+                Assert.Equal("2.9*9.03*0.15\r\n下:0.009*30", w.Cell(74868, 0));
+                ((TextBox)Window.Field(stairs, "countBox")).Text = "";
+                ((Button)Window.Field(stairs, "calculateButton")).PerformClick();
+                Assert.Equal("MessageBoxForm:请输入数字", Assert.Single(w.Shown));
+            }
+        }
+
+        [Fact]
         public void Capture_About_AndTheTreeFromTheStatusLabel()
         {
             using (Window w = new Window(1414))
