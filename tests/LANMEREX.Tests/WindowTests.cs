@@ -216,6 +216,7 @@ namespace LANMEREX.Tests
             OpenNamed();
             Press("buttonStairs");
             Form stairs = Application.OpenForms.OfType<BM_StairsForm>().Single();
+            Named<Button>(stairs, "btnGZ_JS").PerformClick();    // empty boxes: nothing to calculate
             // Tread, riser, width, thickness, "…,steps", name, quantity.
             string[] boxes = { "txtW", "txt_q", "txt_lpc", "txt_M", "txt_Wright", "txt_LO6", "txt_h1" };
             string[] values = { "300", "150", "1200", "120", "n,10", "LT1", "2" };
@@ -227,6 +228,8 @@ namespace LANMEREX.Tests
             stairs.Close();
             Assert.Equal(new object[] { 1, "LT1", 2 }, Row(0).Take(3));
             Assert.StartsWith("1.20.123.35", (string)Grid["mbljss", 0].Value);
+            // The steps' concrete: 0.3 * 0.15 / 2 * 1.2 = 0.027 m³ each, 10 steps.
+            Assert.EndsWith("0.02710", (string)Grid["tljss", 0].Value);
         }
 
         [Fact]
