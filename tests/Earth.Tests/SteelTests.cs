@@ -217,7 +217,8 @@ namespace Earth.Tests
             var parts = s.Cut<Steel3D>(2);
             Assert.Equal(2, parts.Length);
             Assert.Equal(new[] { 3, 2 }, parts.Select(p => p.Count));
-            Assert.Equal("90__100", parts[0].RHook.GetText());
+            Assert.Null(parts[0].RHook);
+            Assert.Equal("90__100", parts[1].RHook.GetText());
             using (var f = new Form { Width = 300, Height = 300 })
             {
                 var v = new SnowDraw3D { Dock = DockStyle.Fill };
