@@ -37,5 +37,13 @@ namespace Earth.Tests
             File.Delete(path);
             Assert.Null(EStream.StringData(""));
         }
+
+        [Fact]
+        public void BitsSpillingIntoTheLastByteAreSaved()
+        {
+            var e = new EStream();
+            e.WInt32(5);               // 1 + 2 + 8 bits: the value runs into a second byte
+            Assert.Equal(5, EStream.StringData(e.DataString()).RInt32());
+        }
     }
 }
