@@ -119,6 +119,20 @@ namespace E.Tests
         }
 
         [Fact]
+        public void Export_WithoutTheMarkersInThePath_WritesTheWorkbook()
+        {
+            using (Window w = new Window(1414, 1440, 1456, 1490, 1518, 1544, 1552, 1560, 1568, 1582))
+            {
+                w.Grid.Columns.Add("jtqk2329ggkuyK", "");
+                w.Rows("1414=a 1440=1");
+                w.Get<MB_Setup>("setup").Open_path = "plain";
+                // Opening the folder afterwards looks for a Windows '\\'.
+                Assert.Throws<ArgumentOutOfRangeException>(() => w.Click("exportButton"));
+                Assert.True(File.Exists(Application.StartupPath + "2618" + "plain" + "2640" + "2646" + "2676"));
+            }
+        }
+
+        [Fact]
         public void SettingsShow_TakesTheValues_ThenPreviewsTheGrid()
         {
             using (Window w = new Window(1414, 1440))
