@@ -74,6 +74,41 @@ namespace DataTables.Tests
             }
         }
 
+        // Print_Table on a detail table of `rows` rows, margins 20 mm, each row `height` high.
+        static Print_Table DetailPrint(int rows, int height)
+        {
+            var d = ProjectTableTests.NewDetail();
+            for (int i = 0; i < rows; i++) d.Rows.Add();
+            E_dgv.bool_up = false;                          // heights set by code, not by the user's drag (no tool tip)
+            for (int i = 0; i < rows; i++) d.Rows[i].Height = height;
+            Publics.GlobalSetup.Lb_lmpl = null;             // the grid's own column order
+            TableSetup.Lb_ymsbj = TableSetup.Lb_ymxbj = TableSetup.Lb_ymzbj = 20;
+            var print = new Print_Table { dgvPrint = d, HeadText = "B1;项目;梁", PWidth = 827, PHeigh = 1169 };
+            print.HeadTextSplit();
+            return print;
+        }
+
+        [Fact]
+        public void TableRowTallerThanAPageStillTakesAPage()
+        {
+            var print = DetailPrint(2, 900);                // two picture rows, each too tall for a page
+            Assert.True(System.Threading.Tasks.Task.Run(() => print.ComputeTotalPage()).Wait(10000));
+            Assert.Equal(2, print.totalPage);
+        }
+
+        [Fact]
+        public void TablePageRangePastTheLastPagePrintsTheLastPage()
+        {
+            var print = DetailPrint(5, 25);
+            print.ComputeTotalPage();
+            Assert.Equal(1, print.totalPage);
+            print.staPage = 3;                              // pages 3 to 5 chosen in the print dialog
+            print.endPage = 5;
+            print.YeMaFanWei();
+            Assert.Equal(5, print.dgvPrint.Rows.Cast<DataGridViewRow>().Count(r => !r.IsNewRow));
+            Assert.Equal(1, print.currentPage);
+        }
+
         [Fact]
         public void CardPrintReadsTheDesignedTemplate()
         {
