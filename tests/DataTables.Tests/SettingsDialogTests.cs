@@ -42,5 +42,31 @@ namespace DataTables.Tests
             string saved = File.ReadAllText(dir + "47192");
             Assert.Contains("<Lb_bt>钢筋明细表</Lb_bt>", saved);
         }
+
+        [Fact]
+        public void OkWithAWordInANumberBoxKeepsThatSettingAndSavesTheRest()
+        {
+            string dir = Path.Combine(Path.GetTempPath(), "dt_set_" + Path.GetRandomFileName()) + "/";
+            Directory.CreateDirectory(dir);
+            File.WriteAllText(dir + "47192", "");
+            Publics.EssInfo.dqszPath = dir;
+            TableSetup.Lb_jtcdqz = 7;
+            var form = new TableSetupForm(ProjectTableTests.NewDetail(), ProjectTableTests.NewDetail());
+            form.Show();
+            void Type(string box, string text) => form.Controls.Find(box, true).Single().Text = text;
+            foreach (string box in new[] { "txtDjxs", "txtXlcdqz", "txtYmsbj", "txtYmxbj", "txtYmzbj", "txtYmybj",
+                                           "txtDgjzxzj", "txtDgjzdcd", "txtDgjzxcd", "txtDgjzdgs", "txtXgjzdgs", "txtXczdzj" })
+                Type(box, "10");
+            Type("txtJtcdqz", "无");                        // the dialog itself turns this into "显示"
+            Type("txtCddw", "mm");
+            Type("txtBt", "钢筋明细表");
+
+            var ok = (Button)typeof(TableSetupForm).GetField("button1", System.Reflection.BindingFlags.Instance | System.Reflection.BindingFlags.NonPublic).GetValue(form);
+            ok.PerformClick();
+
+            Assert.Equal(7, TableSetup.Lb_jtcdqz);
+            Assert.Equal(10, TableSetup.Lb_ymsbj);
+            Assert.Contains("<Lb_bt>钢筋明细表</Lb_bt>", File.ReadAllText(dir + "47192"));
+        }
     }
 }
