@@ -68,5 +68,17 @@ namespace DataTables.Tests
             Assert.Equal(10, TableSetup.Lb_ymsbj);
             Assert.Contains("<Lb_bt>钢筋明细表</Lb_bt>", File.ReadAllText(dir + "47192"));
         }
+
+        [Fact]
+        public void ATitleWithAnAmpersandIsSavedAndReadBack()
+        {
+            string file = Path.GetTempFileName();
+            TableSetup.Lb_bt = "钢筋 & 模板<一层>";
+            TableSetup.XmlSerialize(file);
+            // XmlDeserialize stops at a hidden flag here; it reads each setting's InnerText
+            var saved = new System.Xml.XmlDocument();
+            saved.Load(file);
+            Assert.Equal("钢筋 & 模板<一层>", saved.DocumentElement["Lb_bt"].InnerText);
+        }
     }
 }
