@@ -271,8 +271,8 @@ namespace Publics
         }
 
         /// <summary>
-        /// Writes the XML as plain text lines. Values are inserted unescaped, so a '&lt;' or
-        /// '&amp;' in any string field makes the file unreadable for XmlDeserialize.
+        /// Writes the XML as plain text lines. '&amp;', '&lt;' and '&gt;' in a value are escaped,
+        /// so XmlDeserialize reads the value back as it was.
         /// </summary>
         public static void XmlSerialize(string path)
         {
@@ -338,9 +338,21 @@ namespace Publics
             StreamWriter sw = new StreamWriter(path, false, Encoding.UTF8);
             foreach (string text in list)
             {
-                sw.WriteLine(text);
+                sw.WriteLine(EscapeSettingLine(text));
             }
             sw.Close();
+        }
+
+        private static string EscapeSettingLine(string text)
+        {
+            int start = text.IndexOf('>') + 1;
+            int end = text.LastIndexOf("</");
+            if (end < start)
+            {
+                return text;
+            }
+            string value = text.Substring(start, end - start).Replace("&", "&amp;").Replace("<", "&lt;").Replace(">", "&gt;");
+            return text.Substring(0, start) + value + text.Substring(end);
         }
 
         public static void XmlDeserialize(string path)
