@@ -50,6 +50,21 @@ namespace DataTables.Tests
         }
 
         [Fact]
+        public void IndexPreviewedAgainStillPrintsEveryEntryOnce()
+        {
+            var index = new Print_Index();
+            var names = Enumerable.Range(1, 100).Select(i => "KL" + i).ToList();
+            Answer(() => index.PrintPriview("一层", names, names));
+            Answer(() => index.PrintPriview("一层", names, names));
+            var doc = Field<PrintDocument>(index, "PrintDoc");
+            using (var page = new Bitmap(850, 1100))
+            {
+                Assert.True(NextPage(doc, page));
+                Assert.False(NextPage(doc, page));
+            }
+        }
+
+        [Fact]
         public void Code39LabelsTenToAPage()
         {
             string dir = TempDir("dt_bc_");
