@@ -67,6 +67,18 @@ namespace DataTables.Tests
             Assert.Equal("60", print.dgvPrint[0, print.dgvPrint.RowCount - 2].Value);
         }
 
+        [Fact]
+        public void ATemplateRowTallerThanAPageTakesAPageOfItsOwn()
+        {
+            var mb = TemplateTableTests.NewTemplate("c0", "c1", "81834", "81860");
+            for (int i = 0; i < 2; i++) mb.Rows.Add((i + 1).ToString(), "构件" + i, "", "");
+            for (int i = 0; i < 2; i++) mb.Rows[i].Height = 900;     // two picture rows
+            var print = new Print_MoBan { m_setup = new MB_Setup { Lb_bt = "模板表", Lb_yj = "制表" }, dgvPrint = mb, HeadText = "B1;项目;构件", PWidth = 827, PHeigh = 1169 };
+            print.HeadTextSplit();
+            Assert.True(System.Threading.Tasks.Task.Run(() => print.ComputeTotalPage()).Wait(10000));
+            Assert.Equal(2, print.totalPage);
+        }
+
         // Mono leaves a column's inherited font empty: the page takes the grid's cell font.
         [Fact]
         public void ThreeRowsPrintTheTitleAndTheirText()
