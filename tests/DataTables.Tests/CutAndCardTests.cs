@@ -30,6 +30,19 @@ namespace DataTables.Tests
         }
 
         [Fact]
+        public void TwoTargetPlanTakesAPieceLongerThanTheShortTarget()
+        {
+            var lengths = new DataTable();
+            lengths.Columns.Add("82444");   // hidden names of the length and count columns
+            lengths.Columns.Add("82460");
+            lengths.Rows.Add("450", "3");   // two fill a 1000 target, one is left; 450 > 400
+
+            // the plan runs to its final sort, whose column name is hidden (id 82534)
+            var ex = Record.Exception(() => new Comp().LastFunction(lengths, "1000/400", ""));
+            Assert.IsType<System.IndexOutOfRangeException>(ex);
+        }
+
+        [Fact]
         public void DesignedCardSavesAndOpensWithItsMembers()
         {
             var panel = new LaPaiPanel();
