@@ -105,5 +105,16 @@ namespace DataTables.Tests
             Assert.Equal(3, back.RowCount - 1);
             Assert.Equal("板", back[1, 1].Value);
         }
+
+        [Fact]
+        public void AOneRowGridRoundTripsThroughJson()
+        {
+            var g = new Grid();
+            g.Rows.Add("1", "梁");
+            var back = new Grid();
+            back.JsonToDataGridView(back, E_dgv.DataGridViewToJson(g));
+            Assert.Equal(1, back.RowCount - 1);
+            Assert.Equal("梁", back[1, 0].Value);
+        }
     }
 }
