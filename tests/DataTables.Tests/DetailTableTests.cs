@@ -83,6 +83,16 @@ namespace DataTables.Tests
         }
 
         [Fact]
+        public void WeightOfAMultiLineLengthListAddsItsLines()
+        {
+            TableSetup.Has_gjzl = new Hashtable { { "12", "0.888" } };   // kg/m by diameter
+            TableSetup.Lb_cddw = "";
+            var d = new MingXiBiao();
+            Assert.Equal("2664", d.WeightCompute("C12", "1000\n2000", 1));
+            Assert.Equal("3996", d.WeightCompute("C12", "1000~2000\n3000", 1));   // 1500 + 3000
+        }
+
+        [Fact]
         public void RowsFromTheDrawingSideBecomeTextHeadingAndPictureRows()
         {
             var g = Grid("colPicture", "colText", "colName", "图片", "colFirst", "colSecond", "rowProp");
