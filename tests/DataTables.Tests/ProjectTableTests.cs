@@ -1,4 +1,5 @@
 using System.IO;
+using System.Linq;
 using System.Windows.Forms;
 using DataTables;
 using Ediagram;
@@ -48,6 +49,26 @@ namespace DataTables.Tests
             Assert.Equal("Φ12", back[4, 0].Value);
             Assert.Equal(new[] { "3000", "250" }, List_diagram.GetAllCdu(back[1, 0].Value));
             Assert.Equal(40, RowProp.Read_RowProp((byte[])back[11, 0].Value).RowH);
+        }
+
+        [Fact]
+        public void TableFileInXmlFormReadsItsRowsWithTheNameInCell11()
+        {
+            // the XML form keeps the rows as JSON: a header, then rows whose cell 11 is zipped
+            // (UTF-8) text
+            var rows = new[] { new string[13], new string[13] };
+            for (int i = 0; i < 13; i++) { rows[0][i] = "c" + i; rows[1][i] = ""; }
+            rows[1][4] = "C12";
+            rows[1][11] = new Publics.Methods().GZipCompressString("KL1");
+            string file = Path.GetTempFileName();
+            string json = "[" + string.Join(",", rows.Select(r => "[\"" + string.Join("\",\"", r) + "\"]")) + "]";
+            File.WriteAllText(file, "<Application><DgObj>" + json + "</DgObj></Application>");
+
+            E_Table t = null;
+            var messages = Dialogs.Answer(() => t = NewDetail().XmlDeserializeTable(file, ""));
+            Assert.Empty(messages);
+            Assert.Equal("C12", (string)t.Table.Rows[0][4]);
+            Assert.Equal("KL1", (string)t.Table.Rows[0][11]);
         }
     }
 }
