@@ -50,6 +50,18 @@ namespace DataTables.Tests
         }
 
         [Fact]
+        public void ASecondGridExportWritesOnlyItsOwnSheet()
+        {
+            var grid = new TongYongBiao();
+            grid.NewTable_noSort(new[] { "a", "b" }, new[] { "构件", "数量" }, new[] { 80, 60 }, 30);
+            var excel = new ExcelHelp();
+            Export(f => excel.DataGridViewToExcel(f, grid, "计算书", "2026-12-15", "", "表1"));
+            string file = Export(f => excel.DataGridViewToExcel(f, grid, "计算书", "2026-12-16", "", "表1"));
+            using (var fs = File.OpenRead(file))
+                Assert.Equal(1, new HSSFWorkbook(fs).NumberOfSheets);
+        }
+
+        [Fact]
         public void TemplateExportWritesASheetPerEntryWithItsCells()
         {
             // A template table: seven shown columns, then the two the exporter reads by name.
@@ -109,6 +121,40 @@ namespace DataTables.Tests
                 Assert.Equal("一层梁", s.GetRow(4).GetCell(0).StringCellValue);
                 Assert.Equal(1, book.GetAllPictures().Count);
             }
+        }
+
+        // A detail table of one merged text row, exported with the extra entries arrL.
+        static HSSFWorkbook DetailExport(string mergedText, ArrayList arrL)
+        {
+            string dir = Path.Combine(Path.GetTempPath(), "dt_xd_" + Path.GetRandomFileName()) + "/";
+            Directory.CreateDirectory(dir);
+            TableSetup.ExcelPath = dir;
+            var dt = new DataTable();
+            foreach (var c in new[] { "zhi", "jtqk2329ggkuyK", "Uobj_yz", "bh" }) dt.Columns.Add(c, typeof(object));
+            dt.Rows.Add("", RowProp.Write_RowProp(new RowProp { Merge = true }, ""), mergedText, "");
+            var ex = Record.Exception(() => new ExcelHelp().gangjinmingxibiao(new List<DataTable> { dt }, new List<string> { "工程\\单元\\B1" },
+                new List<string> { "bh", "a", "b", "c", "d", "e" }, new List<string> { "编号", "A", "B", "C", "D", "E" }, new List<int> { 50, 40, 40, 40, 40, 40 }, arrL));
+            Assert.True(ex is System.ComponentModel.Win32Exception, ex?.ToString());   // the folder is opened at the end
+            using (var fs = File.OpenRead(Directory.GetFiles(dir).Single()))
+                return new HSSFWorkbook(fs);
+        }
+
+        [Fact]
+        public void ALongMergedTextIsWrittenUnzipped()
+        {
+            string text = "一层梁 KL1 300×600 上部通长筋 2C25 箍筋 C10@100/200";
+            ISheet s = DetailExport(new Publics.Methods().GZipCompressString(text), null).GetSheet("B1");
+            Assert.Equal(text, s.GetRow(3).GetCell(0).StringCellValue);
+        }
+
+        [Fact]
+        public void AGridPassedWithTitleAndFontBecomesASecondSheet()
+        {
+            var grid = new TongYongBiao();
+            grid.NewTable_noSort(new[] { "a", "b" }, new[] { "构件", "数量" }, new[] { 80, 60 }, 30);
+            HSSFWorkbook book = DetailExport("一层梁", new ArrayList { grid, "汇总表", "宋体" });
+            Assert.Equal(2, book.NumberOfSheets);
+            Assert.Equal("汇总表", book.GetSheetAt(1).GetRow(0).GetCell(0).StringCellValue);
         }
     }
 }
