@@ -42,5 +42,31 @@ namespace DataTables.Tests
             var saved = (DataTable)new Publics.Methods().BinaryDeserialize(file);
             Assert.Equal("非加密区", saved.Rows[0][2]);
         }
+
+        [Fact]
+        public void APhraseGoesIntoTheLastRowOfTheTable()
+        {
+            string dir = Path.Combine(Path.GetTempPath(), "dt_ct_" + Path.GetRandomFileName()) + "/";
+            Directory.CreateDirectory(dir + "zhuangshi");
+            Publics.EssInfo.szPath = Publics.EssInfo.confPath = dir;
+            File.WriteAllBytes(dir + "zhuangshi/Gole.wav", System.Convert.FromBase64String("UklGRiQAAABXQVZFZm10IBAAAAABAAEAQB8AAEAfAAABAAgAZGF0YQAAAAA="));
+            var phrases = new DataTable();
+            foreach (var c in new[] { "id", "名称", "内容" }) phrases.Columns.Add(c);
+            phrases.Rows.Add("1", "箍筋", "加密区");
+            new Publics.Methods().BinarySerialize(dir + "\\共同文字.txt", phrases);
+
+            var detail = ProjectTableTests.NewDetail();
+            detail.AllowUserToAddRows = false;
+            detail.Rows.Add();
+            new Form().Controls.Add(detail);
+            detail.CurrentCell = detail[2, 0];
+            var form = new CommonText(detail);
+            form.Show();
+            Field<CheckBox>(form, "chkMoveText").Checked = true;
+            typeof(DataGridView).GetMethod("OnCellDoubleClick", System.Reflection.BindingFlags.Instance | System.Reflection.BindingFlags.NonPublic)
+                .Invoke(Field<DataGridView>(form, "dgvTexts"), new object[] { new DataGridViewCellEventArgs(2, 0) });
+            Assert.Equal("加密区", detail[2, 0].Value);
+            form.Close();
+        }
     }
 }
