@@ -1794,8 +1794,8 @@ Partial Public Class CalSteelLine
     ''' <summary>
     ''' Maps a joint type code to the character shown in schedules. Codes outside 0–5 give Nothing.
     ''' </summary>
-    Public Shared Function JtType(ByVal cityName As Integer) As String
-        Dim s As String = Switch(cityName = 0, "搭", cityName = 1, "套", cityName = 2, "反", cityName = 3, "对", cityName = 4, "单", cityName = 5, "双")
+    Public Shared Function JtType(ByVal code As Integer) As String
+        Dim s As String = Switch(code = 0, "搭", code = 1, "套", code = 2, "反", code = 3, "对", code = 4, "单", code = 5, "双")
         Return s
     End Function
     '转图

@@ -1218,7 +1218,7 @@ Public Class LangPolyline
         End Function
 
         '获取图名
-        Public Function GetMame()
+        Public Function GetName()
 
             ' Returns the first match: optional digits and "#", then word characters around an L.
             ' For "2#KL6(2A)" that is "2#KL6"; without an L the result is "".
@@ -1291,7 +1291,7 @@ Public Class LangPolyline
             Dim V As Integer = L.NumberOfVertices '顶点个数
             If V < 3 Then Exit Sub
 
-            Dim TM = CStr(GetMame())
+            Dim TM = CStr(GetName())
             F.WriteLine("----------------------------------------------------------------" & If(TM = "", "UnknownL", TM))
             Dim BS As String = If(TM = "", "UnknownL ", "") & JiZong.Replace(vbCrLf, " ")
 

@@ -11,25 +11,25 @@ Partial Public Class 梁分析
     Private Shared L_Ty As String = "KL"
     Private Class SpanSupport
         Public LeftSpan, RightSpan As BeamSpan
-        Public Lenght As Long
+        Public Length As Long
         Sub New(ByVal L As Long)
-            Me.Lenght = L
+            Me.Length = L
         End Sub
         Public Function CalcSupportLength(ByVal i As Integer) As Long
             Dim m As Integer = If(i = 0, 3, 4)
             If LeftSpan IsNot Nothing And RightSpan IsNot Nothing Then
                 If LeftSpan.LeftSupport Is Nothing Then
-                    Return RightSpan.Lenght / m
+                    Return RightSpan.Length / m
                 ElseIf RightSpan.RightSupport Is Nothing Then
-                    Return LeftSpan.Lenght / m
+                    Return LeftSpan.Length / m
                 Else
-                    Return Max(LeftSpan.Lenght, RightSpan.Lenght) / m
+                    Return Max(LeftSpan.Length, RightSpan.Length) / m
                 End If
             End If
             If LeftSpan IsNot Nothing Then
-                Return LeftSpan.Lenght / m
+                Return LeftSpan.Length / m
             ElseIf RightSpan IsNot Nothing Then
-                Return RightSpan.Lenght / m
+                Return RightSpan.Length / m
             Else
                 Return 0
             End If
@@ -38,9 +38,9 @@ Partial Public Class 梁分析
             Dim K As Long = If(m = 0, ScaleFactor, m) * Z
             If RightSpan Is Nothing Then
                 If isT Then
-                    If L_Ty = "WKL" OrElse L_Ty = "KZL" Then Return Me.Lenght + 1.7 * K
+                    If L_Ty = "WKL" OrElse L_Ty = "KZL" Then Return Me.Length + 1.7 * K
                 End If
-                If K < Me.Lenght Then Return Me.Lenght + 15 * Z Else Return K
+                If K < Me.Length Then Return Me.Length + 15 * Z Else Return K
             Else
                 Return K
             End If
@@ -49,9 +49,9 @@ Partial Public Class 梁分析
             Dim K As Long = If(m = 0, ScaleFactor, m) * Z
             If LeftSpan Is Nothing Then
                 If isT Then
-                    If L_Ty = "WKL" OrElse L_Ty = "KZL" Then Return Me.Lenght + 1.7 * K
+                    If L_Ty = "WKL" OrElse L_Ty = "KZL" Then Return Me.Length + 1.7 * K
                 End If
-                If K < Me.Lenght Then Return Me.Lenght + 15 * Z Else Return K
+                If K < Me.Length Then Return Me.Length + 15 * Z Else Return K
             Else
                 Return K
             End If
@@ -61,7 +61,7 @@ Partial Public Class 梁分析
         Public LeftSupport, RightSupport As SpanSupport
         Public TopLeftText, TopCenterText, TopRightText, BottomCenterText As String
         Public _Diao() As String
-        Public Lenght As Long
+        Public Length As Long
         Public TopLeftBars, TopRightBars, TopCenterBars, BottomCenterBars As GjingP
         Public Stirrup As Gujing
         Public WaistBar As LGjing
@@ -71,7 +71,7 @@ Partial Public Class 梁分析
             TopCenterText = ""
             TopRightText = ""
             BottomCenterText = ""
-            Me.Lenght = L
+            Me.Length = L
         End Sub
         Public Sub GetData()
             GetData_T()
@@ -91,9 +91,9 @@ Partial Public Class 梁分析
                         D = LeftSupport.RightAnchorLength(G.Value, True)
                         If RightSupport Is Nothing Then
                             If i = 0 Then
-                                D += Lenght + 15 * G.Value
+                                D += Length + 15 * G.Value
                             Else
-                                D += Lenght * 0.75
+                                D += Length * 0.75
                             End If
                         Else
                             D += RightSupport.CalcSupportLength(i)
@@ -106,7 +106,7 @@ Partial Public Class 梁分析
                 For i = 0 To TopCenterBars.List.Count - 1
                     GS = TopCenterBars.List(i)
                     For Each G In GS.List
-                        D = Lenght - LeftSupport.CalcSupportLength(0) - RightSupport.CalcSupportLength(0)
+                        D = Length - LeftSupport.CalcSupportLength(0) - RightSupport.CalcSupportLength(0)
                         If D > 0 Then
                             D += If(G.Type = "J", 300, 0)
                             Add(G.Kind & G.Value, D * G.Count)
@@ -121,9 +121,9 @@ Partial Public Class 梁分析
                         For Each G In GS.List
                             D = 0
                             If i = 0 Then
-                                D += Lenght + 15 * G.Value
+                                D += Length + 15 * G.Value
                             Else
-                                D += Lenght * 0.75
+                                D += Length * 0.75
                             End If
                             Add(G.Kind & G.Value, D * G.Count)
                         Next
@@ -148,12 +148,12 @@ Partial Public Class 梁分析
                             If RightSupport.RightSpan.TopLeftBars.ClearGjin(G, i) Then
                                 If RightSupport.RightSpan.RightSupport Is Nothing Then
                                     If i = 0 Then
-                                        Add(G.Kind & G.Value, RightSupport.CalcSupportLength(i) + RightSupport.Lenght + RightSupport.RightSpan.Lenght + 15 * OT.Value)
+                                        Add(G.Kind & G.Value, RightSupport.CalcSupportLength(i) + RightSupport.Length + RightSupport.RightSpan.Length + 15 * OT.Value)
                                     Else
-                                        Add(G.Kind & G.Value, RightSupport.CalcSupportLength(i) + RightSupport.Lenght + RightSupport.RightSpan.Lenght * 0.7)
+                                        Add(G.Kind & G.Value, RightSupport.CalcSupportLength(i) + RightSupport.Length + RightSupport.RightSpan.Length * 0.7)
                                     End If
                                 Else
-                                    Add(G.Kind & G.Value, RightSupport.CalcSupportLength(i) * 2 + RightSupport.Lenght)
+                                    Add(G.Kind & G.Value, RightSupport.CalcSupportLength(i) * 2 + RightSupport.Length)
                                 End If
                             Else
                                 Add(G.Kind & G.Value, RightSupport.LeftAnchorLength(G.Value, True))
@@ -170,7 +170,7 @@ Partial Public Class 梁分析
                 GS = BottomCenterBars.List(i)
                 For Each G In GS.List
                     Z = If(L_Ty = "L", 12, 0)
-                    ND = Lenght
+                    ND = Length
                     If LeftSupport Is Nothing Or RightSupport Is Nothing Then
                         ND += 15 * G.Value
                     Else
@@ -184,7 +184,7 @@ Partial Public Class 梁分析
             If WaistBar.Count > 0 Then
                 Dim Z As Integer, ND As Double
                 Z = If(WaistBar.Type = "G", 15, 0)
-                ND = Lenght
+                ND = Length
                 If LeftSupport Is Nothing Or RightSupport Is Nothing Then
                     ND += Z * WaistBar.Value
                 Else
@@ -236,10 +236,10 @@ Partial Public Class 梁分析
                 End If
             End If
             i = GetData_D()
-            If Stirrup.Code2 = 0 OrElse 3 * Section.MaxHeight + 350 > Lenght Then
-                i = (Lenght - 100) / Stirrup.Code + 1
+            If Stirrup.Code2 = 0 OrElse 3 * Section.MaxHeight + 350 > Length Then
+                i = (Length - 100) / Stirrup.Code + 1
             Else
-                Dim a As Long = 1.5 * Section.MaxHeight, b As Long = Lenght - a * 2
+                Dim a As Long = 1.5 * Section.MaxHeight, b As Long = Length - a * 2
                 i += ((a - 50) / Stirrup.Code + 1) * 2
                 i += b / Stirrup.Code2
             End If
@@ -248,7 +248,7 @@ Partial Public Class 梁分析
             If WaistBar.Count > 0 Then
                 Dim y As Integer = WaistBar.Count / 2, k, x, j As Long
                 k = (If(Stirrup.Code2 > 0, Stirrup.Code2, Stirrup.Code)) * 2
-                x = Lenght / k + 1
+                x = Length / k + 1
                 x *= y
                 j = (Section.Width + 150) * x
                 y = If(Section.Width > 350, 8, 6)
