@@ -1278,8 +1278,8 @@ Partial Public Class CalSteelLine
 
                 ' abcd is the array being edited; NV still holds the original hooks for the
                 ' lengths below.
-                abcd(5) = CType(NV(6), TypedValue)
-                abcd(6) = CType(NV(5), TypedValue)
+                abcd(5) = NV(6)
+                abcd(6) = NV(5)
                 Dim Sl As String = CType(NV(2).Value, String)
                 Dim ABL As Double = GetZJ(Sl)
                 Dim L1 As Integer = HookLen(CType(NV(5).Value, Point3d), ABL)

@@ -352,7 +352,7 @@ Jump:
         Dim Ls As List(Of Integer) = Expression.GetJtouS(Value(3).Value)
         If Not Ls Is Nothing Then
             Dim JT As Integer = Val(Expression.GetValue(Value(3).Value, "JC", False))
-            DrawJtou2(wd, line, CDbl(Sec), CDbl(Si), JT, Ls, pp, Value, Rx, H)
+            DrawJtou2(wd, line, Sec, Si, JT, Ls, pp, Value, Rx, H)
         Else
             wd.Geometry.Text(New Point3d(SPt(0) + Rx * Math.Sin(Co) * (H + 40), SPt(1) - Rx * Math.Cos(Co) * (H + 40), 0), line.Normal, pp, GetDbLineLength(line), True, GetTextStyle(H))
         End If

@@ -31,11 +31,11 @@ Public Class MBDialog
         data.UpgradeOpen()
         '制作新数据
         Dim buff As New Autodesk.AutoCad.DatabaseServices.ResultBuffer
-        buff.Add(New Autodesk.AutoCad.DatabaseServices.TypedValue(CInt(Autodesk.AutoCad.DatabaseServices.DxfCode.ExtendedDataRegAppName), "fenvilix"))
+        buff.Add(New Autodesk.AutoCad.DatabaseServices.TypedValue(Autodesk.AutoCad.DatabaseServices.DxfCode.ExtendedDataRegAppName, "fenvilix"))
         ' The draw overrule decorates only records whose entry 1 is 30.
-        buff.Add(New Autodesk.AutoCad.DatabaseServices.TypedValue(CInt(Autodesk.AutoCad.DatabaseServices.DxfCode.ExtendedDataInteger16), 30))
-        buff.Add(New Autodesk.AutoCad.DatabaseServices.TypedValue(CInt(Autodesk.AutoCad.DatabaseServices.DxfCode.ExtendedDataInteger16), 1))
-        buff.Add(New Autodesk.AutoCad.DatabaseServices.TypedValue(CInt(Autodesk.AutoCad.DatabaseServices.DxfCode.ExtendedDataInteger16), ID))
+        buff.Add(New Autodesk.AutoCad.DatabaseServices.TypedValue(Autodesk.AutoCad.DatabaseServices.DxfCode.ExtendedDataInteger16, 30))
+        buff.Add(New Autodesk.AutoCad.DatabaseServices.TypedValue(Autodesk.AutoCad.DatabaseServices.DxfCode.ExtendedDataInteger16, 1))
+        buff.Add(New Autodesk.AutoCad.DatabaseServices.TypedValue(Autodesk.AutoCad.DatabaseServices.DxfCode.ExtendedDataInteger16, ID))
         ' A zero, negative or unreadable height keeps the stored one; below 30 it is scaled by
         ' 1000, so 3.2 becomes 3200.
         Dim dbl As Single = Val(textBox2.Text)
@@ -45,13 +45,13 @@ Public Class MBDialog
             dbl *= 1000
         End If
         Dim height As Integer = dbl
-        buff.Add(New Autodesk.AutoCad.DatabaseServices.TypedValue(CInt(Autodesk.AutoCad.DatabaseServices.DxfCode.ExtendedDataAsciiString), textBox1.Text.Trim))
-        buff.Add(New Autodesk.AutoCad.DatabaseServices.TypedValue(CInt(Autodesk.AutoCad.DatabaseServices.DxfCode.ExtendedDataInteger16), height))
+        buff.Add(New Autodesk.AutoCad.DatabaseServices.TypedValue(Autodesk.AutoCad.DatabaseServices.DxfCode.ExtendedDataAsciiString, textBox1.Text.Trim))
+        buff.Add(New Autodesk.AutoCad.DatabaseServices.TypedValue(Autodesk.AutoCad.DatabaseServices.DxfCode.ExtendedDataInteger16, height))
         '判断是否存在文字定位点
         If data.XData.AsArray.Length < 7 Then
             ' The draw overrule reads entry 6 as the label offset, so a record lacking it gets one
             ' here.
-            buff.Add(New Autodesk.AutoCad.DatabaseServices.TypedValue(CInt(Autodesk.AutoCad.DatabaseServices.DxfCode.ExtendedDataWorldXDisp), MBClass.GetTextPoint(data, data.XData(3).Value)))
+            buff.Add(New Autodesk.AutoCad.DatabaseServices.TypedValue(Autodesk.AutoCad.DatabaseServices.DxfCode.ExtendedDataWorldXDisp, MBClass.GetTextPoint(data, data.XData(3).Value)))
         Else
             buff.Add(data.XData(6))
         End If
