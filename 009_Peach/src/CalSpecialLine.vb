@@ -18,8 +18,7 @@ Public Class CalSpecialLine
         If Pt2Z > line.NumberOfVertices - 1 Then Pt2Z = line.NumberOfVertices - 1
         Dim PtA = line.GetPoint3dAt(Pt2Z - 1)
         Dim PtB = line.GetPoint3dAt(Pt2Z)
-        Dim T1 = New X_LineD(PtA, PtB)
-        Return T1
+        Return New X_LineD(PtA, PtB)
     End Function
     Public Shared Sub ToUpdate(Line As Polyline, XD As ResultBuffer)
         Dim tPts = GetPlinePt(XD)
@@ -56,8 +55,7 @@ Public Class CalSpecialLine
         Dim PointS = GetPointS(XV, oCo, oSi)
         ' Rotates local points by the angle of item 10 and shifts them by the origin in item 9,
         ' giving drawing coordinates.
-        Dim Point2ds = PointS.Select(Function(u) New Point2d(u(0) * oCo - u(1) * oSi + P3d.X, u(0) * oSi + u(1) * oCo + P3d.Y)).ToList
-        Return Point2ds
+        Return PointS.Select(Function(u) New Point2d(u(0) * oCo - u(1) * oSi + P3d.X, u(0) * oSi + u(1) * oCo + P3d.Y)).ToList
     End Function
     Public Shared Function GetPointS(XV As ResultBuffer, ByRef oCo As Double, ByRef oSi As Double) As List(Of Double())
         Dim P1 = DirectCast(XV(11).Value, Point3d)

@@ -1795,8 +1795,7 @@ Partial Public Class CalSteelLine
     ''' Maps a joint type code to the character shown in schedules. Codes outside 0–5 give Nothing.
     ''' </summary>
     Public Shared Function JtType(ByVal code As Integer) As String
-        Dim s As String = Switch(code = 0, "搭", code = 1, "套", code = 2, "反", code = 3, "对", code = 4, "单", code = 5, "双")
-        Return s
+        Return Switch(code = 0, "搭", code = 1, "套", code = 2, "反", code = 3, "对", code = 4, "单", code = 5, "双")
     End Function
     '转图
     Public Shared Function 转图(ByVal Name As String) As String
