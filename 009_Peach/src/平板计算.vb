@@ -76,7 +76,7 @@ Public Class 平板计算
                     If IsDBNull(uid) = False Then
                         ' Opened for write because texts and polylines from this set are erased
                         ' later in the same transaction.
-                        Dim Obj As Entity = Tr.GetObject(uid.ObjectId, 1)
+                        Dim Obj As Entity = Tr.GetObject(uid.ObjectId, OpenMode.ForWrite)
                         If TypeOf (Obj) Is Line Then
                             ' Lines already carrying this application's xdata are skipped, so bars
                             ' drawn by these commands are not taken as grid lines.
@@ -134,7 +134,7 @@ Public Class 平板计算
                             ' Only block references with exactly one attribute are read, and the
                             ' block itself is never erased.
                             If ac.Count = 1 Then
-                                Dim attRef As AttributeReference = Tr.GetObject(ac(0), 0)
+                                Dim attRef As AttributeReference = Tr.GetObject(ac(0), OpenMode.ForRead)
                                 db_Label.Add(attRef.TextString, 板属性)
                             End If
                         End If
@@ -254,9 +254,9 @@ Public Class 平板计算
                             JJ_y.Count1 = JSL_X
                         End If
 
-                        Dim pBlockTable As BlockTable = Tr.GetObject(数据库.BlockTableId, 0)
+                        Dim pBlockTable As BlockTable = Tr.GetObject(数据库.BlockTableId, OpenMode.ForRead)
                         Dim pSpaceBlock As BlockTableRecord =
-                            Tr.GetObject(pBlockTable.Item(BlockTableRecord.ModelSpace), 1)
+                            Tr.GetObject(pBlockTable.Item(BlockTableRecord.ModelSpace), OpenMode.ForWrite)
 
 
                         Dim pLine As Line = x_Yrect.Line
@@ -444,7 +444,7 @@ Public Class 平板计算
 
                 For Each uid As SelectedObject In set_r
                     If IsDBNull(uid) = False Then
-                        Dim Obj As Entity = Tr.GetObject(uid.ObjectId, 1)
+                        Dim Obj As Entity = Tr.GetObject(uid.ObjectId, OpenMode.ForWrite)
                         If TypeOf (Obj) Is Line Then
                             If Obj.GetXDataForApplication("fenvilix") Is Nothing Then
                                 Dim L As Line = CType(Obj, Line)
@@ -527,7 +527,7 @@ Public Class 平板计算
 
                             Dim ac As AttributeCollection = blk.AttributeCollection
                             If ac.Count = 1 Then
-                                Dim attRef As AttributeReference = Tr.GetObject(ac(0), 0)
+                                Dim attRef As AttributeReference = Tr.GetObject(ac(0), OpenMode.ForRead)
                                 db_Label.Add(attRef.TextString, 板属性)
                             End If
 
@@ -856,9 +856,9 @@ Public Class 平板计算
                                 JJ_G.Count2 = 0
                             End If
 
-                            Dim pBlockTable As BlockTable = Tr.GetObject(数据库.BlockTableId, 0)
+                            Dim pBlockTable As BlockTable = Tr.GetObject(数据库.BlockTableId, OpenMode.ForRead)
                             Dim pSpaceBlock As BlockTableRecord =
-                            Tr.GetObject(pBlockTable.Item(BlockTableRecord.ModelSpace), 1)
+                            Tr.GetObject(pBlockTable.Item(BlockTableRecord.ModelSpace), OpenMode.ForWrite)
 
                             Dim pLine1 As Line = LineG.Line
                             pLine1.SetDatabaseDefaults()
@@ -930,7 +930,7 @@ Public Class 平板计算
 
                 For Each uid As SelectedObject In set_r
                     If IsDBNull(uid) = False Then
-                        Dim Obj As Entity = Tr.GetObject(uid.ObjectId, 1)
+                        Dim Obj As Entity = Tr.GetObject(uid.ObjectId, OpenMode.ForWrite)
                         If TypeOf (Obj) Is Line Then
                             If Obj.GetXDataForApplication("fenvilix") Is Nothing Then
                                 Dim L As Line = CType(Obj, Line)
@@ -969,7 +969,7 @@ Public Class 平板计算
                             Dim blk As BlockReference = Obj
                             Dim ac As AttributeCollection = blk.AttributeCollection
                             If ac.Count = 1 Then
-                                Dim attRef As AttributeReference = Tr.GetObject(ac(0), 0)
+                                Dim attRef As AttributeReference = Tr.GetObject(ac(0), OpenMode.ForRead)
                                 db_Label.Add(attRef.TextString, 板属性)
                             End If
                         End If
@@ -1080,9 +1080,9 @@ Public Class 平板计算
                         End If
 
 
-                        Dim pBlockTable As BlockTable = Tr.GetObject(数据库.BlockTableId, 0)
+                        Dim pBlockTable As BlockTable = Tr.GetObject(数据库.BlockTableId, OpenMode.ForRead)
                         Dim pSpaceBlock As BlockTableRecord =
-                            Tr.GetObject(pBlockTable.Item(BlockTableRecord.ModelSpace), 1)
+                            Tr.GetObject(pBlockTable.Item(BlockTableRecord.ModelSpace), OpenMode.ForWrite)
 
 
                         Dim pLine As Line = x_Yrect.Line
@@ -1369,9 +1369,9 @@ Public Class 平板计算
 
         Using Tr As Transaction = 数据库.TransactionManager.StartTransaction
 
-            Dim pBlockTable As BlockTable = Tr.GetObject(数据库.BlockTableId, 0)
+            Dim pBlockTable As BlockTable = Tr.GetObject(数据库.BlockTableId, OpenMode.ForRead)
             Dim pSpaceBlock As BlockTableRecord =
-            Tr.GetObject(pBlockTable.Item(BlockTableRecord.ModelSpace), 1)
+            Tr.GetObject(pBlockTable.Item(BlockTableRecord.ModelSpace), OpenMode.ForWrite)
 
             Dim str As String
 
@@ -1531,7 +1531,7 @@ Public Class 平板计算
 
                 For Each uid As SelectedObject In set_r
                     If IsDBNull(uid) = False Then
-                        Dim Obj As Entity = Tr.GetObject(uid.ObjectId, 1)
+                        Dim Obj As Entity = Tr.GetObject(uid.ObjectId, OpenMode.ForWrite)
                         If TypeOf (Obj) Is Line Then
                             If Obj.GetXDataForApplication("fenvilix") Is Nothing Then
                                 Dim L As Line = CType(Obj, Line)
@@ -1582,7 +1582,7 @@ Public Class 平板计算
                             Dim blk As BlockReference = Obj
                             Dim ac As AttributeCollection = blk.AttributeCollection
                             If ac.Count = 1 Then
-                                Dim attRef As AttributeReference = Tr.GetObject(ac(0), 0)
+                                Dim attRef As AttributeReference = Tr.GetObject(ac(0), OpenMode.ForRead)
                                 db_Label.Add(attRef.TextString, 板属性)
                             End If
 
@@ -1735,8 +1735,8 @@ Public Class 平板计算
                                 JJ_G.Count1 = JSL
                                 JJ_G.Count2 = 0
                             End If
-                            Dim pBlockTable As BlockTable = Tr.GetObject(数据库.BlockTableId, 0)
-                            Dim pSpaceBlock As BlockTableRecord = Tr.GetObject(pBlockTable.Item(BlockTableRecord.ModelSpace), 1)
+                            Dim pBlockTable As BlockTable = Tr.GetObject(数据库.BlockTableId, OpenMode.ForRead)
+                            Dim pSpaceBlock As BlockTableRecord = Tr.GetObject(pBlockTable.Item(BlockTableRecord.ModelSpace), OpenMode.ForWrite)
 
                             Dim pLine1 As Line = x_Yrect.Line
                             pLine1.SetDatabaseDefaults()
