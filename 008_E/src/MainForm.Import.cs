@@ -70,15 +70,15 @@ namespace E筋模板
                 return;
             }
 
-            string fileNmae = CryptoHelper.DecodeString(3518);
-            if (!File.Exists(fileNmae))
+            string fileName = CryptoHelper.DecodeString(3518);
+            if (!File.Exists(fileName))
             {
                 MessageBox.Show(CryptoHelper.DecodeString(3564), CryptoHelper.DecodeString(3588), MessageBoxButtons.OK,
                                 MessageBoxIcon.Information);
                 return;
             }
 
-            FileStream fs = new FileStream(fileNmae, FileMode.Open);
+            FileStream fs = new FileStream(fileName, FileMode.Open);
             DataTable dt = new DataTable();
             dt.Columns.Add(CryptoHelper.DecodeString(3596), typeof(string));
             dt.Columns.Add(CryptoHelper.DecodeString(3608), typeof(int));
@@ -95,9 +95,9 @@ namespace E筋模板
                     // Each record starts with a two-byte little-endian length, followed by that
                     // many payload bytes. For example, a prefix of 0x0C 0x00 means 12 bytes, which
                     // is six UTF-16 characters.
-                    int fhhh = BitConverter.ToInt16(b, 0);
-                    var outb = new byte[fhhh];
-                    fs.Read(outb, 0, fhhh);
+                    int recordLength = BitConverter.ToInt16(b, 0);
+                    var outb = new byte[recordLength];
+                    fs.Read(outb, 0, recordLength);
 
                     for (int k = 0; k < outb.Length; k++)
                     {
@@ -105,10 +105,10 @@ namespace E筋模板
                         // restores the original byte before it is decoded as UTF-16 text.
                         outb[k] = (byte) (255 - outb[k]);
                     }
-                    string ttt = Encoding.Unicode.GetString(outb);
+                    string record = Encoding.Unicode.GetString(outb);
                     // A record holds colon-separated fields, and the first three are copied into
                     // the row.
-                    String[] ss = ttt.Split(':');
+                    String[] ss = record.Split(':');
                     var dr = dt.NewRow();
                     dr[CryptoHelper.DecodeString(3680)] = ss[0];
                     dr[CryptoHelper.DecodeString(3692)] = 1;
@@ -132,7 +132,7 @@ namespace E筋模板
                 // The exchange file is deleted only after the grid has been filled and the stream
                 // closed. If anything fails before this point, the catch block runs and the file
                 // is left in place.
-                File.Delete(fileNmae);
+                File.Delete(fileName);
             }
             catch (Exception ee)
             {

@@ -30,7 +30,7 @@ namespace E筋模板
                 return;
             }
             //保存计算失败的行号
-            List<int> ErrPqIn = new List<int>();
+            List<int> failedRows = new List<int>();
             string ErrMess1 = "";
             // Rows are read from the normalized copy, not from the table passed in.
             DataTable dt1 = NormalizeTable(dt);
@@ -53,7 +53,7 @@ namespace E筋模板
                 {
                     // A failing row is recorded and the loop goes on, so one bad record does not
                     // stop the rest of the import.
-                    ErrPqIn.Add(Row);
+                    failedRows.Add(Row);
                     // Only the first exception text is kept; later failures add their row to the
                     // list but not their message.
                     if (IsSameText(ErrMess1, ""))
@@ -79,12 +79,12 @@ namespace E筋模板
                 }
             }
             //判断是否有计算失败的行
-            if (ErrPqIn.Count > 0)
+            if (failedRows.Count > 0)
             {
-                string ErrMess = (string)JoinValues(GetCellValue(GetCellByName(template, CryptoHelper.DecodeString(1568), ErrPqIn[0])));
-                for (int kk = 1; kk < ErrPqIn.Count; kk++)
+                string ErrMess = (string)JoinValues(GetCellValue(GetCellByName(template, CryptoHelper.DecodeString(1568), failedRows[0])));
+                for (int kk = 1; kk < failedRows.Count; kk++)
                 {
-                    ErrMess = (string)JoinThreeValues(ErrMess, CryptoHelper.DecodeString(1576), GetCellValue(GetCellByName(template, CryptoHelper.DecodeString(1582), ErrPqIn[kk])));
+                    ErrMess = (string)JoinThreeValues(ErrMess, CryptoHelper.DecodeString(1576), GetCellValue(GetCellByName(template, CryptoHelper.DecodeString(1582), failedRows[kk])));
                 }
                 ShowMessage(JoinFourStrings(CryptoHelper.DecodeString(1590), ErrMess, CryptoHelper.DecodeString(1598), ErrMess1));
             }

@@ -230,7 +230,7 @@ namespace E筋模板
 			this.showButton.TabIndex = 90;
 			this.showButton.Text = CryptoHelper.DecodeString(498);
 			this.showButton.UseVisualStyleBackColor = true;
-			this.showButton.Click += new EventHandler(HLBwJW2Pb);
+			this.showButton.Click += new EventHandler(showButton_Click);
 
 			this.hbxtbhCheckBox.AutoSize = true;
 			this.hbxtbhCheckBox.Location = new Point(306, 207);
@@ -278,7 +278,7 @@ namespace E筋模板
 		/// Takes the on-screen values as closing does, then previews the template grid with them;
 		/// nothing is printed for fewer than two rows. The dialog holds no header parts.
 		/// </summary>
-		private void HLBwJW2Pb(object sender, System.EventArgs e)
+		private void showButton_Click(object sender, System.EventArgs e)
 		{
 			SetupForm_FormClosing(sender, null);
 			if (moban.RowCount < 2)

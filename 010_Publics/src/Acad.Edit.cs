@@ -23,9 +23,9 @@ namespace Publics
                 currentEntity = (ToCAD.Entity)GetSelectionItem(ss, i);
                 row = (DataRow)CreateRow(文字数据列表);//新文本行数据
                 SetRowValue(row, "Handle", TrimText(GetTextString(currentEntity)));
-                double[] yyy = (double[])GetInsertionPoint(currentEntity);
-                SetRowValue(row, "X", yyy[0]);
-                SetRowValue(row, "Y", yyy[1]);
+                double[] insertionPoint = (double[])GetInsertionPoint(currentEntity);
+                SetRowValue(row, "X", insertionPoint[0]);
+                SetRowValue(row, "Y", insertionPoint[1]);
                 SetRowValue(row, "n", i);
                 AddRow(GetTableRows(文字数据列表), row);
             }

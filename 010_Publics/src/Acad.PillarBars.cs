@@ -78,7 +78,7 @@ namespace Publics
             double[] pot;
             string FSold;
             string[] sArray;
-            DataTable fidal;
+            DataTable sortedTable;
 
             dt = new DataTable();
             AddColumn(GetTableColumns(dt), StringTable.StringLookup.pIFxCpRCA9(20190), GetTypeFromHandle(GetTypeHandleFromToken(16777226)));
@@ -184,11 +184,11 @@ namespace Publics
                 }
                 // Converting the sorted view to a new table fixes the sorted order so rows can be
                 // read back by index.
-                fidal = (DataTable)ConvertViewToTable(GetDefaultView(dt));
-                sArray = new string[GetCollectionCount(GetTableRows(fidal))];
-                for (i = 0; i < GetCollectionCount(GetTableRows(fidal)); i++)
+                sortedTable = (DataTable)ConvertViewToTable(GetDefaultView(dt));
+                sArray = new string[GetCollectionCount(GetTableRows(sortedTable))];
+                for (i = 0; i < GetCollectionCount(GetTableRows(sortedTable)); i++)
                 {
-                    sArray[i] = GetRowValueByIndex(GetRowByIndex(GetTableRows(fidal), i), 0).ToString();
+                    sArray[i] = GetRowValueByIndex(GetRowByIndex(GetTableRows(sortedTable), i), 0).ToString();
                 }
                 status = (string)JoinStrings2(StringTable.StringLookup.pIFxCpRCA9(20538), sArray);
             }

@@ -101,7 +101,7 @@ namespace Publics
         public string ApplyPatternReplace(string pj)
         {
             Regex strRegex = new Regex(StringTable.StringLookup.pIFxCpRCA9(10618));
-            return c9Asso0oOsU6lOvnJpo(strRegex, pj).ToString();
+            return MatchRegex(strRegex, pj).ToString();
         }
 
         [System.Runtime.CompilerServices.MethodImpl(System.Runtime.CompilerServices.MethodImplOptions.NoInlining)]

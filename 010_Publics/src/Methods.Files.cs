@@ -15,7 +15,7 @@ namespace Publics
         #region 2016-07-07 拷贝操作
         public bool CopyDirectory(string srcdir = "", string desdir = "", string Time = "")
         {
-            bool aa = false;
+            bool copied = false;
             try
             {
                 string newfile = "";
@@ -34,14 +34,14 @@ namespace Publics
                 //循环文件目录名称
                 foreach (string file in files)
                 {
-                    string aa1 = "";
+                    string newDir = "";
                     //循环判断取得的目录是否文件还是文件夹，不是文件夹则按文件处理
                     if (!Directory.Exists(file))
                     {
                         //查找最后一个“\”
-                        string aa11 = file.Substring(file.LastIndexOf(@"\") + 1);
+                        string fileName = file.Substring(file.LastIndexOf(@"\") + 1);
                         //拼接子文件路径
-                        newfile = desdir + @"\" + aa11;
+                        newfile = desdir + @"\" + fileName;
                         //判断文件名是否存在，不存在则直接拷贝
                         if (!File.Exists(newfile))
                         {
@@ -62,25 +62,25 @@ namespace Publics
                     else
                     {
                         //取得文件名称
-                        string aa2 = file.Substring(file.LastIndexOf(@"\") + 1);
+                        string dirName = file.Substring(file.LastIndexOf(@"\") + 1);
                         //把目标文件与文件名合并为目标目录
-                        aa1 = desdir + @"\" + aa2;
-                        if (!Directory.Exists(aa1))
+                        newDir = desdir + @"\" + dirName;
+                        if (!Directory.Exists(newDir))
                         {
-                            Console.WriteLine(aa1);
+                            Console.WriteLine(newDir);
                         }
                         //拷贝文件
-                        CopyDirectory(file, aa1, "");
+                        CopyDirectory(file, newDir, "");
                     }
                 }
 
-                aa = true;
+                copied = true;
             }
             catch (Exception ex)
             {
                 logerror(ex);
             }
-            return aa;
+            return copied;
         }
         #endregion
         #region 2016-07-07 文件比较

@@ -61,7 +61,7 @@ namespace Publics
         {
             return ((string)text).Substring(start, length);
         }
-        internal static object c9Asso0oOsU6lOvnJpo(object regex, object text)
+        internal static object MatchRegex(object regex, object text)
         {
             return ((Regex)regex).Match((string)text);
         }

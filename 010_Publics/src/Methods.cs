@@ -170,28 +170,28 @@ namespace Publics
         /// </summary>
         public void jianchaEjisuan()
         {
-            string talmefenEtempP, newsolution, doansdrailyxiazai, copyfile, downloadpath, solutionpath;
+            string tempSolutionPath, newsolution, tempBatchPath, copyfile, downloadpath, solutionpath;
             FileInfo sjfile, filecopy;
             bool same;
-            talmefenEtempP = Application.StartupPath + @"\temp\doanirailstrySolution";
+            tempSolutionPath = Application.StartupPath + @"\temp\doanirailstrySolution";
             newsolution = @"doanirailstrySolution";
-            if (!File.Exists(talmefenEtempP) || !File.Exists(newsolution))
+            if (!File.Exists(tempSolutionPath) || !File.Exists(newsolution))
             {
                 return;
             }
-            sjfile = new FileInfo(talmefenEtempP);
+            sjfile = new FileInfo(tempSolutionPath);
             filecopy = new FileInfo(newsolution);
             same = sjfile.LastWriteTime.ToString() == filecopy.LastWriteTime.ToString();
             if (!same)
             {
                 try
                 {
-                    if (!FileCompare(talmefenEtempP, newsolution))
+                    if (!FileCompare(tempSolutionPath, newsolution))
                     {
-                        File.Copy(talmefenEtempP, newsolution, true);
-                        doansdrailyxiazai = Application.StartupPath + @"\temp\talmefen.bat";
+                        File.Copy(tempSolutionPath, newsolution, true);
+                        tempBatchPath = Application.StartupPath + @"\temp\talmefen.bat";
                         copyfile = @"talmefen.bat";
-                        File.Copy(doansdrailyxiazai, copyfile, true);
+                        File.Copy(tempBatchPath, copyfile, true);
                     }
                 }
                 catch (Exception)
@@ -261,8 +261,8 @@ namespace Publics
         /// <returns></returns>
         public string getString()
         {
-            string eerwwjjer = (string)primaryType.GetMethod("广州研正电子科技有限公司服务条款").Invoke(Activator.CreateInstance(primaryType), null);
-            return eerwwjjer;
+            string terms = (string)primaryType.GetMethod("广州研正电子科技有限公司服务条款").Invoke(Activator.CreateInstance(primaryType), null);
+            return terms;
         }
 
         /// <summary>
