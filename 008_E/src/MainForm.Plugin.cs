@@ -222,8 +222,7 @@ namespace E筋模板
             {
                 ds[3] = Math.Min(H, ds[3]);
             }
-            double[] dw = ds;
-            return dw;
+            return ds;
         }
         //分配行列指定高度与行宽
         public double Paral(double W)

@@ -122,8 +122,7 @@ namespace Publics
         {
             CurrentPolyline = (Entity) AddPolyline(pt);
             SetConstantWidth(CurrentPolyline, lineW);
-            double num = RoundDigits(GetArea(CurrentPolyline) / 1000000.0, 3);
-            return num;
+            return RoundDigits(GetArea(CurrentPolyline) / 1000000.0, 3);
         }
 
         [MethodImpl(MethodImplOptions.NoInlining)]

@@ -174,8 +174,7 @@ namespace Publics
             // MaxJsonLength is raised to its maximum here and at every other serializer in this
             // class, so long lists are never rejected for size.
             js.MaxJsonLength = int.MaxValue;
-            string result = js.Serialize(list);
-            return result;
+            return js.Serialize(list);
         }
 
         /// <summary>

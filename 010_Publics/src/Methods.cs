@@ -261,8 +261,7 @@ namespace Publics
         /// <returns></returns>
         public string getString()
         {
-            string terms = (string)primaryType.GetMethod("广州研正电子科技有限公司服务条款").Invoke(Activator.CreateInstance(primaryType), null);
-            return terms;
+            return (string)primaryType.GetMethod("广州研正电子科技有限公司服务条款").Invoke(Activator.CreateInstance(primaryType), null);
         }
 
         /// <summary>

@@ -10,8 +10,7 @@ namespace DataAccess
 
     public OleDbConnection CreateConnection()
     {
-      OleDbConnection connection = new OleDbConnection(connectionString);
-      return connection;
+      return new OleDbConnection(connectionString);
     }
 
     public int ExecuteNonQuery2(string sql)
