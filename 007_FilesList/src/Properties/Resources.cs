@@ -3,7 +3,7 @@ using System.Drawing;
 namespace Properties
 {
     /// <summary>
-    /// The right-click menu's icons, in the order of the menu helpers of TreeViews.10.cs: copy,
+    /// The right-click menu's icons, in the order of the menu helpers of TreeViews.Helpers.cs: copy,
     /// paste, delete, by face, new building, statistics.
     /// </summary>
     internal static class Resources
