@@ -13,38 +13,38 @@ namespace PrireFen.CaptureImage {
         private ColorSelector toolColorSelector;
         private TextBox toolInputBox;
         private ContextMenuStrip contextMenuStrip1;
-        private ToolStripMenuItem V9Rc52WHKi;
-        private ToolStripMenuItem PI9cOyPA9O;
-        private ToolStripMenuItem FHPcgAroLW;
-        private ToolStripMenuItem t03cmpK5pm;
-        private ToolStripMenuItem GntcCKrvPy;
-        private ToolTip lRYcN2Vm9o;
+        private ToolStripMenuItem menuFinish;
+        private ToolStripMenuItem menuCancel;
+        private ToolStripMenuItem menuCopy;
+        private ToolStripMenuItem menuUndo;
+        private ToolStripMenuItem menuSave;
+        private ToolTip toolTip;
 
         /// <summary>The frozen screenshot.</summary>
-        private Image BkScGiSCkA;
+        private Image screenImage;
         /// <summary>The selection as dragged, with a size that may be negative.</summary>
-        private Rectangle emBcPZxeXS;
+        private Rectangle dragRect;
         /// <summary>The selection as shown.</summary>
         private Rectangle selectImageRect;
         /// <summary>The mask laid over the screenshot outside the selection.</summary>
-        private Brush NJlcqFW57W = new SolidBrush(Color.FromArgb(100, Color.Black));
+        private Brush shadeBrush = new SolidBrush(Color.FromArgb(100, Color.Black));
         /// <summary>Font of the size label.</summary>
-        private Font P14clLuaGa = SystemFonts.DefaultFont;
+        private Font sizeFont = SystemFonts.DefaultFont;
         /// <summary>Tool tip text while nothing is selected (its text is not in the sources).</summary>
-        private string hGIc1EeTrE;
+        private string tipText;
         /// <summary>The left button is held.</summary>
-        private bool T8tcIQyNxa;
+        private bool leftButtonDown;
         /// <summary>A selection has been made and the tools are shown.</summary>
         private bool selectionDone;
         private Point start;
         private Point end;
         private bool shiftPress;
         private RectPanCornerDirect selectRectanglePoint;
-        private Dictionary<RectPanCornerDirect, Rectangle> pQ7c8fE3KQ = new Dictionary<RectPanCornerDirect, Rectangle>();
-        private List<Point> euVcx4XHYx = new List<Point>();
-        private OperateManager mHKc0gNV9O = new OperateManager();
-        private Cursor xn7cR4ewpm;
-        private Cursor aFxcWH4wLv;
+        private Dictionary<RectPanCornerDirect, Rectangle> sizablePoints = new Dictionary<RectPanCornerDirect, Rectangle>();
+        private List<Point> linePoints = new List<Point>();
+        private OperateManager operateManager = new OperateManager();
+        private Cursor customSelectCursor;
+        private Cursor customDrawCursor;
         private Image captureImage;
 
         public CaptureImageTool() {
@@ -58,14 +58,14 @@ namespace PrireFen.CaptureImage {
             this.toolColorSelector = new ColorSelector();
             this.toolInputBox = new TextBox();
             this.contextMenuStrip1 = new ContextMenuStrip(this.components);
-            this.V9Rc52WHKi = new ToolStripMenuItem("完成");
-            this.PI9cOyPA9O = new ToolStripMenuItem("取消");
-            this.FHPcgAroLW = new ToolStripMenuItem("复制");
-            this.t03cmpK5pm = new ToolStripMenuItem("撤销");
-            this.GntcCKrvPy = new ToolStripMenuItem("保存");
-            this.lRYcN2Vm9o = new ToolTip(this.components);
+            this.menuFinish = new ToolStripMenuItem("完成");
+            this.menuCancel = new ToolStripMenuItem("取消");
+            this.menuCopy = new ToolStripMenuItem("复制");
+            this.menuUndo = new ToolStripMenuItem("撤销");
+            this.menuSave = new ToolStripMenuItem("保存");
+            this.toolTip = new ToolTip(this.components);
             this.contextMenuStrip1.Items.AddRange(new ToolStripItem[] {
-                this.V9Rc52WHKi, this.PI9cOyPA9O, this.FHPcgAroLW, this.t03cmpK5pm, this.GntcCKrvPy });
+                this.menuFinish, this.menuCancel, this.menuCopy, this.menuUndo, this.menuSave });
             this.toolInputBox.Multiline = true;
             this.Controls.Add(this.toolInputBox);
             this.Controls.Add(this.toolColorSelector);

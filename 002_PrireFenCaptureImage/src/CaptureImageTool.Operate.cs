@@ -25,10 +25,10 @@ namespace PrireFen.CaptureImage {
             if (this.toolInputBox.Visible) {
                 this.EndTextInput();
             }
-            this.T8tcIQyNxa = true;
+            this.leftButtonDown = true;
             this.start = e.Location;
             this.end = e.Location;
-            if (this.VJUwr3oO6S() && this.GetDrawStyle() != DrawStyle.None && this.GetSelectImageRect().Contains(this.start)) {
+            if (this.IsSelectionDone() && this.GetDrawStyle() != DrawStyle.None && this.GetSelectImageRect().Contains(this.start)) {
                 // A drawing keeps the cursor inside the selection until the button is released.
                 this.SetCursorClip(false);
                 this.ClearDrawState();
@@ -38,7 +38,7 @@ namespace PrireFen.CaptureImage {
             }
         }
 
-        private bool VJUwr3oO6S() {
+        private bool IsSelectionDone() {
             return this.selectionDone;
         }
 
@@ -64,7 +64,7 @@ namespace PrireFen.CaptureImage {
         }
 
         private Dictionary<RectPanCornerDirect, Rectangle> GetSizablePoints() {
-            return this.pQ7c8fE3KQ;
+            return this.sizablePoints;
         }
 
         private RectPanCornerDirect RectanglePointArea() {
@@ -76,11 +76,11 @@ namespace PrireFen.CaptureImage {
         }
 
         private List<Point> GetLinePoints() {
-            return this.euVcx4XHYx;
+            return this.linePoints;
         }
 
         private OperateManager GetOperationManager() {
-            return this.mHKc0gNV9O;
+            return this.operateManager;
         }
 
         private DrawStyle GetDrawStyle() {
@@ -95,9 +95,9 @@ namespace PrireFen.CaptureImage {
             return this.toolColorSelector.FontSize;
         }
 
-        private Cursor SelectCursor => this.xn7cR4ewpm ?? Cursors.Cross;
+        private Cursor SelectCursor => this.customSelectCursor ?? Cursors.Cross;
 
-        private Cursor DrawCursor => this.aFxcWH4wLv ?? Cursors.Cross;
+        private Cursor DrawCursor => this.customDrawCursor ?? Cursors.Cross;
 
         private CaptureImageToolColorTable ColorTable { get; } = new CaptureImageToolColorTable();
 
@@ -113,17 +113,17 @@ namespace PrireFen.CaptureImage {
         /// <summary>
         /// Builds the result: the selected part of the screenshot with the drawings on it.
         /// </summary>
-        private void oErwx0Zc1I() {
+        private void BuildCaptureImage() {
             if (this.toolInputBox.Visible) {
                 this.EndTextInput();
             }
             Rectangle rect = this.GetSelectImageRect();
             Bitmap bitmap = new Bitmap(rect.Width, rect.Height);
             using (Graphics g = Graphics.FromImage(bitmap)) {
-                g.DrawImage(this.BkScGiSCkA, 0, 0, rect, GraphicsUnit.Pixel);
+                g.DrawImage(this.screenImage, 0, 0, rect, GraphicsUnit.Pixel);
                 g.TranslateTransform(-rect.X, -rect.Y);
                 g.SmoothingMode = SmoothingMode.AntiAlias;
-                this.aMDw8jB6dT(g);
+                this.DrawOperations(g);
             }
             this.captureImage = bitmap;
         }
@@ -131,7 +131,7 @@ namespace PrireFen.CaptureImage {
         /// <summary>
         /// Paints the saved drawings.
         /// </summary>
-        private void aMDw8jB6dT(Graphics graphics) {
+        private void DrawOperations(Graphics graphics) {
             foreach (OperateObject operate in this.GetOperationManager()) {
                 DrawOperation(graphics, operate.Type, operate.Color, operate.Data);
             }
@@ -140,8 +140,8 @@ namespace PrireFen.CaptureImage {
         /// <summary>
         /// Paints the drawing under way, from the press point to point.
         /// </summary>
-        private void JeRwB40SZi(Graphics graphics, Point point) {
-            if (!this.T8tcIQyNxa || !this.GetSelectImageRect().Contains(this.start)) {
+        private void DrawCurrentOperation(Graphics graphics, Point point) {
+            if (!this.leftButtonDown || !this.GetSelectImageRect().Contains(this.start)) {
                 return;
             }
             Color color = this.GetSelectedColor();
@@ -198,7 +198,7 @@ namespace PrireFen.CaptureImage {
         }
 
         private void FinishOperate(object sender, EventArgs e) {
-            this.oErwx0Zc1I();
+            this.BuildCaptureImage();
             this.DialogResult = DialogResult.OK;
         }
 
@@ -208,7 +208,7 @@ namespace PrireFen.CaptureImage {
         }
 
         private void CopyOperate(object sender, EventArgs e) {
-            this.oErwx0Zc1I();
+            this.BuildCaptureImage();
             Clipboard.SetDataObject(this.captureImage, true);
         }
 
@@ -240,7 +240,7 @@ namespace PrireFen.CaptureImage {
         /// Saves the result in the format its extension names: bmp, jpg, gif, else png.
         /// </summary>
         private void SaveImage(string fileName) {
-            this.oErwx0Zc1I();
+            this.BuildCaptureImage();
             ImageFormat format = ImageFormat.Png;
             switch (Path.GetExtension(fileName).ToLower()) {
                 case ".bmp":

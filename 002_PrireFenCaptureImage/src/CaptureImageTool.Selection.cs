@@ -34,13 +34,13 @@ namespace PrireFen.CaptureImage
             this.Bounds = Screen.PrimaryScreen.Bounds;
 
             //图像截取
-            this.BkScGiSCkA = this.GetDesktopImage();
-            // The mask is drawn on a copy, so BkScGiSCkA keeps the pixels without the darkening.
-            Bitmap maskedImage = new Bitmap(this.BkScGiSCkA);
+            this.screenImage = this.GetDesktopImage();
+            // The mask is drawn on a copy, so screenImage keeps the pixels without the darkening.
+            Bitmap maskedImage = new Bitmap(this.screenImage);
             //在背景上覆盖一层半透明的遮罩
             Graphics g = Graphics.FromImage(maskedImage);
-            // NJlcqFW57W is painted over the whole copy to give the darkened background.
-            g.FillRectangle(NJlcqFW57W, 0, 0, maskedImage.Width, maskedImage.Height);
+            // shadeBrush is painted over the whole copy to give the darkened background.
+            g.FillRectangle(shadeBrush, 0, 0, maskedImage.Width, maskedImage.Height);
             g.Dispose();
             this.BackgroundImage = maskedImage;
 
@@ -48,7 +48,7 @@ namespace PrireFen.CaptureImage
             {
                 // If the icon file is missing or cannot be read, the field keeps its earlier
                 // value.
-                this.xn7cR4ewpm = new System.Windows.Forms.Cursor(Application.StartupPath + @"\mouseCursor.ico");
+                this.customSelectCursor = new System.Windows.Forms.Cursor(Application.StartupPath + @"\mouseCursor.ico");
             }
             catch { }
             this.Cursor = this.SelectCursor;
@@ -68,11 +68,11 @@ namespace PrireFen.CaptureImage
             this.toolImageView.BeforeDrawChanged += new EventHandler(this.DrawPanelControl_BeforeDrawChanged);
 
             //菜单设置
-            this.V9Rc52WHKi.Click += new EventHandler(FinishOperate);
-            this.PI9cOyPA9O.Click += new EventHandler(CancelOperate);//取消
-            this.FHPcgAroLW.Click += new EventHandler(CopyOperate);//复制
-            this.t03cmpK5pm.Click += new EventHandler(UndoOperate);//撤销
-            this.GntcCKrvPy.Click += new EventHandler(SaveOperate);//保存
+            this.menuFinish.Click += new EventHandler(FinishOperate);
+            this.menuCancel.Click += new EventHandler(CancelOperate);//取消
+            this.menuCopy.Click += new EventHandler(CopyOperate);//复制
+            this.menuUndo.Click += new EventHandler(UndoOperate);//撤销
+            this.menuSave.Click += new EventHandler(SaveOperate);//保存
         }
         #endregion
         #region 图形处理事件
@@ -125,10 +125,10 @@ namespace PrireFen.CaptureImage
         private Rectangle GetCurRectangle(Point addPoint)
         {
             //获取鼠标移动到的点的坐标
-            this.emBcPZxeXS = GetRectangle(this.start.X, this.start.Y, addPoint.X, addPoint.Y);
+            this.dragRect = GetRectangle(this.start.X, this.start.Y, addPoint.X, addPoint.Y);
 
             //设置名称选择的面积，坐标选择面积的宽和高
-            return NormalRectangle(this.emBcPZxeXS);
+            return NormalRectangle(this.dragRect);
         }
 
         /// <summary>
@@ -239,7 +239,7 @@ namespace PrireFen.CaptureImage
         private void Rectangle_move_change(Point curPoint)
         {
             //获的当前选中区的坐标
-            Rectangle rect = this.emBcPZxeXS;
+            Rectangle rect = this.dragRect;
             //左右边界
             int left = rect.Left, right = rect.Right;
             //上下边界
@@ -306,7 +306,7 @@ namespace PrireFen.CaptureImage
             }
             //记录本次鼠标位置
             this.start = curPoint;
-            this.emBcPZxeXS = rect;
+            this.dragRect = rect;
             //设置选区的区域
             this.UpdateSelectRectangle(this.NormalRectangle(rect));
         }
@@ -336,7 +336,7 @@ namespace PrireFen.CaptureImage
         {
             this.SetToolsVisible(false);
             //清空选择区域
-            this.emBcPZxeXS = Rectangle.Empty;
+            this.dragRect = Rectangle.Empty;
             // Both the stored raw rectangle and the displayed selection are cleared, so the next
             // drag starts from an empty area.
             this.UpdateSelectRectangle(Rectangle.Empty);

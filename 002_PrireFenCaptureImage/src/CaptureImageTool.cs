@@ -26,10 +26,10 @@ namespace PrireFen.CaptureImage {
             base.OnMouseMove(e);
             // This branch runs while the left button is held; the else branch only updates cursor
             // and tooltip while hovering.
-            if (this.T8tcIQyNxa) {
+            if (this.leftButtonDown) {
                 // Until an area exists, dragging redefines the selection from the drag start to
                 // the current point.
-                if (!this.VJUwr3oO6S()) {
+                if (!this.IsSelectionDone()) {
                     this.UpdateSelectRectangle(this.GetCurRectangle(e.Location));
                 }
                 else if (this.GetDrawStyle() == DrawStyle.None) {
@@ -50,8 +50,8 @@ namespace PrireFen.CaptureImage {
                 }
             }
             else {
-                if (!this.VJUwr3oO6S()) {
-                    this.lRYcN2Vm9o.SetToolTip(this, hGIc1EeTrE);
+                if (!this.IsSelectionDone()) {
+                    this.toolTip.SetToolTip(this, tipText);
                 }
                 else if (this.GetDrawStyle() == DrawStyle.None) {
                     // Grip cursors are offered only while nothing has been drawn, so existing
@@ -80,7 +80,7 @@ namespace PrireFen.CaptureImage {
             base.OnMouseUp(e);
             if (e.Button == MouseButtons.Left)
             {
-                if (!this.VJUwr3oO6S())
+                if (!this.IsSelectionDone())
                 {
                     // The final mouse-up point completes the rectangle; a click without movement
                     // yields an empty area and leaves selection mode.
@@ -102,7 +102,7 @@ namespace PrireFen.CaptureImage {
                         {
                             // The resized rectangle becomes the new reference for later resizes
                             // before the grip anchor is cleared.
-                            this.emBcPZxeXS = this.GetSelectImageRect();
+                            this.dragRect = this.GetSelectImageRect();
                             this.SetDrawToolsLocation();
                             this.InitSelectRectanglePonit(RectPanCornerDirect.None);
                         }
@@ -116,12 +116,12 @@ namespace PrireFen.CaptureImage {
                 }
                 // Reset after every left release so the next move is treated as hovering until a
                 // new press.
-                this.T8tcIQyNxa = false;
+                this.leftButtonDown = false;
                 this.start = Point.Empty;
             }
             else if (e.Button == MouseButtons.Right)
             {
-                if (!this.VJUwr3oO6S())
+                if (!this.IsSelectionDone())
                 {
                     // Right click with no selection closes the modal form with Cancel.
                     base.DialogResult = DialogResult.Cancel;
@@ -157,7 +157,7 @@ namespace PrireFen.CaptureImage {
             {
                 if (inside)
                 {
-                    this.oErwx0Zc1I();
+                    this.BuildCaptureImage();
                     // The area is finalised before DialogResult is set, because setting it on a
                     // modal form closes it.
                     base.DialogResult = DialogResult.OK;
@@ -181,7 +181,7 @@ namespace PrireFen.CaptureImage {
             Graphics graphics = e.Graphics;
             // Only the selected part of the frozen screenshot is painted at full brightness;
             // source and destination rectangles match, so no scaling occurs.
-            graphics.DrawImage(this.BkScGiSCkA, this.GetSelectImageRect(), this.GetSelectImageRect(), GraphicsUnit.Pixel);
+            graphics.DrawImage(this.screenImage, this.GetSelectImageRect(), this.GetSelectImageRect(), GraphicsUnit.Pixel);
             graphics.SmoothingMode = SmoothingMode.AntiAlias;
             Rectangle selectRect = this.GetSelectImageRect();
             // Nothing else is drawn for a degenerate area, so size text and grips never appear for
@@ -190,7 +190,7 @@ namespace PrireFen.CaptureImage {
                 return;
             CaptureImageToolColorTable colorTable = this.ColorTable;
             // The size label shows only while dragging a new area or resizing, not while drawing.
-            if (this.T8tcIQyNxa && (!this.VJUwr3oO6S() || this.RectanglePointArea() != RectPanCornerDirect.None))
+            if (this.leftButtonDown && (!this.IsSelectionDone() || this.RectanglePointArea() != RectPanCornerDirect.None))
             {
                 // Alpha 0 makes this fill fully transparent, leaving the screenshot unchanged
                 // underneath.
@@ -220,9 +220,9 @@ namespace PrireFen.CaptureImage {
                 if (borderPen != null) borderPen.Dispose();
             }
             // Saved drawings are painted after the border and grips, so they lie over them.
-            this.aMDw8jB6dT(graphics);
+            this.DrawOperations(graphics);
             if (this.GetDrawStyle() != DrawStyle.None) {
-                this.JeRwB40SZi(graphics, this.end);
+                this.DrawCurrentOperation(graphics, this.end);
             }
         }
 
@@ -234,20 +234,20 @@ namespace PrireFen.CaptureImage {
             // Collections are cleared and released after the base handler; a listener cancelling
             // the close does not stop this, so the form is unusable afterwards.
             base.OnClosing(e);
-            if (this.pQ7c8fE3KQ != null) {
-                this.pQ7c8fE3KQ.Clear();
-                this.pQ7c8fE3KQ = null;
+            if (this.sizablePoints != null) {
+                this.sizablePoints.Clear();
+                this.sizablePoints = null;
             }
-            if (this.euVcx4XHYx != null) {
-                this.euVcx4XHYx.Clear();
-                this.euVcx4XHYx = null;
+            if (this.linePoints != null) {
+                this.linePoints.Clear();
+                this.linePoints = null;
             }
-            if (this.mHKc0gNV9O != null) {
-                this.mHKc0gNV9O.Clear();
-                this.mHKc0gNV9O = null;
+            if (this.operateManager != null) {
+                this.operateManager.Clear();
+                this.operateManager = null;
             }
-            this.xn7cR4ewpm = null;
-            this.aFxcWH4wLv = null;
+            this.customSelectCursor = null;
+            this.customDrawCursor = null;
         }
 
         #endregion message process
@@ -261,7 +261,7 @@ namespace PrireFen.CaptureImage {
         /// <param name="rect">선택 영역</param>
         private void DrawImageSizeText(Graphics graphics, Rectangle rect) {
             string text = string.Format(NqKSeZvUDbV7boU0gJ.WNMTh5H1vG(1304), rect.Width, rect.Height);
-            Size textSize = TextRenderer.MeasureText(text, P14clLuaGa);
+            Size textSize = TextRenderer.MeasureText(text, sizeFont);
             Rectangle bounds = this.ClientRectangle;
             int x = 0;
             int y = 0;
@@ -283,7 +283,7 @@ namespace PrireFen.CaptureImage {
             }
             Rectangle textRect = new Rectangle(x, y, textSize.Width, textSize.Height);
             graphics.FillRectangle(Brushes.Black, textRect);
-            TextRenderer.DrawText(graphics, text, P14clLuaGa, textRect, Color.White);
+            TextRenderer.DrawText(graphics, text, sizeFont, textRect, Color.White);
         }
 
         #endregion private method
