@@ -185,8 +185,7 @@ namespace PrireFen.CaptureImage
                 //获取调整点的面积
                 Rectangle rect = this.GetSizablePoints()[rectPanCornerDirect];
                 //判读，鼠标位置是否在调整点外
-                bool flag = !rect.Contains(mousePoint);
-                if (!flag)
+                if (rect.Contains(mousePoint))
                 {
                     //设置选区
                     InitSelectRectanglePonit(rectPanCornerDirect);

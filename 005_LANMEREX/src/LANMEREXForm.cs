@@ -652,8 +652,7 @@ namespace LANMEREX
             if (dataGridView表格.RowCount > 1)
                 dataGridView表格.Rows.Clear();
             dataGridView表格.DataTableToDataGridView((DataTable)dataGridView表格.BinaryDeserialize(aaa), dataGridView表格);
-            bool flag2 = !aaa.Contains(Publics.EssInfo.userPath);
-            if (flag2)
+            if (!aaa.Contains(Publics.EssInfo.userPath))
             {
                 c_setup.Caption = "Temp" + aaa.Substring(aaa.LastIndexOf(@"\") + 1);
             }
@@ -682,8 +681,7 @@ namespace LANMEREX
         {
             string text = (string)this.dataGridView表格.Saveas(Publics.EssInfo.userPath + c_setup.Caption, Application.ProductName, null, null);
             if (text == "") return;
-            bool flag2 = !text.Contains(Publics.EssInfo.userPath);
-            if (flag2)
+            if (!text.Contains(Publics.EssInfo.userPath))
             {
                 c_setup.Caption = "Temp" + text.Substring(text.LastIndexOf(@"\") + 1);
             }

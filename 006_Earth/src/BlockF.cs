@@ -48,9 +48,8 @@ namespace Earth
 			get
 			{
 				// A JSL below 2 shows only SL; otherwise both counts are joined by a separator.
-				bool flag = this.JSL < 2;
 				string result;
-				if (flag)
+				if (this.JSL < 2)
 				{
 					result = this.SL.ToString();
 				}
@@ -84,9 +83,8 @@ namespace Earth
 		internal object GetBefore()
 		{
 			// A row with no lengths yields null.
-			bool flag = this.Lengths.Count == 0;
 			object result;
-			if (flag)
+			if (this.Lengths.Count == 0)
 			{
 				result = null;
 			}
@@ -94,8 +92,7 @@ namespace Earth
 			{
 				// Any added JTOU entry also suppresses the row, so rows are emitted only for bars
 				// with no JTOU entries.
-				bool flag2 = this.Jtous.Count != 0;
-				if (flag2)
+				if (this.Jtous.Count != 0)
 				{
 					result = null;
 				}
@@ -108,14 +105,12 @@ namespace Earth
 					stringBuilder.Append(this.LWG.LEN);
 					// The separator goes in only after non-empty text, so a missing left hook
 					// leaves no leading ';'.
-					bool flag3 = stringBuilder.Length > 0;
-					if (flag3)
+					if (stringBuilder.Length > 0)
 					{
 						stringBuilder.Append(';');
 					}
 					stringBuilder.Append(this.LenTexe);
-					bool flag4 = stringBuilder.Length > 0;
-					if (flag4)
+					if (stringBuilder.Length > 0)
 					{
 						stringBuilder.Append(';');
 					}

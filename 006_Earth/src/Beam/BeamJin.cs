@@ -18,19 +18,16 @@ namespace Earth.Beam
 			BeamJinFormat result = default(BeamJinFormat);
 			// Returns null when the pattern is absent. With del set, only the first match is
 			// removed from in_str.
-			bool flag = Regex.IsMatch(in_str, BeamJin.Text_5);
-			if (flag)
+			if (Regex.IsMatch(in_str, BeamJin.Text_5))
 			{
 				Match match = Regex.Match(in_str, BeamJin.Text_5);
-				bool flag2 = del;
-				if (flag2)
+				if (del)
 				{
 					in_str = new Regex(BeamJin.Text_5).Replace(in_str, eTx3cVImML9DIa6P9h.etN7ru9NaY2PIZ7XEE.ejmAsiCMZ(4774), 1);
 				}
 				// BT is set only when its group captured text, so otherwise it keeps its default
 				// value.
-				bool flag3 = match.Groups[eTx3cVImML9DIa6P9h.etN7ru9NaY2PIZ7XEE.ejmAsiCMZ(4784)].Value != "";
-				if (flag3)
+				if (match.Groups[eTx3cVImML9DIa6P9h.etN7ru9NaY2PIZ7XEE.ejmAsiCMZ(4784)].Value != "")
 				{
 					result.BT = char.ToUpper(match.Groups[eTx3cVImML9DIa6P9h.etN7ru9NaY2PIZ7XEE.ejmAsiCMZ(4790)].Value[0]);
 				}

@@ -45,9 +45,8 @@ namespace Earth.Beam
 		public static GuJin? Extract(ref string v, bool del = false)
 		{
 			GroupCollection groups = Text.GetGroups(ref v, GuJin.Text_1, del);
-			bool flag = groups == null;
 			GuJin? result;
-			if (flag)
+			if (groups == null)
 			{
 				result = default(GuJin?);
 			}
@@ -103,8 +102,7 @@ namespace Earth.Beam
 				// JJ2 is lost too.
 				this.m_jj &= 4294901760u;
 				uint num = (uint)(value & 65535);
-				bool flag = num != 0u && num != this.m_jj >> 16;
-				if (flag)
+				if (num != 0u && num != this.m_jj >> 16)
 				{
 					this.m_jj |= num;
 				}
@@ -129,8 +127,7 @@ namespace Earth.Beam
 				uint num = (uint)(value & 65535);
 				// JJ2 is stored only when it is nonzero and differs from JJ1; otherwise the high
 				// half stays 0.
-				bool flag = num != 0u && num != this.m_jj;
-				if (flag)
+				if (num != 0u && num != this.m_jj)
 				{
 					this.m_jj |= num << 16;
 				}
@@ -151,13 +148,11 @@ namespace Earth.Beam
 				// ZI is stored minus 2 and clamped, so the readable range is 2 to 17. For example,
 				// 20 stores 15 and reads back as 17.
 				value -= 2;
-				bool flag = value > 15;
-				if (flag)
+				if (value > 15)
 				{
 					value = 15;
 				}
-				bool flag2 = value < 0;
-				if (flag2)
+				if (value < 0)
 				{
 					value = 0;
 				}
@@ -171,8 +166,7 @@ namespace Earth.Beam
 		{
 			t = t + this.ZJ.ToString() + eTx3cVImML9DIa6P9h.etN7ru9NaY2PIZ7XEE.ejmAsiCMZ(5236) + this.JJ1.ToString();
 			// The second spacing appears only when it is set.
-			bool flag = this.JJ2 > 0;
-			if (flag)
+			if (this.JJ2 > 0)
 			{
 				t = t + eTx3cVImML9DIa6P9h.etN7ru9NaY2PIZ7XEE.ejmAsiCMZ(5242) + this.JJ2.ToString();
 			}
@@ -184,9 +178,8 @@ namespace Earth.Beam
 		public override string ToString()
 		{
 			// A zero diameter or zero first spacing gives empty text rather than a partial spec.
-			bool flag = this.ZJ == 0 || this.JJ1 == 0;
 			string result;
-			if (flag)
+			if (this.ZJ == 0 || this.JJ1 == 0)
 			{
 				result = "";
 			}
@@ -202,9 +195,8 @@ namespace Earth.Beam
 		[MethodImpl(MethodImplOptions.NoInlining)]
 		public string RepString()
 		{
-			bool flag = this.ZJ == 0 || this.JJ1 == 0;
 			string result;
-			if (flag)
+			if (this.ZJ == 0 || this.JJ1 == 0)
 			{
 				result = "";
 			}
