@@ -221,15 +221,15 @@ Partial Public Class CAD_Text
         Me._graphics = g
         If Me.FontBold Then
             If Me.FontItalic Then
-                RaiseEvent FistDrawText(Text, offsetMatrix, CType(Me.StartLocation, PointF), New Font(Me.FontName, Me.FontSize, FontStyle.Bold Or FontStyle.Italic, GraphicsUnit.Point), br)
+                RaiseEvent FistDrawText(Text, offsetMatrix, Me.StartLocation, New Font(Me.FontName, Me.FontSize, FontStyle.Bold Or FontStyle.Italic, GraphicsUnit.Point), br)
             Else
-                RaiseEvent FistDrawText(Text, offsetMatrix, CType(Me.StartLocation, PointF), New Font(Me.FontName, Me.FontSize, FontStyle.Bold, GraphicsUnit.Point), br)
+                RaiseEvent FistDrawText(Text, offsetMatrix, Me.StartLocation, New Font(Me.FontName, Me.FontSize, FontStyle.Bold, GraphicsUnit.Point), br)
             End If
         Else
             If Me.FontItalic Then
-                RaiseEvent FistDrawText(Text, offsetMatrix, CType(Me.StartLocation, PointF), New Font(Me.FontName, Me.FontSize, CType(FontStyle.Italic, Integer), GraphicsUnit.Point), br)
+                RaiseEvent FistDrawText(Text, offsetMatrix, Me.StartLocation, New Font(Me.FontName, Me.FontSize, FontStyle.Italic, GraphicsUnit.Point), br)
             Else
-                RaiseEvent FistDrawText(Text, offsetMatrix, CType(Me.StartLocation, PointF), New Font(Me.FontName, Me.FontSize, CType(FontStyle.Regular, Integer), GraphicsUnit.Point), br)
+                RaiseEvent FistDrawText(Text, offsetMatrix, Me.StartLocation, New Font(Me.FontName, Me.FontSize, FontStyle.Regular, GraphicsUnit.Point), br)
             End If
         End If
         ' AntiAlias is set on exit whatever mode was used for this text.

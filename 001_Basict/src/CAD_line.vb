@@ -203,9 +203,9 @@ Partial Public Class J_Line
                 g.FillEllipse(New SolidBrush(Pen_T.Color), Me.X2 - Hair / 2, Me.Y2 - Hair / 2, Hair, Hair)
                 g.FillEllipse(New SolidBrush(Pen_T.Color), Me.Middle.X - Hair / 2, Me.Middle.Y - Hair / 2, Hair, Hair)
                 Hair = 1 / zoom
-                g.DrawEllipse(Pen_T, CType(Me.X1 - Hair / 2, Single), CType(Me.Y1 - Hair / 2, Single), CType(Hair, Single), CType(Hair, Single))
-                g.DrawEllipse(Pen_T, CType(Me.X2 - Hair / 2, Single), CType(Me.Y2 - Hair / 2, Single), CType(Hair, Single), CType(Hair, Single))
-                g.DrawEllipse(Pen_T, CType(Me.Middle.X - Hair / 2, Single), CType(Me.Middle.Y - Hair / 2, Single), CType(Hair, Single), CType(Hair, Single))
+                g.DrawEllipse(Pen_T, Me.X1 - Hair / 2, Me.Y1 - Hair / 2, Hair, Hair)
+                g.DrawEllipse(Pen_T, Me.X2 - Hair / 2, Me.Y2 - Hair / 2, Hair, Hair)
+                g.DrawEllipse(Pen_T, Me.Middle.X - Hair / 2, Me.Middle.Y - Hair / 2, Hair, Hair)
             End Using
         Else
             Using Pen_T = New Pen(Color.Black, 1.0 / zoom)
