@@ -194,18 +194,18 @@ Partial Public Class J_Line
             ' are 1.5 across and the outline circles are 0.5.
             Using Pen_T = New Pen(Color.Red, 1 / zoom)
                 g.DrawLines(Pen_T, gpoints)
-                Dim Hair As Single
-                Hair = 3 / zoom
+                Dim handleSize As Single
+                handleSize = 3 / zoom
                 g.DrawCurve(Pen_T, gpoints)
 
                 ' Handles mark both ends and the midpoint.
-                g.FillEllipse(New SolidBrush(Pen_T.Color), Me.X1 - Hair / 2, Me.Y1 - Hair / 2, Hair, Hair)
-                g.FillEllipse(New SolidBrush(Pen_T.Color), Me.X2 - Hair / 2, Me.Y2 - Hair / 2, Hair, Hair)
-                g.FillEllipse(New SolidBrush(Pen_T.Color), Me.Middle.X - Hair / 2, Me.Middle.Y - Hair / 2, Hair, Hair)
-                Hair = 1 / zoom
-                g.DrawEllipse(Pen_T, Me.X1 - Hair / 2, Me.Y1 - Hair / 2, Hair, Hair)
-                g.DrawEllipse(Pen_T, Me.X2 - Hair / 2, Me.Y2 - Hair / 2, Hair, Hair)
-                g.DrawEllipse(Pen_T, Me.Middle.X - Hair / 2, Me.Middle.Y - Hair / 2, Hair, Hair)
+                g.FillEllipse(New SolidBrush(Pen_T.Color), Me.X1 - handleSize / 2, Me.Y1 - handleSize / 2, handleSize, handleSize)
+                g.FillEllipse(New SolidBrush(Pen_T.Color), Me.X2 - handleSize / 2, Me.Y2 - handleSize / 2, handleSize, handleSize)
+                g.FillEllipse(New SolidBrush(Pen_T.Color), Me.Middle.X - handleSize / 2, Me.Middle.Y - handleSize / 2, handleSize, handleSize)
+                handleSize = 1 / zoom
+                g.DrawEllipse(Pen_T, Me.X1 - handleSize / 2, Me.Y1 - handleSize / 2, handleSize, handleSize)
+                g.DrawEllipse(Pen_T, Me.X2 - handleSize / 2, Me.Y2 - handleSize / 2, handleSize, handleSize)
+                g.DrawEllipse(Pen_T, Me.Middle.X - handleSize / 2, Me.Middle.Y - handleSize / 2, handleSize, handleSize)
             End Using
         Else
             Using Pen_T = New Pen(Color.Black, 1.0 / zoom)

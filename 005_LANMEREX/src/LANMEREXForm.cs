@@ -515,7 +515,7 @@ namespace LANMEREX
             textBoxMinColumnWidth.Text = string.Concat(c_setup.MinColumnWidth);
             textBoxRowSpacing.Text = string.Concat(c_setup.RowSpacing);
             textBoxColumnSpacing.Text = string.Concat(c_setup.ColumnSpacing);
-            KMrFq35dK();
+            CreateGridColumns();
             string name = c_setup.Caption ?? "";
             if (name != "" && File.Exists(Publics.EssInfo.userPath + c_setup.Caption))
             {
@@ -531,7 +531,7 @@ namespace LANMEREX
         }
 
         // The grid's columns, with the widths last saved.
-        private void KMrFq35dK()
+        private void CreateGridColumns()
         {
             string[] names = { "jh", "gjmc", "sl", "mbljss", "mbl", "tljss", "tl", "tyjss", "tyl", "kcmj", "bz" };
             string[] texts = { "件号", "构件名称", "数量", "模板计算式", "模板面积", "砼计算式", "砼体积", "投影计算式", "投影面积", "扣除面积", "备注" };
@@ -647,18 +647,18 @@ namespace LANMEREX
             }
         }
 
-        void LoadProject(string aaa)
+        void LoadProject(string fileName)
         {
             if (dataGridView表格.RowCount > 1)
                 dataGridView表格.Rows.Clear();
-            dataGridView表格.DataTableToDataGridView((DataTable)dataGridView表格.BinaryDeserialize(aaa), dataGridView表格);
-            if (!aaa.Contains(Publics.EssInfo.userPath))
+            dataGridView表格.DataTableToDataGridView((DataTable)dataGridView表格.BinaryDeserialize(fileName), dataGridView表格);
+            if (!fileName.Contains(Publics.EssInfo.userPath))
             {
-                c_setup.Caption = "Temp" + aaa.Substring(aaa.LastIndexOf(@"\") + 1);
+                c_setup.Caption = "Temp" + fileName.Substring(fileName.LastIndexOf(@"\") + 1);
             }
             else
             {
-                c_setup.Caption = aaa.Replace(Publics.EssInfo.userPath, "");
+                c_setup.Caption = fileName.Replace(Publics.EssInfo.userPath, "");
             }
             Text = c_setup.Caption;
             button它们.Enabled = false;
