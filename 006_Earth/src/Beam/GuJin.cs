@@ -212,7 +212,6 @@ namespace Earth.Beam
 		[MethodImpl(MethodImplOptions.NoInlining)]
 		public void Write(object f)
 		{
-			object target = f;
 			string methodName = eTx3cVImML9DIa6P9h.etN7ru9NaY2PIZ7XEE.ejmAsiCMZ(5260);
 			object[] array = new object[]
 			{
@@ -220,15 +219,14 @@ namespace Earth.Beam
 			};
 			// Field order is m_jb, then ZJ, then m_jj, and Read must consume them in this same
 			// order.
-			NewLateBinding.LateCall(target, null, methodName, array, null, null, null, true);
+			NewLateBinding.LateCall(f, null, methodName, array, null, null, null, true);
 			this.m_zj.Write(f);
-			object target2 = f;
 			string methodName2 = eTx3cVImML9DIa6P9h.etN7ru9NaY2PIZ7XEE.ejmAsiCMZ(5282);
 			object[] array2 = new object[]
 			{
 				this.m_jj
 			};
-			NewLateBinding.LateCall(target2, null, methodName2, array2, null, null, null, true);
+			NewLateBinding.LateCall(f, null, methodName2, array2, null, null, null, true);
 		}
 
 		[MethodImpl(MethodImplOptions.NoInlining)]

@@ -43,14 +43,13 @@ namespace Earth.COM.CAD
 			// whose name is already taken fails in the application.
 			this.Delete();
 			object collection = GetObject(eTx3cVImML9DIa6P9h.etN7ru9NaY2PIZ7XEE.ejmAsiCMZ(1018), new object[0]);
-			object target = collection;
 			string memberName = eTx3cVImML9DIa6P9h.etN7ru9NaY2PIZ7XEE.ejmAsiCMZ(1048);
 			object selection;
 			object[] args = new object[1];
 			args[0] = eTx3cVImML9DIa6P9h.etN7ru9NaY2PIZ7XEE.ejmAsiCMZ(1058);
 			// The named set is added to the document's selection set collection and handed to
 			// C_SelectionSet with this document as its owner.
-			selection = RuntimeHelpers.GetObjectValue(NewLateBinding.LateGet(target, null, memberName, args, null, null, null));
+			selection = RuntimeHelpers.GetObjectValue(NewLateBinding.LateGet(collection, null, memberName, args, null, null, null));
 			return new C_SelectionSet(this, selection);
 		}
 
