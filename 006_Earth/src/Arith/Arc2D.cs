@@ -85,7 +85,7 @@ namespace Earth.Arith
 			else
 			{
 				return (angle >= 0 && angle <= ea + precision) || 
-					(angle >= sa - precision && angle <= Math.PI * 2);
+					(angle >= sa - precision && angle <= MathUtil.PI2);
 			}
 		}
 		
