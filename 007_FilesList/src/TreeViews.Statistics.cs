@@ -194,8 +194,8 @@ namespace FilesList
                 // The sum array holds the quantity at index 0, the price at index 1, and a count
                 // at index 2.
                 float[] 统计 = this.TemplateGrid.XmlToNum(BasePath + CachedText + AppStrings.StringLookup.N0PArKYgxN(2380));
-                this.FirstTotal = this.FirstTotal + 统计[0];
-                this.OffsetY = this.OffsetY + 统计[1];
+                this.QuantityTotal = this.QuantityTotal + 统计[0];
+                this.PriceTotal = this.PriceTotal + 统计[1];
 
                 DataRow dr = this.NodeTable.NewRow();
                 dr[AppStrings.StringLookup.N0PArKYgxN(2392)] = CachedText.Replace(任务名称 + AppStrings.StringLookup.N0PArKYgxN(2400), "");

@@ -17,12 +17,12 @@ namespace FilesList
             // Each node gives two rows: one with its name, then one with its rounded totals.
             dr = NodeTable.NewRow();
             dr["颜色"] = "#FFFFE4E1";
-            dr["合计"] = Math.Round(FirstTotal, 3);
-            dr["偏移"] = Math.Round(OffsetY, 3);
+            dr["合计"] = Math.Round(QuantityTotal, 3);
+            dr["偏移"] = Math.Round(PriceTotal, 3);
             NodeTable.Rows.Add(dr);
             // The totals are reset here so they do not carry over into the next node's rows.
-            FirstTotal = 0;
-            OffsetY = 0;
+            QuantityTotal = 0;
+            PriceTotal = 0;
         }
 
         private void CollectNodeRows()

@@ -24,8 +24,8 @@ namespace FilesList
         private string CachedLabel;
         private ArrayList ItemList;
         private DataTable NodeTable;
-        private float FirstTotal;
-        private float OffsetY;
+        private float QuantityTotal;
+        private float PriceTotal;
         private bool IsLoaded;
         [MethodImpl(MethodImplOptions.NoInlining)]
         public TreeViews()
