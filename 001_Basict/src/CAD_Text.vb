@@ -24,7 +24,7 @@ Partial Public Class CAD_Text
         MyBase.New(xml)
         Dim obj As XmlAttributeCollection = xml.Attributes
         Me.Text = obj(0).Value
-        Me.Wsize = CType(obj(1).Value, String)
+        Me.Wsize = obj(1).Value
         Me.FontSize = CSng(obj(2).Value)
         Me.FlipX = CType(obj(3).Value, Boolean)
         Me.FlipY = CType(obj(4).Value, Boolean)

@@ -261,7 +261,7 @@ namespace LANMEREX
             // integer.
             if (!double.TryParse(MiddleInputBox.Text, out treadDepth) || !double.TryParse(TopInputBox.Text, out riserHeight)
                 || !double.TryParse(ThirdInputBox.Text, out stairWidth) || !double.TryParse(ResultBox.Text, out slabThickness)
-                || !int.TryParse((string)methods.TextSplit(TitleBox.Text, ",", 1), out stepCount)
+                || !int.TryParse(methods.TextSplit(TitleBox.Text, ",", 1), out stepCount)
                 || !int.TryParse(SecondInputBox.Text, out secondValue))
             {
                 return;

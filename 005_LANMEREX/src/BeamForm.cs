@@ -127,8 +127,8 @@ namespace LANMEREX
             {
                 for (int x = 0; x < dbseries; x++)
                 {
-                    var input = (double[])objAcad.ClickSelectPoint((x + 1) + ResourceStrings.Get(3236));
-                    var point = (double[])objAcad.ClickSelectPoint(input, (x + 1) + ResourceStrings.Get(3260));
+                    var input = objAcad.ClickSelectPoint((x + 1) + ResourceStrings.Get(3236));
+                    var point = objAcad.ClickSelectPoint(input, (x + 1) + ResourceStrings.Get(3260));
                     // A cancelled pick ends the loop. picked counts only complete start/end pairs,
                     // so k2 always holds 2 × picked values.
                     if (input == null || point == null) break;
@@ -218,8 +218,8 @@ namespace LANMEREX
             double length = 0d;
             for (int x = 0; x < count; x++)
             {
-                var input = (double[])objAcad.ClickSelectPoint(ResourceStrings.Get(3302));
-                var point = (double[])objAcad.ClickSelectPoint(input, ResourceStrings.Get(3322));
+                var input = objAcad.ClickSelectPoint(ResourceStrings.Get(3302));
+                var point = objAcad.ClickSelectPoint(input, ResourceStrings.Get(3322));
                 // Unlike the main loop, a cancelled pick here is not checked before its
                 // coordinates are read.
                 k2.Add(point[0]);
@@ -254,7 +254,7 @@ namespace LANMEREX
                 {
                     row = 3;
                 }
-                double[] pos = (double[])objAcad.MB_NormalPositionSection_tiao(Publics.GlobalSetup.sqhwzys);
+                double[] pos = objAcad.MB_NormalPositionSection_tiao(Publics.GlobalSetup.sqhwzys);
                 resultGrid[3, row].Value = length;
                 if (pos[0] > 0d && pos[1] > 0d)
                 {

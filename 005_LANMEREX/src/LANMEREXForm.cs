@@ -640,7 +640,7 @@ namespace LANMEREX
         private void buttonOpen_Click(object o, EventArgs v)
         {
             string path = Publics.EssInfo.userPath + c_setup.Caption;
-            string file = (string)dataGridView表格.Open(path.Substring(0, path.LastIndexOf(@"\") + 1), "工程文件(*.esp)|*.esp", "esp");
+            string file = dataGridView表格.Open(path.Substring(0, path.LastIndexOf(@"\") + 1), "工程文件(*.esp)|*.esp", "esp");
             if (file != "")
             {
                 LoadProject(file);
@@ -679,7 +679,7 @@ namespace LANMEREX
 
         private void buttonSaveAs_Click(object o, EventArgs v)
         {
-            string text = (string)this.dataGridView表格.Saveas(Publics.EssInfo.userPath + c_setup.Caption, Application.ProductName, null, null);
+            string text = this.dataGridView表格.Saveas(Publics.EssInfo.userPath + c_setup.Caption, Application.ProductName, null, null);
             if (text == "") return;
             if (!text.Contains(Publics.EssInfo.userPath))
             {
@@ -731,7 +731,7 @@ namespace LANMEREX
             }
             else
             {
-                table_qty = (DataTable)a.QuantityStatistics();
+                table_qty = a.QuantityStatistics();
             }
             int tb = dataGridView表格.RowCount - 1;
             for (int y = 0; y < table_qty.Rows.Count; y++)

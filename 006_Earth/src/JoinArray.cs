@@ -148,7 +148,7 @@ namespace Earth
         /// </summary>
         public static JoinArray ReadFiele(SnowFile f)
         {
-            int count = (int)f.ReadUInt16();
+            int count = f.ReadUInt16();
             if (count == 0)
             {
                 return null;

@@ -381,7 +381,7 @@ namespace Earth
         {
             base.WriteFiele(f);
             // Version byte. Reading consumes it without checking it.
-            f.WriteByte((byte)0);
+            f.WriteByte(0);
             f.WriteByte(mLineWidth);
             f.WriteByte(TextPoint);
 
@@ -392,20 +392,20 @@ namespace Earth
 
             if (mLHook == null)
             {
-                f.WriteByte((byte)0);
+                f.WriteByte(0);
             }
             else
             {
-                f.WriteByte((byte)1);
+                f.WriteByte(1);
                 mLHook.Write(f);
             }
             if (mRHook == null)
             {
-                f.WriteByte((byte)0);
+                f.WriteByte(0);
             }
             else
             {
-                f.WriteByte((byte)1);
+                f.WriteByte(1);
                 mRHook.Write(f);
             }
             JoinArray.WriteFiele(mJoins, f);
@@ -542,7 +542,7 @@ namespace Earth
                 JiDat(out dats, js);
             }
             double dStep = mLineWidth * 0.5 + 20;
-            float f = 0.01f * (float)TextPoint;
+            float f = 0.01f * TextPoint;
             // The anchor length is the percentage of the total. For example, a 3000 long bar with
             // TextPoint 50 gives pos 1500.
             uint pos = (uint)(js[js.Count - 1].PF * (double)f);
@@ -571,7 +571,7 @@ namespace Earth
             // With fewer than two points there are no segments to label.
             if (Count < 2) return;
 
-            float f = 0.01f * (float)TextPoint;
+            float f = 0.01f * TextPoint;
             MDT[] dats = new MDT[Count - 1];
             List<MDT> js = new List<MDT>(JoinCount() + Count);
             JiDat(out dats, js);
@@ -613,7 +613,7 @@ namespace Earth
                     // makes it zero or negative. This steps back from the segment end toward the
                     // join point.
                     Point2d pf = dats[index].PT + dats[index].V * (int)(ln - dats[index].PF);
-                    mJoins[i].Draw(g, pf, dats[index].V, (int)mLineWidth);
+                    mJoins[i].Draw(g, pf, dats[index].V, mLineWidth);
                     // Joins go into the same list as the vertex records so that, once sorted, each
                     // length label spans from one mark to the next.
                     js.Add(new MDT(pf, dats[index].V, mJoins[i].Position, mJoins[i].mLen, i));

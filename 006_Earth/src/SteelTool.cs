@@ -615,12 +615,12 @@ namespace Earth
         public Hpart(short a, ushort l)
         {
             Angle = a;
-            Length = new LENGTH((int)l, 0);
+            Length = new LENGTH(l, 0);
         }
         public Hpart(short a, ushort la, ushort lb)
         {
             Angle = a;
-            Length = new LENGTH((int)la, (int)lb);
+            Length = new LENGTH(la, lb);
         }
         public Hpart(short a, LENGTH v)
         {

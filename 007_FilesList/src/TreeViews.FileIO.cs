@@ -56,7 +56,7 @@ namespace FilesList
                     {
                         for (int j = 0; j < ff.Length; j++)
                         {
-                            if ((string)ff[j].Name != "iDesignData_VELSAVIO.Z01")
+                            if (ff[j].Name != "iDesignData_VELSAVIO.Z01")
                             {
                                 DataRow dr = dt.NewRow();
                                 dr[0] = fName;
@@ -84,7 +84,7 @@ namespace FilesList
                     {
                         for (int j = 0; j < ff.Length; j++)
                         {
-                            if ((string)ff[j].Name != "iDesignData_VELSAVIO.Z01")
+                            if (ff[j].Name != "iDesignData_VELSAVIO.Z01")
                             {
                                 DataRow dr = dt.NewRow();
                                 dr[0] = pName;

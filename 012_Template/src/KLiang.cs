@@ -623,7 +623,7 @@ namespace Template
                 Func<ArcStu, bool> func = (Arc) =>
                 {
                     Snow.Circle2d c1 = new Snow.Circle2d(Arc.Mpt, Arc.Radius);
-                    var pts = c1.IntersectPoint((Snow.Linear2d)new Snow.Circle2d(cir.Mpt, cir.Radius));
+                    var pts = c1.IntersectPoint(new Snow.Circle2d(cir.Mpt, cir.Radius));
                     if (pts == null || pts.Length == 1)
                         return false;
                     var len1 = Arc.Line.N * (pts[0] - Arc.Line.SP);
@@ -698,7 +698,7 @@ namespace Template
                 Func<ArcStu, bool> func = (Arc1) =>
                 {
                     Snow.Circle2d c1 = new Snow.Circle2d(Arc1.Mpt, Arc1.Radius);
-                    var pts = c1.IntersectPoint((Snow.Linear2d)new Snow.Circle2d(cir.Mpt, cir.Radius));
+                    var pts = c1.IntersectPoint(new Snow.Circle2d(cir.Mpt, cir.Radius));
                     if (pts == null || pts.Length == 1)
                         return false;
                     var len1 = Arc1.Line.N * (pts[0] - Arc1.Line.SP);
@@ -1249,7 +1249,7 @@ namespace Template
                 Func<ArcStu, bool> func = (Arc) =>
                 {
                     Snow.Circle2d c1 = new Snow.Circle2d(Arc.Mpt, Arc.Radius);
-                    var pts = c1.IntersectPoint((Snow.Linear2d)new Snow.Circle2d(cir.Mpt, cir.Radius));
+                    var pts = c1.IntersectPoint(new Snow.Circle2d(cir.Mpt, cir.Radius));
                     if (pts == null || pts.Length == 1)
                         return false;
                     var len1 = Arc.Line.N * (pts[0] - Arc.Line.SP);
@@ -1352,7 +1352,7 @@ namespace Template
                 Func<ArcStu, bool> func = (Arc1) =>
                 {
                     Snow.Circle2d c1 = new Snow.Circle2d(Arc1.Mpt, Arc1.Radius);
-                    var pts = c1.IntersectPoint((Snow.Linear2d)new Snow.Circle2d(cir.Mpt, cir.Radius));
+                    var pts = c1.IntersectPoint(new Snow.Circle2d(cir.Mpt, cir.Radius));
                     if (pts == null || pts.Length == 1)
                         return false;
                     var len1 = Arc1.Line.N * (pts[0] - Arc1.Line.SP);

@@ -387,7 +387,7 @@ namespace Template
             // Len is the edge length rounded by ECommon._1, an int, so lengths summed by GetPtsLen
             // are whole numbers.
             Len = ECommon._1(N * v);
-            this.Mp = sp + N * (double)Len * 0.5;
+            this.Mp = sp + N * Len * 0.5;
         }
         public static double GetPtsLen(List<Point2d> Ps, double offX)
         {

@@ -190,7 +190,7 @@ namespace Template
             double Y = box.Y1 - 100d;
 
             Polygon pol1 = new Polygon();
-            pol1 = (pol1 << new Point2d(X, Y) << new Point2d(x, Y) << new Point2d(x, y) << new Point2d(X, y)) as Polygon;
+            pol1 = pol1 << new Point2d(X, Y) << new Point2d(x, Y) << new Point2d(x, y) << new Point2d(X, y);
 
             PolygonList returnP = new PolygonList();
 

@@ -235,7 +235,7 @@ namespace Template
 		public override void WriteFiele(SnowFile f)
 		{
 			base.WriteFiele(f);
-			f.WriteInt16((short)1);
+			f.WriteInt16(1);
 			Cir.WriteFile(f);
 
 			f.WriteDouble(gaoDu);

@@ -555,7 +555,7 @@ namespace Template
             act(FindBeamCo);
             // Copies are returned, so later changes to the results do not affect the working
             // shapes.
-            List<Entity> LiangResult = FindBeamCo.Select(F => (Entity)F.Copy()).ToList();
+            List<Entity> LiangResult = FindBeamCo.Select(F => F.Copy()).ToList();
 
             if (isAdd)
             {

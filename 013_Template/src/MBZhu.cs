@@ -186,7 +186,7 @@ namespace Template
             base.WriteFiele(f);
             // Writes version 2 with no label point. On reading, version 2 matches neither branch,
             // so Zpt stays at whatever base.ReadFiele or the constructor left.
-            f.WriteInt16((short)2);
+            f.WriteInt16(2);
             f.WritePolygon(Area);
             f.WriteDouble(GaoDu);
         }

@@ -314,7 +314,7 @@ namespace Template
         {
             base.WriteFiele(f);
             // The field order here must match ReadFiele exactly.
-            f.WriteInt16((short)2);
+            f.WriteInt16(2);
             model.WriteFileBL(f);
             f.WritePoint2dArray(_pts);
             f.WriteText(BianHao);

@@ -83,7 +83,7 @@ namespace Template
         public override void WriteFiele(SnowFile f)
         {
             base.WriteFiele(f);
-            f.WriteInt16((short)0);
+            f.WriteInt16(0);
             f.WritePoint2dArray(Pts);
         }
 

@@ -132,7 +132,7 @@ namespace Template
             // Turns a row tag back into an index: -1 becomes 0, -3 becomes 2.
             t = !IsX ? Math.Abs(t) - 1 : t;
             List<double> Lens = IsX ? XLen : YLen;
-            var edit = (SnowDraw)Doc();
+            var edit = Doc();
             if (ls.Count == 1)
             {
                 // An unchanged value returns early so outlines are not rescaled by a ratio of 1.
@@ -198,7 +198,7 @@ namespace Template
         }
         public override void WriteFiele(SnowFile f)
         {
-            f.WriteInt16((short)1);
+            f.WriteInt16(1);
             EHelp.WriteDoubleArray(f, XLen);
             EHelp.WriteDoubleArray(f, YLen);
             WriteFile(f);

@@ -328,20 +328,20 @@ namespace Earth.IO
             else
             {
                 // Keeps the m_bit leading bits already written in this byte.
-                uint mask = (uint)(int)(m_buffer[m_position]& (((0xFF)) << (8 - m_bit)));
+                uint mask = (uint)(m_buffer[m_position]& (((0xFF)) << (8 - m_bit)));
 
                 m_buffer[m_position]
-                     = (byte)(mask | (uint)((int)valoro >> m_bit));
+                     = (byte)(mask | (uint)(valoro >> m_bit));
                 m_position++;
                 Ensure();
                 m_position--;
                 if (m_position < m_capacity - 1)
                 {
                     // Keeps the trailing bits of the next byte that this value does not cover.
-                    mask = (uint)(int)(m_buffer[m_position + 1] & (((0xFF)) >> (m_bit)));
+                    mask = (uint)(m_buffer[m_position + 1] & (((0xFF)) >> (m_bit)));
 
 
-                    m_buffer[m_position + 1] = (byte)((uint)mask | ((uint)valoro << (8 - m_bit)));
+                    m_buffer[m_position + 1] = (byte)(mask | ((uint)valoro << (8 - m_bit)));
 
                 }
             }
@@ -415,7 +415,7 @@ namespace Earth.IO
             {
                 W2B(2);
 
-                W16B((ushort)v);
+                W16B(v);
             }
             else
             if (v == 0)
@@ -434,14 +434,14 @@ namespace Earth.IO
         }
         public ushort RUInt16() {
             byte tp = R2B();
-            if (tp == 2) { return (ushort)(R16B()); }
-            else if (tp == 1) { return (ushort)(R8B()); }
+            if (tp == 2) { return R16B(); }
+            else if (tp == 1) { return R8B(); }
             else if (tp == 0) {
-                return (ushort)(0); 
+                return 0; 
             }
             else
             {
-                return (ushort)(256);
+                return 256;
             } 
             
 
@@ -458,7 +458,7 @@ namespace Earth.IO
             {
                 W2B(3);
 
-                W32B((UInt32)v);
+                W32B(v);
             }
           
             else if (v > 255u)
@@ -486,7 +486,7 @@ namespace Earth.IO
                 return (0);
             }
             if (tp == 1) { 
-                return (uint)( R8B()) ; }
+                return R8B() ; }
             else if (tp == 2)
             {
                 return R16B();
@@ -755,20 +755,20 @@ namespace Earth.IO
 
         public void WriteInt16(short i) {
 
-            Write(BitConverter.GetBytes((short)i), 0, 2);
+            Write(BitConverter.GetBytes(i), 0, 2);
         }
         public void WriteUInt16(ushort i)
         {
 
-            Write(BitConverter.GetBytes((ushort)i), 0, 2);
+            Write(BitConverter.GetBytes(i), 0, 2);
         }
         public void WriteInt32(int i)
         {
-           Write(BitConverter.GetBytes((int)i), 0, 4);
+           Write(BitConverter.GetBytes(i), 0, 4);
         }
         public void WriteInt64(long i)
         {
-          Write(BitConverter.GetBytes((long)i), 0, 8);
+          Write(BitConverter.GetBytes(i), 0, 8);
         }
         public void WriteDouble(double i) { Write(BitConverter.GetBytes((double)i), 0, 8); }
         public void WriteFloat(float i) { Write(BitConverter.GetBytes((float)i), 0, 4); }
@@ -834,11 +834,11 @@ namespace Earth.IO
         {
             if (s == null || s.Length == 0)
             {
-                WriteInt32((int)0);
+                WriteInt32(0);
                 return;
             }
             byte[] bt = Encoding.Default.GetBytes(s);
-            WriteInt32((int)bt.Length);//*****写入字节长度放上前面
+            WriteInt32(bt.Length);//*****写入字节长度放上前面
             Write(bt, 0, bt.Length);//&& 流的Positon位置在bt末尾//*****写入字符串本身
         }
         public String ReadText()
@@ -859,7 +859,7 @@ namespace Earth.IO
         public void WriteText2(string s) {
             if (string.IsNullOrEmpty(s))
             {
-                WriteInt32((int)0);
+                WriteInt32(0);
                 return;
             }
             byte[] bt = Encoding.Default.GetBytes(s);
@@ -872,7 +872,7 @@ namespace Earth.IO
 
             byte[] bt3 =bt ;
 
-            WriteInt32((int)bt3.Length);//*****写入字节长度放上前面
+            WriteInt32(bt3.Length);//*****写入字节长度放上前面
             Write(bt3, 0, bt3.Length);//&& 流的Positon位置在bt末尾//*****写入字符串本身
         }
         public string ReadText2()
@@ -895,10 +895,10 @@ namespace Earth.IO
         {
             if (bs == null || bs.Length == 0)
             {
-                WriteInt32((int)0);
+                WriteInt32(0);
                 return;
             }
-            WriteInt32((int)bs.Length);//*****写入字节长度放上前面
+            WriteInt32(bs.Length);//*****写入字节长度放上前面
             Write(bs, 0, bs.Length);
         }
         /// <summary>

@@ -306,7 +306,7 @@ namespace Snow
             Bitmap im1 = new Bitmap(i * 2, i * 2);
             Graphics gp = Graphics.FromImage(im1);
             gp.Clear(Color.FromArgb(0, 0, 0, 0));
-            Pen pen = new Pen(Color.FromArgb((int)r, (int)g, (int)b), 1);
+            Pen pen = new Pen(Color.FromArgb(r, g, b), 1);
             if (ty != 1 && ty != -3)
             {
                 gp.DrawLine(pen, 0, i, im1.Width, i);
@@ -1422,7 +1422,7 @@ namespace Snow
             }
             finally
             {
-                ((IDisposable)e1).Dispose();
+                e1.Dispose();
             }
             return pt.PointS;
         }

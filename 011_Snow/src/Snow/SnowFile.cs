@@ -142,7 +142,7 @@ namespace Snow
                 return;
             }
             bs = System.Text.Encoding.Unicode.GetBytes(s);
-            WriteInt32((Int32)bs.Length);
+            WriteInt32(bs.Length);
             Write(bs, 0, bs.Length);
         }
         /// <summary>
@@ -157,7 +157,7 @@ namespace Snow
                 Write(bs, 0, bs.Length);
             }
 
-            WriteByte((byte)0);
+            WriteByte(0);
         }
 
         /// <summary>

@@ -115,7 +115,7 @@ namespace Earth.COM.CAD
             NewLateBinding.LateCall(CadObj, null, "GetBoundingBox", o, null, null, r, true);
             // Read the results from the argument array, not from the local variables. Those locals
             // were copied into the array when it was built, so they stay null.
-            if (r[0]) o1 = (object)o[0]; if (r[1]) o2 = (object)o[1];
+            if (r[0]) o1 = o[0]; if (r[1]) o2 = o[1];
             a = (double[])o1; b = (double[])o2;
             return new Bound2D(new Point2D(a[0], a[1]), new Point2D(b[0], b[1]));
         }
@@ -126,7 +126,7 @@ namespace Earth.COM.CAD
         public Point2D GetWidth(int index)
         {
             double startWidth = 0.0, endWidth = 0;
-            object[] o = new object[] { (object)index, (object)startWidth, (object)endWidth };
+            object[] o = new object[] { index, startWidth, endWidth };
             bool[] r = new bool[] { false, true, true };
             NewLateBinding.LateCall(CadObj, null, "GetWidth", o, null, null, r, true);
             // Unboxes straight to double. This relies on the returned values being boxed doubles;
@@ -288,7 +288,7 @@ namespace Earth.COM.CAD
         /// </summary>
         public object Item(object index)
         {
-            object[] o = new object[] { (object)index };
+            object[] o = new object[] { index };
             return NewLateBinding.LateCall(CadObj, null, "Item", o, null, null, null, false);
         }
     }
