@@ -1,5 +1,5 @@
 // Stand-in of the outside card library's Cards.Variable_H that 003_DataTables calls
-// (E_dgv.13.cs): Name_H turns a stored cell text back into its plain name, here the text with
+// (E_dgv.XmlRead.cs): Name_H turns a stored cell text back into its plain name, here the text with
 // its surrounding blanks and line breaks taken off.
 namespace Cards
 {

@@ -1,5 +1,5 @@
 // Stand-in of the outside helper class `User` that 003_DataTables names once
-// (TableSetupForm.2.Designer.cs, in a wrapper nothing calls). It takes no grid, so it has
+// (TableSetupForm.DesignerWrappers.cs, in a wrapper nothing calls). It takes no grid, so it has
 // nothing to act on: it does nothing.
 public static class User
 {
