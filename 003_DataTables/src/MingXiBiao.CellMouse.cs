@@ -35,7 +35,7 @@ namespace DataTables
             {
                 return;
             }
-            ch1S8fhFFp = curRow;
+            paintedRow = curRow;
             rowProp = null;
             // Row properties are kept as a byte array in the Lb_SPBH cell and converted to RowProp
             // by cast.
@@ -63,8 +63,8 @@ namespace DataTables
                         break;
                     }
                 }
-                iwNlo1ygir = this.GetCellDisplayRectangle(idx, curRow, true).Left;
-                ipMliCWxfg = this.GetCellDisplayRectangle(curCol, curRow, true).Top;
+                editCellLeft = this.GetCellDisplayRectangle(idx, curRow, true).Left;
+                editCellTop = this.GetCellDisplayRectangle(curCol, curRow, true).Top;
                 txt_input.Text = str;
                 txt_input.BackColor = Color.White;
                 txt_input.Font = new Font(TableSetup.Lb_kai, (float)rowProp.FontSize);
@@ -77,30 +77,30 @@ namespace DataTables
                 {
                     txt_input.TextAlign = HorizontalAlignment.Center;
                 }
-                txt_input.Left = iwNlo1ygir + 30 + ceiling(rowProp.FontSize / 5f + 0.1, 1);
+                txt_input.Left = editCellLeft + 30 + ceiling(rowProp.FontSize / 5f + 0.1, 1);
                 // Centres the text vertically: a row height of 30 and a font size of 12 give (30 -
                 // 12) / 2 - 3 = 6 px below the cell top.
-                txt_input.Top = ipMliCWxfg + (this.Rows[curRow].Height - rowProp.FontSize) / 2 - 3;
+                txt_input.Top = editCellTop + (this.Rows[curRow].Height - rowProp.FontSize) / 2 - 3;
                 txt_input.Width = sum_length - 80;
                 txt_input.Visible = true;
                 txt_input.Focus();
                 txt_input.Select(0, 0);
                 // Remembers which row the overlay belongs to.
-                XOGlddG8R0 = curRow;
+                editRow = curRow;
                 return;
             }
             if (this.Columns[curCol].Name == "unreadable-2" && this[TableSetup.Lb_SPBH, curRow].Value is byte[])
             {
-                iwNlo1ygir = this.GetCellDisplayRectangle(curCol, curRow, true).Left;
-                ipMliCWxfg = this.GetCellDisplayRectangle(curCol, curRow, true).Top;
+                editCellLeft = this.GetCellDisplayRectangle(curCol, curRow, true).Left;
+                editCellTop = this.GetCellDisplayRectangle(curCol, curRow, true).Top;
                 tableDiagram = (List_diagram)List_diagram.Deserialize(this[TableSetup.Lb_SPBH, curRow].Value);
                 // Vertical offset that centres the diagram in the row; the row height is scaled by
                 // xtxsbl and the diagram height is capped at Lb_hg.
-                BdLlxRmLDu = (ceiling(this.Rows[curRow].Height / Publics.EssInfo.xtxsbl, 1) - Math.Min(tableDiagram.diaHeight, TableSetup.Lb_hg)) / 2;
-                N95lc6BV8g = ceiling((this.Columns["unreadable-3"].Width - 180) / 2, 1);
+                diagramOffsetY = (ceiling(this.Rows[curRow].Height / Publics.EssInfo.xtxsbl, 1) - Math.Min(tableDiagram.diaHeight, TableSetup.Lb_hg)) / 2;
+                diagramOffsetX = ceiling((this.Columns["unreadable-3"].Width - 180) / 2, 1);
                 // The click point is shifted by both offsets into diagram coordinates.
-                tableDiagram.Add_edit_row(txt_input, new Point(e.X - N95lc6BV8g, e.Y - BdLlxRmLDu), iwNlo1ygir + N95lc6BV8g, ipMliCWxfg + BdLlxRmLDu, false);
-                XOGlddG8R0 = curRow;
+                tableDiagram.Add_edit_row(txt_input, new Point(e.X - diagramOffsetX, e.Y - diagramOffsetY), editCellLeft + diagramOffsetX, editCellTop + diagramOffsetY, false);
+                editRow = curRow;
             }
         }
 

@@ -31,27 +31,27 @@ namespace DataTables
             #region 合并行
             // Only merged rows take the edited text directly as the cell value. Other rows that do
             // not hold drawing bytes are left unchanged.
-            if (!(this[curCol, XOGlddG8R0].Value is System.Byte[]) || (rowProp != null && rowProp.Merge))
+            if (!(this[curCol, editRow].Value is System.Byte[]) || (rowProp != null && rowProp.Merge))
             {
                 if (rowProp == null || !rowProp.Merge)
                 {
                     return;
                 }
-                this[curCol, XOGlddG8R0].Value = txt_input.Text;
+                this[curCol, editRow].Value = txt_input.Text;
                 // If the next row cannot be selected, the error is ignored.
                 try
                 {
-                    CurrentCell = this[curCol, XOGlddG8R0 + 1];
+                    CurrentCell = this[curCol, editRow + 1];
                 }
                 catch
                 {
                 }
-                ch1S8fhFFp = XOGlddG8R0 + 1;
+                paintedRow = editRow + 1;
                 return;
             }
             #endregion
 
-            qx = TextToNum(this[curCol + 1, XOGlddG8R0].Value.ToString());
+            qx = TextToNum(this[curCol + 1, editRow].Value.ToString());
             // The expression is only evaluated when Jtxs is set and the parsed value is positive.
             // Otherwise vv stays empty.
             if (TableSetup.Jtxs != "" && qx > 0)
@@ -61,8 +61,8 @@ namespace DataTables
 
             #region 更新文字
 
-            lt = (List_diagram)List_diagram.ExRead((byte[])this[curCol, XOGlddG8R0].Value);
-            bool up = TxtLt(lt, txt_input, vv, iwNlo1ygir, ipMliCWxfg); //更新到List_diagram中去
+            lt = (List_diagram)List_diagram.ExRead((byte[])this[curCol, editRow].Value);
+            bool up = TxtLt(lt, txt_input, vv, editCellLeft, editCellTop); //更新到List_diagram中去
             // When nothing changed, the stored bytes and the weights stay as they are.
             if (!up)
             {
@@ -70,8 +70,8 @@ namespace DataTables
             }
             // The bytes are stored before weights are computed so the computation reads the
             // updated drawing.
-            this[curCol, XOGlddG8R0].Value = List_diagram.ExWrite(lt);
-            Length_WeightCompute(this, XOGlddG8R0, 0);             //计算分量 
+            this[curCol, editRow].Value = List_diagram.ExWrite(lt);
+            Length_WeightCompute(this, editRow, 0);             //计算分量 
 
             #endregion
         }

@@ -152,7 +152,7 @@ namespace DataTables
                 {
                     if (extra == null)
                         extra = "";
-                    result = (object[])uUPVaks0QRTapu9KdJt(widths, partsC, partsD, weights, extraText, extra);
+                    result = (object[])BuildWidthValues(widths, partsC, partsD, weights, extraText, extra);
                 }
                 else
                 {

@@ -168,24 +168,24 @@ object sender, PreviewKeyDownEventArgs e)
             txt_input.Visible = false;
             // Cells not holding a byte array take the plain validation path instead of diagram
             // editing.
-            bool bo = this[CBale.RowPrice, XOGlddG8R0].Value is byte[];
+            bool bo = this[CBale.RowPrice, editRow].Value is byte[];
             if (!bo)
             {
                 tex_Validating(null, null);
                 return;
             }
-            f = duanbuwanzhe(Convert.ToString(this[CBale.Rowsh, XOGlddG8R0].Value), Convert.ToString(this[CBale.Rowtf, XOGlddG8R0].Value));
+            f = duanbuwanzhe(Convert.ToString(this[CBale.Rowsh, editRow].Value), Convert.ToString(this[CBale.Rowtf, editRow].Value));
 
-            Ediagram.List_diagram ldiag = (Ediagram.List_diagram)List_diagram.ExRead(this[CBale.RowPrice, XOGlddG8R0].Value);
+            Ediagram.List_diagram ldiag = (Ediagram.List_diagram)List_diagram.ExRead(this[CBale.RowPrice, editRow].Value);
 
             // Integer division, so a width of 400 gives (400 - 180) / 2 = 110.
-            N95lc6BV8g = ceiling((Columns[CBale.RowPrice].Width - 180) / 2, 1);
+            diagramOffsetX = ceiling((Columns[CBale.RowPrice].Width - 180) / 2, 1);
 
-            bool focus = ldiag.EditX(txt_input, iwNlo1ygir + N95lc6BV8g, ipMliCWxfg + BdLlxRmLDu, false, f) == 1;
+            bool focus = ldiag.EditX(txt_input, editCellLeft + diagramOffsetX, editCellTop + diagramOffsetY, false, f) == 1;
             if (!focus)
                 return;
 
-            CurrentCell = this[CBale.RowPrice, XOGlddG8R0];
+            CurrentCell = this[CBale.RowPrice, editRow];
             DataGridViewEditMode o = this.EditMode;
 
             // Forces edit mode temporarily so BeginEdit starts whatever the grid's edit mode is.

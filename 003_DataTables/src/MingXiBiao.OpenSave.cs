@@ -147,8 +147,8 @@ namespace DataTables
                 //读取MingXiBiao对象中的数据
                 if (table.Table != null && table.Table.Rows.Count > 0)
                 {
-                    ch1S8fhFFp = -1;
-                    otrlk1sKTG = 0;
+                    paintedRow = -1;
+                    paintErrorsShown = 0;
                     int columnsCount = table.Table.Columns.Count;
 
                     for (int i = 0; i < table.Table.Rows.Count; i++)

@@ -112,7 +112,7 @@ namespace DataTables
             }
             shezhihanggeshi(this, e.Row.Index, "增高行的高", null, "");
             TableSetup.bool_save = true;
-            tip1.Show("小的每该的行：" + Rows[e.Row.Index].Height, this, vatlz8Fwtt + 10, oBsS72CZpg - 25);
+            tip1.Show("小的每该的行：" + Rows[e.Row.Index].Height, this, mouseDownX + 10, mouseDownY - 25);
         }
 
         [MethodImpl(MethodImplOptions.NoInlining)]
@@ -142,15 +142,15 @@ namespace DataTables
                     Publics.GlobalSetup.Lb_lk[X] = ceiling(Publics.GlobalSetup.Lb_lk[X] / Publics.EssInfo.xtxsbl, 1);
                 }
             }
-            tip1.Show("小的每该的列：" + Columns[e.Column.Index].Width, this, vatlz8Fwtt - 25, oBsS72CZpg - 25);
+            tip1.Show("小的每该的列：" + Columns[e.Column.Index].Width, this, mouseDownX - 25, mouseDownY - 25);
         }
 
         [MethodImpl(MethodImplOptions.NoInlining)]
         private void MingXiBiao_MouseDown(object sender, MouseEventArgs e)
         {
             // The press position is kept so the size tooltip appears near the mouse.
-            vatlz8Fwtt = e.X;
-            oBsS72CZpg = e.Y;
+            mouseDownX = e.X;
+            mouseDownY = e.Y;
         }
     }
 }

@@ -87,26 +87,26 @@ namespace DataTables
 
             // The row code and the RowProp are reread only when the painted row changes. Cells of
             // one row painted in sequence reuse them.
-            if (ch1S8fhFFp != nLpt)
+            if (paintedRow != nLpt)
             {
                 if (this[nqpOtXOo470rCyblmb.qAu11ncqB4T8O9KPkm.Y1F3i8yoos(17192), nLpt].Value == null)
                 {
-                    yHJSEuLLkL = "";
+                    paintedRowText = "";
                 }
                 else
-                    yHJSEuLLkL = this[nqpOtXOo470rCyblmb.qAu11ncqB4T8O9KPkm.Y1F3i8yoos(17192), nLpt].Value.ToString();
+                    paintedRowText = this[nqpOtXOo470rCyblmb.qAu11ncqB4T8O9KPkm.Y1F3i8yoos(17192), nLpt].Value.ToString();
 
                 rowProp = null;
                 if (this[nqpOtXOo470rCyblmb.qAu11ncqB4T8O9KPkm.Y1F3i8yoos(17216), nLpt].Value is byte[])
                     rowProp = RowProp.Read_RowProp((byte[])this[nqpOtXOo470rCyblmb.qAu11ncqB4T8O9KPkm.Y1F3i8yoos(17242), nLpt].Value);
-                ch1S8fhFFp = nLpt;
+                paintedRow = nLpt;
             }
 
             // Null cell values concatenate as empty. Rows with both columns and the code empty
             // keep default painting.
             if (string.Concat(this[nqpOtXOo470rCyblmb.qAu11ncqB4T8O9KPkm.Y1F3i8yoos(17268), nLpt].Value,
                     this[nqpOtXOo470rCyblmb.qAu11ncqB4T8O9KPkm.Y1F3i8yoos(17286), nLpt].Value) == ""
-                && yHJSEuLLkL == "")
+                && paintedRowText == "")
                 return;
 
             // Merged rows are drawn by PaintMergedRow in every column, and default painting is suppressed.
@@ -114,7 +114,7 @@ namespace DataTables
                 && string.Concat(this[nqpOtXOo470rCyblmb.qAu11ncqB4T8O9KPkm.Y1F3i8yoos(17314), nLpt].Value,
                     this[nqpOtXOo470rCyblmb.qAu11ncqB4T8O9KPkm.Y1F3i8yoos(17332), nLpt].Value) == "")
             {
-                PaintMergedRow(e, nLpt, nCol, yHJSEuLLkL);
+                PaintMergedRow(e, nLpt, nCol, paintedRowText);
                 e.Handled = true;
                 return;
             }
@@ -151,20 +151,20 @@ namespace DataTables
                     w = (List_diagram)List_diagram.ExRead(this[nqpOtXOo470rCyblmb.qAu11ncqB4T8O9KPkm.Y1F3i8yoos(17390), nLpt].Value);
                     // Vertical offset centres the diagram. It uses the larger of the diagram
                     // height and TableSetup.Lb_hg.
-                    BdLlxRmLDu = (ceiling(Rows[nLpt].Height / Publics.EssInfo.xtxsbl, 1)
+                    diagramOffsetY = (ceiling(Rows[nLpt].Height / Publics.EssInfo.xtxsbl, 1)
                         - Math.Max(w.diaHeight, TableSetup.Lb_hg)) / 2;
                     // For a column width of 380, the horizontal offset is 100.
-                    N95lc6BV8g = ceiling((Columns[nqpOtXOo470rCyblmb.qAu11ncqB4T8O9KPkm.Y1F3i8yoos(17420)].Width - 180) / 2, 1);
+                    diagramOffsetX = ceiling((Columns[nqpOtXOo470rCyblmb.qAu11ncqB4T8O9KPkm.Y1F3i8yoos(17420)].Width - 180) / 2, 1);
                     w.Scale = 1d;
-                    w.LinktoT_diagram(myBuffer.Graphics, N95lc6BV8g, BdLlxRmLDu, false);
+                    w.LinktoT_diagram(myBuffer.Graphics, diagramOffsetX, diagramOffsetY, false);
 
                     // Prefixes are compared from the second character. The red mark uses fixed
                     // points that are not offset by the cell bounds.
-                    if (yHJSEuLLkL != "" && Publics.Safe.ToInt(yHJSEuLLkL) > 10
-                        && ((yHJSEuLLkL.Length > 6 && yHJSEuLLkL.Substring(1, 6) == nqpOtXOo470rCyblmb.qAu11ncqB4T8O9KPkm.Y1F3i8yoos(17450))
-                            || (yHJSEuLLkL.Length > 4 && yHJSEuLLkL.Substring(1, 4) == nqpOtXOo470rCyblmb.qAu11ncqB4T8O9KPkm.Y1F3i8yoos(17466))
-                            || (yHJSEuLLkL.Length > 3 && yHJSEuLLkL.Substring(1, 3) == nqpOtXOo470rCyblmb.qAu11ncqB4T8O9KPkm.Y1F3i8yoos(17478))
-                            || (yHJSEuLLkL.Length > 2 && yHJSEuLLkL.Substring(1, 2) == nqpOtXOo470rCyblmb.qAu11ncqB4T8O9KPkm.Y1F3i8yoos(17488))))
+                    if (paintedRowText != "" && Publics.Safe.ToInt(paintedRowText) > 10
+                        && ((paintedRowText.Length > 6 && paintedRowText.Substring(1, 6) == nqpOtXOo470rCyblmb.qAu11ncqB4T8O9KPkm.Y1F3i8yoos(17450))
+                            || (paintedRowText.Length > 4 && paintedRowText.Substring(1, 4) == nqpOtXOo470rCyblmb.qAu11ncqB4T8O9KPkm.Y1F3i8yoos(17466))
+                            || (paintedRowText.Length > 3 && paintedRowText.Substring(1, 3) == nqpOtXOo470rCyblmb.qAu11ncqB4T8O9KPkm.Y1F3i8yoos(17478))
+                            || (paintedRowText.Length > 2 && paintedRowText.Substring(1, 2) == nqpOtXOo470rCyblmb.qAu11ncqB4T8O9KPkm.Y1F3i8yoos(17488))))
                     {
                         myBuffer.Graphics.DrawLines(new Pen(Color.Red, 6.0f),
                             new Point[] { new Point(6, -3), new Point(-3, 6) });
@@ -179,11 +179,11 @@ namespace DataTables
             {
                 // Only the first three painting errors are shown. Later ones are swallowed, and
                 // Handled stays false, so default painting runs.
-                if (otrlk1sKTG < 3)
+                if (paintErrorsShown < 3)
                 {
                     MessageBox.Show(pp.Message, nqpOtXOo470rCyblmb.qAu11ncqB4T8O9KPkm.Y1F3i8yoos(17496),
                         MessageBoxButtons.OK, MessageBoxIcon.Exclamation);
-                    otrlk1sKTG++;
+                    paintErrorsShown++;
                 }
             }
         }

@@ -14,9 +14,9 @@ namespace DataTables
     {
         // Editing state of the cell editor: the edited row and cell corner, the offsets of the
         // shape drawing inside the cell, the last painted row and its text, the mouse position
-        // for the size tip, the length format and a retry count.
-        int iwNlo1ygir, ipMliCWxfg, XOGlddG8R0, N95lc6BV8g, BdLlxRmLDu, ch1S8fhFFp, vatlz8Fwtt, oBsS72CZpg, otrlk1sKTG;
-        string yHJSEuLLkL = "", V7MlUxVQJF = "";
+        // for the size tip, the length format and the count of painting errors shown.
+        int editCellLeft, editCellTop, editRow, diagramOffsetX, diagramOffsetY, paintedRow, mouseDownX, mouseDownY, paintErrorsShown;
+        string paintedRowText = "", V7MlUxVQJF = "";
         /// <summary>Suffix of the column names of the second spec in a split row.</summary>
         string Biaoming = "";
         /// <summary>Length unit factor, joint length and metric flag of the length-weight table, and its interval columns.</summary>
@@ -57,7 +57,7 @@ namespace DataTables
         }
 
         /// <summary>Shape of a dragged or drawn part: its lengths with the names and marks of its pieces.</summary>
-        object uUPVaks0QRTapu9KdJt(float[] widths, string[] partsC, string[] partsD, float[] weights, string extraText, string extra)
+        object BuildWidthValues(float[] widths, string[] partsC, string[] partsD, float[] weights, string extraText, string extra)
         {
             return zuheJisuan(new[] { "" }.Concat(widths.Select(w => w.ToString())).ToArray(), new[] { extra }, partsC, partsD, false, false);
         }
@@ -209,7 +209,7 @@ namespace DataTables
         void List_KeepSyn(DataGridView dgv, int first) => ScrollToRow(dgv, first);
 
         /// <summary>The cut length: the filled-in formula evaluated, plus the joint allowance num.</summary>
-        string InglNth0y6(string formula, string bz, float num) => (TextToNum(Eval(formula)) + num).ToString();
+        string EvalCutLength(string formula, string bz, float num) => (TextToNum(Eval(formula)) + num).ToString();
 
         /// <summary>The label text of a card in the exchange form: code, content, spec and size, comma-separated.</summary>
         public string ToGLDData(string code, string content, string spec, string size) => string.Join(",", code, content, spec, size);

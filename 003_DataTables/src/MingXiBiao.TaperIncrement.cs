@@ -129,7 +129,7 @@ namespace DataTables
         }
 
         [MethodImpl(MethodImplOptions.NoInlining)]
-        private string UvqlC1Rbm2(string cljs, string gsjs, string bz)
+        private string CutLengthFromFormula(string cljs, string gsjs, string bz)
         {
             string str = cljs;
             // This runs outside the try, so an empty gsjs throws to the caller. The first
@@ -229,7 +229,7 @@ namespace DataTables
                 MessageBox.Show(nqpOtXOo470rCyblmb.qAu11ncqB4T8O9KPkm.Y1F3i8yoos(20684) + gsjs + nqpOtXOo470rCyblmb.qAu11ncqB4T8O9KPkm.Y1F3i8yoos(20714), nqpOtXOo470rCyblmb.qAu11ncqB4T8O9KPkm.Y1F3i8yoos(20732), MessageBoxButtons.OK, MessageBoxIcon.Asterisk);
                 return nqpOtXOo470rCyblmb.qAu11ncqB4T8O9KPkm.Y1F3i8yoos(20744);
             }
-            return InglNth0y6(str, bz, num);
+            return EvalCutLength(str, bz, num);
         }
     }
 }
