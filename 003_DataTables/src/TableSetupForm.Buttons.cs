@@ -71,7 +71,7 @@ namespace DataTables
 			{
 				return;
 			}
-			if (!this.oHOjbMjByX.Checked)
+			if (!this.limitWidthCheckBox.Checked)
 			{
 				TableSetup.Xswlsj = false;
 				return;

@@ -78,9 +78,9 @@ namespace DataTables
             {
                 // Columns beyond the number of boxes are still reset, but have no box to show
                 // their number.
-                if (i < TvgL1wZs5C.Length)
+                if (i < columnOrderBoxes.Length)
                 {
-                    TvgL1wZs5C[i].Text = (i + 1).ToString();
+                    columnOrderBoxes[i].Text = (i + 1).ToString();
                 }
                 dgv1.Columns[i].DisplayIndex = i;
                 GlobalSetup.Lb_lmpl.Add(dgv1.Columns[i].Name);
@@ -92,9 +92,9 @@ namespace DataTables
         /// </summary>
         private void ShowColumnOrder(Object sender, EventArgs e)
         {
-            for (int i = 0; i < TvgL1wZs5C.Length; i++)
+            for (int i = 0; i < columnOrderBoxes.Length; i++)
             {
-                TvgL1wZs5C[i].Text = (dgv1.Columns[i].DisplayIndex + 1).ToString();
+                columnOrderBoxes[i].Text = (dgv1.Columns[i].DisplayIndex + 1).ToString();
             }
             // Writes the current positions to the boxes, then rebuilds the list from them.
             ApplyColumnOrder(null, null);
@@ -111,11 +111,11 @@ namespace DataTables
                 order.Columns.Add(@"序号", typeof(int));
                 order.Columns.Add(@"列名", typeof(string));
                 DataRow row;
-                for (int i = 0; i < TvgL1wZs5C.Length; i++)
+                for (int i = 0; i < columnOrderBoxes.Length; i++)
                 {
                     row = order.NewRow();
-                    row[@"序号"] = TvgL1wZs5C[i].Text;
-                    row[@"列名"] = TvgL1wZs5C[i].Name.Substring(3);
+                    row[@"序号"] = columnOrderBoxes[i].Text;
+                    row[@"列名"] = columnOrderBoxes[i].Name.Substring(3);
                     order.Rows.Add(row);
                 }
                 String[] extra = new String[2];

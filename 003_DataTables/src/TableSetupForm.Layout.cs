@@ -73,11 +73,11 @@ namespace DataTables
         private CheckBox chkXszgs;
         private CheckBox chkXszl;
         private CheckBox chkYkhfghz;
-        private TextBox QQYjYZbCA3, z6ZLBRj6Ur, oXALAnFgKh, mNijJ0iMmT, lKrLMXZDLF;
+        private TextBox coefficientsTextBox, z6ZLBRj6Ur, oXALAnFgKh, mNijJ0iMmT, lKrLMXZDLF;
         /// <summary>The column-order boxes, one per detail column, named "txt" + column name.</summary>
-        private TextBox[] TvgL1wZs5C;
-        private CheckBox oHOjbMjByX;      // limit the width of added columns
-        private Button lCBj1qsGYw;        // design a card template
+        private TextBox[] columnOrderBoxes;
+        private CheckBox limitWidthCheckBox;      // limit the width of added columns
+        private Button designCardButton;        // design a card template
         private Label IAxjlGxGbN;         // registration information
         private bool formReady = true;
         /// <summary>Splits the length settings joined with the separators SaveSettings puts between them.</summary>
@@ -292,15 +292,15 @@ namespace DataTables
             chkXszgs = new CheckBox { Name = "chkXszgs", Text = "Xszgs", AutoSize = true };
             chkXszl = new CheckBox { Name = "chkXszl", Text = "Xszl", AutoSize = true };
             chkYkhfghz = new CheckBox { Name = "chkYkhfghz", Text = "Ykhfghz", AutoSize = true };
-            QQYjYZbCA3 = new TextBox { Name = "QQYjYZbCA3" };
+            coefficientsTextBox = new TextBox { Name = "coefficientsTextBox" };
             z6ZLBRj6Ur = new TextBox { Name = "z6ZLBRj6Ur" };
             oXALAnFgKh = new TextBox { Name = "oXALAnFgKh" };
             mNijJ0iMmT = new TextBox { Name = "mNijJ0iMmT" };
             lKrLMXZDLF = new TextBox { Name = "lKrLMXZDLF" };
-            oHOjbMjByX = new CheckBox { Name = "Xswlsj", Text = "Xswlsj", AutoSize = true };
-            lCBj1qsGYw = new Button { Name = "DesignCard", Text = "…" };
+            limitWidthCheckBox = new CheckBox { Name = "Xswlsj", Text = "Xswlsj", AutoSize = true };
+            designCardButton = new Button { Name = "DesignCard", Text = "…" };
             IAxjlGxGbN = new Label { AutoSize = true };
-            TvgL1wZs5C = dgv1 == null ? new TextBox[0] : dgv1.Columns.Cast<DataGridViewColumn>().Select(c => new TextBox { Name = "txt" + c.Name, Width = 40 }).ToArray();
+            columnOrderBoxes = dgv1 == null ? new TextBox[0] : dgv1.Columns.Cast<DataGridViewColumn>().Select(c => new TextBox { Name = "txt" + c.Name, Width = 40 }).ToArray();
 
             Control[] Flow(params Control[] controls)
             {
@@ -313,8 +313,8 @@ namespace DataTables
 
             tabControl1.Dock = DockStyle.Fill;
             tabControl1.TabPages.AddRange(new[] { tabPage1, tabPage2, tabPage3, tabPage4 });
-            tabPage1.Controls.AddRange(Flow(Own("txt").Concat(Own("chk")).Concat(new Control[] { QQYjYZbCA3, z6ZLBRj6Ur, oXALAnFgKh, mNijJ0iMmT, lKrLMXZDLF, oHOjbMjByX, lCBj1qsGYw, IAxjlGxGbN }).ToArray()));
-            tabPage2.Controls.AddRange(Flow(TvgL1wZs5C.Concat(new Control[] { button3, button4, button5, button6, progressBar1 }).ToArray()));
+            tabPage1.Controls.AddRange(Flow(Own("txt").Concat(Own("chk")).Concat(new Control[] { coefficientsTextBox, z6ZLBRj6Ur, oXALAnFgKh, mNijJ0iMmT, lKrLMXZDLF, limitWidthCheckBox, designCardButton, IAxjlGxGbN }).ToArray()));
+            tabPage2.Controls.AddRange(Flow(columnOrderBoxes.Concat(new Control[] { button3, button4, button5, button6, progressBar1 }).ToArray()));
             tongYongBiao1.Dock = DockStyle.Fill;
             tabPage3.Controls.Add(tongYongBiao1);
             tabPage4.Controls.AddRange(Flow(Own("label").Concat(Own("textBox")).Concat(Own("checkBox")).Concat(Own("comboBox")).Concat(Own("groupBox")).ToArray()));
@@ -334,15 +334,15 @@ namespace DataTables
             button7.Click += SaveButton_Click;
             button8.Click += ShowTabPage;
             button9.Click += ProcessingPriceButton_Click;
-            lCBj1qsGYw.Click += DesignCardButton_Click;
+            designCardButton.Click += DesignCardButton_Click;
             txtJtcdqz.TextChanged += DisplayComboBox_Changed;
             txtXlcdqz.TextChanged += TextFieldComboBox_Changed;
             txtLpys.SelectedIndexChanged += CategoryComboBox_SelectedIndexChanged;
-            QQYjYZbCA3.Leave += CoefficientsTextBox_Leave;
+            coefficientsTextBox.Leave += CoefficientsTextBox_Leave;
             txtEwmnr.Leave += SizesTextBox_Leave;
             chkTjstsl.CheckedChanged += FirstOptionCheckBox_CheckedChanged;
             chkTjtthst.CheckedChanged += SecondOptionCheckBox_CheckedChanged;
-            oHOjbMjByX.CheckedChanged += LimitWidthCheckBox_CheckedChanged;
+            limitWidthCheckBox.CheckedChanged += LimitWidthCheckBox_CheckedChanged;
             IAxjlGxGbN.MouseClick += InfoLabel_MouseClick;
             comboBox1.SelectedValueChanged += comboBox1_SelectedValueChanged;
             comboBox2.SelectedValueChanged += comboBox2_SelectedValueChanged;
@@ -351,7 +351,7 @@ namespace DataTables
             checkBox6.CheckedChanged += checkBox6_CheckedChanged;
             checkBox11.CheckedChanged += checkBox11_CheckedChanged;
             comboBox3.Leave += comboBox3_Leave;
-            foreach (TextBox box in TvgL1wZs5C) box.Validating += FieldTextBox_Validating;
+            foreach (TextBox box in columnOrderBoxes) box.Validating += FieldTextBox_Validating;
         }
     }
 }

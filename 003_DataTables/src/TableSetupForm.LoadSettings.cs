@@ -68,7 +68,7 @@ namespace DataTables
 			chkTjtthst.Checked = TableSetup.Tjtthst;
 			chkSzsdklbgb.Checked = TableSetup.Szsdklbgb;
 			chkXlcdcycts.Checked = TableSetup.Xlcdcycts;
-			QQYjYZbCA3.Text = string.Concat(TableSetup.Yslxs1, qAu11ncqB4T8O9KPkm.Y1F3i8yoos(46938), TableSetup.Yslxs2, qAu11ncqB4T8O9KPkm.Y1F3i8yoos(46944), TableSetup.Yslxs3, qAu11ncqB4T8O9KPkm.Y1F3i8yoos(46950), TableSetup.Yslxs4);
+			coefficientsTextBox.Text = string.Concat(TableSetup.Yslxs1, qAu11ncqB4T8O9KPkm.Y1F3i8yoos(46938), TableSetup.Yslxs2, qAu11ncqB4T8O9KPkm.Y1F3i8yoos(46944), TableSetup.Yslxs3, qAu11ncqB4T8O9KPkm.Y1F3i8yoos(46950), TableSetup.Yslxs4);
 			txtXczdzj.Text = Convert.ToString(TableSetup.Xczdzj);
 			txtEwmnr.Text = TableSetup.Ewmnr;
 			DisplayComboBox_Changed(null, null);
@@ -76,21 +76,21 @@ namespace DataTables
 			// grid row. Otherwise they keep their current text.
 			if (Publics.GlobalSetup.Lb_lmpl != null && Publics.GlobalSetup.Lb_lmpl.Count == dgv1.RowCount)
 			{
-				for (int index = 0; index < TvgL1wZs5C.Length; index++)
+				for (int index = 0; index < columnOrderBoxes.Length; index++)
 				{
 					// Each box's name without its first three characters is looked up in the
 					// stored order. A name not in the list gets IndexOf -1 and shows 0; a name
 					// shorter than three characters throws.
-					TvgL1wZs5C[index].Text = Convert.ToString(Publics.GlobalSetup.Lb_lmpl.IndexOf(TvgL1wZs5C[index].Name.Substring(3)) + 1);
+					columnOrderBoxes[index].Text = Convert.ToString(Publics.GlobalSetup.Lb_lmpl.IndexOf(columnOrderBoxes[index].Name.Substring(3)) + 1);
 				}
 			}
 			// This runs after the boxes set from Gujin and Yanshenlv, so their text is then
 			// replaced by the first grid row's values.
-			mbyL7JIyKE();
+			LoadSizeTable();
 			isChanged = false;
 		}
 
-		private void mbyL7JIyKE()
+		private void LoadSizeTable()
 		{
 			// Clearing first keeps a reload from adding a second set of rows.
 			tongYongBiao1.Rows.Clear();

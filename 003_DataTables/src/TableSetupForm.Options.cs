@@ -41,7 +41,7 @@ namespace DataTables
             // other text disables it and gets two entries.
             if (this.txtLpys.Text == nqpOtXOo470rCyblmb.qAu11ncqB4T8O9KPkm.Y1F3i8yoos(46744) || this.txtLpys.Text == nqpOtXOo470rCyblmb.qAu11ncqB4T8O9KPkm.Y1F3i8yoos(46754))
             {
-                this.lCBj1qsGYw.Enabled = true;
+                this.designCardButton.Enabled = true;
                 // Clearing first keeps entries from piling up across repeated selections.
                 this.txtLpbj.Items.Clear();
                 this.txtLpbj.Items.Add(nqpOtXOo470rCyblmb.qAu11ncqB4T8O9KPkm.Y1F3i8yoos(46766));
@@ -53,7 +53,7 @@ namespace DataTables
             }
             else
             {
-                this.lCBj1qsGYw.Enabled = false;
+                this.designCardButton.Enabled = false;
                 this.txtLpbj.Items.Clear();
                 this.txtLpbj.Items.Add(nqpOtXOo470rCyblmb.qAu11ncqB4T8O9KPkm.Y1F3i8yoos(46844));
                 this.txtLpbj.Items.Add(nqpOtXOo470rCyblmb.qAu11ncqB4T8O9KPkm.Y1F3i8yoos(46852));
@@ -76,13 +76,13 @@ namespace DataTables
         {
             // Text of six characters or fewer is ignored, so the stored coefficients keep their
             // previous values.
-            if (this.QQYjYZbCA3.TextLength <= 6)
+            if (this.coefficientsTextBox.TextLength <= 6)
             {
                 return;
             }
             List<float> list = new List<float>();
             Regex regex = new Regex(nqpOtXOo470rCyblmb.qAu11ncqB4T8O9KPkm.Y1F3i8yoos(46866));
-            Match match = regex.Match(this.QQYjYZbCA3.Text);
+            Match match = regex.Match(this.coefficientsTextBox.Text);
             while (match.Success)
             {
                 list.Add(Convert.ToSingle(match.Value));
