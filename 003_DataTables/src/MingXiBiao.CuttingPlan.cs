@@ -23,8 +23,7 @@ namespace DataTables
             // the blank entry row when adding rows is enabled.
             for (int i = 0; i < dgv6.Rows.Count - 1; i++)
             {
-                bool flag = dgv6["完成卷长", i].Value.ToString() != "";
-                if (!flag)
+                if (dgv6["完成卷长", i].Value.ToString() == "")
                 {
                     continue;
                 }

@@ -168,8 +168,7 @@ object sender, PreviewKeyDownEventArgs e)
             txt_input.Visible = false;
             // Cells not holding a byte array take the plain validation path instead of diagram
             // editing.
-            bool bo = this[CBale.RowPrice, editRow].Value is byte[];
-            if (!bo)
+            if (!(this[CBale.RowPrice, editRow].Value is byte[]))
             {
                 tex_Validating(null, null);
                 return;

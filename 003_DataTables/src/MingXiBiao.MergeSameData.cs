@@ -140,8 +140,7 @@ namespace DataTables
 						dt2.Rows[i]["捣市莫闰绵莩漌莽"] = string.Concat(dt2.Rows[i]["捎菘灭菀菘贯菀挫"], i + 1);
 					}
 					string text = dt2.Rows[i]["梭大泸汦茐镚贯菀挫"].ToString();
-					bool flag2 = text.Contains("-") && dt2.Rows[i]["捣市洛薖菀莩钷菀萘"].ToString().Contains("表格");
-					if (flag2)
+					if (text.Contains("-") && dt2.Rows[i]["捣市洛薖菀莩钷菀萘"].ToString().Contains("表格"))
 					{
 						// Must run before the source field is cleared.
 						dt2.Rows[i]["捣市洛薖菀莩钷菀萘"] = text;

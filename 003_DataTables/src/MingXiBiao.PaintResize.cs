@@ -105,8 +105,7 @@ namespace DataTables
         private void dgv1_RowHeightChanged(object sender, DataGridViewRowEventArgs e)
         {
             // While bool_up is false, size changes are neither stored nor shown.
-            bool Eventdgv1_RowHeightChanged = E_dgv.bool_up;
-            if (!Eventdgv1_RowHeightChanged)
+            if (!E_dgv.bool_up)
             {
                 return;
             }
@@ -118,8 +117,7 @@ namespace DataTables
         [MethodImpl(MethodImplOptions.NoInlining)]
         private void dgv1_ColumnWidthChanged(object sender, DataGridViewColumnEventArgs e)
         {
-            bool Eventdgv1_ColumnWidthChanged = E_dgv.bool_up;
-            if (!Eventdgv1_ColumnWidthChanged)
+            if (!E_dgv.bool_up)
             {
                 return;
             }

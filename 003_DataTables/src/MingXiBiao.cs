@@ -57,22 +57,18 @@ namespace DataTables
         #region 分页显示数据
         public void zhidingliexu_liekuan()
         {
-            bool b7 = TableSetup.Xsjtbh;
             // This only hides the column; it is never shown again here, so a column hidden by an
             // earlier call stays hidden.
-            if (!b7)
+            if (!TableSetup.Xsjtbh)
                 this.Columns[nqpOtXOo470rCyblmb.qAu11ncqB4T8O9KPkm.Y1F3i8yoos(15182)].Visible = false;
 
-            bool b3 = TableSetup.Xsxh;
-            if (!b3)
+            if (!TableSetup.Xsxh)
                 this.Columns[nqpOtXOo470rCyblmb.qAu11ncqB4T8O9KPkm.Y1F3i8yoos(15200)].Visible = false;
 
-            bool b5 = TableSetup.Xszgs;
-            if (!b5)
+            if (!TableSetup.Xszgs)
                 this.Columns[nqpOtXOo470rCyblmb.qAu11ncqB4T8O9KPkm.Y1F3i8yoos(15214)].Visible = false;
 
-            bool b6 = TableSetup.Xszl;
-            if (!b6)
+            if (!TableSetup.Xszl)
                 this.Columns[nqpOtXOo470rCyblmb.qAu11ncqB4T8O9KPkm.Y1F3i8yoos(15238)].Visible = false;
 
             // These two columns are hidden whatever the settings say.

@@ -228,8 +228,7 @@ namespace DataTables
         {
             // A unit made of blanks counts as empty. The message is shown, and the form stays open
             // without saving.
-            bool flag = txtCddw.Text.Trim() != "";
-            if (flag)
+            if (txtCddw.Text.Trim() != "")
             {
                 SaveSettings();
                 Close();
