@@ -49,9 +49,9 @@ namespace DataTables
                     TableSetup.copyRow = dgvCopySelectedRows(this);
                     dgvInsertCopy(TableSetup.Lb_hg);
                     this[CBale.Rowshuliang, curRow].Value = upper;
-                    WeightCompute((DataGridView)this, curRow);
+                    WeightCompute(this, curRow);
                     this[CBale.Rowshuliang, curRow + 1].Value = lower;
-                    WeightCompute((DataGridView)this, curRow + 1);
+                    WeightCompute(this, curRow + 1);
                     // Steps past both split rows but never beyond the second-to-last row.
                     curRow = Math.Min(Rows.Count - 2, curRow + 2);
                     CurrentCell = this[0, curRow];
