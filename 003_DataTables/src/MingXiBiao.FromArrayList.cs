@@ -199,10 +199,10 @@ namespace DataTables
 					{
 						filter = "shortFilterStart" + table_x[1] + "shortFilterEnd";
 					}
-					DataRow[] tAarrM = Publics.GlobalSetup.jiantu0.Select(filter);
-					if (tAarrM.Length >= 1)
+					DataRow[] sketchRows = Publics.GlobalSetup.jiantu0.Select(filter);
+					if (sketchRows.Length >= 1)
 					{
-						dgv_gjb["colSketch", hh].Value = tAarrM[0]["sketchField"];
+						dgv_gjb["colSketch", hh].Value = sketchRows[0]["sketchField"];
 						String cn = Regex.Match(table_x[2], "sizePattern").Value;
 						// A match longer than one character is split: its first character stays in
 						// the text and the rest is prefixed to table_x[5]. For example, a
@@ -212,7 +212,7 @@ namespace DataTables
 							table_x[2] = table_x[2].Replace(cn, cn.Substring(0, 1));
 							table_x[5] = "sizeStart" + cn.Substring(1) + "sizeEnd" + table_x[5];
 						}
-						dgv_gjb["colSketchText", hh].Value = tAarrM[0]["sketchTextField"] + table_x[2];
+						dgv_gjb["colSketchText", hh].Value = sketchRows[0]["sketchTextField"] + table_x[2];
 					}
 					else
 					{
