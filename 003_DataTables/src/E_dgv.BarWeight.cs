@@ -219,6 +219,8 @@ namespace DataTables
                     try
                     {
                         XmlDocument doc = new XmlDocument();
+                        doc.XmlResolver = null;
+                        doc.Load(FilePath);
                         XmlElement xElement = (XmlElement)doc.GetElementsByTagName("Application")[0];
                         doc.Save(FilePath); return xElement;
                     }
