@@ -119,23 +119,11 @@ namespace DataTables
 			StreamWriter writer = new StreamWriter(path, false, Encoding.UTF8);
 			foreach (string text in list)
 			{
-				writer.WriteLine(EscapeSettingLine(text));
+				writer.WriteLine(Publics.GlobalSetup.EscapeSettingLine(text));
 			}
 			// Closing the writer flushes the buffered lines to the file. Without it the file may
 			// be left incomplete.
 			writer.Close();
-		}
-
-		private static string EscapeSettingLine(string text)
-		{
-			int start = text.IndexOf('>') + 1;
-			int end = text.LastIndexOf("</");
-			if (end < start)
-			{
-				return text;
-			}
-			string value = text.Substring(start, end - start).Replace("&", "&amp;").Replace("<", "&lt;").Replace(">", "&gt;");
-			return text.Substring(0, start) + value + text.Substring(end);
 		}
 	}
 }

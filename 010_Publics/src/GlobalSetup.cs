@@ -342,7 +342,12 @@ namespace Publics
             sw.Close();
         }
 
-        private static string EscapeSettingLine(string text)
+        /// <summary>
+        /// One setting line, "&lt;Name&gt;value&lt;/Name&gt;", with '&amp;', '&lt;' and '&gt;' in
+        /// the value escaped. Lines without a value (the root tags) come back as they are.
+        /// TableSetup in 003 writes its settings file with it too.
+        /// </summary>
+        public static string EscapeSettingLine(string text)
         {
             int start = text.IndexOf('>') + 1;
             int end = text.LastIndexOf("</");
