@@ -36,8 +36,8 @@ Public Class CalSpecialLine
             k += 1
         Next
         ' Z of item 13 holds the middle bar number that GetLine reads. The point count is always
-        ' even, and CInt rounds halves to even, so 20 points give 5 but 10 points give 2.
-        Dim VG = CInt(tPts.Count / 4)
+        ' even, and a half rounds up, so 20 points give 5 and 10 points give 3.
+        Dim VG = (tPts.Count + 2) \ 4
         Dim Pt2 = DirectCast(XD(13).Value, Point3d)
         Pt2 = New Point3d(Pt2.X, Pt2.Y, VG)
         XD = ModifyXdata(XD, 13, New TypedValue(1010, Pt2))
@@ -176,7 +176,7 @@ Public Class CalSpecialLine
         Dim Pts = GetPlinePt(XV)
         ' Fewer than two bars fit, so nothing is drawn.
         If Pts.Count < 4 Then Exit Sub
-        Dim VG = CInt(Pts.Count / 4)
+        Dim VG = (Pts.Count + 2) \ 4
         Dim PtV = DirectCast(XV(13).Value, Point3d)
         PtV = New Point3d(PtV.X, PtV.Y, VG)
         XV = ModifyXdata(XV, 13, New TypedValue(1010, PtV))
@@ -370,7 +370,7 @@ Public Class CalSpecialLine
         XV.Add(New TypedValue(1010, New Point3d(L5.StartY - F1(1), L5.EndY - L5.StartY, 0)))
         Dim Pts = GetPlinePt(XV)
         If Pts.Count < 4 Then Return Nothing
-        Dim VG = CInt(Pts.Count / 4)
+        Dim VG = (Pts.Count + 2) \ 4
         Dim PtV = DirectCast(XV(13).Value, Point3d)
         PtV = New Point3d(PtV.X, PtV.Y, VG)
         XV = ModifyXdata(XV, 13, New TypedValue(1010, PtV))

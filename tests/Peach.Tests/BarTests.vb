@@ -66,6 +66,19 @@ Public Class BarTests
     End Sub
 
     <Fact>
+    Public Sub SpecialShapeBarsOfAnOddCountLabelTheMiddleBar()
+        Start()
+        Tools()
+        L(-200, 0, -200, 3000) : L(0, 0, 0, 3000) : L(4000, 0, 5000, 3000) : L(4200, 0, 5200, 3000)
+        Script("pick -200,1500", "pick 0,1500", "pick 4500,1500", "pick 4700,1500", "point 1000,100", "point 1000,2700", "cancel")
+        Host.Run("GangJingToolYixing")
+        Dim pl = All(Of Polyline)().Single(Function(p) XD(p) IsNot Nothing)
+        Assert.Equal(26, pl.NumberOfVertices)
+        Assert.Equal(7.0, CType(XD(pl)(13).Value, Point3d).Z)
+        Assert.Contains("draw polyline (0,1200) (0,1350) ", Host.Dump())
+    End Sub
+
+    <Fact>
     Public Sub BarEditsSplitGripAndExplode()
         Start()
         Tools()
