@@ -83,7 +83,7 @@ Public Structure Gujing
             If Size = 0 Then Return ""
             Dim gjxx As String = "@" & Code
             If Size2 > 0 And (Size <> Size2) Then
-                gjxx &= "@" & Code2 & "(" & Count2 & ")"
+                gjxx &= "(" & Count & ")/@" & Code2 & "(" & Count2 & ")"
             ElseIf Count <> Count2 And Count2 > 0 Then
                 gjxx &= "(" & Count & ")/" & Code2 & "(" & Count2 & ")"
             Else
@@ -221,13 +221,15 @@ Public Class NumEval
             Dim Symbol = M.Groups(2).Value
             Dim B = Val(M.Groups(3).Value)
             Dim R As String = ""
-            If A <> 0 And B <> 0 Then
+            If Symbol = "*" Or B <> 0 Then
                 Select Case Symbol
                     Case "*"
                         R = A * B
                     Case "/"
                         R = A / B
                 End Select
+                ' A zero keeps the minus the pair took from before it, so "50-0*12" gives "50-0".
+                If R = "0" And S.StartsWith("-") Then R = "-0"
             End If
             Regex = New System.Text.RegularExpressions.Regex(S1)
             Txt = Regex.Replace(Txt, R, 1)

@@ -79,6 +79,12 @@ Public Class BarTests
     End Sub
 
     <Fact>
+    Public Sub DistanceFormulasKeepZeroProducts()
+        Assert.Equal("5", NumEval.Eval("10/(3*0+2)", New String() {}))
+        Assert.Equal("50", NumEval.Eval("50-W*12", "W", "0"))
+    End Sub
+
+    <Fact>
     Public Sub BarEditsSplitGripAndExplode()
         Start()
         Tools()
