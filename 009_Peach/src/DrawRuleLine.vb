@@ -427,16 +427,16 @@ Jump:
             Dim dzj As Point3d = If(Value(5).Value Is Nothing, zPoint, Value(5).Value)
             If dzj.Y <> 0 Then
                 llz = Math.Abs(Math.Sqrt(dzj.X ^ 2 + dzj.Y ^ 2))
-                llz += dzj.Z
+                llz += Math.Abs(dzj.Z)
                 ' End-hook extra length uses fixed deductions per bend: 2·JJ when the leg has no X
                 ' run, otherwise 0.5·JJ, and again if a Z leg exists. Example: dzj = (0, 300, 0),
                 ' JJ = 12 gives 300 - 24 = 276.
                 If dzj.X = 0 Then
                     llz -= 2 * JJ
-                    If dzj.Z > 0 Then llz -= 2 * JJ
+                    If dzj.Z <> 0 Then llz -= 2 * JJ
                 Else
                     llz -= 0.5 * JJ
-                    If dzj.Z > 0 Then llz -= 0.5 * JJ
+                    If dzj.Z <> 0 Then llz -= 0.5 * JJ
                 End If
             End If
             If llz > 0 Then
