@@ -18,7 +18,7 @@ Public Class DrawRulePolyline
                 Dim p1 As Point3d
                 Dim i As Integer
                 ' Red ones: vertices pair as 0-1, 2-3, each pair drawn as a separate line.
-                For i = 0 To ent.NumberOfVertices - 1 Step 2
+                For i = 0 To ent.NumberOfVertices - 2 Step 2
                     p1 = ent.GetPoint3dAt(i)
                     p2 = ent.GetPoint3dAt(i + 1)
                     wd.Geometry.WorldLine(p1, p2)

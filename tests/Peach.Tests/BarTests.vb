@@ -93,6 +93,24 @@ Public Class BarTests
         Assert.Contains("""(3352)""", Host.Dump())
     End Sub
 
+    ''' <summary>A red bar polyline of five vertices, zig-zagging up 500 and back, with its kind and spec.</summary>
+    Shared Function RedPairs(kind As Short, ParamArray more() As TypedValue) As Polyline
+        Dim p As New Polyline With {.ColorIndex = 1}
+        For i = 0 To 4 : p.AddVertexAt(i, New Point2d(i * 1000, (i Mod 2) * 500), 0, 0, 0) : Next
+        p.XData = New ResultBuffer({New TypedValue(1001, "fenvilix"), New TypedValue(1070, kind)}.Concat(more).ToArray)
+        Db.ModelSpace.AppendEntity(p)
+        Return p
+    End Function
+
+    <Fact>
+    Public Sub RedRulePolylineWithAnOddVertexDrawsItsPairs()
+        Start()
+        RedPairs(4, New TypedValue(1000, ""), New TypedValue(1000, "C12@200"), New TypedValue(1010, New Point3d))
+        Dim d = Host.Dump()
+        Assert.Contains("draw line (2000,0,0) (3000,500,0)", d)
+        Assert.DoesNotContain("display error", d)
+    End Sub
+
     <Fact>
     Public Sub BarEditsSplitGripAndExplode()
         Start()
