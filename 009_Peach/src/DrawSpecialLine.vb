@@ -28,7 +28,7 @@ Public Class DrawSpecialLine
                     ' segment joining one pair to the next.
                     If pline.ColorIndex = 1 Then
 
-                        For i = 0 To NumOfPoint Step 2
+                        For i = 0 To NumOfPoint - 1 Step 2
                             Dim Point1 As Point3d = pline.GetPoint3dAt(i)
                             Dim Point2 As Point3d = pline.GetPoint3dAt(i + 1)
                             wd.Geometry.WorldLine(Point1, Point2)

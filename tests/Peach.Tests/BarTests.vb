@@ -112,6 +112,15 @@ Public Class BarTests
     End Sub
 
     <Fact>
+    Public Sub RedSpecialBarWithAnOddVertexDrawsOnlyItsPairs()
+        Start()
+        RedPairs(11, New TypedValue(1000, "2C12"))
+        Dim d = Host.Dump()
+        Assert.Contains("draw line (2000,0,0) (3000,500,0)", d)
+        Assert.DoesNotContain("draw polyline", d)
+    End Sub
+
+    <Fact>
     Public Sub BarEditsSplitGripAndExplode()
         Start()
         Tools()
