@@ -367,5 +367,7 @@ Public Structure Draw_Mtext
                     End If
                 End If
         End Select
+        ' A polyline that was not collected is not handed to the caller, so it is disposed here.
+        If Not entitySet.Contains(pls) Then pls.Dispose()
     End Sub
 End Structure
