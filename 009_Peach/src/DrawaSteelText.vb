@@ -32,6 +32,8 @@ Public Class DrawaSteelText
                     End If
                 End If
             Catch
+            Finally
+                rb.Dispose()
             End Try
         End If
         Return MyBase.WorldDraw(drawable, wd)
@@ -59,7 +61,7 @@ Public Class DrawaSteelText
         Dim Co, Si As Double
         Co = Math.Cos(arg)
         Si = Math.Sin(arg)
-        Dim wz As Point3d = txt.AlignmentPoint
+        Dim wz As Point3d = If(txt.HorizontalMode = TextHorizontalMode.TextLeft AndAlso txt.VerticalMode = TextVerticalMode.TextBase, txt.Position, txt.AlignmentPoint)
         Dim xmin#, ymin#, xmax#, ymax#
         xmin = 0
         ymin = 0

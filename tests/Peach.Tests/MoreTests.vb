@@ -28,6 +28,15 @@ Public Class MoreTests
     End Sub
 
     <Fact>
+    Public Sub LeftAlignedBarTextIsBoxedWhereItStands()
+        Start()
+        Dim t As New DBText With {.Position = New Point3d(1000, 2000, 0), .Height = 250, .TextString = "[分布筋]4300-12C8@200"}
+        t.XData = New ResultBuffer(New TypedValue(1001, "fenvilix"), New TypedValue(1070, 12))
+        Db.ModelSpace.AppendEntity(t)
+        Assert.Contains("draw text (1000,2000,0) h=250 ""4300-12""", Host.Dump())
+    End Sub
+
+    <Fact>
     Public Sub RaftGridFromTheBoundaryThenCutByALine()
         Start("point 0,0", "point 20000,0", "point 20000,10000", "point 0,10000", "cancel", "point 5000,-100", "point 5000,10100", "cancel")
         Dim p As New 基础构件面板
