@@ -15,7 +15,9 @@ Public Class EMtext
         End If
         ' Only annotations whose second XData value is 13 are drawn as a table; all others fall
         ' back to normal MText drawing.
-        If rb(1).Value = 13 Then
+        Dim IsTable As Boolean = rb(1).Value = 13
+        rb.Dispose()
+        If IsTable Then
             Dim N As String = ""
             Dim S = Text.Text
             If S.Trim = "" Then Return MyBase.WorldDraw(drawable, wd)
