@@ -273,8 +273,8 @@ Public Class GripSteelLine
             dL.EndPoint = New Point3d(dL.StartPoint.X + 100, dL.StartPoint.Y, 0)
         End If
 
-        ' XRds was read before the move, but the joints are re-laid against the new length.
-        Dim TVS1() As TypedValue = XRds.AsArray
+        ' The XData is read again after the move, and the joints are re-laid against the new length.
+        Dim TVS1() As TypedValue = dL.GetXDataForApplication("fenvilix").AsArray
 
 
         If TVS1.Length > 9 Then

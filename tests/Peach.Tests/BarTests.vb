@@ -54,6 +54,19 @@ Public Class BarTests
     End Sub
 
     <Fact>
+    Public Sub HookGripOfAJointedBarFlipsItsHook()
+        Start()
+        Tools()
+        Script("point 0,0", "point 12000,0", "cancel", "pick 100,500", "int 0", "point 0,100")
+        Host.Run("QiangBuZiSuiPing")
+        Host.Run("grip")
+        Dim x = XD(Bars.Single(Function(b) b.StartPoint.Y = 500))
+        Assert.Equal(New Point3d(0, -150, 0), x(5).Value)
+        Assert.Equal(New Point3d(8695, 0, 350), x(9).Value)
+        Assert.DoesNotContain(Host.Messages, Function(m) m.StartsWith("error"))
+    End Sub
+
+    <Fact>
     Public Sub SpecialShapeBarsSpanBetweenSlantedEdges()
         Start()
         Tools()
