@@ -70,8 +70,8 @@ Public Class GUClass
 
         ' Spacing is uniform when there is no second spacing, or when two dense zones plus one
         ' spacing would not fit in the line.
-        If SZ.Y < 1 OrElse SZ.Z * Bi.Y * 2 + SZ.X > Len Then
-            While Displace < Len
+        If SZ.Y < 1 OrElse Math.Max(SZ.Z * Bi.Y, 500) * 2 + SZ.X > Len Then
+            While Displace <= Len - 50
 
                 wd.Geometry.WorldLine(New Geometry.Point3d(line1(0), line1(1), 0), New Geometry.Point3d(line2(0), line2(1), 0))
 
@@ -224,7 +224,7 @@ Z_Ed:
 
         CGs = 0
 
-        If SZ.Y < 1 OrElse SZ.Z * Bi.Y * 2 + SZ.X > Len Then
+        If SZ.Y < 1 OrElse Math.Max(SZ.Z * Bi.Y, 500) * 2 + SZ.X > Len Then
             CGs = GetQuantity(Len, SZ.X, 50)
         Else
             total = Math.Max(Bi.Y * SZ.Z - 50, 450)

@@ -76,6 +76,28 @@ Public Class MoreTests
         Assert.Contains("A8:", report)
     End Sub
 
+    ''' <summary>A stirrup line (SteelLineToolCoomJ's xdata): spacings and dense-zone factor, section 300x300, no labels.</summary>
+    Shared Sub Stirrups(y#, len#, sz As Point3d, mark$)
+        Dim x As New Line(New Point3d(0, y, 0), New Point3d(len, y, 0))
+        x.XData = New ResultBuffer(New TypedValue(1001, "fenvilix"), New TypedValue(1070, 12), New TypedValue(1000, "A8@100/200"), New TypedValue(1000, "250x250"), New TypedValue(1000, mark),
+                                   New TypedValue(1010, sz), New TypedValue(1010, New Point3d(300, 300, 0)), New TypedValue(1010, New Point3d(0, 0, 0)), New TypedValue(1010, New Point3d(0, 0, 2)))
+        Db.ModelSpace.AppendEntity(x)
+    End Sub
+
+    <Fact>
+    Public Sub StirrupsKeepTheEndCoverAndTheScheduleCountsThemAsDrawn()
+        Start("window -1000,-1000 7000,3000")
+        Host.Run("AddGangJingTooLForm")
+        Stirrups(0, 980, New Point3d(100, 0, 0), "G1")
+        Stirrups(1000, 800, New Point3d(100, 200, 1), "G2")
+        Dim dump = Host.Dump()
+        Assert.Contains("draw line (930,150,0) (930,-150,0)", dump)
+        Assert.DoesNotContain("draw line (950,150,0)", dump)
+        Host.Run("GangJingTooLFormToolB")
+        ' 800 cannot hold two dense zones of at least 500: all at 100, eight stirrups as drawn.
+        Assert.Contains("G2|2|A8|74202|250;250||8", IO.File.ReadAllLines(ScheduleFile))
+    End Sub
+
     ''' <summary>A beam polyline: spans (wide) of 6000 between supports (narrow) of 400, and its annotation.</summary>
     Shared Function Beam(ByVal spans As Integer, ByVal d As LangPolyline.LData) As Polyline
         Dim pl As New Polyline
