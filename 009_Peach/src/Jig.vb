@@ -148,7 +148,7 @@ Public Class ElRecJig
         pl.AddVertexAt(3, New Point2d(x2, y1), 0, LW, LW)
         ' CShort throws if the colour index does not fit in a Short.
         draw.SubEntityTraits.Color = CShort(CI)
-        draw.Geometry.Polyline(pl, 0, 3)
+        draw.Geometry.Polyline(pl, 0, 4)
         ' The preview polyline is never added to a database, so it is disposed after each frame.
         pl.Dispose()
 

@@ -106,6 +106,7 @@ Public Class WorkTests
         AddLayer("E计算_筏板X")
         L(0, 0, 6000, 0, "E计算_筏板X").XData = CalSteelLine.SetNewXData(-11, "C12", "", "@200", Point3d.Origin, Point3d.Origin, 3000, New Point3d(250, 250, 250))
         Host.Run("JiChuGangJingToolCoomD")
+        Assert.Contains("  jig: polyline (2000,-500) (2000,500) (3000,500) (3000,-500) (2000,-500)", Host.Messages)
         Dim pieces = All(Of Line)()
         Assert.Equal({2000.0, 6000.0}, pieces.Select(Function(x) x.EndPoint.X))
         Assert.All(pieces, Sub(x) Assert.Equal("E计算_筏板X", x.Layer))
