@@ -199,7 +199,7 @@ Public Class LangPolyline
                     Dim FX16 As Double = AX1 + COSA * (OC + 2 * OW1 + 200) * IsReverse
                     Dim FY16 As Double = AY1 + Sina * (OC + 2 * OW1 + 200) * IsReverse
 
-                    Dim FlagLine As New Autodesk.AutoCAD.DatabaseServices.Polyline
+                    Using FlagLine As New Autodesk.AutoCAD.DatabaseServices.Polyline
                     FlagLine.AddVertexAt(0, New Point2d(FX11, FY11), 0, 10, 10)
                     FlagLine.AddVertexAt(1, New Point2d(FX12, FY12), 0, 10, 10)
                     FlagLine.AddVertexAt(2, New Point2d(FX13, FY13), 0, 10, 10)
@@ -207,8 +207,9 @@ Public Class LangPolyline
                     FlagLine.AddVertexAt(4, New Point2d(FX15, FY15), 0, 10, 10)
                     FlagLine.AddVertexAt(5, New Point2d(FX16, FY16), 0, 10, 10)
                     wd.Geometry.Polyline(FlagLine, 0, 5)
+                    End Using
                     Dim FXT As Double = OC + 2 * OW1, FYT = -75
-                    Dim LX = FXT * COSA - FYT * Sina + DX * IsReverse, LY = FYT * COSA + FXT * Sina + DY
+                    Dim LX = (FXT * COSA - FYT * Sina) * IsReverse + DX, LY = (FYT * COSA + FXT * Sina) * IsReverse + DY
 
                     wd.Geometry.Text(New Point3d(LX, LY, 0), New Vector3d(0, 0, 1), New Vector3d(VX, VY, 1), DS(2), False, tp)
 
@@ -334,7 +335,7 @@ Public Class LangPolyline
 
                         Dim OW1 = W - 20 '绘制最外层的半边宽
                         Dim FXT As Double = OC + 2 * OW1
-                        Dim LX = FXT * COSA + DX * IsReverse, LY = FXT * Sina + DY
+                        Dim LX = FXT * COSA * IsReverse + DX, LY = FXT * Sina * IsReverse + DY
                         grips.Add(New LangGripA(New Point3d(LX, LY, 0), 6, U, FJ))
                     End If
 
@@ -406,7 +407,7 @@ Public Class LangPolyline
                 ' from the start vertex, so they shift by R2 - R1 to stay in place.
                 Dim R1 As Double = (New XLine2D(SP, GP.GripPoint)).Length, R2 As Double = (New XLine2D(SP, UplRt)).Length
 
-                DATA.MoveKouAllAt(0, R2 - R1, R2)
+                If W <> 0 Then DATA.MoveKouAllAt(0, R2 - R1, R2)
 
                 line.XData = DATA.GetXData
 
@@ -419,7 +420,7 @@ Public Class LangPolyline
                 If PP.X > SP.X Then Exit Sub
                 Dim DATA As New LData(Xdata)
                 If SP.X - PP.X < 50 Then
-                    If line.GetStartWidthAt(GP.Index) = 0 Then
+                    If line.GetEndWidthAt(GP.Index - 1) = 0 Then
                         DATA.ItemTR(DATA.LastItem) = ""
                         DATA.ItemTC(DATA.LastItem) = ""
                     Else
@@ -435,7 +436,7 @@ Public Class LangPolyline
                 Dim R1 As Double = (New XLine2D(SP, UplRt)).Length
                 ' Moving the end vertex keeps the offsets (mL = 0); only marks beyond the new
                 ' length less 100 are dropped.
-                DATA.MoveKouAllAt(DATA.FujaS.Count - 1, 0, R1)
+                If line.GetEndWidthAt(GP.Index - 1) <> 0 Then DATA.MoveKouAllAt(DATA.FujaS.Count - 1, 0, R1)
 
                 line.XData = DATA.GetXData
 

@@ -144,6 +144,29 @@ Public Class MoreTests
     End Sub
 
     <Fact>
+    Public Sub BeamEndGripsKeepTheSpanMarksAndAFlippedSpanLabelsItsFlag()
+        Start("pick 6800,0", "int 9", "point 200,0", "pick 0,0", "int 0", "point -200,0")
+        Dim d As New LangPolyline.LData(1)
+        d.FujaS(0) = "3000,200,4C25"
+        Dim b = Beam(1, d)
+        Host.Run("grip")
+        Assert.Equal("3000,200,4C25", XD(b)(9).Value)
+        Host.Run("grip")
+        Assert.Equal("3000,200,4C25", XD(b)(9).Value)
+        ' Drawn right to left, the span flips; its mark label still starts at the flag's outer corner and is centred on the beam.
+        Dim r As New Polyline
+        r.AddVertexAt(0, New Point2d(6800, 0), 0, 0, 0)
+        r.AddVertexAt(1, New Point2d(6400, 0), 0, 300, 300)
+        r.AddVertexAt(2, New Point2d(400, 0), 0, 0, 0)
+        r.AddVertexAt(3, New Point2d(0, 0), 0, 0, 0)
+        r.XData = d.GetXData
+        Db.ModelSpace.AppendEntity(r)
+        Dim dump = Host.Dump()
+        Assert.Contains("(9810,130) (10010,130)", dump)
+        Assert.Contains("text (9810,-75,0) h=150 ""4C25""", dump)
+    End Sub
+
+    <Fact>
     Public Sub PropertiesOfABarOpenItsDialogAndOkCommitsTheEdit()
         Start("point 0,0", "point 6000,0", "point 1000,-500", "point 1000,500", "cancel", "pick 3000,0")
         Host.Run("AddGangJingTooLForm")
