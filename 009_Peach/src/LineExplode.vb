@@ -137,7 +137,7 @@ Public Class LineExplode
                 ' A last segment shorter than 300 clears Green.
                 If l - ds < 300 Then Green = False
                 Dim zj2 As Double = l / 2 - ds
-                If l > 0 Then
+                If l > 0 AndAlso VP.X > 50 Then
                     Dim Text As DBText = AddText(l, New Point3d(Txs + Data.CosAngle * zj2, Tys + Data.SinAngle * zj2, 0), VP.X, Data.ViewDirection, Line.Layer, Line.Color, 1)
                     Text.WidthFactor = 0.7
                     entitySet.Add(Text)
@@ -145,12 +145,14 @@ Public Class LineExplode
             Else
                 ' With no segment points, the whole line length is labelled once, k along the
                 ' line.
-                Dim l = CLng(Data.EP.DistanceTo(Data.SP))
-                Txs += Data.CosAngle * k
-                Tys += Data.SinAngle * k
-                Dim Text As DBText = AddText(l, New Point3d(Txs, Tys, 0), VP.X, Data.ViewDirection, Line.Layer, Line.Color, 1)
-                Text.WidthFactor = 0.7
-                entitySet.Add(Text)
+                If VP.X > 50 Then
+                    Dim l = CLng(Data.EP.DistanceTo(Data.SP))
+                    Txs += Data.CosAngle * k
+                    Tys += Data.SinAngle * k
+                    Dim Text As DBText = AddText(l, New Point3d(Txs, Tys, 0), VP.X, Data.ViewDirection, Line.Layer, Line.Color, 1)
+                    Text.WidthFactor = 0.7
+                    entitySet.Add(Text)
+                End If
             End If
             '--------------加工线-----------
             Dim workLine = CalSteelLine.GetPolyline(Data, arr, {Red, Green})
@@ -497,6 +499,8 @@ Public Class LineExplode
 
         Dim pl As New Polyline
         pl.SetDatabaseDefaults()
+        pl.Layer = Line.Layer
+        pl.Color = Line.Color
         Dim num As Integer = 0
         ' Unlike ExplodeLine_5, a zero hook adds no vertex at all.
         If VP.Y <> 0 Then

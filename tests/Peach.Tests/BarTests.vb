@@ -161,4 +161,23 @@ Public Class BarTests
         Assert.Single(Bars())
         Assert.Contains(All(Of DBText), Function(t) t.TextString = "6%%13210@200")
     End Sub
+
+    <Fact>
+    Public Sub ExplodedBarsWithTheLengthLabelOffGetNoLengthText()
+        Start()
+        Tools()
+        Script("point 0,0", "point 6000,0", "point 1000,-500", "point 1000,500", "cancel")
+        Host.Run("GangJingToolZhiYuBuJing")
+        Dim b = Bars.Single
+        Dim x = XD(b).ToList
+        x(7) = New TypedValue(1010, New Point3d(0, 250, 250))
+        b.XData = New ResultBuffer(x.ToArray)
+        Dim c = L(0, 1000, 6000, 1000)
+        x.Add(New TypedValue(1010, New Point3d(3000, 0, 600)))
+        c.XData = New ResultBuffer(x.ToArray)
+        Script("select " & b.Handle.Value, "select " & c.Handle.Value)
+        Host.Run("explode") : Host.Run("explode")
+        Assert.Empty(Bars())
+        Assert.DoesNotContain(All(Of DBText), Function(t) t.TextString.All(AddressOf Char.IsDigit))
+    End Sub
 End Class
