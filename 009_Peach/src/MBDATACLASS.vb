@@ -572,7 +572,7 @@ Finish:
             End If
             Dim SelSet = acSSPrompt.Value
             For Each item1 As SelectedObject In SelSet
-                Dim item2 As Entity = acTrans.GetObject(item1.ObjectId, OpenMode.ForWrite)
+                Dim item2 As Entity = acTrans.GetObject(item1.ObjectId, OpenMode.ForRead)
                 If IsDBNull(item1) Then
                     Exit Sub
                 End If
@@ -591,6 +591,7 @@ Finish:
                     item2.UpgradeOpen()
                     item2.Erase()
                 Else
+                    item2.UpgradeOpen()
                     If TypeOf item2 Is Polyline Then
                         Dim pt1 As Polyline = item2
                         ' Polylines also lose all segment widths, so they draw as thin lines
