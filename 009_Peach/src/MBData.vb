@@ -269,9 +269,9 @@ Public Structure MLine
                 End If
 
                 ' Reload the piece, since it may have been trimmed. Once it is 10 units or less,
-                ' the whole merge for this segment pair ends.
+                ' the merge moves on to the next piece of this edge.
                 p = Projections(u)
-                If Math.Abs(p.Y - p.X) <= 10 Then Exit Sub
+                If Math.Abs(p.Y - p.X) <= 10 Then Exit For
 
             Next
 

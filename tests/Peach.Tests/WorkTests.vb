@@ -132,4 +132,21 @@ Public Class WorkTests
         Host.Run("MBTOOLWRALLHH")
         Assert.All(All(Of Polyline), Sub(p) Assert.Equal(CShort(0), p.ColorIndex))
     End Sub
+
+    Shared Sub Outline(n$, x1#, y1#, x2#, y2#)
+        Db.ModelSpace.AppendEntity(MBClass.CreatePolyline(n, 3000, 0, New Point2d(x1, y1), New Point2d(x2, y1), New Point2d(x2, y2), New Point2d(x1, y2)))
+    End Sub
+
+    <Fact>
+    Public Sub FormworkEdgeCutByAColumnIsAlsoCoveredByTheBeamAlongIt()
+        Start("window -2000,-2000 8000,2000")
+        Host.Run("AddMBTOOLForm")
+        ' A slab edge, a column standing on it from 2000 to 3000, and a beam along the whole edge.
+        Outline("A", 0, 0, 6000, 1000) : Outline("C", 2000, 0, 3000, 500) : Outline("B", -1000, -300, 7000, 0)
+        Host.Run("MBTOOLWRALLD")
+        ' Records: a 2-byte length, then UTF-16 bytes each stored as 255 minus its value.
+        Dim by = IO.File.ReadAllBytes(IO.Path.Combine(GetDLLPath(), "embfile.mb"))
+        Dim n = by(0) + 256 * by(1)
+        Assert.StartsWith("A:(1+6+1)*3:", Text.Encoding.Unicode.GetString(by.Skip(2).Take(n).Select(Function(c) CByte(255 - c)).ToArray))
+    End Sub
 End Class
