@@ -64,12 +64,15 @@ Public Class OverruleLoader
             acadApp.DocumentManager.MdiActiveDocument.Editor.Regen()
         End If
 
+        RemoveHandler acadApp.DocumentManager.DocumentLockModeChanged, New DocumentLockModeChangedEventHandler(AddressOf DocumentLockModeChanged)
         AddHandler acadApp.DocumentManager.DocumentLockModeChanged, New DocumentLockModeChangedEventHandler(AddressOf DocumentLockModeChanged)
 
+        RemoveHandler acadApp.BeginDoubleClick, AddressOf ApplicationBeginDoubleClick
         AddHandler acadApp.BeginDoubleClick, AddressOf ApplicationBeginDoubleClick
 
         ' Attached only to the document active at this moment. Selections in other documents do
         ' not set 属性块.
+        RemoveHandler acadApp.DocumentManager.MdiActiveDocument.Editor.SelectionAdded, AddressOf OverruleLoader.ed_SelectionAdded
         AddHandler acadApp.DocumentManager.MdiActiveDocument.Editor.SelectionAdded, AddressOf OverruleLoader.ed_SelectionAdded
 
         Register_XData()
@@ -98,6 +101,7 @@ Public Class OverruleLoader
                     ' Any failure, such as the picked object not being a Line, is swallowed before
                     ' Veto and the standard command proceeds. 属性块 is cleared after this block in
                     ' every case, so an old id is never reused.
+                    Dim vetoed As Boolean = False
                     Try
                         Dim objDB As Database = HostApplicationServices.WorkingDatabase
                         Using ta As Transaction = objDB.TransactionManager.StartOpenCloseTransaction
@@ -112,6 +116,7 @@ Public Class OverruleLoader
                                         ' Veto comes before the dialog so the standard editor
                                         ' never opens alongside it.
                                         e.Veto()
+                                        vetoed = True
                                         Command("SetNothing")
                                         Dim editor As New 墙立筋编辑(pLine, pBuff)
                                         If editor.ShowDialog() = DialogResult.OK Then
@@ -123,6 +128,7 @@ Public Class OverruleLoader
                                         Veto = False
                                     Case 11
                                         e.Veto()
+                                        vetoed = True
                                         Command("SetNothing")
                                         Dim editor As New Dialog2(pLine, pBuff)
                                         If editor.ShowDialog() = DialogResult.OK Then
@@ -131,6 +137,7 @@ Public Class OverruleLoader
                                         Veto = False
                                     Case 12
                                         e.Veto()
+                                        vetoed = True
                                         Command("SetNothing")
                                         Dim mark As New RebarMark(pBuff)
                                         Dim editor As New Dialog1(mark)
@@ -150,13 +157,15 @@ Public Class OverruleLoader
                             End If
 
                         End Using
-                    Catch
+                    Catch ex As System.Exception
+                        If vetoed Then acadApp.ShowAlertDialog(ex.Message)
                     End Try
                     属性块 = ObjectId.Null
                 End If
             Case "eattedit"
                 If 属性块 = ObjectId.Null Then
                 Else
+                    Dim vetoed As Boolean = False
                     Try
                         Dim objDB As Database = HostApplicationServices.WorkingDatabase
                         Using ta As Transaction = objDB.TransactionManager.StartOpenCloseTransaction
@@ -170,6 +179,7 @@ Public Class OverruleLoader
                                 If Not pBuff Is Nothing Then
                                     If pBuff(1).Value = 1 Then
                                         e.Veto()
+                                        vetoed = True
                                         Command("SetNothing")
                                         ' Form1 is given the open transaction. The commit still
                                         ' happens only here, and only on OK.
@@ -182,13 +192,15 @@ Public Class OverruleLoader
                                 End If
                             End If
                         End Using
-                    Catch
+                    Catch ex As System.Exception
+                        If vetoed Then acadApp.ShowAlertDialog(ex.Message)
                     End Try
                     属性块 = ObjectId.Null
                 End If
             Case "pedit"
                 If 属性块 = ObjectId.Null Then
                 Else
+                    Dim vetoed As Boolean = False
                     Try
                         Dim objDB As Database = HostApplicationServices.WorkingDatabase
                         Using ta As Transaction = objDB.TransactionManager.StartOpenCloseTransaction
@@ -200,6 +212,7 @@ Public Class OverruleLoader
                                 ' under properties.
                                 If pBuff(1).Value = 11 Then
                                     e.Veto()
+                                    vetoed = True
                                     Command("SetNothing")
                                     Dim editor As New Dialog3(pLine, pBuff)
                                     If editor.ShowDialog() = DialogResult.OK Then
@@ -208,6 +221,7 @@ Public Class OverruleLoader
                                     Veto = False
                                 ElseIf pBuff(1).Value = 14 Then
                                     e.Veto()
+                                    vetoed = True
                                     Command("SetNothing")
                                     Dim editor As New 梁属性(pLine)
                                     If editor.ShowDialog() = DialogResult.OK Then
@@ -216,6 +230,7 @@ Public Class OverruleLoader
                                     Veto = False
                                 ElseIf pBuff(1).Value = 30 Then
                                     e.Veto()
+                                    vetoed = True
                                     Command("SetNothing")
                                     Dim editor As New MBDialog(pLine)
                                     If editor.ShowDialog() = DialogResult.OK Then
@@ -226,7 +241,8 @@ Public Class OverruleLoader
                             End If
 
                         End Using
-                    Catch
+                    Catch ex As System.Exception
+                        If vetoed Then acadApp.ShowAlertDialog(ex.Message)
                     End Try
                     属性块 = ObjectId.Null
                 End If
