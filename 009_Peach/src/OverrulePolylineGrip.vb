@@ -89,13 +89,13 @@ Public Class OverrulePolylineGrip
                         LOCK.Commit()
                     End Using
                 End If
-                For AK As Integer = 0 To grips.Count - 1
+                For AK As Integer = grips.Count - 1 To 0 Step -1
                     grips.Remove(grips(AK))
                 Next
             ElseIf rb_E(1).Value = 30 Then
                 If TypeOf grips(0) Is LineDGrip Then
                     Call MBClass.SetTextMove(Line, offset)
-                    For AK As Integer = 0 To grips.Count - 1
+                    For AK As Integer = grips.Count - 1 To 0 Step -1
                         grips.Remove(grips(AK))
                     Next
                 End If
