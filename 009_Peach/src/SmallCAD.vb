@@ -8,6 +8,7 @@ Public Class SmallCAD
     Inherits UserControl
     Public Zoom As Single = 1
     Public _bufferedGraphics As BufferedGraphics = Nothing
+    Private _targetGraphics As Graphics = Nothing
     Public SeleBase As BaseShape() = {Nothing, Nothing}
     Public DrawBase As BaseShape = Nothing
     Public MousePoint As PointF
@@ -32,7 +33,10 @@ Public Class SmallCAD
     Private Sub SmallCAD_Load(sender As Object, e As EventArgs) Handles MyBase.Load
         ' The buffer must exist before the first DrawShap, which draws into it without
         ' checking.
-        _bufferedGraphics = BufferedGraphicsManager.Current.Allocate(CreateGraphics(), ClientRectangle)
+        If _bufferedGraphics IsNot Nothing Then _bufferedGraphics.Dispose()
+        If _targetGraphics IsNot Nothing Then _targetGraphics.Dispose()
+        _targetGraphics = CreateGraphics()
+        _bufferedGraphics = BufferedGraphicsManager.Current.Allocate(_targetGraphics, ClientRectangle)
         ' Background erasing is suppressed because DrawShap clears and fills the whole buffer
         ' itself.
         SetStyle(ControlStyles.Opaque Or ControlStyles.AllPaintingInWmPaint, True)
@@ -41,7 +45,10 @@ Public Class SmallCAD
         MyBase.OnSizeChanged(e)
         ' A zero-size client area has nothing to allocate, so the previous buffer is kept.
         If ClientRectangle.Width > 0 And ClientRectangle.Height > 0 Then
-            _bufferedGraphics = BufferedGraphicsManager.Current.Allocate(CreateGraphics(), ClientRectangle)
+            If _bufferedGraphics IsNot Nothing Then _bufferedGraphics.Dispose()
+            If _targetGraphics IsNot Nothing Then _targetGraphics.Dispose()
+            _targetGraphics = CreateGraphics()
+            _bufferedGraphics = BufferedGraphicsManager.Current.Allocate(_targetGraphics, ClientRectangle)
         End If
     End Sub
 
