@@ -70,8 +70,8 @@ Public Class SteelLine
 
     Public Function isParallelTo(ByVal sl As SteelLine)
 
-        ' Tolerance 10 on both equal-point and equal-vector checks.
-        Return Me.LineSegment.IsParallelTo(sl.LineSegment, New Tolerance(10, 10))
+        ' Global tolerance on the equal-vector check; tolerance 10 on the equal-point check.
+        Return Me.LineSegment.IsParallelTo(sl.LineSegment, New Tolerance(Tolerance.Global.EqualVector, 10))
     End Function
 
 
