@@ -9,7 +9,7 @@ Public Class WanGouEditor
            ByVal provider As IServiceProvider, _
            ByVal value As Object) As Object
 
-        Dim f As New Dialog4(context)
+        Using f As New Dialog4(context)
         f.TextBox1.Text = value
         If f.ShowDialog = Windows.Forms.DialogResult.OK Then
             ' Integer properties stay integers. Val reads only a leading number, so "12abc" gives
@@ -23,6 +23,7 @@ Public Class WanGouEditor
             ' Cancel keeps the old value.
             Return value
         End If
+        End Using
     End Function
 
 
