@@ -163,31 +163,21 @@ Public Class XLine2D
         ' touching end gives 0 and falls to the branches below.
         If ((c1 > 0 And c2 < 0) Or (c1 < 0 And c2 > 0)) And (((c3 > 0 And c4 < 0) Or (c3 < 0 And c4 > 0))) Then
             Return 1
-        ElseIf c1 = 0 And Contains(line.StartPoint) Then
-            ' Vertex is on the other infinite line, check if it's within the segment
-            If c2 = 0 Then
+        ElseIf c1 = 0 And c2 = 0 Then
+            ' Both segments lie on the same infinite line
+            Dim inThis As Boolean = Contains(line.StartPoint) And Contains(line.EndPoint)
+            Dim inLine As Boolean = line.Contains(StartPoint) And line.Contains(EndPoint)
+            If inThis And inLine Then
                 Return 3
-            Else
+            ElseIf inThis Or inLine Then
                 Return 2
+            ElseIf Contains(line.StartPoint) Or Contains(line.EndPoint) Then
+                Return 1
             End If
-        ElseIf c2 = 0 And Contains(line.EndPoint) Then
-            If c1 = 0 Then
-                Return 3
-            Else
-                Return 2
-            End If
-        ElseIf c3 = 0 And Contains(StartPoint) Then
-            If c4 = 0 Then
-                Return 3
-            Else
-                Return 2
-            End If
-        ElseIf c4 = 0 And Contains(EndPoint) Then
-            If c3 = 0 Then
-                Return 3
-            Else
-                Return 2
-            End If
+        ElseIf (c1 = 0 And Contains(line.StartPoint)) Or (c2 = 0 And Contains(line.EndPoint)) Or
+               (c3 = 0 And line.Contains(StartPoint)) Or (c4 = 0 And line.Contains(EndPoint)) Then
+            ' Vertex is on the other segment, so the segments touch
+            Return 1
         End If
 
         Return 0
