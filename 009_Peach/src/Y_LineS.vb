@@ -109,7 +109,9 @@ Public Class Y_LineS
         If Me.Controls.Count > 1 Then
             Select Case Show
                 Case DrawType.Normal
-                    Me.Draw2(g, zoom, New Pen(Me.PColor, Me.Weight * zoom))
+                    Using normalPen As New Pen(Me.PColor, Me.Weight * zoom)
+                        Me.Draw2(g, zoom, normalPen)
+                    End Using
                 Case DrawType.Edit
                     Dim newPen As New Pen(Me.PColor, Me.Weight * zoom)
                     newPen.DashStyle = Drawing2D.DashStyle.Solid
