@@ -42,8 +42,10 @@ Public Class Y_Point
     Public Overrides Sub Draw(ByVal g As System.Drawing.Graphics, ByVal z As Single)
         ' The 10-pixel square is centred on the scaled point and not scaled itself, so grips keep
         ' the same size at every zoom.
-        g.FillRectangle(New SolidBrush(Color.Blue), Me.X * z - 5, Me.Y * z - 5, 10, 10)
-        g.DrawRectangle(New Pen(Color.Yellow, 0), Me.X * z - 5, Me.Y * z - 5, 10, 10)
+        Using br As New SolidBrush(Color.Blue), pn As New Pen(Color.Yellow, 0)
+            g.FillRectangle(br, Me.X * z - 5, Me.Y * z - 5, 10, 10)
+            g.DrawRectangle(pn, Me.X * z - 5, Me.Y * z - 5, 10, 10)
+        End Using
 
     End Sub
     ''本控件的捡起函数，即上层调用点捡起时调用该函数
@@ -62,9 +64,11 @@ Public Class Y_Point
     Public Sub SetControl(ByVal control As Control, ByVal cad As SmallCAD)
         control.Font = New Font("宋体", 80 * cad.Zoom)
         Dim Ptxb As PointF
-        Dim mgcs As Graphics = control.CreateGraphics
-        ' The extra "4" leaves room for one more character before the box is resized.
-        Dim myS As SizeF = mgcs.MeasureString(control.Text & "4", New Font("宋体", 80 * cad.Zoom))
+        Dim myS As SizeF
+        Using mgcs As Graphics = control.CreateGraphics, mFont As New Font("宋体", 80 * cad.Zoom)
+            ' The extra "4" leaves room for one more character before the box is resized.
+            myS = mgcs.MeasureString(control.Text & "4", mFont)
+        End Using
         ' The 150 offset is added in model units, before GetFromPoint converts the position.
         Ptxb = cad.GetFromPoint(Me.X, Me.Y + 150)
         control.Left = CInt(Ptxb.X - myS.Width / 2)
