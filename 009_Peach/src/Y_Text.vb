@@ -64,7 +64,10 @@ Public Class Y_Text
         ' Empty text is measured as "12345" so that an empty label still has an area that can be
         ' picked.
         Dim NewS As String = If(Text = "", "12345", Text)
-        Dim TextSize As SizeF = TextRenderer.MeasureText(NewS, New Font(FontName, Height, FontStyle))
+        Dim TextSize As SizeF
+        Using fnt As New Font(FontName, Height, FontStyle)
+            TextSize = TextRenderer.MeasureText(NewS, fnt)
+        End Using
         Dim x As Single = 0
         Dim y As Single = 0
         ' Shifts the box by half or all of its width for Center or Far, matching the StringFormat
@@ -88,6 +91,7 @@ Public Class Y_Text
         offset = New Matrix(1, 0, 0, -1, InPoint.X, InPoint.Y)
         offset.Rotate(Angle)
         SetAreaPath.Transform(offset)
+        offset.Dispose()
     End Function
 
     Public Overrides Sub Draw(g As Graphics, z As Single)
@@ -106,19 +110,27 @@ Public Class Y_Text
                 ' Blank or whitespace-only text shows TipText in HotPink as a placeholder.
                 If Trim(tt) = "" Then
                     If TipText <> "" Then
-                        g.DrawString(TipText, New Font(FontName, Height * z, FontStyle), New SolidBrush(Color.HotPink), 0, 0, StringFormat)
+                        Using fnt As New Font(FontName, Height * z, FontStyle), br As New SolidBrush(Color.HotPink), sf As StringFormat = StringFormat
+                            g.DrawString(TipText, fnt, br, 0, 0, sf)
+                        End Using
                     End If
                 Else
-                    g.DrawString(_Text, New Font(FontName, Height * z, FontStyle), New SolidBrush(PColor), 0, 0, StringFormat)
+                    Using fnt As New Font(FontName, Height * z, FontStyle), br As New SolidBrush(PColor), sf As StringFormat = StringFormat
+                        g.DrawString(_Text, fnt, br, 0, 0, sf)
+                    End Using
                 End If
             Case DrawType.Edit
                 If Trim(Text) = "" Then
                     If TipText <> "" Then
-                        g.DrawString(TipText, New Font(FontName, Height * z, FontStyle), New SolidBrush(Color.HotPink), 0, 0, StringFormat)
+                        Using fnt As New Font(FontName, Height * z, FontStyle), br As New SolidBrush(Color.HotPink), sf As StringFormat = StringFormat
+                            g.DrawString(TipText, fnt, br, 0, 0, sf)
+                        End Using
                     End If
                 Else
                     ' In Edit mode, non-empty text is drawn in red instead of PColor.
-                    g.DrawString(_Text, New Font(FontName, Height * z, FontStyle), New SolidBrush(Color.Red), 0, 0, StringFormat)
+                    Using fnt As New Font(FontName, Height * z, FontStyle), br As New SolidBrush(Color.Red), sf As StringFormat = StringFormat
+                        g.DrawString(_Text, fnt, br, 0, 0, sf)
+                    End Using
                 End If
 
         End Select
@@ -126,6 +138,7 @@ Public Class Y_Text
         g.RotateTransform(-Angle)
         g.ScaleTransform(1, -1)
         g.TranslateTransform(-x, -y)
+        P.Dispose()
 
         If isShowPt And Show = DrawType.Edit Then
             Dim IPt As New Y_Point(Me.InPoint)
@@ -138,12 +151,14 @@ Public Class Y_Text
     Public Overrides Function Pickup(ByVal rect As RectangleF) As Boolean
         ' A label being edited (Hit) cannot be picked.
         If Me.Show <> DrawType.Hit Then
-            Dim path As GraphicsPath = SetAreaPath()
-            If path Is Nothing Then
-                Return False
-            End If
-            Dim region As New Region(path)
-            Return region.IsVisible(rect)
+            Using path As GraphicsPath = SetAreaPath()
+                If path Is Nothing Then
+                    Return False
+                End If
+                Using region As New Region(path)
+                    Return region.IsVisible(rect)
+                End Using
+            End Using
         End If
         Return False
     End Function
@@ -159,10 +174,12 @@ Public Class Y_Text
 
     Public Sub SetControl(ByVal control As Control, ByVal cad As SmallCAD)
         control.Font = New Font(FontName, Height * cad.Zoom)
-        Dim gg As Graphics = control.CreateGraphics
-        ' The extra "4" leaves one character of room for the caret; TextBox_TextChanged does the
-        ' same.
-        Dim textsize As SizeF = gg.MeasureString(control.Text + "4", New Font(FontName, Height * cad.Zoom))
+        Dim textsize As SizeF
+        Using gg As Graphics = control.CreateGraphics, mf As New Font(FontName, Height * cad.Zoom)
+            ' The extra "4" leaves one character of room for the caret; TextBox_TextChanged does the
+            ' same.
+            textsize = gg.MeasureString(control.Text + "4", mf)
+        End Using
         Dim pt As PointF = cad.GetFromPoint(InPoint.X, InPoint.Y)
         Dim ax As Single = 0
         If Format(0) = 2 Then
@@ -172,7 +189,7 @@ Public Class Y_Text
             ax = textsize.Width / 2
         End If
         control.Left = CInt(pt.X - ax)
-        control.Top = CInt(If(Format(1) = 1, pt.Y - textsize.Height / 2, pt.Y))
+        control.Top = CInt(If(Format(1) = 1, pt.Y - textsize.Height / 2, If(Format(1) = 2, pt.Y - textsize.Height, pt.Y)))
         control.Width = CInt(textsize.Width + 5)
         control.Height = CInt(textsize.Height)
     End Sub

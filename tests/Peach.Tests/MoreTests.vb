@@ -207,4 +207,15 @@ Public Class MoreTests
         Assert.Equal("C12@200", c.Document.OfType(Of Y_Text).Single.Text)
         f.Close()
     End Sub
+
+    <Fact>
+    Public Sub SmallCADPutsTheEditorOverATextDrawnAboveItsPoint()
+        Dim c As New Canvas With {.Size = New Drawing.Size(300, 200)}
+        Dim f As New Form : f.Controls.Add(c) : f.Show()
+        Dim t As New Y_Text("C12@200", New Drawing.PointF(50, 450), 20) : t.Format(1) = 2
+        c.Document.Add(t)
+        Dim tb As TextBox = t.GetTextBox : c.Controls.Add(tb) : c.SetControl()
+        Assert.InRange(tb.Top, c.GetFromPoint(50, 450).Y - tb.Height - 1, c.GetFromPoint(50, 450).Y - tb.Height + 1)
+        f.Close()
+    End Sub
 End Class
