@@ -229,7 +229,7 @@ Public Structure 墙数据结构
                         ' rows, so 12 ties.
                         Dim LLc = l0 / Ldf.Rate, Sl As Integer = Ldf.EffectiveTimes, HSL0 As Integer : If Ldf.IsMultiply Then Sl /= 2
                         Dim HSL1 As Double = 层高 / Sl, HSL As Integer, Ly As Double
-                        HSL = Fix(LLc) : HSL0 = Fix(HSL1) + 1 : If Ldf.IsMultiply Then Ly = HSL1 - HSL0 : If Ly >= 0.4 Then HSL0 += 1
+                        HSL = Fix(LLc) : HSL0 = Fix(HSL1) + 1 : If Ldf.IsMultiply Then Ly = HSL1 - Fix(HSL1) : If Ly >= 0.4 Then HSL0 += 1
                         Dim Lgo = "4|" & Ldf.Kind & Ldf.Value & "|74220|" & 墙厚 - bf & "|" & Ldf.Remark
                         result.Add({Lgo, CInt(HSL * HSL0)})
                     End If

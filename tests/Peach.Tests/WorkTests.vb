@@ -23,6 +23,24 @@ Public Class WorkTests
         Assert.Contains(lines, Function(x) x.StartsWith("Q1|1|C12|00|"))
     End Sub
 
+    <Fact>
+    Public Sub StaggeredTiesRoundTheirRowsUp()
+        Start("point 0,0", "point 6000,0", "cancel", "point 1000,0", "point 2500,0", "cancel", "cancel", "window -1000,-1000 8000,8000")
+        Host.Run("ADDWALLMANAGE")
+        墙计算.设置.QH = 3150 : 墙计算.设置.LAg = "A6@600*600"
+        Try
+            Host.Run("Thearrangementofthewall")
+            Host.Run("AddNewWall")
+            Host.Run("SelectObjectsOnscreenx")
+        Finally
+            墙计算.设置.QH = 3000 : 墙计算.设置.LAg = "A6@600" : 墙计算.设置.BHao = "Q1+"
+        End Try
+        ' 1500 along the wall at 600 gives 2 ties a row; 3150 / 300 = 10.5 gives 11 rows, and the
+        ' half row left over one more: 2 x 12.
+        Dim lines = IO.File.ReadAllLines(ScheduleFile)
+        Assert.Contains(lines, Function(x) x.StartsWith("Q1|4|A6|") AndAlso x.EndsWith("|24"))
+    End Sub
+
     Shared Sub CapSettings()
         Host.Run("AddGangJingTooLForm")
         CtForm_Tool.Settings.XDirectionBar = "C16@150" : CtForm_Tool.Settings.YDirectionBar = "C16@150" : CtForm_Tool.Settings.CoverThickness = 50
