@@ -414,8 +414,8 @@ Public Structure X_LineS
         Next
 
 
-        ' Distinct drops repeated crossing X values before the counts on each side are taken.
-        ps = From p As Double In ps_x Distinct Order By p
+        ' Repeated crossing X values are kept before the counts on each side are taken.
+        ps = From p As Double In ps_x Order By p
 
         Dim c1, c2 As Integer
         c1 = ps.Sum(Function(U) If(U <= Pt(0), 1, 0))
