@@ -266,7 +266,7 @@ Public Class 板属性
                 ZQ = Val(Settings_Default("平板", "底筋取整"))
         End Select
         If ZQ < 2 Then Return 0
-        Dim vv As Double = V, VX As Double = Math.Round(V / ZQ + 0.1)
+        Dim vv As Double = V, VX As Double = Math.Round(V / ZQ + 0.1, MidpointRounding.AwayFromZero)
         V = VX * ZQ : Return V - vv
     End Function
 End Class

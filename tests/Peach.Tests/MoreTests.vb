@@ -37,6 +37,25 @@ Public Class MoreTests
     End Sub
 
     <Fact>
+    Public Sub SlabBottomBarLengthRoundsAHalfStepUp()
+        Start("window -500,-500 7000,5000", "cancel")
+        Host.Run("AddGangJingTooLForm")
+        平板计算.板属性.规格间距 = "C8@200 C10@150"
+        平板计算.板属性.底筋锚入 = "W/2"
+        平板计算.板属性.底筋取整 = 100
+        For Each x In {0, 200, 6040, 6240} : L(x, -200, x, 4400) : Next
+        For Each y In {0, 200, 4000, 4200} : L(-200, y, 6400, y) : Next
+        Try
+            Host.Run("GangJingToolPinBanBuJingA")
+        Finally
+            平板计算.板属性.底筋取整 = 0
+        End Try
+        ' 5840 between the supports and 100 into each gives 6040, 60.4 steps: up to 6100.
+        Dim b = Bars().Where(Function(x) x.Layer = "E计算_板底筋").OrderBy(Function(x) x.Angle).ToList
+        Assert.Equal(6100, b(0).Length, 3)
+    End Sub
+
+    <Fact>
     Public Sub RaftGridFromTheBoundaryThenCutByALine()
         Start("point 0,0", "point 20000,0", "point 20000,10000", "point 0,10000", "cancel", "point 5000,-100", "point 5000,10100", "cancel")
         Dim p As New 基础构件面板
