@@ -411,9 +411,9 @@ Public Class 墙计算
                 myLine.SetDatabaseDefaults()
                 myLine.Layer = "E计算_墙水立筋"
                 LineID = myModelSpace.AppendEntity(myLine)
-                ' The line is already appended to model space, so SetData can open it by its ID.
-                SetData(LineID)
                 trans.AddNewlyCreatedDBObject(myLine, True)
+                ' The line is already appended to model space and added to the transaction, so SetData can open it by its ID.
+                SetData(LineID)
                 trans.Commit()
             End Using
             Return True
@@ -562,7 +562,8 @@ Public Class 墙计算
                                Return False
                            End If
                            Using trans As Transaction = 数据库.TransactionManager.StartTransaction()
-                               Dim DBObj As BlockReference = trans.GetObject(PE.ObjectId, OpenMode.ForRead)
+                               Dim DBObj As BlockReference = TryCast(trans.GetObject(PE.ObjectId, OpenMode.ForRead), BlockReference)
+                               If DBObj Is Nothing Then Return True
                                Dim rb As ResultBuffer = DBObj.GetXDataForApplication("fenvilix")
                                If rb Is Nothing Then Return True
                                Dim BlockPtx As Point3d

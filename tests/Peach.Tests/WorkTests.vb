@@ -24,6 +24,19 @@ Public Class WorkTests
     End Sub
 
     <Fact>
+    Public Sub HookFlipGoesOnPastAPickedBarLine()
+        Start("point 0,0", "point 6000,0", "cancel", "point 1000,-100", "point 1000,100", "cancel", "cancel", "pick 1000,0", "pick 25,400", "cancel")
+        Host.Run("ADDWALLMANAGE")
+        Host.Run("Thearrangementofthewall")
+        Host.Run("AddNewWall")
+        Host.Run("QiangLineToolCoomA")
+        墙计算.设置.BHao = "Q1+"
+        Dim def As BlockTableRecord = All(Of BlockReference).Single.BlockTableRecord.GetObject(OpenMode.ForRead)
+        Dim bars = def.Cast(Of ObjectId).Select(Function(i) i.GetObject(OpenMode.ForRead)).OfType(Of Polyline)
+        Assert.Contains(bars, Function(p) p.GetPoint2dAt(0) = New Point2d(25, 150))
+    End Sub
+
+    <Fact>
     Public Sub StaggeredTiesRoundTheirRowsUp()
         Start("point 0,0", "point 6000,0", "cancel", "point 1000,0", "point 2500,0", "cancel", "cancel", "window -1000,-1000 8000,8000")
         Host.Run("ADDWALLMANAGE")
