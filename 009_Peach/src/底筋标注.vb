@@ -163,7 +163,7 @@ Public Class 底筋标注
                         End If
                         d = Math.Abs(d)
                         If d > 2 * Math.PI Then
-                            d = d Mod (2 * Math.PI) * 2 * Math.PI
+                            d = d Mod (2 * Math.PI)
                         End If
                         Return d
                     End Function
