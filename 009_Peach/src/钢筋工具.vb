@@ -578,6 +578,8 @@ Public Class 钢筋工具
                     SetData_Q(L5, 0, Ho, 0)
                     Dim I7 As ObjectId = BTR.AppendEntity(L5)
                     Trans.AddNewlyCreatedDBObject(L5, True)
+                Else
+                    L5.Dispose()
                 End If
 
                 Trans.Commit()   ' 提交事务
@@ -612,8 +614,6 @@ Public Class 钢筋工具
         Dim HL As Integer = HookLen(HK1, CurrentJJBiao.Value1), HR As Integer = HookLen(HK2, CurrentJJBiao.Value1)
         接头计算(RB, CurrentJJBiao.Value1, 设置.原材长度, HL, HR, GetDbLineLength(L), 设置.接头类型, 接头长)
         L.XData = RB
-        ' Cleared so that each face line, and the next wall, recomputes its own quantity.
-        CurrentJJBiao.Count1 = 0
     End Sub
 
 End Class

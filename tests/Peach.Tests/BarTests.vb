@@ -67,6 +67,16 @@ Public Class BarTests
     End Sub
 
     <Fact>
+    Public Sub WallBarsKeepTheCountOfTheSpecOnBothFaces()
+        Start()
+        Tools()
+        钢筋工具.设置.SpacingSpec = "12C10@200"
+        Script("point 0,0", "point 6000,0", "point 0,3000", "point 6000,3000", "cancel")
+        Host.Run("QiangBuZiSuiPing")
+        Assert.Equal({"12C10", "12C10", "12C10", "12C10"}, Bars().Select(Function(x) CStr(XD(x)(2).Value)))
+    End Sub
+
+    <Fact>
     Public Sub SpecialShapeBarsSpanBetweenSlantedEdges()
         Start()
         Tools()
