@@ -95,11 +95,15 @@ Public Class 基础构件面板
         Dim Buf As BufferedGraphicsContext = BufferedGraphicsManager.Current
         Dim BG As BufferedGraphics = Buf.Allocate(e.Graphics, e.Bounds)
         Dim graph As Graphics = BG.Graphics
-        graph.FillRectangle(New SolidBrush(Color.FromArgb(255, 255, 255)), e.Bounds)
+        Using 底刷 As New SolidBrush(Color.FromArgb(255, 255, 255))
+            graph.FillRectangle(底刷, e.Bounds)
+        End Using
         ' An item is painted as highlighted when its state lists more than three flags.
         Dim A() = Split(e.State.ToString, ",")
         If A.Length > 3 Then
-            graph.FillRectangle(New SolidBrush(Color.FromArgb(229, 195, 101)), e.Bounds)
+            Using 选刷 As New SolidBrush(Color.FromArgb(229, 195, 101))
+                graph.FillRectangle(选刷, e.Bounds)
+            End Using
         End If
         Dim Y As Integer = e.Bounds.Y
         Dim L As Integer = e.Bounds.Height
