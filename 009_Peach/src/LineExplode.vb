@@ -451,17 +451,17 @@ Public Class LineExplode
             Dim N As Long = 0
             Dim LJ As Point3d = Value(5).Value
             ' End hook length is the leg lengths minus a bend deduction: 2 * ZJ1 per bend when
-            ' LJ.X is 0, otherwise 0.5 * ZJ1. The second deduction applies only when LJ.Z is
-            ' positive. Example: LJ (0, 300, 0) and ZJ1 20 give N = 300 - 40 = 260.
+            ' LJ.X is 0, otherwise 0.5 * ZJ1. The second deduction applies when there is a Z
+            ' leg. Example: LJ (0, 300, 0) and ZJ1 20 give N = 300 - 40 = 260.
             If Not LJ.Y = 0 Then
                 N = Math.Abs(Math.Sqrt(LJ.X ^ 2 + LJ.Y ^ 2))
-                N += LJ.Z
+                N += Math.Abs(LJ.Z)
                 If LJ.X = 0 Then
                     N -= 2 * ZJ1
-                    If LJ.Z > 0 Then N -= 2 * ZJ1
+                    If LJ.Z <> 0 Then N -= 2 * ZJ1
                 Else
                     N -= 0.5 * ZJ1
-                    If LJ.Z > 0 Then N -= 0.5 * ZJ1
+                    If LJ.Z <> 0 Then N -= 0.5 * ZJ1
                 End If
             End If
             If N > 0 Then

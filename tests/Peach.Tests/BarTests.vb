@@ -114,6 +114,9 @@ Public Class BarTests
         x.XData = New ResultBuffer(New TypedValue(1001, "fenvilix"), New TypedValue(1070, 6), New TypedValue(1040, 0.0), New TypedValue(1000, "C12@200<J>3000</J>"), New TypedValue(1010, New Point3d(0, 0, 0)), New TypedValue(1010, New Point3d(0, 300, -100)))
         ' The last piece 3000 plus the end hook 300 + 100, less 2·12 for each of its two bends.
         Assert.Contains("""(3352)""", Host.Dump())
+        Script("select " & x.Handle.Value)
+        Host.Run("explode")
+        Assert.Contains(All(Of DBText), Function(t) t.TextString = "(3352)")
     End Sub
 
     ''' <summary>A red bar polyline of five vertices, zig-zagging up 500 and back, with its kind and spec.</summary>
