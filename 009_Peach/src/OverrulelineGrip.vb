@@ -305,15 +305,15 @@ Public Class OverrulelineGrip
                 ' less a deduction of ZJ. Example: (0, 300, 0) with ZJ = 20 gives 300 - 40 = 260.
                 ' DXX is Long, so 0.5 * ZJ terms are rounded on assignment.
                 DXX = Abs(Sqrt(Xyzs.X ^ 2 + Xyzs.Y ^ 2))
-                DXX += Xyzs.Z
+                DXX += Abs(Xyzs.Z)
                 If Xyzs.X = 0 Then
                     DXX -= 2 * ZJ
-                    If Xyzs.Z > 0 Then
+                    If Xyzs.Z <> 0 Then
                         DXX -= 2 * ZJ
                     End If
                 Else
                     DXX -= 0.5 * ZJ
-                    If Xyzs.Z > 0 Then
+                    If Xyzs.Z <> 0 Then
                         DXX -= 0.5 * ZJ
                     End If
                 End If
