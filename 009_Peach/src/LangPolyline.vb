@@ -200,13 +200,13 @@ Public Class LangPolyline
                     Dim FY16 As Double = AY1 + Sina * (OC + 2 * OW1 + 200) * IsReverse
 
                     Using FlagLine As New Autodesk.AutoCAD.DatabaseServices.Polyline
-                    FlagLine.AddVertexAt(0, New Point2d(FX11, FY11), 0, 10, 10)
-                    FlagLine.AddVertexAt(1, New Point2d(FX12, FY12), 0, 10, 10)
-                    FlagLine.AddVertexAt(2, New Point2d(FX13, FY13), 0, 10, 10)
-                    FlagLine.AddVertexAt(3, New Point2d(FX14, FY14), 0, 10, 10)
-                    FlagLine.AddVertexAt(4, New Point2d(FX15, FY15), 0, 10, 10)
-                    FlagLine.AddVertexAt(5, New Point2d(FX16, FY16), 0, 10, 10)
-                    wd.Geometry.Polyline(FlagLine, 0, 5)
+                        FlagLine.AddVertexAt(0, New Point2d(FX11, FY11), 0, 10, 10)
+                        FlagLine.AddVertexAt(1, New Point2d(FX12, FY12), 0, 10, 10)
+                        FlagLine.AddVertexAt(2, New Point2d(FX13, FY13), 0, 10, 10)
+                        FlagLine.AddVertexAt(3, New Point2d(FX14, FY14), 0, 10, 10)
+                        FlagLine.AddVertexAt(4, New Point2d(FX15, FY15), 0, 10, 10)
+                        FlagLine.AddVertexAt(5, New Point2d(FX16, FY16), 0, 10, 10)
+                        wd.Geometry.Polyline(FlagLine, 0, 5)
                     End Using
                     Dim FXT As Double = OC + 2 * OW1, FYT = -75
                     Dim LX = (FXT * COSA - FYT * Sina) * IsReverse + DX, LY = (FYT * COSA + FXT * Sina) * IsReverse + DY

@@ -10,19 +10,19 @@ Public Class WanGouEditor
            ByVal value As Object) As Object
 
         Using f As New Dialog4(context)
-        f.TextBox1.Text = value
-        If f.ShowDialog = Windows.Forms.DialogResult.OK Then
-            ' Integer properties stay integers. Val reads only a leading number, so "12abc" gives
-            ' 12 and text with no number gives 0.
-            If TypeOf (value) Is Integer Then
-                Return CInt(Val(f.TextBox1.Text))
+            f.TextBox1.Text = value
+            If f.ShowDialog = Windows.Forms.DialogResult.OK Then
+                ' Integer properties stay integers. Val reads only a leading number, so "12abc" gives
+                ' 12 and text with no number gives 0.
+                If TypeOf (value) Is Integer Then
+                    Return CInt(Val(f.TextBox1.Text))
+                Else
+                    Return f.TextBox1.Text
+                End If
             Else
-                Return f.TextBox1.Text
+                ' Cancel keeps the old value.
+                Return value
             End If
-        Else
-            ' Cancel keeps the old value.
-            Return value
-        End If
         End Using
     End Function
 
