@@ -15,16 +15,16 @@ Partial Public Class CalSteelLine
     ''' Selects the XData text field that 修改参数 and 编号 overwrite. 修改参数 accepts only 2 to 4. On
     ''' polylines 4 is written at index 3, and 修改参数 skips 3.
     ''' </summary>
-    Public Shared JointKind As Short = 0
+    Public Shared FieldIndex As Short = 0
     Public Shared RebarText As String = "" '钢筋编号
     ''' <summary>
-    ''' End type codes 1 to 3 store no length. Any other code takes its length from LeftFormula,
-    ''' evaluated with d and D set to the bar diameter.
+    ''' Joint type codes 1 to 3 store no length. Any other code takes its length from
+    ''' ChangeJointFormula, evaluated with d and D set to the bar diameter.
     ''' </summary>
-    Public Shared LeftEndType As Short = 0 '钢筋接头
-    Public Shared LeftFormula As String = "" '钢筋接头长度
-    Public Shared RightEndType As Short = 0
-    Public Shared RightFormula As String = ""
+    Public Shared ChangeJointType As Short = 0 '钢筋接头
+    Public Shared ChangeJointFormula As String = "" '钢筋接头长度
+    Public Shared AddJointType As Short = 0
+    Public Shared AddJointFormula As String = ""
     ''' <summary>
     ''' Remembered as the prompt default for the next 延伸钢筋. A zero entry cancels without changing
     ''' it, and a negative value moves the picked end inward.
@@ -36,15 +36,15 @@ Partial Public Class CalSteelLine
     ''' value leaves it as it is.
     ''' </summary>
     Public Shared TextHeights() As Integer
-    Public Shared MidEndType As Short = 0
-    Public Shared MidFormula As String = "" '接头长度
+    Public Shared RecalcJointType As Short = 0
+    Public Shared RecalcJointFormula As String = "" '接头长度
     ''' <summary>
     ''' Stock lengths for 重算钢筋. Every digit run is one length and the last one repeats, so "9000"
     ''' cuts every piece from 9000.
     ''' </summary>
     Public Shared ConnectLengthText As String = "9000" '最大长度
     ''' <summary>
-    ''' Raised after 修改参数, 修改编号 and 设置字高 commit, with the current JointKind and RebarText.
+    ''' Raised after 修改参数, 修改编号 and 设置字高 commit, with the current FieldIndex and RebarText.
     ''' </summary>
     Public Shared Event onSetText(ByVal i As Short, ByVal Value As String)
     Private JeDuanZI As Integer = 1
@@ -494,10 +494,10 @@ Partial Public Class CalSteelLine
     Public Shared Sub 修改参数()
         ' Only fields 2 to 4 may be edited here.
         If RebarText Is Nothing Then Exit Sub
-        If JointKind < 2 Or JointKind > 4 Then Exit Sub
+        If FieldIndex < 2 Or FieldIndex > 4 Then Exit Sub
         ' Computed once before the loop. When it is empty, RaiseNO is called for each entity
         ' instead.
-        Dim RaiseBH As String = If(JointKind = 4, Expression.RaiseNO2(RebarText), "")
+        Dim RaiseBH As String = If(FieldIndex = 4, Expression.RaiseNO2(RebarText), "")
         Using trans As Transaction = 数据库.TransactionManager.StartTransaction()
             ' Filter: LINE or LWPOLYLINE carrying XData for "fenvilix". The app-name entry keeps
             ' plain lines out of the selection.
@@ -520,7 +520,7 @@ Partial Public Class CalSteelLine
                         If NV(1).Value = 11 Then
                             Eobj.UpgradeOpen()
                             Dim BHao As String = RebarText
-                            If JointKind = 4 Then
+                            If FieldIndex = 4 Then
                                 If RaiseBH <> "" Then
                                     BHao = RaiseBH
                                 Else
@@ -529,7 +529,7 @@ Partial Public Class CalSteelLine
                             End If
                             If TypeOf Eobj Is Line Then
                                 '线条
-                                If JointKind = 2 Then
+                                If FieldIndex = 2 Then
                                     ' A field 2 input with no diameter (Value1 = 0) must be a
                                     ' positive number and only replaces Count1 of the stored spec.
                                     ' An input with a diameter but no count keeps the stored
@@ -551,12 +551,12 @@ Partial Public Class CalSteelLine
                                         BHao = BJN.Text
                                     End If
                                 End If
-                                ' JointKind doubles as the buffer index, 2 to 4.
-                                Eobj.XData = SetXDataAt(NV.AsArray, JointKind, New TypedValue(1000, BHao))
+                                ' FieldIndex doubles as the buffer index, 2 to 4.
+                                Eobj.XData = SetXDataAt(NV.AsArray, FieldIndex, New TypedValue(1000, BHao))
 
                             Else
                                 '折弯钢筋
-                                Dim Index As Integer = JointKind
+                                Dim Index As Integer = FieldIndex
                                 ' Field 3 is left unchanged on polylines.
                                 If Index <> 3 Then
                                     '多变钢筋修改
@@ -604,7 +604,7 @@ Partial Public Class CalSteelLine
                             End If
                         ElseIf NV(1).Value = 12 Then
                             '钢筋焊接头
-                            If TypeOf Eobj Is Line And JointKind = 4 Then
+                            If TypeOf Eobj Is Line And FieldIndex = 4 Then
                                 ' Type 12 entries on lines accept only a new field 4 value.
                                 Dim BHao As String = RebarText
                                 If RaiseBH <> "" Then
@@ -613,7 +613,7 @@ Partial Public Class CalSteelLine
                                     BHao = Expression.RaiseNO(RebarText)
                                 End If
                                 Eobj.UpgradeOpen()
-                                Eobj.XData = SetXDataAt(NV.AsArray, JointKind, New TypedValue(1000, BHao))
+                                Eobj.XData = SetXDataAt(NV.AsArray, FieldIndex, New TypedValue(1000, BHao))
                             End If
                         End If
                     End If
@@ -622,7 +622,7 @@ Partial Public Class CalSteelLine
             trans.Commit()
         End Using
         ' Raised after the commit.
-        RaiseEvent onSetText(JointKind, RebarText)
+        RaiseEvent onSetText(FieldIndex, RebarText)
     End Sub
     ''' <summary>
     ''' Gives each group of identical bars one new value. Bars are grouped by their schedule text,
@@ -696,10 +696,10 @@ Partial Public Class CalSteelLine
             ' One commit covers all groups; an exception before it leaves no entity renumbered.
             trans.Commit()
         End Using
-        RaiseEvent onSetText(JointKind, RebarText)
+        RaiseEvent onSetText(FieldIndex, RebarText)
     End Sub
     ''' <summary>
-    ''' Writes S into field JointKind of a type 11 entity; on polylines, 4 is written to 3. Other
+    ''' Writes S into field FieldIndex of a type 11 entity; on polylines, 4 is written to 3. Other
     ''' ids are ignored. The entity must be open in the caller's transaction.
     ''' </summary>
     Private Shared Sub 编号(ByVal Eobj As Entity, ByVal S As String)
@@ -709,11 +709,11 @@ Partial Public Class CalSteelLine
 
             If TypeOf Eobj Is Line Then
                 '线条
-                Eobj.XData = SetXDataAt(NV.AsArray, JointKind, New TypedValue(1000, S))
+                Eobj.XData = SetXDataAt(NV.AsArray, FieldIndex, New TypedValue(1000, S))
             Else
 
                 '折弯钢筋
-                Dim Index As Integer = JointKind
+                Dim Index As Integer = FieldIndex
                 If Index = 4 Then '注 重新定义的序列号4代表的是编号位于多段线数据中序列号3！！！
                     Index = 3
                 End If
@@ -742,12 +742,12 @@ Partial Public Class CalSteelLine
                                        If Sx > S - L And Sx < S + L Then
                                            Dim m As Integer = 0
                                            ' Types 1 to 3 store length 0. Other types evaluate
-                                           ' LeftFormula with d = D = diameter, e.g. "35d" on a 25
-                                           ' bar gives 875. A zero result leaves the bar
+                                           ' ChangeJointFormula with d = D = diameter, e.g. "35d" on a
+                                           ' 25 bar gives 875. A zero result leaves the bar
                                            ' unchanged.
-                                           If LeftEndType < 1 Or LeftEndType > 3 Then
+                                           If ChangeJointType < 1 Or ChangeJointType > 3 Then
                                                Dim G As Double = GetZJ(XV(2).Value)
-                                               m = Math.Abs(Val(NumEval.Eval(LeftFormula, {"d", G, "D", G})))
+                                               m = Math.Abs(Val(NumEval.Eval(ChangeJointFormula, {"d", G, "D", G})))
 
                                                If m = 0 Then
                                                    Return False
@@ -756,7 +756,7 @@ Partial Public Class CalSteelLine
                                            Lx.UpgradeOpen()
                                            ' The new length may overlap a neighbour or the bar
                                            ' end, so CheckJetou filters the rebuilt buffer.
-                                           Lx.XData = (CheckJetou(SetXDataAt(XV, i, New TypedValue(1010, New Point3d(P.X, LeftEndType, m))), GetDbLineLength(Lx)))
+                                           Lx.XData = (CheckJetou(SetXDataAt(XV, i, New TypedValue(1010, New Point3d(P.X, ChangeJointType, m))), GetDbLineLength(Lx)))
                                            Return True
                                        End If
                                    End If
@@ -803,9 +803,9 @@ Partial Public Class CalSteelLine
         Dim JointAddHandler = Sub(Lx As Line, XV() As TypedValue, Sx As Double)
                                   Dim m As Integer = 0
 
-                                  If RightEndType < 1 Or RightEndType > 3 Then
+                                  If AddJointType < 1 Or AddJointType > 3 Then
                                       Dim G As Double = GetZJ(XV(2).Value)
-                                      m = Math.Abs(Val(NumEval.Eval(RightFormula, {"d", G, "D", G})))
+                                      m = Math.Abs(Val(NumEval.Eval(AddJointFormula, {"d", G, "D", G})))
                                       If m = 0 Then Exit Sub
                                   End If
 
@@ -838,12 +838,12 @@ Partial Public Class CalSteelLine
                                               If EL - Sx - (P.Z + m) / 2 >= 0 And (P.X - EL + Sx - SL - m / 2) >= 0 Then
                                                   ' A type 1 or 2 joint picked within 100 of the start
                                                   ' snaps to the start.
-                                                  If Sx < 100 AndAlso (RightEndType = 1 Or RightEndType = 2) Then Sx = 0
+                                                  If Sx < 100 AndAlso (AddJointType = 1 Or AddJointType = 2) Then Sx = 0
                                                   ' Splits the found offset: the new joint takes the
                                                   ' part up to Sx and the old joint keeps the rest, so
                                                   ' later joints do not move. E.g. a joint at 4000 and
                                                   ' a pick at 1500 give (1500, type, m) and (2500, …).
-                                                  Rb.Add(New TypedValue(1010, New Point3d(P.X - EL + Sx, RightEndType, m)))
+                                                  Rb.Add(New TypedValue(1010, New Point3d(P.X - EL + Sx, AddJointType, m)))
                                                   Rb.Add(New TypedValue(1010, New Point3d(EL - Sx, P.Y, P.Z)))
                                               Else
                                                   Rb.Add(XV(i))
@@ -863,8 +863,8 @@ Partial Public Class CalSteelLine
                                       ' within 150 of the end snaps to the end.
                                       If Sx - EL - SL - (m / 2) >= 0 Then
                                           Dim L1 = Sx - EL
-                                          If GetDbLineLength(Lx) - EL - L1 < 150 AndAlso (RightEndType = 1 Or RightEndType = 2) Then L1 = GetDbLineLength(Lx) - EL
-                                          Rb.Add(New TypedValue(1010, New Point3d(L1, RightEndType, m)))
+                                          If GetDbLineLength(Lx) - EL - L1 < 150 AndAlso (AddJointType = 1 Or AddJointType = 2) Then L1 = GetDbLineLength(Lx) - EL
+                                          Rb.Add(New TypedValue(1010, New Point3d(L1, AddJointType, m)))
                                       End If
                                   End If
                                   Lx.UpgradeOpen()
@@ -1001,7 +1001,7 @@ Partial Public Class CalSteelLine
             End If
             trans.Commit()
         End Using
-        RaiseEvent onSetText(JointKind, RebarText)
+        RaiseEvent onSetText(FieldIndex, RebarText)
     End Sub
     ''' <summary>
     ''' The length is remembered as the default. Entering 0 ends the command without change.
@@ -1631,9 +1631,9 @@ Partial Public Class CalSteelLine
                                           ' length.
                                           Dim L1 As Double = HookLen(CType(NV(5).Value, Point3d), ABL)
                                           Dim L3 As Integer = 0
-                                          If MidEndType < 1 Or MidEndType > 3 Then
+                                          If RecalcJointType < 1 Or RecalcJointType > 3 Then
                                               Dim G As Double = ABL
-                                              L3 = Val(NumEval.Eval(MidFormula, {"d", G, "D", G}))
+                                              L3 = Val(NumEval.Eval(RecalcJointFormula, {"d", G, "D", G}))
                                               If L3 = 0 Then
                                                   Return True
                                               End If
@@ -1675,7 +1675,7 @@ Partial Public Class CalSteelLine
                                               ' A joint is written only when its whole lap lies on
                                               ' the bar.
                                               If L4 + L3 / 2 < LN Then
-                                                  rb.Add(New TypedValue(1010, New Point3d(S1, MidEndType, L3)))
+                                                  rb.Add(New TypedValue(1010, New Point3d(S1, RecalcJointType, L3)))
                                               End If
                                               I4 += 1
                                           Loop

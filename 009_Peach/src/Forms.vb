@@ -113,14 +113,14 @@ Public Class EditSteelLine
     ''' <summary>Hands the page's texts to the edit commands.</summary>
     Public Function Apply() As Boolean
         CalSteelLine.EndPotText = EndPot.Text
-        CalSteelLine.JointKind = Field.SelectedIndex + 2
+        CalSteelLine.FieldIndex = Field.SelectedIndex + 2
         CalSteelLine.RebarText = Value.Text
-        CalSteelLine.LeftEndType = LeftType.SelectedIndex
-        CalSteelLine.LeftFormula = LeftLength.Text
-        CalSteelLine.RightEndType = RightType.SelectedIndex
-        CalSteelLine.RightFormula = RightLength.Text
-        CalSteelLine.MidEndType = LeftType.SelectedIndex
-        CalSteelLine.MidFormula = LeftLength.Text
+        CalSteelLine.ChangeJointType = LeftType.SelectedIndex
+        CalSteelLine.ChangeJointFormula = LeftLength.Text
+        CalSteelLine.AddJointType = RightType.SelectedIndex
+        CalSteelLine.AddJointFormula = RightLength.Text
+        CalSteelLine.RecalcJointType = LeftType.SelectedIndex
+        CalSteelLine.RecalcJointFormula = LeftLength.Text
         CalSteelLine.TextHeights = Heights.Text.Split(","c).Select(Function(s) CInt(Val(s))).Concat({-1, -1, -1}).Take(3).ToArray
         CalSteelLine.ConnectLengthText = Stock.Text
         Return True
