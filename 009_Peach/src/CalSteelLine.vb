@@ -446,7 +446,7 @@ Partial Public Class CalSteelLine
     Public Shared Sub 修改端部()
         ' Parsed once, so every pick in this run gets the same hook. Empty or digit-free text
         ' gives (0,0,0), which removes the hook.
-        Dim PickedPoint As Point3d = GetDanPot(EndPotText)
+        Dim NewHook As Point3d = GetDanPot(EndPotText)
         Dim PickAndEditEnd = Function() As Boolean
                                  Dim utr As PromptEntityResult = GetEntity(vbLf & "选择钢筋端部", GetType(Line), GetType(Polyline))
                                  If utr Is Nothing Then Return False
@@ -465,9 +465,9 @@ Partial Public Class CalSteelLine
                                              ' The end nearer the picked point decides whether
                                              ' entry 5 (start) or entry 6 (end) is replaced.
                                              If Lx.StartPoint.DistanceTo(P) < Lx.EndPoint.DistanceTo(P) Then
-                                                 Lx.XData = SetXDataAt(NV.AsArray, 5, New TypedValue(1010, PickedPoint))
+                                                 Lx.XData = SetXDataAt(NV.AsArray, 5, New TypedValue(1010, NewHook))
                                              Else
-                                                 Lx.XData = SetXDataAt(NV.AsArray, 6, New TypedValue(1010, PickedPoint))
+                                                 Lx.XData = SetXDataAt(NV.AsArray, 6, New TypedValue(1010, NewHook))
                                              End If
                                          Else
                                              ' Polyline buffers use their own layout, where the
@@ -476,9 +476,9 @@ Partial Public Class CalSteelLine
                                              Dim P1 As New Point3d(XLine.StartX, XLine.StartY, 0)
                                              Dim P2 As New Point3d(XLine.EndX, XLine.EndY, 0)
                                              If P1.DistanceTo(P) < P2.DistanceTo(P) Then
-                                                 Eobj.XData = CalSpecialLine.ModifyXdata(NV, 4, New TypedValue(1010, PickedPoint))
+                                                 Eobj.XData = CalSpecialLine.ModifyXdata(NV, 4, New TypedValue(1010, NewHook))
                                              Else
-                                                 Eobj.XData = CalSpecialLine.ModifyXdata(NV, 5, New TypedValue(1010, PickedPoint))
+                                                 Eobj.XData = CalSpecialLine.ModifyXdata(NV, 5, New TypedValue(1010, NewHook))
                                              End If
                                          End If
                                          trans.Commit()
@@ -1274,22 +1274,22 @@ Partial Public Class CalSteelLine
             If TypeOf Eobj Is Line Then
                 If NV(1).Value <> 11 Then Return True
                 Dim Lx As Line = Eobj
-                Dim abcd() As TypedValue = NV.AsArray
+                Dim Swapped() As TypedValue = NV.AsArray
 
-                ' abcd is the array being edited; NV still holds the original hooks for the
+                ' Swapped is the array being edited; NV still holds the original hooks for the
                 ' lengths below.
-                abcd(5) = NV(6)
-                abcd(6) = NV(5)
+                Swapped(5) = NV(6)
+                Swapped(6) = NV(5)
                 Dim Sl As String = CType(NV(2).Value, String)
                 Dim ABL As Double = GetZJ(Sl)
                 Dim L1 As Integer = HookLen(CType(NV(5).Value, Point3d), ABL)
                 Dim L2 As Integer = HookLen(CType(NV(6).Value, Point3d), ABL)
                 Dim rb As New ResultBuffer
                 For i As Integer = 0 To 8
-                    rb.Add(abcd(i))
+                    rb.Add(Swapped(i))
                 Next
-                If abcd.Length > 9 Then
-                    For i As Integer = 9 To abcd.Length - 1
+                If Swapped.Length > 9 Then
+                    For i As Integer = 9 To Swapped.Length - 1
                         If i = 9 Then
                             Dim PP As Point3d = CType(NV(9).Value, Point3d)
                             ' Only the first joint offset changes, by left hook length minus right
@@ -1298,7 +1298,7 @@ Partial Public Class CalSteelLine
                             PP = New Point3d(PP.X + L1 - L2, PP.Y, PP.Z)
                             rb.Add(New TypedValue(1010, PP))
                         Else
-                            rb.Add(abcd(i))
+                            rb.Add(Swapped(i))
                         End If
                     Next
                 End If
@@ -1602,90 +1602,90 @@ Partial Public Class CalSteelLine
     ''' </summary>
     <CommandMethod("SteelLineToolCoomI")>
     Public Shared Sub 重算钢筋()
-        Dim Spacings As New List(Of Long)
+        Dim StockLengths As New List(Of Long)
         ' Indexes beyond the list reuse the last length.
-        Dim SpacingProvider = Function(i As Integer) As Long
-                                  Dim n As Integer = Spacings.Count - 1
-                                  If i < n Then Return Spacings(i)
-                                  Return Spacings(n)
-                              End Function
-        Dim CutRebarSpacing = Function() As Boolean
-                                  Dim msg As String = vbLf & "选择钢筋"
-                                  Dim utr As PromptEntityResult = GetEntity(msg, GetType(Line))
-                                  If utr Is Nothing Then Return False
-                                  Using trans As Transaction = 数据库.TransactionManager.StartTransaction()
-                                      Dim Eobj As Entity = trans.GetObject(utr.ObjectId, OpenMode.ForRead)
-                                      Dim NV As ResultBuffer = Eobj.GetXDataForApplication("fenvilix")
-                                      If NV Is Nothing Then
-                                          Return True
-                                      End If
-                                      If TypeOf Eobj Is Line Then
-                                          If NV(1).Value <> 11 Then
-                                              Return True
-                                          End If
-                                          Dim Lx As Line = Eobj
-                                          Dim sl As String = CType(NV(2).Value, String)
-                                          Dim ABL As Double = GetZJ(sl)
+        Dim StockLengthAt = Function(i As Integer) As Long
+                                Dim n As Integer = StockLengths.Count - 1
+                                If i < n Then Return StockLengths(i)
+                                Return StockLengths(n)
+                            End Function
+        Dim RecutRebarJoints = Function() As Boolean
+                                   Dim msg As String = vbLf & "选择钢筋"
+                                   Dim utr As PromptEntityResult = GetEntity(msg, GetType(Line))
+                                   If utr Is Nothing Then Return False
+                                   Using trans As Transaction = 数据库.TransactionManager.StartTransaction()
+                                       Dim Eobj As Entity = trans.GetObject(utr.ObjectId, OpenMode.ForRead)
+                                       Dim NV As ResultBuffer = Eobj.GetXDataForApplication("fenvilix")
+                                       If NV Is Nothing Then
+                                           Return True
+                                       End If
+                                       If TypeOf Eobj Is Line Then
+                                           If NV(1).Value <> 11 Then
+                                               Return True
+                                           End If
+                                           Dim Lx As Line = Eobj
+                                           Dim sl As String = CType(NV(2).Value, String)
+                                           Dim ABL As Double = GetZJ(sl)
 
-                                          ' The left hook length counts against the first stock
-                                          ' length.
-                                          Dim L1 As Double = HookLen(CType(NV(5).Value, Point3d), ABL)
-                                          Dim L3 As Integer = 0
-                                          If RecalcJointType < 1 Or RecalcJointType > 3 Then
-                                              Dim G As Double = ABL
-                                              L3 = Val(NumEval.Eval(RecalcJointFormula, {"d", G, "D", G}))
-                                              If L3 = 0 Then
-                                                  Return True
-                                              End If
-                                          End If
+                                           ' The left hook length counts against the first stock
+                                           ' length.
+                                           Dim L1 As Double = HookLen(CType(NV(5).Value, Point3d), ABL)
+                                           Dim L3 As Integer = 0
+                                           If RecalcJointType < 1 Or RecalcJointType > 3 Then
+                                               Dim G As Double = ABL
+                                               L3 = Val(NumEval.Eval(RecalcJointFormula, {"d", G, "D", G}))
+                                               If L3 = 0 Then
+                                                   Return True
+                                               End If
+                                           End If
 
-                                          ' The first piece must leave at least 50 after the hook
-                                          ' and one joint length.
-                                          If Spacings(0) - L1 - L3 < 50 Then
-                                              Return True
-                                          End If
-                                          Dim rb As New ResultBuffer
-                                          For i As Integer = 0 To 8
-                                              rb.Add(NV(i))
-                                          Next
+                                           ' The first piece must leave at least 50 after the hook
+                                           ' and one joint length.
+                                           If StockLengths(0) - L1 - L3 < 50 Then
+                                               Return True
+                                           End If
+                                           Dim rb As New ResultBuffer
+                                           For i As Integer = 0 To 8
+                                               rb.Add(NV(i))
+                                           Next
 
-                                          Dim LN As Double = GetDbLineLength(Lx)
-                                          Dim L4 As Double = 0
-                                          Dim I4 As Integer = 0
-                                          Dim S1 As Double
-                                          ' The first offset is stock − hook − half lap; later
-                                          ' offsets are stock − lap, centre to centre. E.g. a
-                                          ' 20000 bar, stock 9000, hook 250, lap 875: 8312.5, then
-                                          ' 8125 (centre at 16437.5). The next centre would be
-                                          ' 24562.5, off the bar, so the loop stops.
-                                          Do While L4 < LN
-                                              S1 = SpacingProvider(I4)
-                                              If I4 = 0 Then
-                                                  S1 = S1 - L1 - L3 / 2
-                                              Else
-                                                  S1 -= L3
-                                              End If
-                                              ' Stops when an offset would be shorter than one
-                                              ' lap, or when the offset plus a lap reaches the bar
-                                              ' length.
-                                              If S1 < L3 OrElse S1 + L3 >= LN Then
-                                                  Exit Do
-                                              End If
-                                              L4 += S1
-                                              ' A joint is written only when its whole lap lies on
-                                              ' the bar.
-                                              If L4 + L3 / 2 < LN Then
-                                                  rb.Add(New TypedValue(1010, New Point3d(S1, RecalcJointType, L3)))
-                                              End If
-                                              I4 += 1
-                                          Loop
-                                          Lx.UpgradeOpen()
-                                          Lx.XData = rb
-                                          trans.Commit()
-                                      End If
-                                  End Using
-                                  Return True
-                              End Function
+                                           Dim LN As Double = GetDbLineLength(Lx)
+                                           Dim L4 As Double = 0
+                                           Dim I4 As Integer = 0
+                                           Dim S1 As Double
+                                           ' The first offset is stock − hook − half lap; later
+                                           ' offsets are stock − lap, centre to centre. E.g. a
+                                           ' 20000 bar, stock 9000, hook 250, lap 875: 8312.5, then
+                                           ' 8125 (centre at 16437.5). The next centre would be
+                                           ' 24562.5, off the bar, so the loop stops.
+                                           Do While L4 < LN
+                                               S1 = StockLengthAt(I4)
+                                               If I4 = 0 Then
+                                                   S1 = S1 - L1 - L3 / 2
+                                               Else
+                                                   S1 -= L3
+                                               End If
+                                               ' Stops when an offset would be shorter than one
+                                               ' lap, or when the offset plus a lap reaches the bar
+                                               ' length.
+                                               If S1 < L3 OrElse S1 + L3 >= LN Then
+                                                   Exit Do
+                                               End If
+                                               L4 += S1
+                                               ' A joint is written only when its whole lap lies on
+                                               ' the bar.
+                                               If L4 + L3 / 2 < LN Then
+                                                   rb.Add(New TypedValue(1010, New Point3d(S1, RecalcJointType, L3)))
+                                               End If
+                                               I4 += 1
+                                           Loop
+                                           Lx.UpgradeOpen()
+                                           Lx.XData = rb
+                                           trans.Commit()
+                                       End If
+                                   End Using
+                                   Return True
+                               End Function
         Dim Puts As New PromptStringOptions(vbLf & "输入连接长度: ")
         Puts.DefaultValue = ConnectLengthText
         Dim Res As PromptResult = 文档.Editor.GetString(Puts)
@@ -1696,12 +1696,12 @@ Partial Public Class CalSteelLine
             ' digits ends the command and is not remembered.
             Do While Regex.IsMatch(S, "\d+")
                 Dim Match As Match = Regex.Match(S, "\d+")
-                Spacings.Add(CLng(Val(Match.Value)))
+                StockLengths.Add(CLng(Val(Match.Value)))
                 S = New Regex("\d+").Replace(S, "", 1)
             Loop
-            If Spacings.Count = 0 Then Exit Sub
+            If StockLengths.Count = 0 Then Exit Sub
             ConnectLengthText = Str
-            Do While CutRebarSpacing()
+            Do While RecutRebarJoints()
             Loop
         End If
     End Sub
