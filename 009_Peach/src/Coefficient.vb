@@ -20,7 +20,7 @@ Public Structure Gujing
     ''' <summary>
     ''' 间距1
     ''' </summary>
-    Dim Code As Integer
+    Dim Spacing As Integer
 
 
     ''' <summary>
@@ -43,7 +43,7 @@ Public Structure Gujing
     ''' <summary>
     ''' 间距2
     ''' </summary>
-    Dim Code2 As Integer
+    Dim Spacing2 As Integer
 
 
     ''' <summary>
@@ -59,16 +59,16 @@ Public Structure Gujing
         Get
             ' Size 0 means nothing was parsed, so the text is empty.
             If Size = 0 Then Return ""
-            Dim gjxx As String = Grade & Size & "@" & Code
+            Dim gjxx As String = Grade & Size & "@" & Spacing
             ' Example: C8@100 with second spacing 200 and legs 4 and 4 gives "C8@100/200(4)". With
             ' legs 4 and 2 it gives "C8@100(4)/200(2)". The bar count is prefixed only when above
             ' zero.
             If Size2 > 0 And (Size <> Size2) Then
-                gjxx &= "(" & Count & ")/" & Grade2 & Size2 & "@" & Code2 & "(" & Count2 & ")"
+                gjxx &= "(" & Count & ")/" & Grade2 & Size2 & "@" & Spacing2 & "(" & Count2 & ")"
             ElseIf Count <> Count2 And Count2 > 0 Then
-                gjxx &= "(" & Count & ")/" & Code2 & "(" & Count2 & ")"
+                gjxx &= "(" & Count & ")/" & Spacing2 & "(" & Count2 & ")"
             Else
-                gjxx &= If(Code2 = 0, "", "/" & Code2) & "(" & Count & ")"
+                gjxx &= If(Spacing2 = 0, "", "/" & Spacing2) & "(" & Count & ")"
             End If
             Return If(Quantity > 0, Quantity, "") & gjxx
         End Get
@@ -81,13 +81,13 @@ Public Structure Gujing
     Public ReadOnly Property Text2() As String
         Get
             If Size = 0 Then Return ""
-            Dim gjxx As String = "@" & Code
+            Dim gjxx As String = "@" & Spacing
             If Size2 > 0 And (Size <> Size2) Then
-                gjxx &= "(" & Count & ")/@" & Code2 & "(" & Count2 & ")"
+                gjxx &= "(" & Count & ")/@" & Spacing2 & "(" & Count2 & ")"
             ElseIf Count <> Count2 And Count2 > 0 Then
-                gjxx &= "(" & Count & ")/" & Code2 & "(" & Count2 & ")"
+                gjxx &= "(" & Count & ")/" & Spacing2 & "(" & Count2 & ")"
             Else
-                gjxx &= If(Code2 = 0, "", "/" & Code2) & "(" & Count & ")"
+                gjxx &= If(Spacing2 = 0, "", "/" & Spacing2) & "(" & Count & ")"
             End If
             Return If(Quantity > 0, Quantity, "") & gjxx
         End Get
@@ -99,13 +99,13 @@ Public Structure Gujing
     Public ReadOnly Property Text3() As String
         Get
             If Size = 0 Then Return ""
-            Dim gjxx As String = Grade & Size & "@" & Code
+            Dim gjxx As String = Grade & Size & "@" & Spacing
             If Size2 > 0 And (Size <> Size2) Then
-                gjxx &= "/" & Grade2 & Size2 & "@" & Code2
+                gjxx &= "/" & Grade2 & Size2 & "@" & Spacing2
             ElseIf Count <> Count2 And Count2 > 0 Then
-                gjxx &= "/" & Code2
+                gjxx &= "/" & Spacing2
             Else
-                gjxx &= If(Code2 = 0, "", "/" & Code2)
+                gjxx &= If(Spacing2 = 0, "", "/" & Spacing2)
             End If
             Return If(Quantity > 0, Quantity, "") & gjxx
         End Get
@@ -129,7 +129,7 @@ Public Structure Gujing
             Quantity = Val(m0.Groups("P").Value)
             Grade = UCase(m0.Groups("A").Value)
             Size = Val(m0.Groups("B").Value)
-            Code = Val(m0.Groups("C").Value)
+            Spacing = Val(m0.Groups("C").Value)
             Count = Val(m0.Groups("D").Value)
             ' A missing leg count defaults to 2 legs.
             If Count = 0 Then
@@ -137,7 +137,7 @@ Public Structure Gujing
             End If
             Grade2 = UCase(m0.Groups("E").Value)
             Size2 = Val(m0.Groups("F").Value)
-            Code2 = Val(m0.Groups("G").Value)
+            Spacing2 = Val(m0.Groups("G").Value)
             Count2 = Val(m0.Groups("H").Value)
             If Count2 = 0 Then
                 Count2 = 2
@@ -152,12 +152,12 @@ Public Structure Gujing
             Dim s = m.Value
             Grade = UCase(m.Groups("A").Value)
             Size = Val(m.Groups("B").Value)
-            Code = Val(m.Groups("C").Value)
+            Spacing = Val(m.Groups("C").Value)
             Count = Val(m.Groups("D").Value)
             If Count = 0 Then
                 Count = 2
             End If
-            Code2 = Val(m.Groups("E").Value)
+            Spacing2 = Val(m.Groups("E").Value)
             Count2 = Val(m.Groups("F").Value)
             If Count2 = 0 Then
                 Count2 = 2
@@ -170,8 +170,8 @@ Public Structure Gujing
             Dim s = m.Value
             Grade = UCase(m.Groups("A").Value)
             Size = Val(m.Groups("B").Value)
-            Code = Val(m.Groups("C").Value)
-            Code2 = Val(m.Groups("D").Value)
+            Spacing = Val(m.Groups("C").Value)
+            Spacing2 = Val(m.Groups("D").Value)
             Count = Val(m.Groups("E").Value)
             If Count = 0 Then
                 Count = 2

@@ -236,18 +236,18 @@ Partial Public Class 梁分析
                 End If
             End If
             i = GetData_D()
-            If Stirrup.Code2 = 0 OrElse 3 * Section.MaxHeight + 350 > Length Then
-                i = (Length - 100) / Stirrup.Code + 1
+            If Stirrup.Spacing2 = 0 OrElse 3 * Section.MaxHeight + 350 > Length Then
+                i = (Length - 100) / Stirrup.Spacing + 1
             Else
                 Dim a As Long = 1.5 * Section.MaxHeight, b As Long = Length - a * 2
-                i += ((a - 50) / Stirrup.Code + 1) * 2
-                i += b / Stirrup.Code2
+                i += ((a - 50) / Stirrup.Spacing + 1) * 2
+                i += b / Stirrup.Spacing2
             End If
             L *= i
             Add(Stirrup.Grade & Stirrup.Size, L, True)
             If WaistBar.Count > 0 Then
                 Dim y As Integer = WaistBar.Count / 2, k, x, j As Long
-                k = (If(Stirrup.Code2 > 0, Stirrup.Code2, Stirrup.Code)) * 2
+                k = (If(Stirrup.Spacing2 > 0, Stirrup.Spacing2, Stirrup.Spacing)) * 2
                 x = Length / k + 1
                 x *= y
                 j = (Section.Width + 150) * x
