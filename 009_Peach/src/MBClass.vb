@@ -3,13 +3,13 @@ Imports Autodesk.AutoCAD.Geometry
 Imports Autodesk.AutoCAD.Runtime
 Imports Autodesk.AutoCAD.EditorInput
 ''' <summary>
-''' Node of a doubly linked vertex chain: fist is the previous node, last the next.
+''' Node of a doubly linked vertex chain, linked to its PreviousNode and NextNode.
 ''' </summary>
 Public Class Brept
     Public Point As Point2d
     Public Bulge As Double
-    Public fist As Brept
-    Public last As Brept
+    Public PreviousNode As Brept
+    Public NextNode As Brept
     ''' <summary>
     ''' Points match when X and Y each differ by less than 2; (0,0) matches (1.9,1.9) but not (2,0).
     ''' </summary>
@@ -25,12 +25,12 @@ Public Class Brept
     ''' Both link methods set both directions so the chain stays consistent from either end.
     ''' </summary>
     Public Sub LinkPrevious(ByVal bp As Brept)
-        fist = bp
-        bp.last = Me
+        PreviousNode = bp
+        bp.NextNode = Me
     End Sub
     Public Sub LinkNext(ByVal bp As Brept)
-        last = bp
-        bp.fist = Me
+        NextNode = bp
+        bp.PreviousNode = Me
     End Sub
 End Class
 Public Class MBClass
@@ -164,13 +164,13 @@ Public Class MBClass
                 If Not TryExtendChain() Then Exit Do
             Loop
             ' A chain of only two nodes, a single unjoined line, gives no polyline.
-            If StartNode.last.Equals(EndNode) Then Continue Do
+            If StartNode.NextNode.Equals(EndNode) Then Continue Do
             Dim plx As New Polyline
             Dim idx As Integer = 0
-            ' Walks from the start node along the last links, adding one vertex per node.
+            ' Walks from the start node along the NextNode links, adding one vertex per node.
             Do While Not StartNode Is Nothing
                 plx.AddVertexAt(idx, StartNode.Point, 0, 0, StartNode.Bulge)
-                StartNode = StartNode.last
+                StartNode = StartNode.NextNode
                 idx += 1
             Loop
             plx.Closed = True
