@@ -83,7 +83,7 @@ Public Shared Sub 选择要隐藏的图层()
     End Sub
 
     <CommandMethod("SelectLayersShowAll")> _
-    Public Shared Sub 选择要隐藏的图层2()
+    Public Shared Sub 只显示选择的图层()
         Dim lstLayers As New List(Of String)
         Dim psr As Autodesk.AutoCAD.EditorInput.PromptSelectionResult = _
             编辑.GetSelection()
@@ -164,7 +164,7 @@ Public Shared Sub 选择要锁定的图层()
     End Sub
 
     <CommandMethod("LayersExplodeAll")> _
-   Public Shared Sub Button19_Click()
+   Public Shared Sub 分解图层对象()
         If 分解图层 <> "" Then
 
             ' Both conditions must hold: only lightweight polylines on the chosen layer are
@@ -201,7 +201,7 @@ Public Shared Sub 选择要锁定的图层()
     End Sub
 
     <CommandMethod("LayersExplodeArea")> _
-    Public Shared Sub Area1()
+    Public Shared Sub 绘制面积边线()
 
         ' The layer is made current so that the boundary drawn next lands on it.
         Using tr As Transaction = 数据库.TransactionManager.StartTransaction()
@@ -215,7 +215,7 @@ Public Shared Sub 选择要锁定的图层()
     End Sub
 
     <CommandMethod("LayersExplodeAreaPoint")> _
-    Public Shared Sub Area2()
+    Public Shared Sub 标注面积()
         ' {0} and {1} are filled with the picked X and Y, with Z fixed at 0. Any literal brace
         ' added to this script must be doubled for String.Format.
         Dim text1 As String = "(command ""bpoly""  '({0} {1} 0)  """")"
