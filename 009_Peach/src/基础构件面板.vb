@@ -4,7 +4,7 @@ Imports Autodesk.AutoCAD.ApplicationServices
 Imports Autodesk.AutoCAD.EditorInput
 Imports Autodesk.AutoCAD.Geometry
 Public Class 基础构件面板
-    Private PP As Boolean = True
+    Private 弯钩有效 As Boolean = True
 
     Private Sub Button1_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Button1.Click
         弯钩 = 取钩(ComboBox1, TextBox1)
@@ -26,15 +26,15 @@ Public Class 基础构件面板
         X筋.Count1 = 1
         Y筋.Count1 = 1
         JointType = ComboBox3.SelectedIndex
-        If PP Then Command("JiChuGangJingToolCoomA")
+        If 弯钩有效 Then Command("JiChuGangJingToolCoomA")
     End Sub
     ''' <summary>
     ''' Turns the hook shape index and the length text into an offset vector. Index 0 means no hook
-    ''' and returns the zero vector. PP is reset to True here and set to False on bad input; callers
-    ''' check PP before running a command.
+    ''' and returns the zero vector. 弯钩有效 is reset to True here and set to False on bad input; callers
+    ''' check 弯钩有效 before running a command.
     ''' </summary>
     Private Function 取钩(ByVal ComboBox As ComboBox, ByVal TextBox As TextBox) As Point3d '钢筋钩的方向
-        PP = True
+        弯钩有效 = True
         If ComboBox.SelectedIndex < 1 Then Return New Point3d(0, 0, 0)
         Dim 长度1 As Integer = 0
         Dim 长度2 As Integer = 0
@@ -50,7 +50,7 @@ Public Class 基础构件面板
 
         If 长度1 = 0 Then
             MsgBox("输入的弯钩长度不正确", 0, "操作提示")
-            PP = False
+            弯钩有效 = False
             Return New Point3d(0, 0, 0)
         End If
 
@@ -72,7 +72,7 @@ Public Class 基础构件面板
 
                 If 长度2 = 0 Then
                     MsgBox("输入的弯钩长度不正确", 0, "操作提示")
-                    PP = False
+                    弯钩有效 = False
                     Return New Point3d(0, 0, 0)
                 End If
 
@@ -169,17 +169,17 @@ Public Class 基础构件面板
 
     Private Sub Button2_Click(ByVal sender As System.Object, ByVal e As EventArgs) Handles Button2.Click
         设置弯钩2()
-        If PP Then Command("JiChuGangJingToolCoomC")
+        If 弯钩有效 Then Command("JiChuGangJingToolCoomC")
     End Sub
 
     Private Sub Button5_Click(ByVal sender As System.Object, ByVal e As EventArgs) Handles Button5.Click
         设置弯钩2()
-        If PP Then Command("JiChuGangJingToolCoomD")
+        If 弯钩有效 Then Command("JiChuGangJingToolCoomD")
     End Sub
 
     Private Sub Button6_Click(ByVal sender As System.Object, ByVal e As EventArgs) Handles Button6.Click
         设置弯钩2()
-        If PP Then Command("JiChuGangJingToolCoomE")
+        If 弯钩有效 Then Command("JiChuGangJingToolCoomE")
     End Sub
     Private Sub 设置弯钩2()
         缩进 = Val(TextBox5.Text)
@@ -187,9 +187,9 @@ Public Class 基础构件面板
     End Sub
 
     Private Sub Button4_Click(ByVal sender As System.Object, ByVal e As EventArgs) Handles Button4.Click
-        ' PP still holds the result of the last hook read, so a failed hook entry also blocks this
+        ' 弯钩有效 still holds the result of the last hook read, so a failed hook entry also blocks this
         ' command.
-        If PP Then Command("JiChuGangJingToolCoomF")
+        If 弯钩有效 Then Command("JiChuGangJingToolCoomF")
     End Sub
 
     Private Sub Button18_Click(ByVal sender As System.Object, ByVal e As EventArgs) Handles Button18.Click
