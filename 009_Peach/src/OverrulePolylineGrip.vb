@@ -12,8 +12,8 @@ Public Class OverrulePolylineGrip
         If rb_E IsNot Nothing Then
             If rb_E(1).Value = 4 Then
                 ' The X of point 4 is the stored layout length, which becomes L in GetPointS.
-                Dim 缩进 As Integer = rb_E(2).Value, c As Point3d = rb_E(4).Value, 偏移 As Double = rb_E(7).Value
-                Dim H() As Point3d = GetPointS(LD, c.X, 缩进, 偏移)
+                Dim 缩进 As Integer = rb_E(2).Value, c As Point3d = rb_E(4).Value, 角度 As Double = rb_E(7).Value
+                Dim H() As Point3d = GetPointS(LD, c.X, 缩进, 角度)
                 If H IsNot Nothing Then
                     Dim AG0 As New ArcGrip With {.GripPoint = H(0)}
                     grips.Add(AG0)
@@ -57,8 +57,8 @@ Public Class OverrulePolylineGrip
         Dim rb_E As ResultBuffer = Line.GetXDataForApplication("fenvilix")
         If rb_E IsNot Nothing Then
             If rb_E(1).Value = 4 Then
-                Dim sp As Point3d = grips(0).GripPoint, index As Integer = rb_E(2).Value, c As Point3d = rb_E(4).Value, 偏移 As Double = rb_E(7).Value
-                Dim H() As Point3d = GetPointS(Line, c.X, index, 偏移)
+                Dim sp As Point3d = grips(0).GripPoint, 缩进 As Integer = rb_E(2).Value, c As Point3d = rb_E(4).Value, 角度 As Double = rb_E(7).Value
+                Dim H() As Point3d = GetPointS(Line, c.X, 缩进, 角度)
                 Dim Z As New X_LineD(H(0), H(1))
                 Dim q As Integer = 1
                 If TypeOf grips(0) Is ArcGrip Then
@@ -70,14 +70,14 @@ Public Class OverrulePolylineGrip
                     ' For this stored angle the end takes the full drag offset. For any other
                     ' angle it is projected onto the line through both grips, so the layout only
                     ' lengthens or shortens along its own direction.
-                    If 偏移 = 4.71238898038469 Then
+                    If 角度 = 4.71238898038469 Then
                         H(q) += offset
                     Else
                         NP = Z.RecentlyPt(NP)
                         H(q) = NP
                     End If
                     Dim X As New X_LineD(H(0), H(1))
-                    Dim R As New X_LineD(X.StartX, X.StartY, X.StartX + Math.Cos(偏移) * index * 2, X.StartY + Math.Sin(偏移) * index * 2)
+                    Dim R As New X_LineD(X.StartX, X.StartY, X.StartX + Math.Cos(角度) * 缩进 * 2, X.StartY + Math.Sin(角度) * 缩进 * 2)
                     R = R.Rotation
                     SetPoly(Line, X, R, rb_E)
                     Using LOCK As Transaction = 数据库.TransactionManager.StartTransaction
@@ -85,7 +85,7 @@ Public Class OverrulePolylineGrip
                         Dim MG As Point3d = New Point3d(X.Length, EP.Y, EP.Z)
                         ' The new length goes back into point 4, so the next GetGripPoints places
                         ' the grips at the stretched ends.
-                        Line.XData = EditXData(4, 1071, rb_E(2).Value, 1000, rb_E(3).Value, 1010, MG, 1011, rb_E(5).Value, 1012, rb_E(6).Value, 1040, 偏移)
+                        Line.XData = EditXData(4, 1071, rb_E(2).Value, 1000, rb_E(3).Value, 1010, MG, 1011, rb_E(5).Value, 1012, rb_E(6).Value, 1040, 角度)
                         LOCK.Commit()
                     End Using
                 End If
