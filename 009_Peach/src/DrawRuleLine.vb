@@ -14,7 +14,7 @@ Public Class DrawRuleLine
                 Dim pp As Vector3d
                 Dim H As Integer
                 Dim pm As Polyline
-                Dim Co As Double
+                Dim Ang As Double
                 Dim p3 As Point3d
                 Dim Output As Point3d
                 Dim spt As Point3d
@@ -24,7 +24,7 @@ Public Class DrawRuleLine
                 Dim qb As Integer
                 Dim sSr As Double()
                 Dim Ls As List(Of Integer)
-                Dim Sec As Double
+                Dim Co As Double
                 Dim Si As Double
                 Dim LZ As String
                 Dim JT As Integer
@@ -38,7 +38,7 @@ Public Class DrawRuleLine
                         spt = sLine.EndPoint
                         Dim pnt As Point3d = If(Value(4).Value Is Nothing, zPoint, Value(4).Value)
                         Output = pnt
-                        Co = sLine.Angle
+                        Ang = sLine.Angle
                         'Get Vec
                         pp = spt - p3
                         Dim Rx As Integer = 1
@@ -55,7 +55,7 @@ Public Class DrawRuleLine
                         pm.SetDatabaseDefaults()
                         Dim ptx As Integer = 0
                         If Not Output.Y = 0 Then
-                            pm.AddVertexAt(ptx, New Point2d(p3.X + Output.Y * Math.Sin(Co) * Rx, p3.Y - Output.Y * Math.Cos(Co) * Rx), 0, 35, 35)
+                            pm.AddVertexAt(ptx, New Point2d(p3.X + Output.Y * Math.Sin(Ang) * Rx, p3.Y - Output.Y * Math.Cos(Ang) * Rx), 0, 35, 35)
                             ptx += 1
                         End If
                         pm.AddVertexAt(ptx, New Point2d(p3.X, p3.Y), 0, 35, 35)
@@ -63,22 +63,22 @@ Public Class DrawRuleLine
                         pm.AddVertexAt(ptx, New Point2d(spt.X, spt.Y), 0, 35, 35)
                         If Not Output.Z = 0 Then
                             ptx += 1
-                            pm.AddVertexAt(ptx, New Point2d(spt.X + Output.Z * Math.Sin(Co) * Rx, spt.Y - Output.Z * Math.Cos(Co) * Rx), 0, 35, 35)
+                            pm.AddVertexAt(ptx, New Point2d(spt.X + Output.Z * Math.Sin(Ang) * Rx, spt.Y - Output.Z * Math.Cos(Ang) * Rx), 0, 35, 35)
                         End If
                         ' ptx ends as the index of the last vertex, which equals the number of
                         ' segments to draw. It therefore has to be incremented only for vertices
                         ' actually added.
                         wd.Geometry.Polyline(pm, 0, ptx)
                         pm.Dispose()
-                        Si = Math.Sin(Co)
-                        Sec = Math.Cos(Co)
+                        Si = Math.Sin(Ang)
+                        Co = Math.Cos(Ang)
                         Dim LX As New X_LineD(p3.X, p3.Y, spt.X, spt.Y)
                         Z = LX.Middle
                         Dim i9, j9 As Double
                         ' The start point moves half of Output.X to the left of the midpoint.
-                        ' DrawArc then walks along Co - π/2, so the row of circles crosses the
+                        ' DrawArc then walks along Ang - π/2, so the row of circles crosses the
                         ' bar, centred on it.
-                        i9 = Output.X * Sec * 0.5
+                        i9 = Output.X * Co * 0.5
                         j9 = Output.X * Si * 0.5
                         p3 = New Point3d(Z(0) - j9, Z(1) + i9, 0)
                         Dim JJ As New OddsBet(Value(3).Value, False)
@@ -86,11 +86,11 @@ Public Class DrawRuleLine
                         qb = Value(2).Value
                         ' Circles are drawn only when the line's color index is 1, but the
                         ' returned count always prefixes the label text.
-                        TJs = DrawArc(wd, 20, j2, p3, Output.X, Co - Math.PI / 2, qb, sLine.Delta, sLine.Normal, sLine.ColorIndex = 1, True)
+                        TJs = DrawArc(wd, 20, j2, p3, Output.X, Ang - Math.PI / 2, qb, sLine.Delta, sLine.Normal, sLine.ColorIndex = 1, True)
                         wd.SubEntityTraits.Color = 6
                         ReDim sSr(1)
-                        sSr(0) = Z(0) + Math.Cos(Co) * 250 * Rx
-                        sSr(1) = Z(1) + Math.Sin(Co) * 250 * Rx
+                        sSr(0) = Z(0) + Math.Cos(Ang) * 250 * Rx
+                        sSr(1) = Z(1) + Math.Sin(Ang) * 250 * Rx
                         ' The text height has a floor of 100, so H - 50 is at least 50. The mark
                         ' text sits H + 80 to the left, the spec text 40 to the left, and the
                         ' length H + 40 to the right.
@@ -99,15 +99,15 @@ Public Class DrawRuleLine
                         ' An empty mark value skips only the mark text; the spec text is always
                         ' drawn.
                         If LZ = "" Then GoTo Jump3
-                        wd.Geometry.Text(New Point3d(sSr(0) - Rx * Math.Sin(Co) * (H + 80), sSr(1) + Rx * Math.Cos(Co) * (H + 80), 0), sLine.Normal, pp, LZ, True, GetTextStyle(H + 50))
+                        wd.Geometry.Text(New Point3d(sSr(0) - Rx * Math.Sin(Ang) * (H + 80), sSr(1) + Rx * Math.Cos(Ang) * (H + 80), 0), sLine.Normal, pp, LZ, True, GetTextStyle(H + 50))
 Jump3:
-                        wd.Geometry.Text(New Point3d(sSr(0) - Rx * Math.Sin(Co) * 40, sSr(1) + Rx * Math.Cos(Co) * 40, 0), sLine.Normal, pp, TJs & JJ.Text, True, GetTextStyle(Math.Abs(H - 50)))
+                        wd.Geometry.Text(New Point3d(sSr(0) - Rx * Math.Sin(Ang) * 40, sSr(1) + Rx * Math.Cos(Ang) * 40, 0), sLine.Normal, pp, TJs & JJ.Text, True, GetTextStyle(Math.Abs(H - 50)))
                         Ls = Expression.GetJtouS(Value(3).Value)
                         If Not Ls Is Nothing Then
                             JT = Val(Expression.GetValue(Value(3).Value, "JC", False))
-                            DrawJtou(wd, sLine, Sec, Si, JT, Ls, pp, sLine.Normal, Rx, H)
+                            DrawJtou(wd, sLine, Co, Si, JT, Ls, pp, sLine.Normal, Rx, H)
                         Else
-                            wd.Geometry.Text(New Point3d(sSr(0) + Rx * Math.Sin(Co) * (H + 40), sSr(1) - Rx * Math.Cos(Co) * (H + 40), 0), sLine.Normal, pp, CInt(GetDbLineLength(sLine)), True, GetTextStyle(H))
+                            wd.Geometry.Text(New Point3d(sSr(0) + Rx * Math.Sin(Ang) * (H + 40), sSr(1) - Rx * Math.Cos(Ang) * (H + 40), 0), sLine.Normal, pp, CInt(GetDbLineLength(sLine)), True, GetTextStyle(H))
                         End If
                         WorldDraw = True : Exit Function
                     Case 5
@@ -115,7 +115,7 @@ Jump3:
                         Output = sLine.EndPoint
                         Dim pnt As Point3d = If(Value(4).Value Is Nothing, zPoint, Value(4).Value)
                         spt = pnt
-                        Co = sLine.Angle
+                        Ang = sLine.Angle
                         'Get Vec
                         pp = Output - p3
                         Dim Rx As Integer = 1
@@ -129,9 +129,9 @@ Jump3:
                         ' When no hook length is stored, case 5 still draws a default hook 175
                         ' along and 100 across the bar, so this polyline always has four vertices.
                         If Not spt.Y = 0 Then
-                            pm.AddVertexAt(ptx, New Point2d(p3.X + spt.Y * Math.Sin(Co) * Rx, p3.Y - spt.Y * Math.Cos(Co) * Rx), 0, 35, 35)
+                            pm.AddVertexAt(ptx, New Point2d(p3.X + spt.Y * Math.Sin(Ang) * Rx, p3.Y - spt.Y * Math.Cos(Ang) * Rx), 0, 35, 35)
                         Else
-                            pm.AddVertexAt(ptx, New Point2d(p3.X + Math.Cos(Co) * 175 - Math.Sin(Co) * 100 * Rx, p3.Y + Math.Sin(Co) * 175 + Math.Cos(Co) * 100 * Rx), 0, 35, 35)
+                            pm.AddVertexAt(ptx, New Point2d(p3.X + Math.Cos(Ang) * 175 - Math.Sin(Ang) * 100 * Rx, p3.Y + Math.Sin(Ang) * 175 + Math.Cos(Ang) * 100 * Rx), 0, 35, 35)
                         End If
                         ptx += 1
                         pm.AddVertexAt(ptx, New Point2d(p3.X, p3.Y), 0, 35, 35)
@@ -139,14 +139,14 @@ Jump3:
                         pm.AddVertexAt(ptx, New Point2d(Output.X, Output.Y), 0, 35, 35)
                         ptx += 1
                         If Not spt.Z = 0 Then
-                            pm.AddVertexAt(ptx, New Point2d(Output.X + spt.Z * Math.Sin(Co) * Rx, Output.Y - spt.Z * Math.Cos(Co) * Rx), 0, 35, 35)
+                            pm.AddVertexAt(ptx, New Point2d(Output.X + spt.Z * Math.Sin(Ang) * Rx, Output.Y - spt.Z * Math.Cos(Ang) * Rx), 0, 35, 35)
                         Else
-                            pm.AddVertexAt(ptx, New Point2d(Output.X - Math.Cos(Co) * 175 - Math.Sin(Co) * 100 * Rx, Output.Y - Math.Sin(Co) * 175 + Math.Cos(Co) * 100 * Rx), 0, 35, 35)
+                            pm.AddVertexAt(ptx, New Point2d(Output.X - Math.Cos(Ang) * 175 - Math.Sin(Ang) * 100 * Rx, Output.Y - Math.Sin(Ang) * 175 + Math.Cos(Ang) * 100 * Rx), 0, 35, 35)
                         End If
                         wd.Geometry.Polyline(pm, 0, ptx)
                         pm.Dispose()
-                        Si = Math.Sin(Co)
-                        Sec = Math.Cos(Co)
+                        Si = Math.Sin(Ang)
+                        Co = Math.Cos(Ang)
                         Dim LX As New X_LineD(sLine)
                         LX.Extension(spt.X, 0)
                         dy = LX.SPoint
@@ -154,17 +154,17 @@ Jump3:
                         H = Math.Max(Val(Expression.GetValue(Value(3).Value, "H", False)), 100)
                         LZ = Expression.GetValue(Value(3).Value, "号", False)
                         If LZ = "" Then GoTo Jump5
-                        wd.Geometry.Text(New Point3d(dy(0) - Rx * Math.Sin(Co) * (H + 80), dy(1) + Rx * Math.Cos(Co) * (H + 80), 0), sLine.Normal, pp, LZ, True, GetTextStyle(H + 50))
+                        wd.Geometry.Text(New Point3d(dy(0) - Rx * Math.Sin(Ang) * (H + 80), dy(1) + Rx * Math.Cos(Ang) * (H + 80), 0), sLine.Normal, pp, LZ, True, GetTextStyle(H + 50))
 Jump5:
                         Dim JJ As New OddsBet(Value(3).Value, False)
-                        wd.Geometry.Text(New Point3d(dy(0) - Rx * Math.Sin(Co) * 40, dy(1) + Rx * Math.Cos(Co) * 40, 0), sLine.Normal, pp, JJ.Text2, True, GetTextStyle(Math.Abs(H - 50)))
+                        wd.Geometry.Text(New Point3d(dy(0) - Rx * Math.Sin(Ang) * 40, dy(1) + Rx * Math.Cos(Ang) * 40, 0), sLine.Normal, pp, JJ.Text2, True, GetTextStyle(Math.Abs(H - 50)))
 
                         Ls = Expression.GetJtouS(Value(3).Value)
                         If Not Ls Is Nothing Then
                             JT = Val(Expression.GetValue(Value(3).Value, "JC", False))
-                            DrawJtou(wd, sLine, Sec, Si, JT, Ls, pp, sLine.Normal, Rx, H)
+                            DrawJtou(wd, sLine, Co, Si, JT, Ls, pp, sLine.Normal, Rx, H)
                         Else
-                            wd.Geometry.Text(New Point3d(dy(0) + Rx * Math.Sin(Co) * (H + 40), dy(1) - Rx * Math.Cos(Co) * (H + 40), 0), sLine.Normal, pp, CInt(GetDbLineLength(sLine)), True, GetTextStyle(H))
+                            wd.Geometry.Text(New Point3d(dy(0) + Rx * Math.Sin(Ang) * (H + 40), dy(1) - Rx * Math.Cos(Ang) * (H + 40), 0), sLine.Normal, pp, CInt(GetDbLineLength(sLine)), True, GetTextStyle(H))
                         End If
                         WorldDraw = True : Exit Function
                     Case 6
@@ -263,9 +263,9 @@ Jump5:
         Dim sp1 As Point3d = line.StartPoint
         Dim ep1 As Point3d = line.EndPoint
         Dim Lx As New X_LineD(line)
-        Dim Co As Double = line.Angle
-        Dim Si As Double = Math.Sin(Co)
-        Dim Sec As Double = Math.Cos(Co)
+        Dim Ang As Double = line.Angle
+        Dim Si As Double = Math.Sin(Ang)
+        Dim Co As Double = Math.Cos(Ang)
         Dim Rx As Integer = 1
         Dim pp As Vector3d = Lx.GetVec(Rx)
         Dim pm As New Polyline()
@@ -280,10 +280,10 @@ Jump5:
         ' across it, and z adds a further leg parallel to the line. Vertices are added in order
         ' from the outermost point so the polyline runs continuously into the bar.
         If Not y = 0 Then
-            Dim dy() As Double = {sp1.X - x * Sec, sp1.Y - x * Si}
-            p2 = New Point2d(dy(0) - y * Si, dy(1) + y * Sec)
+            Dim dy() As Double = {sp1.X - x * Co, sp1.Y - x * Si}
+            p2 = New Point2d(dy(0) - y * Si, dy(1) + y * Co)
             If Not z = 0 Then
-                Dim p3 As New Point2d(p2.X - z * Sec, p2.Y - z * Si)
+                Dim p3 As New Point2d(p2.X - z * Co, p2.Y - z * Si)
 
                 pm.AddVertexAt(ptx, p3, 0, 35, 35)
                 ptx += 1
@@ -314,8 +314,8 @@ Jump5:
         ' are appended after the end vertex.
         If Not y = 0 Then
             ptx += 1
-            Dim dy() As Double = {ep1.X + x * Sec, ep1.Y + x * Si}
-            p2 = New Point2d(dy(0) - y * Si, dy(1) + y * Sec)
+            Dim dy() As Double = {ep1.X + x * Co, ep1.Y + x * Si}
+            p2 = New Point2d(dy(0) - y * Si, dy(1) + y * Co)
             pm.AddVertexAt(ptx, p2, 0, 35, 35)
             Dim Line1 As New X_LineD(ep1, p2)
             Dim Z1 As Long = Line1.Length
@@ -324,7 +324,7 @@ Jump5:
             DrawMText(Line1, Z1, 100, 50, pX1, Rx1, wd)
             If Not z = 0 Then
                 ptx += 1
-                Dim p3 As New Point2d(p2.X + z * Sec, p2.Y + z * Si)
+                Dim p3 As New Point2d(p2.X + z * Co, p2.Y + z * Si)
                 pm.AddVertexAt(ptx, p3, 0, 35, 35)
                 Dim Line0 As New X_LineD(p2, p3)
                 Dim Z0 As Long = Line0.Length
@@ -344,17 +344,17 @@ Jump5:
         Dim H As Integer = Math.Max(Val(JJ), 100)
         Dim LZ = Expression.GetValue(Value(3).Value, "号", False)
         If LZ = "" Then GoTo Jump
-        wd.Geometry.Text(New Point3d(SPt(0) - Rx * Math.Sin(Co) * (H + 80), SPt(1) + Rx * Math.Cos(Co) * (H + 80), 0), line.Normal, pp, LZ, True, GetTextStyle(H + 50))
+        wd.Geometry.Text(New Point3d(SPt(0) - Rx * Math.Sin(Ang) * (H + 80), SPt(1) + Rx * Math.Cos(Ang) * (H + 80), 0), line.Normal, pp, LZ, True, GetTextStyle(H + 50))
 Jump:
         Dim bg As New OddsBet(Value(3).Value, False)
-        wd.Geometry.Text(New Point3d(SPt(0) - Rx * Math.Sin(Co) * 40, SPt(1) + Rx * Math.Cos(Co) * 40, 0), line.Normal, pp, bg.Text2, True, GetTextStyle(Math.Abs(H - 50)))
+        wd.Geometry.Text(New Point3d(SPt(0) - Rx * Math.Sin(Ang) * 40, SPt(1) + Rx * Math.Cos(Ang) * 40, 0), line.Normal, pp, bg.Text2, True, GetTextStyle(Math.Abs(H - 50)))
 
         Dim Ls As List(Of Integer) = Expression.GetJtouS(Value(3).Value)
         If Not Ls Is Nothing Then
             Dim JT As Integer = Val(Expression.GetValue(Value(3).Value, "JC", False))
-            DrawJtou2(wd, line, Sec, Si, JT, Ls, pp, Value, Rx, H)
+            DrawJtou2(wd, line, Co, Si, JT, Ls, pp, Value, Rx, H)
         Else
-            wd.Geometry.Text(New Point3d(SPt(0) + Rx * Math.Sin(Co) * (H + 40), SPt(1) - Rx * Math.Cos(Co) * (H + 40), 0), line.Normal, pp, GetDbLineLength(line), True, GetTextStyle(H))
+            wd.Geometry.Text(New Point3d(SPt(0) + Rx * Math.Sin(Ang) * (H + 40), SPt(1) - Rx * Math.Cos(Ang) * (H + 40), 0), line.Normal, pp, GetDbLineLength(line), True, GetTextStyle(H))
         End If
         Return True
     End Function
