@@ -229,8 +229,7 @@ Public Class OverrulelineGrip
             Dim ST As Point3d = line.StartPoint
             Dim bc As Integer = 0
             For i As Integer = 0 To JtouPtS.Count - 1
-                Dim Line_1 As New X_LineD(ST, JtouPtS(i))
-                Dim LenL As X_LineD = Line_1
+                Dim LenL As New X_LineD(ST, JtouPtS(i))
                 ' dw_L is Long, so the measured length is rounded to a whole unit on assignment.
                 ' The first segment adds JC/2 and later ones add a full JC, which undoes the
                 ' half-splice offsets that GetJtouS placed. bc carries the previous rounding error
@@ -260,7 +259,6 @@ Public Class OverrulelineGrip
                 ST = JtouPtS(i)
             Next
             Using transaction As Transaction = Module1.数据库.TransactionManager.StartTransaction
-                Dim NewXdata As New ResultBuffer
                 Dim YY_DM As String = Value(3).Value
                 Expression.SetValue(YY_DM, "J", JJZ)
                 ' This keeps the 1071/1010 layout of types 3 and 5, so it suits only those types.
@@ -320,8 +318,7 @@ Public Class OverrulelineGrip
             End If
 
             For i As Integer = 0 To JtouPtS.Count - 1
-                Dim Line_1 As New X_LineD(ST, JtouPtS(i))
-                Dim LenL As X_LineD = Line_1
+                Dim LenL As New X_LineD(ST, JtouPtS(i))
                 ' For the first segment, DXX adds the start hook, so rounding applies to the full
                 ' bar. The hook is subtracted again at the second "If i = 0" line, so the stored
                 ' value excludes it while bc still carries the remainder.
@@ -348,7 +345,6 @@ Public Class OverrulelineGrip
                 ST = JtouPtS(i)
             Next
             Using transaction As Transaction = Module1.数据库.TransactionManager.StartTransaction
-                Dim NewXdata As New ResultBuffer
                 Dim YY_DM As String = Value(3).Value
                 Expression.SetValue(YY_DM, "J", JJZ)
                 ' Rewrites the type 6 layout: 1041 length, the string, then the start and end hook
@@ -408,7 +404,6 @@ Public Class OverrulelineGrip
             ElseIf xdata(1).Value = 5 Then
                 Dim PTX As Point3d = grips(0).GripPoint
                 Dim DM As Point3d = xdata(4).Value
-                Dim n As Integer = 1
                 If TypeOf (grips(0)) Is ArcGrip Then
                     PTX += offset
                     Dim Line2 As New X_LineD(Line)
@@ -427,7 +422,6 @@ Public Class OverrulelineGrip
                 End If
             ElseIf xdata(1).Value = 6 Then
                 Dim PTX As Point3d = grips(0).GripPoint
-                Dim n As Integer = 1
                 If TypeOf (grips(0)) Is ArcGrip Then
                     PTX += offset
 
@@ -438,8 +432,7 @@ Public Class OverrulelineGrip
                     Using transaction As Transaction = Module1.数据库.TransactionManager.StartTransaction
                         ' Type 6 stores the length as 1041 in slot 2, while types 3 and 5 keep
                         ' 1071. Slots 4 and 5 hold the start and end hook triples.
-                        Dim NewXdata As ResultBuffer = GetXData(6, 1041, L, 1000, xdata(3).Value, 1012, xdata(4).Value, 1013, xdata(5).Value)
-                        Line.XData = NewXdata
+                        Line.XData = GetXData(6, 1041, L, 1000, xdata(3).Value, 1012, xdata(4).Value, 1013, xdata(5).Value)
                         transaction.Commit()
                     End Using
                 ElseIf TypeOf (grips(0)) Is OffsetGrip Then
@@ -545,8 +538,7 @@ Public Class OverrulelineGrip
                             DXYZ2 = New Point3d(DXYZ2.X, DXYZ2.Y, DW_L)
                     End Select
                     Using transaction As Transaction = Module1.数据库.TransactionManager.StartTransaction
-                        Dim NewXdata As ResultBuffer = GetXData(6, 1041, xdata(2).Value, 1000, xdata(3).Value, 1012, DXYZ, 1013, DXYZ2)
-                        Line.XData = NewXdata
+                        Line.XData = GetXData(6, 1041, xdata(2).Value, 1000, xdata(3).Value, 1012, DXYZ, 1013, DXYZ2)
                         transaction.Commit()
                     End Using
                 ElseIf TypeOf (grips(0)) Is TickGrip Then
