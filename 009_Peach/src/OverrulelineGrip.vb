@@ -26,12 +26,12 @@ Public Class OverrulelineGrip
             ' grips.
             If xdata(1).Value = 3 Then
                 Dim DM As Point3d = xdata(4).Value
-                Dim Lines As Point3d() = GetPointS(Line, DM.X)
+                Dim Ends As Point3d() = GetPointS(Line, DM.X)
                 Dim GripT As New ArcGrip
-                GripT.GripPoint = Lines(0)
+                GripT.GripPoint = Ends(0)
                 grips.Add(GripT)
                 Dim GripT2 As New ArcGrip
-                GripT2.GripPoint = Lines(1)
+                GripT2.GripPoint = Ends(1)
                 grips.Add(GripT2)
 
                 Dim Jtous As List(Of Point3d) = GetJtouS(Line, xdata)
@@ -366,20 +366,20 @@ Public Class OverrulelineGrip
                 Dim PTX As Point3d = grips(0).GripPoint
 
                 Dim DM As Point3d = xdata(4).Value
-                Dim Lines As Point3d() = GetPointS(Line, DM.X)
-                Dim X_Line As New X_LineD(Lines(0), Lines(1))
+                Dim Ends As Point3d() = GetPointS(Line, DM.X)
+                Dim X_Line As New X_LineD(Ends(0), Ends(1))
                 Dim n As Integer = 1
                 If TypeOf (grips(0)) Is ArcGrip Then
                     ' n picks the end that was dragged. It defaults to the second point unless the
                     ' grip matches the first within 2 units.
-                    If Lines(0).IsEqualTo(PTX, New Tolerance(2, 2)) Then n = 0
-                    Lines(n) = Lines(n) + offset
+                    If Ends(0).IsEqualTo(PTX, New Tolerance(2, 2)) Then n = 0
+                    Ends(n) = Ends(n) + offset
                     ' Both ends are projected back onto the perpendicular, so only the along-axis
                     ' part of the drag counts.
-                    Dim Line1 As Double() = X_Line.RecentlyPt(New Double() {Lines(0).X, Lines(0).Y})
-                    Dim Line2 As Double() = X_Line.RecentlyPt(New Double() {Lines(1).X, Lines(1).Y})
+                    Dim End1 As Double() = X_Line.RecentlyPt(New Double() {Ends(0).X, Ends(0).Y})
+                    Dim End2 As Double() = X_Line.RecentlyPt(New Double() {Ends(1).X, Ends(1).Y})
                     Dim Mid1 As Double() = New X_LineD(Line.StartPoint, Line.EndPoint).Middle
-                    Dim Xline3 As New X_LineD(Line1, Line2)
+                    Dim Xline3 As New X_LineD(End1, End2)
                     Dim Mid2 As Double() = Xline3.Middle
                     Dim Delta As New Vector3d(Mid2(0) - Mid1(0), Mid2(1) - Mid1(1), 0)
                     ' The line is shifted so its midpoint follows the new midpoint, even when the
