@@ -97,8 +97,7 @@ Public Class MBClass
     Shared Function CreatePolyline(ByVal pl As Polyline, ByVal R As Region) As List(Of Polyline)
         Dim Lines As New DBObjectCollection
         R.Explode(Lines)
-        Dim ck As Integer = Lines.Count
-        If ck = 0 Then
+        If Lines.Count = 0 Then
             Return Nothing
         End If
         Dim StartNode As Brept = Nothing
@@ -220,7 +219,6 @@ Public Class MBClass
         Dim v3d As Vector3d = (ee.MaxPoint - ee.MinPoint) / 2
         Dim cpt As Point3d = ee.MinPoint + v3d
         v3d = cpt - pl.GetPoint3dAt(0)
-        cpt = New Point3d(v3d.X, v3d.Y, 0)
-        Return cpt
+        Return New Point3d(v3d.X, v3d.Y, 0)
     End Function
 End Class

@@ -51,13 +51,11 @@ line:
             ' Bitmaps are written once and kept if already present. Errors are ignored, and a
             ' button then has no image.
             If Not IO.File.Exists(pp & "\m1.bmp") Then
-                Dim BM = My.Resources.m1
-                BM.Save(pp & "\m1.bmp")
+                My.Resources.m1.Save(pp & "\m1.bmp")
             End If
 
             If Not IO.File.Exists(pp & "\m2.bmp") Then
-                Dim BM = My.Resources.m2
-                BM.Save(pp & "\m2.bmp")
+                My.Resources.m2.Save(pp & "\m2.bmp")
             End If
         Catch
         End Try

@@ -15,10 +15,8 @@ Public Class OverrulePolylineGrip
                 Dim 缩进 As Integer = rb_E(2).Value, c As Point3d = rb_E(4).Value, 角度 As Double = rb_E(7).Value
                 Dim H() As Point3d = GetPointS(LD, c.X, 缩进, 角度)
                 If H IsNot Nothing Then
-                    Dim AG0 As New ArcGrip With {.GripPoint = H(0)}
-                    grips.Add(AG0)
-                    Dim AG1 As New ArcGrip With {.GripPoint = H(1)}
-                    grips.Add(AG1)
+                    grips.Add(New ArcGrip With {.GripPoint = H(0)})
+                    grips.Add(New ArcGrip With {.GripPoint = H(1)})
                 End If
             ElseIf rb_E(1).Value = 30 Then
                 Dim sp As Point3d = LD.GetPoint3dAt(0)
@@ -26,8 +24,7 @@ Public Class OverrulePolylineGrip
                 ' The label grip sits at vertex 0 plus the stored displacement, with Z forced to
                 ' 0.
                 sp = New Point3d(sp.X + 位移.X, sp.Y + 位移.Y, 0)
-                Dim W As New LineDGrip(sp, 0)
-                grips.Add(W)
+                grips.Add(New LineDGrip(sp, 0))
             End If
         End If
         MyBase.GetGripPoints(entity, grips, curViewUnitSize, gripSize, curViewDir, bitFlags)

@@ -40,9 +40,7 @@ Public Class 图层操作
 
             图层管理面板.Size = New System.Drawing.Size(180, 300)
 
-            Dim ShowBaseControl As New 图层管理()
-
-            图层管理面板.Add("人防面板", ShowBaseControl)
+            图层管理面板.Add("人防面板", New 图层管理())
         Else
             图层管理面板.Visible = True
         End If
@@ -94,10 +92,9 @@ Public Shared Sub 选择要隐藏的图层()
                     If Not IsDBNull(so) Then
                         Dim ent As Entity = tr.GetObject(so.ObjectId, OpenMode.ForRead)
                         If Not IsDBNull(ent) Then
-                            Dim strLyrName As String = ent.Layer
                             ' Duplicates do no harm here because the list is only checked with
                             ' Contains.
-                            lstLayers.Add(strLyrName)
+                            lstLayers.Add(ent.Layer)
                         End If
                     End If
                 Next
@@ -139,8 +136,7 @@ Public Shared Sub 选择要锁定的图层()
                     If Not IsDBNull(so) Then
                         Dim ent As Entity = tr.GetObject(so.ObjectId, OpenMode.ForRead)
                         If Not IsDBNull(ent) Then
-                            Dim strLyrName As String = ent.Layer
-                            lstLayers.Add(strLyrName)
+                            lstLayers.Add(ent.Layer)
                         End If
                     End If
                 Next
@@ -210,7 +206,7 @@ Public Shared Sub 选择要锁定的图层()
             tr.Commit()
         End Using
         ' Must be set before the pline command starts so the new polyline takes this width.
-        SetSystemVariable("PLINEWID", CObj(50))
+        SetSystemVariable("PLINEWID", 50)
         Command("pline")
     End Sub
 
@@ -238,8 +234,7 @@ Public Shared Sub 选择要锁定的图层()
         Dim ptr = COM_GetPoint("指定区域内一点:")
         ' Stops when no point is returned.
         If ptr Is Nothing Then Exit Sub
-        Dim text2 As String = String.Format(text1, ptr(0), ptr(1))
-        Command(text2)
+        Command(String.Format(text1, ptr(0), ptr(1)))
     End Sub
 
 
