@@ -16,10 +16,10 @@ Imports Autodesk.AutoCAD.Runtime
     ''' caller's string.
     ''' </summary>
     Public Sub New(ByRef txt As String, Optional ByVal isD As Boolean = False)
-        Dim gap As String
-        gap = "(?<A>[ABCDabcd])(?<B>\d{1,2}(\.\d)?)[@-](?<C>\d{2,3})([/](?<D>\d{2,3}))?([（(](?<E>\d)[)）])?"
+        Dim pattern As String
+        pattern = "(?<A>[ABCDabcd])(?<B>\d{1,2}(\.\d)?)[@-](?<C>\d{2,3})([/](?<D>\d{2,3}))?([（(](?<E>\d)[)）])?"
 
-        Dim r As New System.Text.RegularExpressions.Regex(gap)
+        Dim r As New System.Text.RegularExpressions.Regex(pattern)
         If r.IsMatch(txt) Then
             Dim m As System.Text.RegularExpressions.Match = r.Match(txt)
             Grade = m.Groups("A").Value.ToUpper
@@ -30,7 +30,7 @@ Imports Autodesk.AutoCAD.Runtime
             LegCount = Val(m.Groups("E").Value)
             If LegCount = 0 Then LegCount = 2
             If isD Then
-                txt = New Text.RegularExpressions.Regex(gap).Replace(txt, "", 1)
+                txt = New Text.RegularExpressions.Regex(pattern).Replace(txt, "", 1)
 
             End If
         End If
@@ -54,10 +54,10 @@ End Structure
     Dim Height As Integer
 
     Public Sub New(ByRef txt As String, Optional ByVal isD As Boolean = False)
-        Dim gap As String
-        gap = "(?<A>\d{2,4})([x X*](?<B>\d{2,4}))?"
+        Dim pattern As String
+        pattern = "(?<A>\d{2,4})([x X*](?<B>\d{2,4}))?"
 
-        Dim r As New System.Text.RegularExpressions.Regex(gap)
+        Dim r As New System.Text.RegularExpressions.Regex(pattern)
 
         If r.IsMatch(txt) Then
             Dim w, h As Integer
@@ -71,7 +71,7 @@ End Structure
             Me.Width = w
             Me.Height = h
             If isD Then
-                txt = New Text.RegularExpressions.Regex(gap).Replace(txt, "", 1)
+                txt = New Text.RegularExpressions.Regex(pattern).Replace(txt, "", 1)
             End If
         End If
     End Sub

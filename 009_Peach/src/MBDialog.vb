@@ -1,12 +1,12 @@
 Public Class MBDialog
-    Dim data As Autodesk.AutoCAD.DatabaseServices.Polyline = Nothing
+    Dim outline As Autodesk.AutoCAD.DatabaseServices.Polyline = Nothing
     Private ID As Integer = 0
     Public Sub New(ByVal pl As Autodesk.AutoCad.DatabaseServices.Polyline)
         ' 此调用是设计器所必需的。
         InitializeComponent()
 
         ' 在 InitializeComponent() 调用之后添加任何初始化。
-        data = pl
+        outline = pl
         ' Entries are read by position (3 kind ID, 4 name, 5 height), so the record needs at least
         ' six.
         Dim buff = pl.XData
@@ -28,7 +28,7 @@ Public Class MBDialog
     'OK 按钮事件 
     Private Sub OK_Button_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles OK_Button.Click
         '取数据
-        data.UpgradeOpen()
+        outline.UpgradeOpen()
         '制作新数据
         Dim buff As New Autodesk.AutoCad.DatabaseServices.ResultBuffer
         buff.Add(New Autodesk.AutoCad.DatabaseServices.TypedValue(Autodesk.AutoCad.DatabaseServices.DxfCode.ExtendedDataRegAppName, "fenvilix"))
@@ -40,7 +40,7 @@ Public Class MBDialog
         ' 1000, so 3.2 becomes 3200.
         Dim dbl As Single = Val(textBox2.Text)
         If (dbl <= 0) Then
-            dbl = data.XData(5).Value
+            dbl = outline.XData(5).Value
         ElseIf (dbl < 30) Then
             dbl *= 1000
         End If
@@ -48,16 +48,16 @@ Public Class MBDialog
         buff.Add(New Autodesk.AutoCad.DatabaseServices.TypedValue(Autodesk.AutoCad.DatabaseServices.DxfCode.ExtendedDataAsciiString, textBox1.Text.Trim))
         buff.Add(New Autodesk.AutoCad.DatabaseServices.TypedValue(Autodesk.AutoCad.DatabaseServices.DxfCode.ExtendedDataInteger16, height))
         '判断是否存在文字定位点
-        If data.XData.AsArray.Length < 7 Then
+        If outline.XData.AsArray.Length < 7 Then
             ' The draw overrule reads entry 6 as the label offset, so a record lacking it gets one
             ' here.
-            buff.Add(New Autodesk.AutoCad.DatabaseServices.TypedValue(Autodesk.AutoCad.DatabaseServices.DxfCode.ExtendedDataWorldXDisp, MBClass.GetTextPoint(data, data.XData(3).Value)))
+            buff.Add(New Autodesk.AutoCad.DatabaseServices.TypedValue(Autodesk.AutoCad.DatabaseServices.DxfCode.ExtendedDataWorldXDisp, MBClass.GetTextPoint(outline, outline.XData(3).Value)))
         Else
-            buff.Add(data.XData(6))
+            buff.Add(outline.XData(6))
         End If
 
         '写入数据
-        data.XData = buff
+        outline.XData = buff
 
         Me.DialogResult = System.Windows.Forms.DialogResult.OK
         Me.Close()

@@ -10,14 +10,14 @@ Public Class MenuGroup
 
         Dim MenuGroup1 As Object
         Dim MenuGroups1 As Object
-        Dim memuM As Object
+        Dim Menus1 As Object
         Dim Menu1 As Object, Menu2 As Object, Menu3 As Object, Menu4 As Object, Menu5 As Object, Menu6 As Object
 
         MenuGroups1 = COM_Application.MenuGroups
         ' Items go into the first loaded menu group.
         MenuGroup1 = MenuGroups1.Item(0)
-        memuM = MenuGroup1.Menus
-        Menu1 = memuM.Add("E计算")
+        Menus1 = MenuGroup1.Menus
+        Menu1 = Menus1.Add("E计算")
 
         ' The trailing space works as Enter so the command runs.
         Menu2 = Menu1.AddMenuItem(Menu1.Count + 1, "钢筋工具", "_AddGangJingTooLForm ")
@@ -62,12 +62,12 @@ line:
 
         Dim MenuGroup1 As Object
         Dim MenuGroups1 As Object
-        Dim MemuTooL2 As Object
+        Dim Toolbars1 As Object
         Dim Toolbar1 As Object
         MenuGroups1 = COM_Application.MenuGroups
         MenuGroup1 = MenuGroups1.Item(0)
-        MemuTooL2 = MenuGroup1.Toolbars
-        Toolbar1 = MemuTooL2.Add("E计算")
+        Toolbars1 = MenuGroup1.Toolbars
+        Toolbar1 = Toolbars1.Add("E计算")
 
         AddToolButton(Toolbar1, "合并", "多条钢筋合并为缩尺", "SteelLineToolCoomM", "m1.bmp")
         AddToolButton(Toolbar1, "属性字转换", "属性文字转单行文字", "ECATTDEF", "m2.bmp")
