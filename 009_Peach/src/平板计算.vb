@@ -49,12 +49,12 @@ Public Class 平板计算
             ' if it matches any listed DXF name. LWPOLYLINE arrives as Polyline and INSERT as
             ' BlockReference.
             Dim values(6 - 1) As TypedValue
-            values(0) = New TypedValue(-4, "<or")
-            values(1) = New TypedValue(0, "LINE")
-            values(2) = New TypedValue(0, "TEXT")
-            values(3) = New TypedValue(0, "LWPOLYLINE")
-            values(4) = New TypedValue(0, "INSERT")
-            values(5) = New TypedValue(-4, "or>")
+            values(0) = New TypedValue(DxfCode.Operator, "<or")
+            values(1) = New TypedValue(DxfCode.Start, "LINE")
+            values(2) = New TypedValue(DxfCode.Start, "TEXT")
+            values(3) = New TypedValue(DxfCode.Start, "LWPOLYLINE")
+            values(4) = New TypedValue(DxfCode.Start, "INSERT")
+            values(5) = New TypedValue(DxfCode.Operator, "or>")
             Filter = New SelectionFilter(values)
             Res = 文档.Editor.GetSelection(Filter)
 
@@ -402,14 +402,14 @@ Public Class 平板计算
 
             Dim Filter As SelectionFilter, Res As PromptSelectionResult
             Dim values(8 - 1) As TypedValue
-            values(0) = New TypedValue(-4, "<or")
-            values(1) = New TypedValue(0, "LINE")
-            values(2) = New TypedValue(0, "TEXT")
-            values(3) = New TypedValue(0, "LWPOLYLINE")
-            values(4) = New TypedValue(0, "POLYLINE")
-            values(5) = New TypedValue(0, "DIMENSION")
-            values(6) = New TypedValue(0, "INSERT")
-            values(7) = New TypedValue(-4, "or>")
+            values(0) = New TypedValue(DxfCode.Operator, "<or")
+            values(1) = New TypedValue(DxfCode.Start, "LINE")
+            values(2) = New TypedValue(DxfCode.Start, "TEXT")
+            values(3) = New TypedValue(DxfCode.Start, "LWPOLYLINE")
+            values(4) = New TypedValue(DxfCode.Start, "POLYLINE")
+            values(5) = New TypedValue(DxfCode.Start, "DIMENSION")
+            values(6) = New TypedValue(DxfCode.Start, "INSERT")
+            values(7) = New TypedValue(DxfCode.Operator, "or>")
             Filter = New SelectionFilter(values)
             Res = 文档.Editor.GetSelection(Filter)
 
@@ -905,12 +905,12 @@ Public Class 平板计算
 
             Dim Filter As SelectionFilter, Res As PromptSelectionResult
             Dim values(6 - 1) As TypedValue
-            values(0) = New TypedValue(-4, "<or")
-            values(1) = New TypedValue(0, "LINE")
-            values(2) = New TypedValue(0, "TEXT")
-            values(3) = New TypedValue(0, "LWPOLYLINE")
-            values(4) = New TypedValue(0, "INSERT")
-            values(5) = New TypedValue(-4, "or>")
+            values(0) = New TypedValue(DxfCode.Operator, "<or")
+            values(1) = New TypedValue(DxfCode.Start, "LINE")
+            values(2) = New TypedValue(DxfCode.Start, "TEXT")
+            values(3) = New TypedValue(DxfCode.Start, "LWPOLYLINE")
+            values(4) = New TypedValue(DxfCode.Start, "INSERT")
+            values(5) = New TypedValue(DxfCode.Operator, "or>")
             Filter = New SelectionFilter(values)
             Res = 文档.Editor.GetSelection(Filter)
 
@@ -1142,7 +1142,7 @@ Public Class 平板计算
             For Each VertexId As ObjectId In Pline
                 Dim PointT As Point2d
                 Dim NewVertex As Vertex2d =
-                    VertexId.GetObject(0)
+                    VertexId.GetObject(OpenMode.ForRead)
                 Dim pt = Pline.VertexPosition(NewVertex)
                 PointT = New Point2d(pt.X, pt.Y)
                 If A <> 0 Then
@@ -1493,14 +1493,14 @@ Public Class 平板计算
 
             Dim Filter As SelectionFilter, Res As PromptSelectionResult
             Dim values(8 - 1) As TypedValue
-            values(0) = New TypedValue(-4, "<or")
-            values(1) = New TypedValue(0, "LINE")
-            values(2) = New TypedValue(0, "TEXT")
-            values(3) = New TypedValue(0, "LWPOLYLINE")
-            values(4) = New TypedValue(0, "POLYLINE")
-            values(5) = New TypedValue(0, "DIMENSION")
-            values(6) = New TypedValue(0, "INSERT")
-            values(7) = New TypedValue(-4, "or>")
+            values(0) = New TypedValue(DxfCode.Operator, "<or")
+            values(1) = New TypedValue(DxfCode.Start, "LINE")
+            values(2) = New TypedValue(DxfCode.Start, "TEXT")
+            values(3) = New TypedValue(DxfCode.Start, "LWPOLYLINE")
+            values(4) = New TypedValue(DxfCode.Start, "POLYLINE")
+            values(5) = New TypedValue(DxfCode.Start, "DIMENSION")
+            values(6) = New TypedValue(DxfCode.Start, "INSERT")
+            values(7) = New TypedValue(DxfCode.Operator, "or>")
             Filter = New SelectionFilter(values)
             Res = 文档.Editor.GetSelection(Filter)
 

@@ -112,8 +112,8 @@ Public Class 钢筋工具
             Dim Pt As Point3d = New Point3d(cor(0), cor(1), 0), rel As PromptResult
             Jig = New FreeJig(Pt, 左钩长, 右钩长)
             rel = 文档.Editor.Drag(Jig)
-            ' 5100 is the value of PromptStatus.OK; any other drag result ends the loop.
-            If rel.Status = 5100 Then
+            ' Any other drag result ends the loop.
+            If rel.Status = PromptStatus.OK Then
                 Pt = Jig.EndPoint
             Else
                 Return False
@@ -229,7 +229,7 @@ Public Class 钢筋工具
             Dim MP As Point3d = New Point3d(cor(0), cor(1), 0), Pt As Point3d, rel As PromptResult
             Jig = New FreeJig(MP, 左钩长, 右钩长)
             rel = 文档.Editor.Drag(Jig)
-            If rel.Status = 5100 Then
+            If rel.Status = PromptStatus.OK Then
                 Pt = Jig.EndPoint
             Else
                 Return False
@@ -281,7 +281,7 @@ Public Class 钢筋工具
             TVs.SetValue(New TypedValue(DxfCode.Start, "LWPOLYLINE"), 3)
             TVs.SetValue(New TypedValue(DxfCode.Start, "MTEXT"), 4)
             TVs.SetValue(New TypedValue(DxfCode.Operator, "or>"), 5)
-            TVs.SetValue(New TypedValue(1001, "fenvilix"), 6)
+            TVs.SetValue(New TypedValue(DxfCode.ExtendedDataRegAppName, "fenvilix"), 6)
             Dim SelF As New SelectionFilter(TVs)
             Dim Res As PromptSelectionResult = 文档.Editor.GetSelection(SelF)
             If Res.Status = PromptStatus.OK Then
