@@ -222,7 +222,6 @@ Public Class CalSpecialLine
 
     End Function
     Public Shared Sub Arrangement(XV As ResultBuffer, ByRef V As Double())
-        Dim Pt2s As New List(Of Double())
         Dim Pt1 = DirectCast(XV(10).Value, Point3d)
         Dim L1 = New X_LineD(0, 0, Pt1.X, Pt1.Y)
         Dim oAngle = L1.Angle

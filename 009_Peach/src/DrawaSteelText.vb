@@ -114,8 +114,7 @@ Public Class DrawaSteelText
     Private Function Rotation(pt As Point3d, vp As Point3d, ByVal Co As Double, Si As Double) As Point3d
         Dim mx As Double = pt.X * Co - pt.Y * Si + vp.X
         Dim [My] As Double = pt.X * Si + pt.Y * Co + vp.Y
-        Dim Tmppoint As New Point3d(mx, [My], 0)
-        Return Tmppoint
+        Return New Point3d(mx, [My], 0)
     End Function
     Private Function GetText(txt As String) As String
         ' Returns only the first match: 3 to 5 digits, a hyphen with optional spaces, then 1 to 4

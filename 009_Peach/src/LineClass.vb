@@ -20,9 +20,8 @@ Public Class LineRecJig2
         ' X1..Y2 are offsets from the cursor to the two bar ends. Example: X1 1000, X2 -1000 and
         ' both Y 0 give a horizontal 2000 preview centred on the cursor.
         Dim NewX1 As New Point3d(outPt.X - X1, outPt.Y - Y1, 0)
-        Dim Temp As Point3d = NewX1
         Dim NewX2 As New Point3d(outPt.X - X2, outPt.Y - Y2, 0)
-        Dim Data As New Data(New Line(Temp, NewX2))
+        Dim Data As New Data(New Line(NewX1, NewX2))
         Dim Elmegt As Point3d = NV(5).Value
         Dim Excise As Point3d = NV(6).Value
         ' The preview always draws both hooks, because no joint data is checked here.

@@ -257,8 +257,7 @@ Public Class OverruleLoader
         属性块 = ObjectId.Null
         Try
             If e.AddedObjects.Count = 1 Then
-                Dim objid As SelectedObject = e.AddedObjects(0)
-                属性块 = objid.ObjectId
+                属性块 = e.AddedObjects(0).ObjectId
             End If
         Catch
         End Try

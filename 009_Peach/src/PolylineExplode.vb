@@ -102,9 +102,8 @@ Public Class PolylineExplode
 
             ld = New X_LineD(ptstart, ptend)
             Dim ds() As Double = ld.Middle
-            Dim txm11 As String = Expression.GetValue(vTyped(3).Value, "H", False)
             ' The "H" entry sets the text height. An empty or small value becomes 100.
-            Dim txH As Int32 = Math.Max(Val(txm11), 100)
+            Dim txH As Int32 = Math.Max(Val(Expression.GetValue(vTyped(3).Value, "H", False)), 100)
             Dim pos As Point3d
             Dim sNumber As String = Expression.GetValue(vTyped(3).Value, "号", False)
             If sNumber <> "" Then

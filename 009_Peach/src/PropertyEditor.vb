@@ -17,16 +17,14 @@ Public Class PropertyEditor
         ' Bring the drawing window forward so the pick happens in the drawing, not in the property
         ' grid.
         SetFocusAPI(Application.MainWindow.Handle)
-        Dim s As String = vbLf & "选择钢筋标注:"
-        Dim res As PromptEntityResult = GetEntity(s, GetType(DBText))
+        Dim res As PromptEntityResult = GetEntity(vbLf & "选择钢筋标注:", GetType(DBText))
         ' When no entity comes back, the property keeps its old value.
         If res Is Nothing Then
             Return value
         End If
         Using tr As Transaction = 数据库.TransactionManager.StartTransaction
             Dim t As DBText = tr.GetObject(res.ObjectId, OpenMode.ForRead)
-            Dim a$ = Symbol(t.TextString)
-            Return a
+            Return Symbol(t.TextString)
         End Using
     End Function
 

@@ -23,8 +23,7 @@ Public Class Y_Point
     End Sub
     Property Point() As PointF
         Get
-            Dim bp As New PointF(Me.X, Me.Y)
-            Return bp
+            Return New PointF(Me.X, Me.Y)
         End Get
         Set(ByVal value As PointF)
             Me.X = value.X

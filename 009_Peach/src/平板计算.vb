@@ -105,9 +105,7 @@ Public Class 平板计算
                                     If 方向角度 = 0 Then
                                         lines.Add(New X_LineD(L))
                                     Else
-                                        Dim LineT = New X_LineD(L)
-                                        Dim LineZxz = LineT.Rotation(原点, -方向角度)
-                                        lines.Add(LineZxz)
+                                        lines.Add(New X_LineD(L).Rotation(原点, -方向角度))
                                     End If
                                 End If
                             End If
@@ -464,9 +462,7 @@ Public Class 平板计算
                                     If 方向角度 = 0 Then
                                         lines.Add(New X_LineD(L))
                                     Else
-                                        Dim LineT = New X_LineD(L)
-                                        Dim LineZxz = LineT.Rotation(原点, -方向角度)
-                                        lines.Add(LineZxz)
+                                        lines.Add(New X_LineD(L).Rotation(原点, -方向角度))
                                     End If
                                 End If
                             End If
@@ -836,8 +832,7 @@ Public Class 平板计算
 
                             Dim Le1 = New X_LineD(Le.RecentlyPt(LinesV(n).SPoint),
                                            Le.RecentlyPt(LinesV(n).EPoint))
-                            Dim Le2 = Le1.Length
-                            JSL += GetQuantity(Le2, JJ_G.Rate, 板属性.起步距)
+                            JSL += GetQuantity(Le1.Length, JJ_G.Rate, 板属性.起步距)
                         Next
 
                         ' A zero count returns before commit, so nothing is drawn or erased.
@@ -949,9 +944,7 @@ Public Class 平板计算
                                     If 方向角度 = 0 Then
                                         lines.Add(New X_LineD(L))
                                     Else
-                                        Dim LineT = New X_LineD(L)
-                                        Dim LineZxz = LineT.Rotation(原点, -方向角度)
-                                        lines.Add(LineZxz)
+                                        lines.Add(New X_LineD(L).Rotation(原点, -方向角度))
                                     End If
                                 End If
                             End If
@@ -1256,8 +1249,7 @@ Public Class 平板计算
         ' Rotation is used only if points 1 and 2 differ by at least 30 in both X and Y. Point 1
         ' then becomes the origin.
         If Not (Math.Abs(L1(0) - L2(0)) < 30 Or Math.Abs(L1(1) - L2(1)) < 30) Then
-            Dim xxx As New X_LineD(L1, L2)
-            方向角度 = xxx.GetAngle
+            方向角度 = New X_LineD(L1, L2).GetAngle
             原点 = New Point3d(L1(0), L1(1), 0)
         End If
         Dim L3 As Object = COM_GetPoint(L2, "拾取X方向点 3")
@@ -1550,9 +1542,7 @@ Public Class 平板计算
                                     If 方向角度 = 0 Then
                                         lines.Add(New X_LineD(L))
                                     Else
-                                        Dim LineT = New X_LineD(L)
-                                        Dim LineZxz = LineT.Rotation(原点, -方向角度)
-                                        lines.Add(LineZxz)
+                                        lines.Add(New X_LineD(L).Rotation(原点, -方向角度))
                                     End If
                                 End If
                             End If
@@ -1718,8 +1708,7 @@ Public Class 平板计算
 
                             Dim Le1 = New X_LineD(Le.RecentlyPt(LinesV(n).SPoint),
                                            Le.RecentlyPt(LinesV(n).EPoint))
-                            Dim Le2 = Le1.Length
-                            JSL += GetQuantity(Le2, JJ_G.Rate, 板属性.起步距)
+                            JSL += GetQuantity(Le1.Length, JJ_G.Rate, 板属性.起步距)
                         Next
 
                         ' A zero count returns before commit, so nothing is drawn or erased.

@@ -150,7 +150,7 @@ Public Class 钢筋工具
                     ' afterwards.
                     L3.SetDatabaseDefaults()
                     L3.Layer = "E计算_自由钢筋"
-                    Dim I As ObjectId = BTR.AppendEntity(L3)
+                    BTR.AppendEntity(L3)
                     ' The length written into XData is measured after the covers are trimmed.
                     SetData(L3, GetDbLineLength(L3), La.Length)
                     Trans.AddNewlyCreatedDBObject(L3, True)
@@ -246,7 +246,7 @@ Public Class 钢筋工具
                 L3.EndPoint -= Right
                 L3.SetDatabaseDefaults()
                 L3.Layer = "E计算_自由钢筋"
-                Dim I As ObjectId = BTR.AppendEntity(L3)
+                BTR.AppendEntity(L3)
                 SetData2(L3, GetDbLineLength(L3))
                 Trans.AddNewlyCreatedDBObject(L3, True)
                 Trans.Commit()   ' 提交事务
@@ -555,8 +555,8 @@ Public Class 钢筋工具
 
                 L3.Layer = "E计算_墙水平筋"
                 L4.Layer = "E计算_墙水平筋"
-                Dim ID As ObjectId = BTR.AppendEntity(L3)
-                Dim I2 As ObjectId = BTR.AppendEntity(L4)
+                BTR.AppendEntity(L3)
+                BTR.AppendEntity(L4)
                 Dim Ho As String = Expression.RaiseNO(设置.Number)
 
                 ' The label goes on one face chosen by direction: L4 when the line runs right to
@@ -576,7 +576,7 @@ Public Class 钢筋工具
                     L5.SetDatabaseDefaults()
                     L5.Layer = "E计算_墙水平筋"
                     SetData_Q(L5, 0, Ho, 0)
-                    Dim I7 As ObjectId = BTR.AppendEntity(L5)
+                    BTR.AppendEntity(L5)
                     Trans.AddNewlyCreatedDBObject(L5, True)
                 Else
                     L5.Dispose()
