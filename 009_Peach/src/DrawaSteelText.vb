@@ -154,19 +154,19 @@ Public Class DrawaSteelText
         If System.Text.RegularExpressions.Regex.IsMatch(TextStr, rgx_leixing2) Then
             Dim m As System.Text.RegularExpressions.Match = System.Text.RegularExpressions.Regex.Match(TextStr, rgx_leixing2)
             rgx_leixing2 = m.Value.ToUpper
-            Dim dia_ As Integer = 0
-            Dim len_ As Integer = 0
+            Dim length_ As Integer = 0
+            Dim count_ As Integer = 0
             If System.Text.RegularExpressions.Regex.IsMatch(TextStr, rgx_length) Then
                 Dim m3 As System.Text.RegularExpressions.Match = System.Text.RegularExpressions.Regex.Match(TextStr, rgx_length)
-                ' dia_ takes the 3 to 5 digit group before the hyphen and len_ the group after it.
-                ' A zero in either discards the text.
-                dia_ = Val(m3.Groups("A").Value)
-                len_ = Val(m3.Groups("B").Value)
-                If dia_ = 0 Or len_ = 0 Then Exit Sub
+                ' length_ takes the 3 to 5 digit group before the hyphen and count_ the group after
+                ' it. A zero in either discards the text.
+                length_ = Val(m3.Groups("A").Value)
+                count_ = Val(m3.Groups("B").Value)
+                If length_ = 0 Or count_ = 0 Then Exit Sub
                 '"2一根钢筋的信息 1:钢筋代码 2:钢筋型号 3:钢筋形状代码 4:钢筋直径 5:钢筋长度 6:钢筋根数"
                 Dim strformat As String = "{0}|{1}|{2}|{3}|{4}"
                 ' For "c12 6000-4" the record is "0|C12|10000|6000|" paired with 4.
-                Arr.Add(New Object(1) {String.Format(strformat, 0, rgx_leixing2, "10000", dia_, ""), len_})
+                Arr.Add(New Object(1) {String.Format(strformat, 0, rgx_leixing2, "10000", length_, ""), count_})
                 If OutArr.ContainsKey(rgx_leixing) Then
                     OutArr(rgx_leixing).AddRange(Arr)
                 Else
@@ -206,15 +206,15 @@ Public Class DrawaSteelText
         Else
             Return ""
         End If
-        Dim dia_ As Integer = 0
+        Dim count_ As Integer = 0
         If System.Text.RegularExpressions.Regex.IsMatch(TextStr, rgx_length) Then
             Dim m3 As System.Text.RegularExpressions.Match = System.Text.RegularExpressions.Regex.Match(TextStr, rgx_length)
             len = Val(m3.Groups("A").Value)
-            dia_ = Val(m3.Groups("B").Value)
+            count_ = Val(m3.Groups("B").Value)
         Else
             Return ""
         End If
-        If len = 0 Or dia_ = 0 Then
+        If len = 0 Or count_ = 0 Then
             Return ""
         End If
         Return rgx_leixing2 & " " & len

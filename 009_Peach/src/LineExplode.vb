@@ -136,9 +136,9 @@ Public Class LineExplode
                 Dim l As Integer = CInt(Data.EP.DistanceTo(New Point3d(Sx - Data.CosAngle * ds, Sy - Data.SinAngle * ds, 0)))
                 ' A last segment shorter than 300 clears Green.
                 If l - ds < 300 Then Green = False
-                Dim zj2 As Double = l / 2 - ds
+                Dim lMid As Double = l / 2 - ds
                 If l > 0 AndAlso VP.X > 50 Then
-                    Dim Text As DBText = AddText(l, New Point3d(Txs + Data.CosAngle * zj2, Tys + Data.SinAngle * zj2, 0), VP.X, Data.ViewDirection, Line.Layer, Line.Color, 1)
+                    Dim Text As DBText = AddText(l, New Point3d(Txs + Data.CosAngle * lMid, Tys + Data.SinAngle * lMid, 0), VP.X, Data.ViewDirection, Line.Layer, Line.Color, 1)
                     Text.WidthFactor = 0.7
                     entitySet.Add(Text)
                 End If
@@ -173,7 +173,7 @@ Public Class LineExplode
         Dim p As Point3d = Line.StartPoint '起点
         Dim Jd As Point3d = Line.EndPoint '加工点
         Dim VP As Point3d = Value(4).Value
-        Dim zj = Line.Angle, k As Integer
+        Dim ang = Line.Angle, k As Integer
         Dim 作图向量方向 = Jd - p
         ' Every case that enters here (pointing left, or straight down) ends with 作图向量方向 equal to
         ' the reverse of Jd - p, so text always runs rightward or straight up. k = -1 records the
@@ -196,9 +196,9 @@ Public Class LineExplode
         Dim num As Integer = 0
         If VP.Y <> 0 Then
             ' If VP.Y is 0, a fixed tick 175 along and 100 across is drawn instead of a hook.
-            pl.AddVertexAt(num, New Point2d(p.X + VP.Y * Math.Sin(zj) * k, p.Y - VP.Y * Math.Cos(zj) * k), 0, 35, 35)
+            pl.AddVertexAt(num, New Point2d(p.X + VP.Y * Math.Sin(ang) * k, p.Y - VP.Y * Math.Cos(ang) * k), 0, 35, 35)
         Else
-            pl.AddVertexAt(num, New Point2d(p.X + Math.Cos(zj) * 175 - Math.Sin(zj) * 100 * k, p.Y + Math.Sin(zj) * 175 + Math.Cos(zj) * 100 * k), 0, 35, 35)
+            pl.AddVertexAt(num, New Point2d(p.X + Math.Cos(ang) * 175 - Math.Sin(ang) * 100 * k, p.Y + Math.Sin(ang) * 175 + Math.Cos(ang) * 100 * k), 0, 35, 35)
         End If
         num += 1
         pl.AddVertexAt(num, New Point2d(p.X, p.Y), 0, 35, 35)
@@ -206,13 +206,13 @@ Public Class LineExplode
         pl.AddVertexAt(num, New Point2d(Jd.X, Jd.Y), 0, 35, 35)
         num += 1
         If VP.Z <> 0 Then
-            pl.AddVertexAt(num, New Point2d(Jd.X + VP.Z * Math.Sin(zj) * k, Jd.Y - VP.Z * Math.Cos(zj) * k), 0, 35, 35)
+            pl.AddVertexAt(num, New Point2d(Jd.X + VP.Z * Math.Sin(ang) * k, Jd.Y - VP.Z * Math.Cos(ang) * k), 0, 35, 35)
         Else
-            pl.AddVertexAt(num, New Point2d(Jd.X - Math.Cos(zj) * 175 - Math.Sin(zj) * 100 * k, Jd.Y - Math.Sin(zj) * 175 + Math.Cos(zj) * 100 * k), 0, 35, 35)
+            pl.AddVertexAt(num, New Point2d(Jd.X - Math.Cos(ang) * 175 - Math.Sin(ang) * 100 * k, Jd.Y - Math.Sin(ang) * 175 + Math.Cos(ang) * 100 * k), 0, 35, 35)
         End If
 
         entitySet.Add(pl)
-        Dim ii As Double = Math.Sin(zj), jj As Double = Math.Cos(zj)
+        Dim ii As Double = Math.Sin(ang), jj As Double = Math.Cos(ang)
         Dim lineD As New X_LineD(Line)
         lineD.Extension(VP.X, 0)
         Dim zp = lineD.SPoint
@@ -223,14 +223,14 @@ Public Class LineExplode
         Dim da = Expression.GetValue(Value(3).Value, "号", False)
         Dim da2 As Point3d
         If da <> "" Then
-            da2 = New Point3d(zp(0) - k * Math.Sin(zj) * (J1 + 80), zp(1) + k * Math.Cos(zj) * (J1 + 80), 0)
+            da2 = New Point3d(zp(0) - k * Math.Sin(ang) * (J1 + 80), zp(1) + k * Math.Cos(ang) * (J1 + 80), 0)
             entitySet.Add(AddText(da, da2, J1 + 50, 作图向量方向, Line.Layer, Line.Color, 0))
         End If
 
         Dim JJB As New OddsBet(Value(3).Value, False)
         ' With J1 at 100, the mark sits 180 out at height 150, this text 40 out at height 50, and
         ' the length label 140 out on the other side.
-        Dim t1 As Point3d = New Point3d(zp(0) - k * Math.Sin(zj) * (40), zp(1) + k * Math.Cos(zj) * (40), 0)
+        Dim t1 As Point3d = New Point3d(zp(0) - k * Math.Sin(ang) * (40), zp(1) + k * Math.Cos(ang) * (40), 0)
 
         entitySet.Add(AddText(JJB.Text2, t1, Math.Abs(J1 - 50), 作图向量方向, Line.Layer, Line.Color, 0))
         '---------------------加弯---------------------------
@@ -239,7 +239,7 @@ Public Class LineExplode
             Dim JC = Val(Expression.GetValue(Value(3).Value, "JC", False))
             Call DrawJtou(Line, jj, ii, JC, Jt, 作图向量方向, k, Value, J1, entitySet)
         Else
-            Dim t2 As Point3d = New Point3d(zp(0) + k * Math.Sin(zj) * (J1 + 40), zp(1) - k * Math.Cos(zj) * (J1 + 40), 0)
+            Dim t2 As Point3d = New Point3d(zp(0) + k * Math.Sin(ang) * (J1 + 40), zp(1) - k * Math.Cos(ang) * (J1 + 40), 0)
             entitySet.Add(AddText(CInt(GetDbLineLength(Line)), t2, J1, 作图向量方向, Line.Layer, Line.Color, 0))
         End If
     End Sub
@@ -253,8 +253,8 @@ Public Class LineExplode
         Dim p As Point3d = Line.StartPoint '起点
         Dim Jd As Point3d = Line.EndPoint '加工点
         Dim lineD As New X_LineD(Line)
-        Dim zj = Line.Angle
-        Dim ii As Double = Math.Sin(zj), jj As Double = Math.Cos(zj)
+        Dim ang = Line.Angle
+        Dim ii As Double = Math.Sin(ang), jj As Double = Math.Cos(ang)
         Dim k As Integer = 1
         Dim 作图向量方向 = lineD.GetVec(k)
         Dim pl As New Polyline
@@ -310,12 +310,12 @@ Public Class LineExplode
         Dim da = Expression.GetValue(Value(3).Value, "号", False)
         Dim da2 As Point3d
         If da <> "" Then
-            da2 = New Point3d(zp(0) - k * Math.Sin(zj) * (J1 + 80), zp(1) + k * Math.Cos(zj) * (J1 + 80), 0)
+            da2 = New Point3d(zp(0) - k * Math.Sin(ang) * (J1 + 80), zp(1) + k * Math.Cos(ang) * (J1 + 80), 0)
             entitySet.Add(AddText(da, da2, J1 + 50, 作图向量方向, Line.Layer, Line.Color, 0))
         End If
         '标注截距
         Dim JJB As New OddsBet(Value(3).Value, False)
-        Dim t1 As Point3d = New Point3d(zp(0) - k * Math.Sin(zj) * (40), zp(1) + k * Math.Cos(zj) * (40), 0)
+        Dim t1 As Point3d = New Point3d(zp(0) - k * Math.Sin(ang) * (40), zp(1) + k * Math.Cos(ang) * (40), 0)
 
         entitySet.Add(AddText(JJB.Text2, t1, Math.Abs(J1 - 50), 作图向量方向, Line.Layer, Line.Color, 0))
         '---------------------加弯---------------------------
@@ -324,7 +324,7 @@ Public Class LineExplode
             Dim JC = Val(Expression.GetValue(Value(3).Value, "JC", False))
             Call DrawJtou2(Line, jj, ii, JC, Jt, 作图向量方向, k, Value, J1, entitySet)
         Else
-            Dim t2 As Point3d = New Point3d(zp(0) + k * Math.Sin(zj) * (J1 + 40), zp(1) - k * Math.Cos(zj) * (J1 + 40), 0)
+            Dim t2 As Point3d = New Point3d(zp(0) + k * Math.Sin(ang) * (J1 + 40), zp(1) - k * Math.Cos(ang) * (J1 + 40), 0)
             entitySet.Add(AddText(CInt(GetDbLineLength(Line)), t2, J1, 作图向量方向, Line.Layer, Line.Color, 0))
         End If
 
@@ -481,7 +481,7 @@ Public Class LineExplode
         Dim p As Point3d = Line.StartPoint '起点
         Dim Jd As Point3d = Line.EndPoint '加工点
         Dim VP As Point3d = Value(4).Value '偏心尺寸
-        Dim zj = Line.Angle, k As Integer
+        Dim ang = Line.Angle, k As Integer
         '----计算方向------⑥
         Dim 作图向量方向 = Jd - p
         ' Same flip as in ExplodeLine_5: 作图向量方向 becomes the reverse of Jd - p, and k = -1 keeps
@@ -504,7 +504,7 @@ Public Class LineExplode
         Dim num As Integer = 0
         ' Unlike ExplodeLine_5, a zero hook adds no vertex at all.
         If VP.Y <> 0 Then
-            pl.AddVertexAt(num, New Point2d(p.X + VP.Y * Math.Sin(zj) * k, p.Y - VP.Y * Math.Cos(zj) * k), 0, 35, 35)
+            pl.AddVertexAt(num, New Point2d(p.X + VP.Y * Math.Sin(ang) * k, p.Y - VP.Y * Math.Cos(ang) * k), 0, 35, 35)
             num += 1
         End If
         pl.AddVertexAt(num, New Point2d(p.X, p.Y), 0, 35, 35)
@@ -512,11 +512,11 @@ Public Class LineExplode
         pl.AddVertexAt(num, New Point2d(Jd.X, Jd.Y), 0, 35, 35)
         If VP.Z <> 0 Then
             num += 1
-            pl.AddVertexAt(num, New Point2d(Jd.X + VP.Z * Math.Sin(zj) * k, Jd.Y - VP.Z * Math.Cos(zj) * k), 0, 35, 35)
+            pl.AddVertexAt(num, New Point2d(Jd.X + VP.Z * Math.Sin(ang) * k, Jd.Y - VP.Z * Math.Cos(ang) * k), 0, 35, 35)
         End If
         entitySet.Add(pl)
 
-        Dim Sin = Math.Sin(zj), Cos = Math.Cos(zj)
+        Dim Sin = Math.Sin(ang), Cos = Math.Cos(ang)
         Dim lineD As New X_LineD(p.X, p.Y, Jd.X, Jd.Y)
         Dim cc = lineD.Middle '中点
         Dim dz As Double = VP.X * Cos * 0.5, dw As Double = VP.X * Sin * 0.5
@@ -530,16 +530,16 @@ Public Class LineExplode
         Dim SL = GetQuantity(VP.X, n, V2)
 
         ' Labels are anchored 250 along the bar from its midpoint, on the side given by k.
-        Dim pp As Double() = {cc(0) + Math.Cos(zj) * 250 * k, cc(1) + Math.Sin(zj) * 250 * k}
+        Dim pp As Double() = {cc(0) + Math.Cos(ang) * 250 * k, cc(1) + Math.Sin(ang) * 250 * k}
         Dim J1 As Integer = Val(Expression.GetValue(Value(3).Value, "H", False))
         J1 = Math.Max(J1, 100)
         Dim da = Expression.GetValue(Value(3).Value, "号", False)
         Dim da2 As Point3d
         If da <> "" Then
-            da2 = New Point3d(pp(0) - k * Math.Sin(zj) * (J1 + 80), pp(1) + k * Math.Cos(zj) * (J1 + 80), 0)
+            da2 = New Point3d(pp(0) - k * Math.Sin(ang) * (J1 + 80), pp(1) + k * Math.Cos(ang) * (J1 + 80), 0)
             entitySet.Add(AddText(da, da2, J1 + 50, 作图向量方向, Line.Layer, Line.Color, 0))
         End If
-        Dim t2 As Point3d = New Point3d(pp(0) - k * Math.Sin(zj) * (40), pp(1) + k * Math.Cos(zj) * (40), 0)
+        Dim t2 As Point3d = New Point3d(pp(0) - k * Math.Sin(ang) * (40), pp(1) + k * Math.Cos(ang) * (40), 0)
         entitySet.Add(AddText(SL & YJB.Text, t2, Math.Abs(J1 - 50), 作图向量方向, Line.Layer, Line.Color, 0))
         '---------------------加弯---------------------------
         Dim Jt = Expression.GetJtouS(Value(3).Value)
@@ -547,7 +547,7 @@ Public Class LineExplode
             Dim JC = Val(Expression.GetValue(Value(3).Value, "JC", False))
             Call DrawJtou(Line, Cos, Sin, JC, Jt, 作图向量方向, k, Value, J1, entitySet)
         Else
-            Dim t3 As Point3d = New Point3d(pp(0) + k * Math.Sin(zj) * (J1 + 40), pp(1) - k * Math.Cos(zj) * (J1 + 40), 0)
+            Dim t3 As Point3d = New Point3d(pp(0) + k * Math.Sin(ang) * (J1 + 40), pp(1) - k * Math.Cos(ang) * (J1 + 40), 0)
             entitySet.Add(AddText(CInt(GetDbLineLength(Line)), t3, J1, 作图向量方向, Line.Layer, Line.Color, 0))
         End If
     End Sub
