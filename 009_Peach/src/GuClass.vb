@@ -28,36 +28,34 @@ Public Class GUClass
         Dim total As Double, Len, Displace, LW As Double
         Len = GetDbLineLength(line)
 
-        Dim disx As Double
         Dim nums As Integer
-        disx = Bi.X / 2
 
-        Dim md As Double = (disx)
+        Dim halfWidth As Double = Bi.X / 2
 
-        Dim twice() As Double
-        Dim ang As Double
-        ReDim twice(1)
-        twice(0) = Dat.CosAngle * md
-        twice(1) = Dat.SinAngle * md
+        Dim halfVec() As Double
+        Dim frac As Double
+        ReDim halfVec(1)
+        halfVec(0) = Dat.CosAngle * halfWidth
+        halfVec(1) = Dat.SinAngle * halfWidth
         Displace = 50
         Dim m, m1 As Double
         m = Dat.CosAngle * SZ.X
         m1 = Dat.SinAngle * SZ.X
 
-        Dim line1, line2, line3, cue As Double()
+        Dim line1, line2, line3, firstMid As Double()
         Dim p() As Double
         ReDim p(1)
         p(0) = Dat.SP.X + Dat.CosAngle * 50
         p(1) = Dat.SP.Y + Dat.SinAngle * 50
-        cue = p
+        firstMid = p
         ReDim p(1)
-        p(0) = cue(0) - twice(1)
-        p(1) = cue(1) + twice(0)
+        p(0) = firstMid(0) - halfVec(1)
+        p(1) = firstMid(1) + halfVec(0)
         line1 = p
 
         ReDim p(1)
-        p(0) = cue(0) + twice(1)
-        p(1) = cue(1) - twice(0)
+        p(0) = firstMid(0) + halfVec(1)
+        p(1) = firstMid(1) - halfVec(0)
         line2 = p
 
         ReDim p(1)
@@ -144,8 +142,8 @@ Public Class GUClass
             Dim ct As Double
             ct = LW / SZ.Y
             nums = Math.Truncate(ct)
-            ang = ct - nums
-            If ang > 0.2 Then nums += 1
+            frac = ct - nums
+            If frac > 0.2 Then nums += 1
             LW = LW / nums
             nums -= 1
         End If
@@ -182,15 +180,15 @@ Z_Ed:
             Bc &= vs(2).Value
             ' Mark and spec go on one side, half the width plus 50 out, times the drawing scale.
             ' The size label sits on the other side, a further text height out.
-            Dim d_start As Double = line3(0) - ((Dat.SinAngle * (md + 50)) * Dat.Scale)
-            Dim d_y As Double = line3(1) + ((Dat.CosAngle * (md + 50)) * Dat.Scale)
+            Dim d_start As Double = line3(0) - ((Dat.SinAngle * (halfWidth + 50)) * Dat.Scale)
+            Dim d_y As Double = line3(1) + ((Dat.CosAngle * (halfWidth + 50)) * Dat.Scale)
             CalSteelLine.DrawText(Dat, Bc, BF.X, d_start, d_y, True, wd, 1)
 
         End If
         If BF.Y > 1 Then
             Dim bz As String = CInt(Bi.X) & "x" & CInt(Bi.Y)
-            Dim d_start As Double = line3(0) + ((Dat.SinAngle * (md + 50 + BF.Y)) * Dat.Scale)
-            Dim d_y As Double = line3(1) - ((Dat.CosAngle * (md + 50 + BF.Y)) * Dat.Scale)
+            Dim d_start As Double = line3(0) + ((Dat.SinAngle * (halfWidth + 50 + BF.Y)) * Dat.Scale)
+            Dim d_y As Double = line3(1) - ((Dat.CosAngle * (halfWidth + 50 + BF.Y)) * Dat.Scale)
             CalSteelLine.DrawText(Dat, bz, BF.Y, d_start, d_y, True, wd, 1)
         End If
     End Sub
@@ -250,15 +248,15 @@ Z_Ed:
         ' with stirrups times pieces per stirrup.
         szf = "{0}|{1}|{2}|{3}|{4}"
         Dim xz As String = "[Ll]\s*(?<A>\d{2,4})([x\-X*](?<B>\d{1,2}))?"
-        Dim ang As Integer
+        Dim perStirrup As Integer
         ' Tie lines are read and removed first. Otherwise the hoop pattern would also match
         ' "570x12" inside "L570x12".
         While Regex.IsMatch(updX, xz)
             Dim m As Match = Regex.Match(updX, xz)
             strx = m.Groups("A").Value
-            ang = CInt(Val(m.Groups("B").Value))
-            If ang = 0 Then ang = 1
-            dLx.Add(New Object() {String.Format(szf, New Object() {3, jn.Grade & jn.Diameter, "74220", strx, ""}), CGs * ang})
+            perStirrup = CInt(Val(m.Groups("B").Value))
+            If perStirrup = 0 Then perStirrup = 1
+            dLx.Add(New Object() {String.Format(szf, New Object() {3, jn.Grade & jn.Diameter, "74220", strx, ""}), CGs * perStirrup})
             ' Removing each match lets the loop reach the next one and stop.
             updX = New Text.RegularExpressions.Regex(xz).Replace(updX, "", 1)
         End While
@@ -270,9 +268,9 @@ Z_Ed:
             Dim m As Match = Regex.Match(updX, xz)
             strx = m.Groups("A").Value
             gs = m.Groups("B").Value
-            ang = CInt(Val(m.Groups("C").Value))
-            If ang = 0 Then ang = 1
-            dLx.Add(New Object() {String.Format(szf, New Object() {2, jn.Grade & jn.Diameter, "74202", strx & ";" & gs, ""}), CGs * ang})
+            perStirrup = CInt(Val(m.Groups("C").Value))
+            If perStirrup = 0 Then perStirrup = 1
+            dLx.Add(New Object() {String.Format(szf, New Object() {2, jn.Grade & jn.Diameter, "74202", strx & ";" & gs, ""}), CGs * perStirrup})
             updX = New Text.RegularExpressions.Regex(xz).Replace(updX, "", 1)
         End While
         If OutArr.ContainsKey(Tp) Then
