@@ -88,9 +88,9 @@ Public Class LineGrip
             Dim HookX2, HookY2 As Double
             Dim HookXYV3d As Vector3d
             Dim HookLen As Integer
-            Dim XU1Y1V3d As Vector3d
-            Dim X1, Y1, X12, Y12 As Double, Len As Integer
-            Dim XU1Y1V3d2 As Vector3d
+            Dim HookV3d As Vector3d
+            Dim RHookX, RHookY, RHookX2, RHookY2 As Double, RHookLen As Integer
+            Dim RHookV3d As Vector3d
             If LHook.Y <> 0 Then
                 ' A nonzero LHook.Y marks a left hook. Y gives the scaled offset across the bar, X
                 ' the offset along it, and Z an extra leg whose length is labelled unsigned.
@@ -103,20 +103,20 @@ Public Class LineGrip
                     worldDraw.Geometry.Text(GetVertical(New Point3d(HookX2, HookY2, 0), New Point3d(HookX, HookY, 0), -80, -50), New Vector3d(0, 0, 1), HookXYV3d, CInt(Math.Abs(LHook.Z)), True, GetTextStyle(50, False))
                 End If
                 HookLen = CInt(New Point2d(HookX, HookY).GetDistanceTo(New Point2d(Data.SP.X, Data.SP.Y)))
-                XU1Y1V3d = GetVector3d(New Point3d(HookX, HookY, 0), Data.SP)
-                worldDraw.Geometry.Text(GetVertical(New Point3d(HookX, HookY, 0), Data.SP, 30, -50), New Vector3d(0, 0, 1), XU1Y1V3d, HookLen, True, GetTextStyle(50, False))
+                HookV3d = GetVector3d(New Point3d(HookX, HookY, 0), Data.SP)
+                worldDraw.Geometry.Text(GetVertical(New Point3d(HookX, HookY, 0), Data.SP, 30, -50), New Vector3d(0, 0, 1), HookV3d, HookLen, True, GetTextStyle(50, False))
             End If
             If RHook.Y <> 0 Then
-                X1 = Data.EP.X + (RHook.Y) * Data.SinAngle * Data.Scale + RHook.X * Data.CosAngle
-                Y1 = Data.EP.Y - (RHook.Y) * Data.CosAngle * Data.Scale + RHook.X * Data.SinAngle
-                XU1Y1V3d2 = GetVector3d(Data.EP, New Point3d(X1, Y1, 0))
-                Len = CInt(New Point2d(X1, Y1).GetDistanceTo(New Point2d(Data.EP.X, Data.EP.Y)))
-                worldDraw.Geometry.Text(GetVertical(Data.EP, New Point3d(X1, Y1, 0), 30, -50), New Vector3d(0, 0, 1), XU1Y1V3d2, Len, True, GetTextStyle(50, False))
+                RHookX = Data.EP.X + (RHook.Y) * Data.SinAngle * Data.Scale + RHook.X * Data.CosAngle
+                RHookY = Data.EP.Y - (RHook.Y) * Data.CosAngle * Data.Scale + RHook.X * Data.SinAngle
+                RHookV3d = GetVector3d(Data.EP, New Point3d(RHookX, RHookY, 0))
+                RHookLen = CInt(New Point2d(RHookX, RHookY).GetDistanceTo(New Point2d(Data.EP.X, Data.EP.Y)))
+                worldDraw.Geometry.Text(GetVertical(Data.EP, New Point3d(RHookX, RHookY, 0), 30, -50), New Vector3d(0, 0, 1), RHookV3d, RHookLen, True, GetTextStyle(50, False))
                 If RHook.Z <> 0 Then
-                    X12 = X1 + RHook.Z * Data.CosAngle
-                    Y12 = Y1 + RHook.Z * Data.SinAngle
-                    XU1Y1V3d = GetVector3d(New Point3d(X1, Y1, 0), New Point3d(X12, Y12, 0))
-                    worldDraw.Geometry.Text(GetVertical(New Point3d(X1, Y1, 0), New Point3d(X12, Y12, 0), -80, -50), New Vector3d(0, 0, 1), XU1Y1V3d, CInt(Math.Abs(RHook.Z)), True, GetTextStyle(50, False))
+                    RHookX2 = RHookX + RHook.Z * Data.CosAngle
+                    RHookY2 = RHookY + RHook.Z * Data.SinAngle
+                    HookV3d = GetVector3d(New Point3d(RHookX, RHookY, 0), New Point3d(RHookX2, RHookY2, 0))
+                    worldDraw.Geometry.Text(GetVertical(New Point3d(RHookX, RHookY, 0), New Point3d(RHookX2, RHookY2, 0), -80, -50), New Vector3d(0, 0, 1), HookV3d, CInt(Math.Abs(RHook.Z)), True, GetTextStyle(50, False))
                 End If
             End If
             ' A midpoint grip with Index -1 shows only the hook labels, with no top text or
@@ -132,10 +132,10 @@ Public Class LineGrip
         End If
         ' A total-length grip shows only its text and draws no circle.
         If GType = GripType.总长 Then Return True
-        Dim nUnitsPerPixel As Point2d = worldDraw.Viewport.GetNumPixelsInUnitSquare(GripPoint)
+        Dim pixelsPerUnit As Point2d = worldDraw.Viewport.GetNumPixelsInUnitSquare(GripPoint)
         ' Pixels divided by pixels-per-unit gives drawing units. Example: a 10-pixel grip at 2
         ' pixels per unit gets a radius of 4.5.
-        worldDraw.Geometry.Circle(GripPoint, 0.9 * gripSizeInPixels / nUnitsPerPixel.X, worldDraw.Viewport.ViewDirection)
+        worldDraw.Geometry.Circle(GripPoint, 0.9 * gripSizeInPixels / pixelsPerUnit.X, worldDraw.Viewport.ViewDirection)
         Return True
     End Function
 
@@ -158,8 +158,8 @@ Public Class LineDGrip
         Index = i
     End Sub
     Public Overrides Function ViewportDraw(ByVal worldDraw As Autodesk.AutoCAD.GraphicsInterface.ViewportDraw, ByVal entityId As Autodesk.AutoCAD.DatabaseServices.ObjectId, ByVal type As Autodesk.AutoCAD.DatabaseServices.GripData.DrawType, ByVal imageGripPoint As System.Nullable(Of Autodesk.AutoCAD.Geometry.Point3d), ByVal gripSizeInPixels As Integer) As Boolean
-        Dim nUnitsPerPixel As Point2d = worldDraw.Viewport.GetNumPixelsInUnitSquare(GripPoint)
-        worldDraw.Geometry.Circle(GripPoint, 0.9 * gripSizeInPixels / nUnitsPerPixel.X, worldDraw.Viewport.ViewDirection)
+        Dim pixelsPerUnit As Point2d = worldDraw.Viewport.GetNumPixelsInUnitSquare(GripPoint)
+        worldDraw.Geometry.Circle(GripPoint, 0.9 * gripSizeInPixels / pixelsPerUnit.X, worldDraw.Viewport.ViewDirection)
         Return True
     End Function
 End Class
@@ -204,7 +204,7 @@ Public Class DrawaSteelLine
         Dim R0 As Integer
         Dim X1 As Double = Data.SP.X
         Dim Y1 As Double = Data.SP.Y
-        Dim Elmegt As Point3d = NV(7).Value
+        Dim TextH As Point3d = NV(7).Value
         Dim Dist As Double = NV(8).Value
         Dim X, Y As Double
 
@@ -213,9 +213,9 @@ Public Class DrawaSteelLine
         Dim NT As String = NV(2).Value
         Dim ET As String = NV(4).Value
         Dim DrawNT As Boolean = True
-        ' The Elmegt heights also act as switches: mark text is drawn only above 5, and ET and
+        ' The TextH heights also act as switches: mark text is drawn only above 5, and ET and
         ' lengths only above 50.
-        If Elmegt.Y > 5 Then
+        If TextH.Y > 5 Then
             ' Every A to D anywhere in the mark is replaced, not just a leading grade letter.
             NT = NT.Replace("A", "%%130")
             NT = NT.Replace("B", "%%131")
@@ -231,18 +231,18 @@ Public Class DrawaSteelLine
                 End If
                 DrawNT = False
             End If
-            DrawText(Data, NT & NV(3).Value, Elmegt.Y, X, Y, False, wd, 0.7)
+            DrawText(Data, NT & NV(3).Value, TextH.Y, X, Y, False, wd, 0.7)
         End If
-        If Elmegt.Z > 50 Then
+        If TextH.Z > 50 Then
             ' When the mark is hidden (Y at most 5), DrawNT stays True and ET is still drawn.
             If DrawNT Then
-                X -= Data.SinAngle * (Elmegt.Y + 10) * Data.Scale
-                Y += Data.CosAngle * (Elmegt.Y + 10) * Data.Scale
-                DrawText(Data, ET, Elmegt.Z, X, Y, True, wd, 0.7)
+                X -= Data.SinAngle * (TextH.Y + 10) * Data.Scale
+                Y += Data.CosAngle * (TextH.Y + 10) * Data.Scale
+                DrawText(Data, ET, TextH.Z, X, Y, True, wd, 0.7)
             End If
         End If
-        X = X1 + Data.SinAngle * (Elmegt.X + 50) * Data.Scale
-        Y = Y1 - Data.CosAngle * (Elmegt.X + 50) * Data.Scale
+        X = X1 + Data.SinAngle * (TextH.X + 50) * Data.Scale
+        Y = Y1 - Data.CosAngle * (TextH.X + 50) * Data.Scale
         Dim ZJ As Double = GetZJ(NV(2).Value)
         L0 = HookLen(NV(5).Value, ZJ)
         R0 = HookLen(NV(6).Value, ZJ)
@@ -264,7 +264,7 @@ Public Class DrawaSteelLine
                         wd.Geometry.Polyline(NL(LI), 0, NL(LI).NumberOfVertices - 1)
                         NL(LI).Dispose()
                     Next
-                    If Elmegt.X > 50 Then
+                    If TextH.X > 50 Then
                         Dim jt As Double = Z1.Z / 2
                         X += Data.CosAngle * Z1.X
                         Y += Data.SinAngle * Z1.X
@@ -277,7 +277,7 @@ Public Class DrawaSteelLine
                         Dim Off As Double = jt - T / 2
                         Kz = jt
                         If T > 0 Then
-                            DrawText(Data, T, Elmegt.X, X + Data.CosAngle * Off, Y + Data.SinAngle * Off, False, wd, 0.7)
+                            DrawText(Data, T, TextH.X, X + Data.CosAngle * Off, Y + Data.SinAngle * Off, False, wd, 0.7)
                         End If
                     End If
                     I += 1
@@ -292,15 +292,15 @@ Public Class DrawaSteelLine
             ' 300 of the end turns off the right hook, as the first joint does for the left.
             If E - Kz < 300 Then IsDrawR = False
             Dim FLen As Double = E / 2 - Kz
-            If E > 0 And Elmegt.X > 50 Then
-                DrawText(Data, E, Elmegt.X, X + Data.CosAngle * FLen, Y + Data.SinAngle * FLen, False, wd, 0.7)
+            If E > 0 And TextH.X > 50 Then
+                DrawText(Data, E, TextH.X, X + Data.CosAngle * FLen, Y + Data.SinAngle * FLen, False, wd, 0.7)
             End If
         Else
-            If Elmegt.X > 50 Then
+            If TextH.X > 50 Then
                 Dim L As Long = Data.EP.DistanceTo(Data.SP)
                 X += Data.CosAngle * Dist
                 Y += Data.SinAngle * Dist
-                DrawText(Data, L, Elmegt.X, X, Y, False, wd, 0.7)
+                DrawText(Data, L, TextH.X, X, Y, False, wd, 0.7)
             End If
         End If
         ' GetPolyline receives these flags and leaves off a hook whose flag is False.
