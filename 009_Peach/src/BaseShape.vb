@@ -16,8 +16,8 @@ Public Class BaseShape
     Public Controls As List(Of BaseShape)
 
     '事件处理：移动时将自己的引用发送给调用者（所以必须知道自己是什么类型,模型数据控件属于所在容器的一部分，只有容器释放后才会被释放，
-    Event onMove(ByVal serder As Object)
-    Event onSendOut(ByVal serder As Object)
+    Event onMove(ByVal sender As Object)
+    Event onSendOut(ByVal sender As Object)
 
     Overridable Function Pickup(ByVal rect As RectangleF) As Boolean
         Return False

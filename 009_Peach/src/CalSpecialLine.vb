@@ -123,10 +123,10 @@ Public Class CalSpecialLine
         Dim Line4 = New X_LineD(L4)
 
 
-        Dim Polyline1 As New X_LineD(Line1.RecentlyPt(Line2.SPoint), Line2.SPoint)
-        Dim lg = CInt(Polyline1.Length)
-        Polyline1 = New X_LineD(Line3.RecentlyPt(Line4.SPoint), Line4.SPoint)
-        Dim rg = CInt(Polyline1.Length)
+        Dim gapLine As New X_LineD(Line1.RecentlyPt(Line2.SPoint), Line2.SPoint)
+        Dim lg = CInt(gapLine.Length)
+        gapLine = New X_LineD(Line3.RecentlyPt(Line4.SPoint), Line4.SPoint)
+        Dim rg = CInt(gapLine.Length)
 
         Dim L5 = New X_LineD(Pt1, Pt2)
         Dim L6 = L5.Rotation
@@ -329,10 +329,10 @@ Public Class CalSpecialLine
                                      ByVal Ltb As String, ByVal Rtb As String, ByVal Ho As String,
                                      ByVal La As X_LineD, ByVal Lb As X_LineD, ByVal Lc As X_LineD, ByVal Ld As X_LineD, ByVal Pt1 As Point2d, ByVal Pt2 As Point2d) As Polyline
 
-        Dim Polyline1 As New X_LineD(La.RecentlyPt(Lb.SPoint), Lb.SPoint)
-        Dim lg = CInt(Polyline1.Length)
-        Polyline1 = New X_LineD(Lc.RecentlyPt(Ld.SPoint), Ld.SPoint)
-        Dim rg = CInt(Polyline1.Length)
+        Dim gapLine As New X_LineD(La.RecentlyPt(Lb.SPoint), Lb.SPoint)
+        Dim lg = CInt(gapLine.Length)
+        gapLine = New X_LineD(Lc.RecentlyPt(Ld.SPoint), Ld.SPoint)
+        Dim rg = CInt(gapLine.Length)
 
         Dim L5 = New X_LineD(Pt1, Pt2)
         Dim L6 = L5.Rotation

@@ -22,7 +22,7 @@ Public Class PolylineExplode
 
         ' Type code 4 draws a reinforcement bar. Code 11, below, draws a structural line.
         If vTyped(1).Value = 4 Then
-            Dim ptS As Point3d, ptE As Vector3d, ptstart, ptend As Point3d
+            Dim hooks As Point3d, textDir As Vector3d, ptstart, ptend As Point3d
             Dim ue As Int32
 
             ' The polyline must be opened for write before its XData is changed and before it is
@@ -30,7 +30,7 @@ Public Class PolylineExplode
             td.UpgradeOpen()
             td.XData = NullXData()
 
-            ptS = If(vTyped(4).Value, New Point3d())
+            hooks = If(vTyped(4).Value, New Point3d())
             ue = td.NumberOfVertices
             Dim i As Int32 = 0
             ' VB "/" returns a Double and rounds half to even when stored in Int32: 5 vertices
@@ -47,15 +47,15 @@ Public Class PolylineExplode
             Dim ld As New X_LineD(ptstart, ptend)
             Dim al As Double = ld.GetAngle
             Dim y As String = vTyped(3).Value
-            ptE = ptend - ptstart
+            textDir = ptend - ptstart
             Dim sy As Int32 = 1
-            ' When the segment points left or straight down, ptE is reversed so the labels read
+            ' When the segment points left or straight down, textDir is reversed so the labels read
             ' left to right. sy = -1 then moves the hooks and labels to the other side.
-            If ptE.X <= 0 And Not (ptE.X = 0 And ptE.Y > 0) Then
-                If ptE.X < 0 And ptE.Y > 0 Then
-                    ptE = New Vector3d(Math.Abs(ptE.X), -ptE.Y, ptE.Z)
+            If textDir.X <= 0 And Not (textDir.X = 0 And textDir.Y > 0) Then
+                If textDir.X < 0 And textDir.Y > 0 Then
+                    textDir = New Vector3d(Math.Abs(textDir.X), -textDir.Y, textDir.Z)
                 Else
-                    ptE = New Vector3d(Math.Abs(ptE.X), Math.Abs(ptE.Y), ptE.Z)
+                    textDir = New Vector3d(Math.Abs(textDir.X), Math.Abs(textDir.Y), textDir.Z)
                 End If
                 sy = -1
             End If
@@ -64,18 +64,18 @@ Public Class PolylineExplode
             objPline.Layer = td.Layer
             objPline.Color = td.Color
             i = 0
-            ' A nonzero ptS.Y adds a hook at the start, set perpendicular to the segment at that
-            ' length. ptS.Z does the same at the end.
-            If ptS.Y <> 0 Then
-                objPline.AddVertexAt(i, New Point2d(ptstart.X + ptS.Y * Math.Sin(al) * sy, ptstart.Y - ptS.Y * Math.Cos(al) * sy), 0, 35, 35)
+            ' A nonzero hooks.Y adds a hook at the start, set perpendicular to the segment at that
+            ' length. hooks.Z does the same at the end.
+            If hooks.Y <> 0 Then
+                objPline.AddVertexAt(i, New Point2d(ptstart.X + hooks.Y * Math.Sin(al) * sy, ptstart.Y - hooks.Y * Math.Cos(al) * sy), 0, 35, 35)
                 i += 1
             End If
             objPline.AddVertexAt(i, New Point2d(ptstart.X, ptstart.Y), 0, 35, 35)
             i += 1
             objPline.AddVertexAt(i, New Point2d(ptend.X, ptend.Y), 0, 35, 35)
-            If ptS.Z <> 0 Then
+            If hooks.Z <> 0 Then
                 i += 1
-                objPline.AddVertexAt(i, New Point2d(ptend.X + ptS.Z * Math.Sin(al) * sy, ptend.Y - ptS.Z * Math.Cos(al) * sy), 0, 35, 35)
+                objPline.AddVertexAt(i, New Point2d(ptend.X + hooks.Z * Math.Sin(al) * sy, ptend.Y - hooks.Z * Math.Cos(al) * sy), 0, 35, 35)
             End If
 
             entitySet.Add(objPline)
@@ -108,13 +108,13 @@ Public Class PolylineExplode
             Dim sNumber As String = Expression.GetValue(vTyped(3).Value, "号", False)
             If sNumber <> "" Then
                 pos = New Dbg.Point3d(ds(0) - sy * Math.Sin(al) * (txH + 80), ds(1) + sy * Math.Cos(al) * (txH + 80), 0)
-                entitySet.Add(AddText(sNumber, pos, txH + 50, ptE, td.Layer, td.Color, 0))
+                entitySet.Add(AddText(sNumber, pos, txH + 50, textDir, td.Layer, td.Color, 0))
             End If
             pos = New Dbg.Point3d(ds(0) - sy * Math.Sin(al) * 40, ds(1) + sy * Math.Cos(al) * 40, 0)
-            entitySet.Add(AddText(px & New OddsBet(y, False).Text, pos, Math.Abs(txH - 50), ptE, td.Layer, td.Color, 0))
+            entitySet.Add(AddText(px & New OddsBet(y, False).Text, pos, Math.Abs(txH - 50), textDir, td.Layer, td.Color, 0))
             Dim dt() As Double = {ds(0) + Math.Sin(al) * (txH + 50) * sy, ds(1) - Math.Cos(al) * (txH + 50) * sy}
             pos = New Dbg.Point3d(dt(0), dt(1), 0)
-            entitySet.Add(AddText(AM, pos, txH, ptE, td.Layer, td.Color, 0))
+            entitySet.Add(AddText(AM, pos, txH, textDir, td.Layer, td.Color, 0))
             td.Erase(True)
 
             Exit Sub

@@ -201,8 +201,8 @@ Public Class 平板计算
                         ' LS_X(1) = 200, LS_X(2) = 4200 and L_X = 4 give 200 + 4000 × 0.3 = 1400.
                         Dim X12 = If(L_X > 4, (LS_X(2) + LS_X(1)) / 2, LS_X(1) + (LS_X(2) - LS_X(1)) * 0.3)
                         Dim Y12 = If(L_Y > 4, (LS_Y(2) + LS_Y(1)) / 2, LS_Y(1) + (LS_Y(2) - LS_Y(1)) * 0.3)
-                        Dim x_Yrect = New X_LineD(LS_X(1), Y12, LS_X(L_X - 2), Y12)
-                        Dim y_xrect = New X_LineD(X12, LS_Y(1), X12, LS_Y(L_Y - 2))
+                        Dim xBar = New X_LineD(LS_X(1), Y12, LS_X(L_X - 2), Y12)
+                        Dim yBar = New X_LineD(X12, LS_Y(1), X12, LS_Y(L_Y - 2))
                         ' These are the outer support widths at each end. A padded zero-width end
                         ' gets -25. Any other width is passed as W to the 底筋锚入 expression.
                         Dim LenW As Double = LS_X(1) - LS_X(0)
@@ -216,18 +216,18 @@ Public Class 平板计算
                         LenW3 = If(LenW3 = 0, -25, Val(Eval(板属性.底筋锚入, "W", LenW3)))
                         ' Total bar length, including both end extensions. The amount from 板属性.取整
                         ' is added only to the far-end extension.
-                        Dim Lx = x_Yrect.Length + Math.Abs(LenW) + Math.Abs(LenW1)
-                        Dim Ly = y_xrect.Length + Math.Abs(LenW2) + Math.Abs(LenW3)
+                        Dim Lx = xBar.Length + Math.Abs(LenW) + Math.Abs(LenW1)
+                        Dim Ly = yBar.Length + Math.Abs(LenW2) + Math.Abs(LenW3)
                         LenW1 += 板属性.取整(1, Lx)
                         LenW3 += 板属性.取整(1, Ly)
-                        x_Yrect.Extension(-LenW, LenW1)
-                        y_xrect.Extension(-LenW2, LenW3)
+                        xBar.Extension(-LenW, LenW1)
+                        yBar.Extension(-LenW2, LenW3)
 
                         ' All geometry is worked out in the rotated frame and turned back only
                         ' here, after every length is final.
                         If 方向角度 <> 0 Then
-                            x_Yrect = x_Yrect.Rotation(原点, 方向角度)
-                            y_xrect = y_xrect.Rotation(原点, 方向角度)
+                            xBar = xBar.Rotation(原点, 方向角度)
+                            yBar = yBar.Rotation(原点, 方向角度)
                         End If
 
                         ' Bars running in X are counted across the Y spans with the X spacing, and
@@ -257,13 +257,13 @@ Public Class 平板计算
                             Tr.GetObject(pBlockTable.Item(BlockTableRecord.ModelSpace), OpenMode.ForWrite)
 
 
-                        Dim pLine As Line = x_Yrect.Line
+                        Dim pLine As Line = xBar.Line
                         pLine.SetDatabaseDefaults()
                         pSpaceBlock.AppendEntity(pLine)
                         Tr.AddNewlyCreatedDBObject(pLine, True)
 
 
-                        Dim pLine2 As Line = y_xrect.Line
+                        Dim pLine2 As Line = yBar.Line
                         pLine2.SetDatabaseDefaults()
                         pSpaceBlock.AppendEntity(pLine2)
                         Tr.AddNewlyCreatedDBObject(pLine2, True)
@@ -1017,8 +1017,8 @@ Public Class 平板计算
                         ' L_X = 4 give 800, where 底筋 would give 1400.
                         Dim X12 = LS_X(1) + (If(L_X > 4, (LS_X(2) - LS_X(1)) * 0.2, (LS_X(2) - LS_X(1)) * 0.15))
                         Dim Y12 = LS_Y(1) + (If(L_Y > 4, (LS_Y(2) - LS_Y(1)) * 0.2, (LS_Y(2) - LS_Y(1)) * 0.15))
-                        Dim x_Yrect = New X_LineD(LS_X(1), Y12, LS_X(L_X - 2), Y12)
-                        Dim y_xrect = New X_LineD(X12, LS_Y(1), X12, LS_Y(L_Y - 2))
+                        Dim xBar = New X_LineD(LS_X(1), Y12, LS_X(L_X - 2), Y12)
+                        Dim yBar = New X_LineD(X12, LS_Y(1), X12, LS_Y(L_Y - 2))
                         Dim LenW As Double = LS_X(1) - LS_X(0)
                         Dim LenW1 As Double = LS_X(L_X - 1) - LS_X(L_X - 2)
                         Dim LenW2 As Double = LS_Y(1) - LS_Y(0)
@@ -1041,16 +1041,16 @@ Public Class 平板计算
                         LenW2 -= If(LenW2 = 0, 25, 板属性.保护层)
                         LenW3 -= If(LenW3 = 0, 25, 板属性.保护层)
 
-                        Dim Lx = x_Yrect.Length + Math.Abs(LenW) + Math.Abs(LenW1)
-                        Dim Ly = y_xrect.Length + Math.Abs(LenW2) + Math.Abs(LenW3)
+                        Dim Lx = xBar.Length + Math.Abs(LenW) + Math.Abs(LenW1)
+                        Dim Ly = yBar.Length + Math.Abs(LenW2) + Math.Abs(LenW3)
                         LenW1 += 板属性.取整(2, Lx)
                         LenW3 += 板属性.取整(2, Ly)
-                        x_Yrect.Extension(-LenW, LenW1)
-                        y_xrect.Extension(-LenW2, LenW3)
+                        xBar.Extension(-LenW, LenW1)
+                        yBar.Extension(-LenW2, LenW3)
 
                         If 方向角度 <> 0 Then
-                            x_Yrect = x_Yrect.Rotation(原点, 方向角度)
-                            y_xrect = y_xrect.Rotation(原点, 方向角度)
+                            xBar = xBar.Rotation(原点, 方向角度)
+                            yBar = yBar.Rotation(原点, 方向角度)
                         End If
 
                         Dim JSL_Y As Integer = GetNumber(LS_Y, JJ_x.Rate)
@@ -1078,13 +1078,13 @@ Public Class 平板计算
                             Tr.GetObject(pBlockTable.Item(BlockTableRecord.ModelSpace), OpenMode.ForWrite)
 
 
-                        Dim pLine As Line = x_Yrect.Line
+                        Dim pLine As Line = xBar.Line
                         pLine.SetDatabaseDefaults()
                         pSpaceBlock.AppendEntity(pLine)
                         Tr.AddNewlyCreatedDBObject(pLine, True)
 
 
-                        Dim pLine2 As Line = y_xrect.Line
+                        Dim pLine2 As Line = yBar.Line
                         pLine2.SetDatabaseDefaults()
                         pSpaceBlock.AppendEntity(pLine2)
                         Tr.AddNewlyCreatedDBObject(pLine2, True)
@@ -1625,7 +1625,7 @@ Public Class 平板计算
                         End If
                         Dim pt_ = line1.Middle
                         Dim L1 As Integer = 0
-                        Dim x_Yrect As X_LineD
+                        Dim bar As X_LineD
                         If 横向 Then
 
                             pt_(0) -= line1.Length * 0.2
@@ -1636,65 +1636,65 @@ Public Class 平板计算
                             ' width is narrower is anchored, and the other end stops cover short
                             ' of the outer line.
                             If LenLS = 2 Then
-                                x_Yrect = New X_LineD(pt_(0), LS_D(0) + 板属性.保护层, pt_(0), LS_D.Last - 板属性.保护层)
+                                bar = New X_LineD(pt_(0), LS_D(0) + 板属性.保护层, pt_(0), LS_D.Last - 板属性.保护层)
                             Else
                                 Dim LenW = LS_D(1) - LS_D(0)
                                 Dim LenW1 = LS_D(LS_D.Count - 1) - LS_D(LS_D.Count - 2)
                                 If LenLS Mod 2 > 0 Then
                                     If LenW < LenW1 Then
-                                        x_Yrect = New X_LineD(pt_(0), LS_D(1) - Val(Eval(板属性.底筋锚入, "W", LenW)), pt_(0), LS_D.Last - 板属性.保护层)
+                                        bar = New X_LineD(pt_(0), LS_D(1) - Val(Eval(板属性.底筋锚入, "W", LenW)), pt_(0), LS_D.Last - 板属性.保护层)
                                     Else
-                                        x_Yrect = New X_LineD(pt_(0), LS_D(0) + 板属性.保护层, pt_(0), LS_D(LS_D.Count - 2) + Val(Eval(板属性.底筋锚入, "W", LenW1)))
+                                        bar = New X_LineD(pt_(0), LS_D(0) + 板属性.保护层, pt_(0), LS_D(LS_D.Count - 2) + Val(Eval(板属性.底筋锚入, "W", LenW1)))
                                     End If
 
                                 Else
-                                    x_Yrect = New X_LineD(pt_(0), LS_D(1) - Val(Eval(板属性.底筋锚入, "W", LenW)), pt_(0), LS_D(LS_D.Count - 2) + Val(Eval(板属性.底筋锚入, "W", LenW1)))
+                                    bar = New X_LineD(pt_(0), LS_D(1) - Val(Eval(板属性.底筋锚入, "W", LenW)), pt_(0), LS_D(LS_D.Count - 2) + Val(Eval(板属性.底筋锚入, "W", LenW1)))
 
                                 End If
                             End If
 
-                            Dim Lx = x_Yrect.Length
-                            x_Yrect.EndY += 板属性.取整(0, Lx)
+                            Dim Lx = bar.Length
+                            bar.EndY += 板属性.取整(0, Lx)
                         Else
                             pt_(1) -= line1.Length * 0.2
 
                             If LenLS = 2 Then
-                                x_Yrect = New X_LineD(LS_D(0) + 板属性.保护层, pt_(1), LS_D.Last - 板属性.保护层, pt_(1))
+                                bar = New X_LineD(LS_D(0) + 板属性.保护层, pt_(1), LS_D.Last - 板属性.保护层, pt_(1))
                             Else
                                 Dim LenW = LS_D(1) - LS_D(0)
                                 Dim LenW1 = LS_D(LS_D.Count - 1) - LS_D(LS_D.Count - 2)
                                 If LenLS Mod 2 > 0 Then
                                     If LenW < LenW1 Then
 
-                                        x_Yrect = New X_LineD(LS_D(1) - Val(Eval(板属性.底筋锚入, "W", LenW)), pt_(1), LS_D.Last - 板属性.保护层, pt_(1))
+                                        bar = New X_LineD(LS_D(1) - Val(Eval(板属性.底筋锚入, "W", LenW)), pt_(1), LS_D.Last - 板属性.保护层, pt_(1))
                                     Else
-                                        x_Yrect = New X_LineD(LS_D(0) + 板属性.保护层, pt_(1), LS_D(LS_D.Count - 2) + Val(Eval(板属性.底筋锚入, "W", LenW1)), pt_(1))
+                                        bar = New X_LineD(LS_D(0) + 板属性.保护层, pt_(1), LS_D(LS_D.Count - 2) + Val(Eval(板属性.底筋锚入, "W", LenW1)), pt_(1))
                                     End If
 
                                 Else
-                                    x_Yrect = New X_LineD(LS_D(1) - Val(Eval(板属性.底筋锚入, "W", LenW)), pt_(1), LS_D(LS_D.Count - 2) + Val(Eval(板属性.底筋锚入, "W", LenW1)), pt_(1))
+                                    bar = New X_LineD(LS_D(1) - Val(Eval(板属性.底筋锚入, "W", LenW)), pt_(1), LS_D(LS_D.Count - 2) + Val(Eval(板属性.底筋锚入, "W", LenW1)), pt_(1))
 
                                 End If
 
                             End If
-                            Dim Lx = x_Yrect.Length
-                            x_Yrect.EndX += GetInteger(Lx)
+                            Dim Lx = bar.Length
+                            bar.EndX += GetInteger(Lx)
 
                         End If
 
                         Select Case L1
                             Case 1
-                                L1 = (LS_D(0) - If(横向, x_Yrect.StartY, x_Yrect.StartX)) / 2
+                                L1 = (LS_D(0) - If(横向, bar.StartY, bar.StartX)) / 2
                             Case 2
-                                L1 = LS_D(1) - If(横向, x_Yrect.StartY, x_Yrect.StartX) + (If(横向, x_Yrect.EndY, x_Yrect.EndX) - LS_D(1)) / 2
+                                L1 = LS_D(1) - If(横向, bar.StartY, bar.StartX) + (If(横向, bar.EndY, bar.EndX) - LS_D(1)) / 2
                             Case Else
-                                L1 = x_Yrect.Length * 0.5
+                                L1 = bar.Length * 0.5
                         End Select
 
                         ' Rotated back only after the text offset has been taken in the working
                         ' frame.
                         If 方向角度 <> 0 Then
-                            x_Yrect = x_Yrect.Rotation(原点, 方向角度)
+                            bar = bar.Rotation(原点, 方向角度)
                         End If
 
                         Dim JSL As Integer = 0
@@ -1727,7 +1727,7 @@ Public Class 平板计算
                             Dim pBlockTable As BlockTable = Tr.GetObject(数据库.BlockTableId, OpenMode.ForRead)
                             Dim pSpaceBlock As BlockTableRecord = Tr.GetObject(pBlockTable.Item(BlockTableRecord.ModelSpace), OpenMode.ForWrite)
 
-                            Dim pLine1 As Line = x_Yrect.Line
+                            Dim pLine1 As Line = bar.Line
                             pLine1.SetDatabaseDefaults()
                             pSpaceBlock.AppendEntity(pLine1)
                             Tr.AddNewlyCreatedDBObject(pLine1, True)
