@@ -48,7 +48,6 @@ Public Class EMtext
         Return MyBase.WorldDraw(drawable, wd)
     End Function
     Private Sub WorldLine(wd As WorldDraw, X1 As Double, L As Double, Y As Double, Z As Double)
-        Dim X2 = X1
         ' Draws dashes 100 long with 100 gaps until the width is used up. At Z = 1 that is 23
         ' dashes.
         Do While L > 0
@@ -60,14 +59,14 @@ Public Class EMtext
     Public Shared Function FxText(txt As String, ByRef N As String) As List(Of Draw_Mtext)
         Dim ss = txt.Split(ChrW(13))
         Dim Ls = New List(Of Draw_Mtext)
-        Dim i As Boolean = True
+        Dim First As Boolean = True
         For Each s In ss
             ' The parse runs for every line. Only a first line that fails to parse becomes the
             ' title, and later failing lines are dropped.
-            If Not FxText(s, Ls) And i Then
+            If Not FxText(s, Ls) And First Then
                 N = s.Trim
             End If
-            i = False
+            First = False
         Next
         Return Ls
     End Function
@@ -211,8 +210,7 @@ Public Class EMtext
             Cs.Add(Cs(0))
         End If
         If Cs.Count = 0 Then Return False
-        Dim A1 As New Draw_Mtext(TYPE, TP, Cs, KG)
-        Ls.Add(A1.GJFdata)
+        Ls.Add(New Draw_Mtext(TYPE, TP, Cs, KG).GJFdata)
         Return True
     End Function
 End Class
