@@ -71,7 +71,7 @@ Public Class SpecialGrip
             MyBase.MoveGripPointsAt(entity, grips, offset, bitFlags)
             Return
         End If
-        Dim Arrage_G As Point3d
+        Dim Arrange_G As Point3d
         Dim new_Data As ResultBuffer
         If Data(1).Value = 11 Then
 
@@ -85,15 +85,15 @@ Public Class SpecialGrip
                     ' pos is read after this call, so any change Arrangement makes to its elements
                     ' is what gets applied.
                     CalSpecialLine.Arrangement(Data, pos)
-                    Arrage_G = Data(13).Value
+                    Arrange_G = Data(13).Value
                     ' Dragging grip 0 moves pos(1) out of Y and into X, keeping X + Y unchanged.
                     ' Grip 1 changes only Y.
                     If grip1.Index = 0 Then
-                        Arrage_G = New Point3d(Arrage_G.X + pos(1), Arrage_G.Y - pos(1), Arrage_G.Z)
+                        Arrange_G = New Point3d(Arrange_G.X + pos(1), Arrange_G.Y - pos(1), Arrange_G.Z)
                     Else
-                        Arrage_G = New Point3d(Arrage_G.X, Arrage_G.Y + pos(1), Arrage_G.Z)
+                        Arrange_G = New Point3d(Arrange_G.X, Arrange_G.Y + pos(1), Arrange_G.Z)
                     End If
-                    new_Data = CalSpecialLine.ModifyXdata(Data, 13, New TypedValue(1010, Arrage_G))
+                    new_Data = CalSpecialLine.ModifyXdata(Data, 13, New TypedValue(1010, Arrange_G))
                     CalSpecialLine.ToUpdate(pline, new_Data)
                 ElseIf grip1.Index = 2 Then
                     Dim dist_x As Double = 0, dist_y As Double = 0
@@ -101,37 +101,37 @@ Public Class SpecialGrip
                     Dim pointS As System.Collections.Generic.List(Of Double()) = CalSpecialLine.GetPointS(Data, dist_x, dist_y)
                     ' Splits the offset into its component along (dist_x, dist_y) and its
                     ' component across it.
-                    Dim dist_left As Double = offset.X * dist_x + offset.Y * dist_y
-                    Dim dist_lef_y As Double = offset.Y * dist_x - offset.X * dist_y
+                    Dim dist_along As Double = offset.X * dist_x + offset.Y * dist_y
+                    Dim dist_across As Double = offset.Y * dist_x - offset.X * dist_y
 
-                    Arrage_G = Data(13).Value
+                    Arrange_G = Data(13).Value
                     Dim Point1 As Point3d = Data(10).Value
-                    Dim num As Integer = Arrage_G.Z
+                    Dim cur_slot As Integer = Arrange_G.Z
                     ' At least two slots are needed, because pointS(2) is read to get the spacing.
                     If pointS.Count > 3 Then
-                        ' The slot number in Arrage_G.Z is 1-based with two points per slot, so
+                        ' The slot number in Arrange_G.Z is 1-based with two points per slot, so
                         ' slot n starts at index 2n−2. A slot outside the list falls back to the
                         ' first.
-                        Dim down As Integer = num * 2 - 2
+                        Dim start_index As Integer = cur_slot * 2 - 2
 
-                        If down < 0 Or down > pointS.Count - 1 Then down = 0
-                        Dim num_b As Double = pointS(down)(1) + dist_lef_y
+                        If start_index < 0 Or start_index > pointS.Count - 1 Then start_index = 0
+                        Dim target_y As Double = pointS(start_index)(1) + dist_across
                         ' The drag snaps to the first slot lying within half the spacing of the
                         ' first two slots. Example: slot y values 0, 100, 200, current slot 1,
                         ' drag of 160 across; 160 is within 50 only of 200, giving slot 3. When
                         ' nothing matches, the count ends one past the last slot.
-                        Dim num_b_b As Double = Math.Abs((pointS(2)(1) - pointS(0)(1))) / 2
-                        Dim zero As Integer = 1
+                        Dim half_spacing As Double = Math.Abs((pointS(2)(1) - pointS(0)(1))) / 2
+                        Dim new_slot As Integer = 1
                         For i = 0 To pointS.Count - 1 Step 2
-                            If Math.Abs(num_b - pointS(i)(1)) < num_b_b Then Exit For
-                            zero += 1
+                            If Math.Abs(target_y - pointS(i)(1)) < half_spacing Then Exit For
+                            new_slot += 1
                         Next
-                        Arrage_G = New Point3d(Arrage_G.X, Arrage_G.Y, zero)
+                        Arrange_G = New Point3d(Arrange_G.X, Arrange_G.Y, new_slot)
                         ' Data is reassigned so the slot change and the along-bar shift in element
                         ' 10 are written together.
-                        Data = CalSpecialLine.ModifyXdata(Data, 13, New TypedValue(1010, Arrage_G))
+                        Data = CalSpecialLine.ModifyXdata(Data, 13, New TypedValue(1010, Arrange_G))
 
-                        Point1 = New Point3d(Point1.X, Point1.Y, Point1.Z + dist_left)
+                        Point1 = New Point3d(Point1.X, Point1.Y, Point1.Z + dist_along)
                         pline.XData = CalSpecialLine.ModifyXdata(Data, 10, New TypedValue(1010, Point1))
                     End If
                 End If
