@@ -63,13 +63,13 @@ Public Class DrawSpecialLine
                         If arrange.X > 50 Then
                             ' These are the lengths of the last and first segments, held as Long
                             ' so the label shows whole numbers.
-                            Dim Lab_busbar1 As Long = pline.GetPoint2dAt(NumOfPoint - 1).GetDistanceTo(pline.GetPoint2dAt(NumOfPoint))
-                            Dim Lab_busbar2 As Long = pline.GetPoint2dAt(0).GetDistanceTo(pline.GetPoint2dAt(1))
-                            Dim Str As String = CInt(Lab_busbar1 + GetInteger(Lab_busbar1))
+                            Dim LenLast As Long = pline.GetPoint2dAt(NumOfPoint - 1).GetDistanceTo(pline.GetPoint2dAt(NumOfPoint))
+                            Dim LenFirst As Long = pline.GetPoint2dAt(0).GetDistanceTo(pline.GetPoint2dAt(1))
+                            Dim Str As String = CInt(LenLast + GetInteger(LenLast))
                             ' When the two end lengths differ by more than 50, the label shows a
                             ' range, last segment first.
-                            If Math.Abs(Lab_busbar2 - Lab_busbar1) > 50 Then
-                                Str += "~" + CStr(CInt(Lab_busbar2 + GetInteger(Lab_busbar2)))
+                            If Math.Abs(LenFirst - LenLast) > 50 Then
+                                Str += "~" + CStr(CInt(LenFirst + GetInteger(LenFirst)))
                             End If
                             ' This label goes on the opposite side from the other two, (arrange.X
                             ' + 80) × Scale from the bar.
@@ -122,17 +122,17 @@ Public Class DrawSpecialLine
     Public Shared Function GetPolyline(Data As CalSteelLine.Data, NV As TypedValue()) As Polyline
         Dim pline As New Polyline
         pline.SetDatabaseDefaults()
-        Dim arrange As Point3d = NV(4).Value
-        Dim arrange_G As Point3d = NV(5).Value
+        Dim LHook As Point3d = NV(4).Value
+        Dim RHook As Point3d = NV(5).Value
         Dim N As Integer = 0
         ' When there is a hook depth Y, the hook runs Y × Scale toward the (sin, −cos) side, set
         ' back X along the bar, with an optional Z leg further back. Example: angle 0, Scale 1, SP
         ' (0,0), Y 200, X 0 gives (0, −200).
-        If Not arrange.Y = 0 Then
-            Dim X As Double = Data.SP.X + arrange.Y * Data.SinAngle * Data.Scale - arrange.X * Data.CosAngle
-            Dim Y As Double = Data.SP.Y - arrange.Y * Data.CosAngle * Data.Scale - arrange.X * Data.SinAngle
-            If Not arrange.Z = 0 Then
-                pline.AddVertexAt(N, New Point2d(X - arrange.Z * Data.CosAngle, Y - arrange.Z * Data.SinAngle), 0, 40, 40)
+        If Not LHook.Y = 0 Then
+            Dim X As Double = Data.SP.X + LHook.Y * Data.SinAngle * Data.Scale - LHook.X * Data.CosAngle
+            Dim Y As Double = Data.SP.Y - LHook.Y * Data.CosAngle * Data.Scale - LHook.X * Data.SinAngle
+            If Not LHook.Z = 0 Then
+                pline.AddVertexAt(N, New Point2d(X - LHook.Z * Data.CosAngle, Y - LHook.Z * Data.SinAngle), 0, 40, 40)
                 N += 1
             End If
 
@@ -150,13 +150,13 @@ Public Class DrawSpecialLine
         N += 1
         ' This mirrors the left hook at the end point, with along-bar offsets running forward
         ' instead of back.
-        If Not arrange_G.Y = 0 Then
-            Dim X As Double = Data.EP.X + arrange_G.Y * Data.SinAngle * Data.Scale + arrange_G.X * Data.CosAngle
-            Dim Y As Double = Data.EP.Y - arrange_G.Y * Data.CosAngle * Data.Scale + arrange_G.X * Data.SinAngle
+        If Not RHook.Y = 0 Then
+            Dim X As Double = Data.EP.X + RHook.Y * Data.SinAngle * Data.Scale + RHook.X * Data.CosAngle
+            Dim Y As Double = Data.EP.Y - RHook.Y * Data.CosAngle * Data.Scale + RHook.X * Data.SinAngle
             pline.AddVertexAt(N, New Point2d(X, Y), 0, 40, 40)
             N += 1
-            If Not arrange_G.Z = 0 Then
-                pline.AddVertexAt(N, New Point2d(X + arrange_G.Z * Data.CosAngle, Y + arrange_G.Z * Data.SinAngle), 0, 40, 40)
+            If Not RHook.Z = 0 Then
+                pline.AddVertexAt(N, New Point2d(X + RHook.Z * Data.CosAngle, Y + RHook.Z * Data.SinAngle), 0, 40, 40)
             End If
         Else
             pline.AddVertexAt(N, New Point2d(Data.EP.X - Data.CosAngle * 100 - Data.SinAngle * 57 * Data.Scale, Data.EP.Y - Data.SinAngle * 100 + Data.CosAngle * 57 * Data.Scale), 0, 40, 40)
