@@ -156,8 +156,7 @@ Public Class ElRecJig
     End Function
 
     Protected Overloads Overrides Function Sampler(ByVal prompts As JigPrompts) As SamplerStatus
-        Dim editor As Editor = 文档.Editor
-        Dim ucs As Matrix3d = editor.CurrentUserCoordinateSystem
+        Dim ucs As Matrix3d = 文档.Editor.CurrentUserCoordinateSystem
 
         '弹出拾取点用户界面，该方法设置提示和拾取点的其他选项
         Dim ppo As New JigPromptPointOptions(vbLf & Message)
@@ -210,8 +209,7 @@ Public Class LineRecJig
     End Function
 
     Protected Overloads Overrides Function Sampler(ByVal prompts As JigPrompts) As SamplerStatus
-        Dim editor As Editor = 文档.Editor
-        Dim ucs As Matrix3d = editor.CurrentUserCoordinateSystem
+        Dim ucs As Matrix3d = 文档.Editor.CurrentUserCoordinateSystem
 
         Dim ppo As New JigPromptPointOptions(vbLf & Message)
         ppo.UserInputControls = UserInputControls.AcceptOtherInputString
