@@ -99,17 +99,17 @@ Imports Autodesk.AutoCAD.DatabaseServices
 
 #Region"线段延长"
     ''' <summary>
-    ''' Lx moves the start toward the end and Ly moves the end away from the start. Extension(-2, 3)
-    ''' on (0,0)-(10,0) gives (-2,0)-(13,0).
+    ''' LStart moves the start toward the end and LEnd moves the end away from the start.
+    ''' Extension(-2, 3) on (0,0)-(10,0) gives (-2,0)-(13,0).
     ''' </summary>
-    Public Sub Extension(ByVal Lx As Double, ByVal Ly As Double)
+    Public Sub Extension(ByVal LStart As Double, ByVal LEnd As Double)
         Dim A As Double = GetAngle()
         Dim Si, Co As Double
         Si = Math.Sin(A) : Co = Math.Cos(A)
-        StartX += Lx * Co
-        StartY += Lx * Si
-        EndX += Ly * Co
-        EndY += Ly * Si
+        StartX += LStart * Co
+        StartY += LStart * Si
+        EndX += LEnd * Co
+        EndY += LEnd * Si
     End Sub
 #End Region
 
@@ -124,7 +124,7 @@ Imports Autodesk.AutoCAD.DatabaseServices
 #End Region
 
 
-#Region"isY"
+#Region"AxisDominance"
     Public ReadOnly Property AxisDominance() As Integer
         Get
             ' The differences are narrowed to Single before comparing, so differences that round
@@ -165,8 +165,7 @@ Imports Autodesk.AutoCAD.DatabaseServices
     End Function
 
     Public Function Rotation() As X_LineD
-        Dim pt() As Double = Middle
-        Return Rotation(pt)
+        Return Rotation(Middle)
     End Function
 
     Public Sub RotationS()
@@ -316,7 +315,7 @@ Imports Autodesk.AutoCAD.DatabaseServices
 
     Public Function isParallel(ByVal Lx As Line) As Boolean
 
-        Dim LeA = CType(ToLine2D, Geometry.LinearEntity2d)
+        Dim LeA = ToLine2D
 
         Dim LeB = New X_LineD(Lx).ToLine2D
 
@@ -327,8 +326,7 @@ Imports Autodesk.AutoCAD.DatabaseServices
     End Function
     Public Function isParallel2(ByVal Lx As Line) As Boolean
         Dim Le As Geometry.LinearEntity2d = ToLine2D
-        Dim Lin As New X_LineD(Lx)
-        Return Le.IsParallelTo(Lin.ToLine2D)
+        Return Le.IsParallelTo(New X_LineD(Lx).ToLine2D)
     End Function
 #End Region
 
@@ -454,8 +452,7 @@ Imports Autodesk.AutoCAD.DatabaseServices
     End Function
 
     Public Function PointLen(ByVal pt As Geometry.Point3d) As Double
-        Dim Pr = RecentlyPt(pt)
-        Return New X_LineD(Pr, pt).Length
+        Return New X_LineD(RecentlyPt(pt), pt).Length
     End Function
 
     Public Function isAbove(ByVal Pt As Double()) As Boolean
