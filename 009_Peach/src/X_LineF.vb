@@ -387,8 +387,7 @@ Public Structure X_LineS
         For i As Integer = 0 To Segments.Count - 1
             Dim bl As Integer = L.isIntersect(Segments(i))
             If bl = 1 Or bl = 2 Then
-                Dim pt As Double() = L.IntersectPt(Segments(i))
-                pts.Add(pt)
+                pts.Add(L.IntersectPt(Segments(i)))
             End If
         Next
         Return pts
@@ -400,10 +399,9 @@ Public Structure X_LineS
 
         Dim ps_x As New List(Of Double)
         For i As Integer = 0 To Segments.Count - 1
-            Dim L0 As X_LineD = Segments(i)
             ' Horizontal edges are skipped. Each edge's Y range is min-inclusive and
             ' max-exclusive, so a vertex shared by two edges is counted once.
-            If L0.StartY <> Segments(i).EndY Then
+            If Segments(i).StartY <> Segments(i).EndY Then
                 If Pt(1) >= Math.Min(Segments(i).StartY, Segments(i).EndY) Then
                     If Pt(1) < Math.Max(Segments(i).StartY, Segments(i).EndY) Then
                         Dim b As Double() = L.IntersectPt(Segments(i))
