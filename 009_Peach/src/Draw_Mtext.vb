@@ -200,40 +200,38 @@ Public Structure Draw_Mtext
     End Function
     '材料表格数据
     Public Function GJFdata() As String()
-        ' Each case writes the shape code into sl and the joined lengths into dz, whatever the
-        ' variable names and comments say. The number of values passed to LADD matches how many
-        ' labels the shape draws.
+        ' The number of values passed to LADD matches how many labels the shape draws.
         Dim f As String = "{0}|{1}|{2}|{3}|{4}" '序号|名称|数量|单重|备注
-        Dim dz As String = "" '单重
-        Dim sl As String = "" '数量
+        Dim lens As String = "" '长度
+        Dim shape As String = "" '形状
         Dim z As New ComboBet(MainText, False)
         Select Case Code
             Case "TZ", "Z"
-                sl = "10000" : dz = LADD(0)
+                shape = "10000" : lens = LADD(0)
             Case "BZ", ""
-                sl = "10000" : dz = LADD(0)
+                shape = "10000" : lens = LADD(0)
             Case "TW", "W"
-                sl = "30101" : dz = LADD(2)
+                shape = "30101" : lens = LADD(2)
             Case "BW"
-                sl = "30202" : dz = LADD(2)
+                shape = "30202" : lens = LADD(2)
             Case "TLW", "LW"
-                sl = "20100" : dz = LADD(1)
+                shape = "20100" : lens = LADD(1)
             Case "BLW"
-                sl = "20200" : dz = LADD(1)
+                shape = "20200" : lens = LADD(1)
             Case "TRW", "RW"
-                sl = "20001" : dz = LADD(1)
+                shape = "20001" : lens = LADD(1)
             Case "BRW"
-                sl = "20002" : dz = LADD(1)
+                shape = "20002" : lens = LADD(1)
             Case "G"
-                sl = "74201" : dz = LADD(1)
+                shape = "74201" : lens = LADD(1)
             Case "L"
-                sl = "74220" : dz = LADD(0)
+                shape = "74220" : lens = LADD(0)
             Case "FW", "F"
-                sl = "30201" : dz = LADD(2)
+                shape = "30201" : lens = LADD(2)
         End Select
         ' The row has seven entries with blanks at both ends. The third and fourth entries come
-        ' from parsing MainText with ComboBet. An unmatched Code leaves sl and dz empty.
-        Return {"", sl, dz, z.Kind1 & z.Value1, z.Count1, Remark, ""}
+        ' from parsing MainText with ComboBet. An unmatched Code leaves shape and lens empty.
+        Return {"", shape, lens, z.Kind1 & z.Value1, z.Count1, Remark, ""}
     End Function
     '分解
     Public Sub Explode(ByVal entitySet As Autodesk.AutoCAD.DatabaseServices.DBObjectCollection, ByVal X As Double, ByVal Y As Double, ByVal Z As Double, _
