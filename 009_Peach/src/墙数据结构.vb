@@ -6,10 +6,10 @@ Public Structure 墙数据结构
     Dim 角度, 长度 As Double
     Dim 水平筋长度() As String
     Dim StandDataS As List(Of StandData)
-    Dim Corners() As Double, DrawingIds() As String
+    Dim Corners() As Double, ShapeCodes() As String
     Public Sub New(ByVal Bk As BlockReference, ByVal acTrans As Transaction)
         StandDataS = New List(Of StandData)
-        Dim 钩长(3) As String, 筋长串(1) As String, ABC(1) As String
+        Dim 钩长(3) As String, 筋长串(1) As String, 形状码(1) As String
         基点 = {Bk.Position.X, Bk.Position.Y}
         Dim b As AttributeCollection = Bk.AttributeCollection
         Dim l As ObjectId, t As AttributeReference
@@ -56,16 +56,16 @@ Public Structure 墙数据结构
                     ' Equal cross-product signs put both hooks on the same side of the main run
                     ' ("11"); different signs put them on opposite sides ("12").
                     If L0f0 = L0f1 Then
-                        ABC(q) = "11"
+                        形状码(q) = "11"
                     Else
-                        ABC(q) = "12"
+                        形状码(q) = "12"
                     End If
                 ElseIf 起钩 And Not 终钩 Then
-                    ABC(q) = "10"
+                    形状码(q) = "10"
                 ElseIf Not 起钩 And 终钩 Then
-                    ABC(q) = "01"
+                    形状码(q) = "01"
                 Else
-                    ABC(q) = "00"
+                    形状码(q) = "00"
                 End If
                 q += 1
             End If
@@ -87,7 +87,7 @@ Public Structure 墙数据结构
         '为了方便后面判断数据是否在区域内，这里直接将坐标 = 基点 + 平移后的坐标。
         pt(0) += 基点(0) : pt(1) += 基点(1) : pt(2) += 基点(0) : pt(3) += 基点(1)
         pt(4) += 基点(0) : pt(5) += 基点(1) : pt(6) += 基点(0) : pt(7) += 基点(1)
-        Corners = pt : DrawingIds = ABC
+        Corners = pt : ShapeCodes = 形状码
     End Sub
     Public Function AddStandData(ByVal W As StandData) As Boolean
         ' A loose bar belongs to this wall only when both of its end points lie inside the region.
@@ -122,10 +122,10 @@ Public Structure 墙数据结构
                         ' Integer assignment rounds half to even, so 7 bars split 4 + 3 and 5
                         ' split 2 + 3 between the two joint layouts.
                         Dim M As Integer = Sl / 2
-                        result.Add({String.Format(ss1, 1, ba1.Kind1 & ba1.Value1, DrawingIds(dd), List_Ld_Str(0)) & ba1.Rate, M})
-                        result.Add({String.Format(ss1, 1, ba1.Kind1 & ba1.Value1, DrawingIds(dd), List_Ld_Str(1)) & ba1.Rate, Sl - M})
+                        result.Add({String.Format(ss1, 1, ba1.Kind1 & ba1.Value1, ShapeCodes(dd), List_Ld_Str(0)) & ba1.Rate, M})
+                        result.Add({String.Format(ss1, 1, ba1.Kind1 & ba1.Value1, ShapeCodes(dd), List_Ld_Str(1)) & ba1.Rate, Sl - M})
                     Else
-                        result.Add({String.Format(ss1, 1, ba1.Kind1 & ba1.Value1, DrawingIds(dd), List_Ld_Str(0)) & ba1.Rate, Sl})
+                        result.Add({String.Format(ss1, 1, ba1.Kind1 & ba1.Value1, ShapeCodes(dd), List_Ld_Str(0)) & ba1.Rate, Sl})
                     End If
                 Else
                     Dim M1 = 0, M2 = 0
@@ -156,8 +156,8 @@ Public Structure 墙数据结构
                             End If
                         End If
                     End If
-                    If M1 > 0 Then result.Add({String.Format(ss1, 1, ba1.Kind1 & ba1.Value1, DrawingIds(dd), List_Ld_Str(0)) & ba1.Rate, M1})
-                    If M2 > 0 Then result.Add({String.Format(ss1, 1, ba1.Kind2 & ba1.Value2, DrawingIds(dd), List_Ld_Str(1)) & ba1.Rate, M2})
+                    If M1 > 0 Then result.Add({String.Format(ss1, 1, ba1.Kind1 & ba1.Value1, ShapeCodes(dd), List_Ld_Str(0)) & ba1.Rate, M1})
+                    If M2 > 0 Then result.Add({String.Format(ss1, 1, ba1.Kind2 & ba1.Value2, ShapeCodes(dd), List_Ld_Str(1)) & ba1.Rate, M2})
                 End If
             End If
         Next
@@ -192,12 +192,12 @@ Public Structure 墙数据结构
 
         Dim list_x As New List(Of Object())
         If StandDataS.Count > 0 Then
-            Dim K7 As New X_LineD(基点(0), 基点(1), 基点(0) + 长度 * Cos(角度), 基点(1) + 长度 * Sin(角度))
+            Dim 墙线 As New X_LineD(基点(0), 基点(1), 基点(0) + 长度 * Cos(角度), 基点(1) + 长度 * Sin(角度))
             For m1 = 0 To StandDataS.Count - 1
-                Dim pt = K7.RecentlyPt(StandDataS(m1).sPt)
-                Dim pt1 = K7.RecentlyPt(StandDataS(m1).ePt)
+                Dim pt = 墙线.RecentlyPt(StandDataS(m1).sPt)
+                Dim pt1 = 墙线.RecentlyPt(StandDataS(m1).ePt)
                 pt(0) = Round(pt(0)) : pt1(0) = Round(pt1(0))
-                ' Each loose bar is reduced to the segment between K7.RecentlyPt of its two end
+                ' Each loose bar is reduced to the segment between 墙线.RecentlyPt of its two end
                 ' points, with X rounded to whole units.
                 list_x.Add({New X_LineD(pt, pt1), StandDataS(m1).Lgo})
             Next
@@ -268,24 +268,24 @@ Public Structure 墙数据结构
                 If m1 = 1 Then
                     Dim Temp = L0 : L0 = L1 : L1 = Temp
                 End If
-                Dim field = 0, AFFF = ""
-                If m1 = 0 Then L0X = JJTie(field)
-                Dim L00 As Integer = (JJTie(field) - If(L0 > 0, L0 - 2 * ZJ(m1), 0))
+                Dim tieIdx = 0, 分段串 = ""
+                If m1 = 0 Then L0X = JJTie(tieIdx)
+                Dim L00 As Integer = (JJTie(tieIdx) - If(L0 > 0, L0 - 2 * ZJ(m1), 0))
                 Dim Js1 = ""
                 While True
-                    Js1 = "" : AFFF = L00
+                    Js1 = "" : 分段串 = L00
                     ' Each full stock bar of length Ycc advances the covered length by Ycc - Ln,
                     ' because consecutive pieces overlap by the lap Ln. Example: with lh 20000,
                     ' Ycc 9000, Ln 500 and a first piece of 9000, the pieces are 9000;9000;3000,
                     ' which sum to 20000 plus two laps.
                     While L00 + Ycc - Ln < lh
-                        If m1 = 0 Then AFFF &= ";" & Ycc Else AFFF = Ycc & ";" & AFFF
+                        If m1 = 0 Then 分段串 &= ";" & Ycc Else 分段串 = Ycc & ";" & 分段串
                         Js1 &= If(Js1 = "", "", ",") & Js
                         L00 += Ycc - Ln
                     End While
                     Dim L01 = lh - L00 + Ln
                     If m1 = 0 Then L0Y = L01
-                    If m1 = 0 Then AFFF &= ";" & L01 Else AFFF = L01 & ";" & AFFF
+                    If m1 = 0 Then 分段串 &= ";" & L01 Else 分段串 = L01 & ";" & 分段串
                     Js1 &= If(Js1 = "", "", ",") & Js
                     If Ld(0) = Ld(2) Then
                         ' A candidate is kept only when the last piece exceeds 800 and its joint
@@ -294,33 +294,33 @@ Public Structure 墙数据结构
                         ' JJTie is tried.
                         If Abs(L01 + L1 - L0X) >= LG0 And L01 > 800 Then
                             If m1 = 0 Then
-                                result.Add(L0 & "+" & AFFF & "+" & L1 & "+" & Js1 & GS)
+                                result.Add(L0 & "+" & 分段串 & "+" & L1 & "+" & Js1 & GS)
                                 Exit While
                             Else
-                                result.Add(L1 & "+" & AFFF & "+" & L0 & "+" & Js1 & GS)
+                                result.Add(L1 & "+" & 分段串 & "+" & L0 & "+" & Js1 & GS)
                                 Exit While
                             End If
                         Else
-                            If m1 = 0 Then L0X = JJTie(field)
-                            L00 = (JJTie(field) - If(L0 > 0, L0 - 2 * ZJ(m1), 0))
-                            If m1 = 0 Then L0X = JJTie(field)
-                            field += 1
+                            If m1 = 0 Then L0X = JJTie(tieIdx)
+                            L00 = (JJTie(tieIdx) - If(L0 > 0, L0 - 2 * ZJ(m1), 0))
+                            If m1 = 0 Then L0X = JJTie(tieIdx)
+                            tieIdx += 1
                         End If
                     Else
                         ' With unequal hooks the first pass has nothing to stagger against, so
                         ' only the 800 limit applies to it.
                         If (m1 = 0 Or Abs(L01 + L1 - L0X) >= LG0) And L01 > 800 Then
                             If m1 = 0 Then
-                                result.Add(L0 & "+" & AFFF & "+" & L1 & "+" & Js1 & GS)
+                                result.Add(L0 & "+" & 分段串 & "+" & L1 & "+" & Js1 & GS)
                                 Exit While
                             Else
-                                result.Add(L1 & "+" & AFFF & "+" & L0 & "+" & Js1 & GS)
+                                result.Add(L1 & "+" & 分段串 & "+" & L0 & "+" & Js1 & GS)
                                 Exit While
                             End If
                         Else
-                            L00 = (JJTie(field) - If(L0 > 0, L0 - 2 * ZJ(m1), 0))
-                            If m1 = 0 Then L0X = JJTie(field)
-                            field += 1
+                            L00 = (JJTie(tieIdx) - If(L0 > 0, L0 - 2 * ZJ(m1), 0))
+                            If m1 = 0 Then L0X = JJTie(tieIdx)
+                            tieIdx += 1
                         End If
                     End If
                 End While
