@@ -85,17 +85,17 @@ Public Class 底筋标注
             If LEN2 IsNot Nothing AndAlso LEN1 IsNot Nothing Then Exit Sub
             a = a.Trim
             If a = "" Then Exit Sub
-            Dim v As Boolean = True
+            Dim allDigits As Boolean = True
             ' Only all-digit text of at least 200 is a length. For example "1500" is a length,
             ' while "150" and "1500a" go to FaiYi.
             For ii = 0 To a.Length - 1
-                Dim i = AscW(a.Chars(ii))
-                If i < AscW("0") OrElse i > AscW("9") Then
-                    v = False
+                Dim code = AscW(a.Chars(ii))
+                If code < AscW("0") OrElse code > AscW("9") Then
+                    allDigits = False
                     Exit For
                 End If
             Next
-            If v Then
+            If allDigits Then
                 Dim vl% = Val(a)
                 If vl >= 200 Then
                     If LEN1 Is Nothing Then
