@@ -26,7 +26,6 @@ Public Class CtForm_Tool
         Dim maxY As Double
         Dim rb As ResultBuffer
         Dim mt As MText
-        Dim mtid As ObjectId
 
         Using tran As Transaction = 数据库.TransactionManager.StartTransaction
             Dim bt As BlockTable = tran.GetObject(数据库.BlockTableId, OpenMode.ForRead)
@@ -52,7 +51,7 @@ Public Class CtForm_Tool
             rb.Add(New TypedValue(1001, "fenvilix"))
             rb.Add(New TypedValue(1070, 13))
             mt.XData = rb
-            mtid = btr.AppendEntity(mt)
+            btr.AppendEntity(mt)
             tran.AddNewlyCreatedDBObject(mt, True)
             tran.Commit()
         End Using
@@ -636,7 +635,7 @@ Public Class CtForm_Tool
     ''' </summary>
     Private Shared Function Pianyi(ByVal PS As List(Of Double())) As List(Of Double())
 
-        Dim HHH As Double
+        Dim EdgeAngle As Double
         Dim W1 As Double
         Dim H1 As Double
         Dim WBX As Double
@@ -656,7 +655,7 @@ Public Class CtForm_Tool
             PP1 = PS(N1)
             PP2 = PS(N1 + 1)
             Dim ZX As New X_LineD(PP1, PP)
-            HHH = ZX.Angle
+            EdgeAngle = ZX.Angle
             Dim PSI3 As Double = Geometry.Vamgle(PP, PP1, PP2) / 2
 
 
@@ -664,16 +663,16 @@ Public Class CtForm_Tool
             ' the cover distance from both adjacent edges. For a 90° corner and cover 50, PSI3 =
             ' 45° and R ≈ 70.7, which is 50 along each edge normal.
             Dim R As Double = Settings.CoverThickness / Sin(PSI3)
-            W1 = R * Cos(HHH)
-            H1 = R * Sin(HHH)
+            W1 = R * Cos(EdgeAngle)
+            H1 = R * Sin(EdgeAngle)
 
 
-            Dim z As Double = Cos(PSI3)
-            Dim h As Double = Sin(PSI3)
+            Dim Co As Double = Cos(PSI3)
+            Dim Si As Double = Sin(PSI3)
             ' Turns (W1, H1) counterclockwise by PSI3 and adds the result to the vertex. (W1, H1)
             ' is the R-long vector pointing from PP1 toward the previous vertex.
-            WBX = (W1 * z - H1 * h) + PP1(0)
-            WBY = (H1 * z + W1 * h) + PP1(1)
+            WBX = (W1 * Co - H1 * Si) + PP1(0)
+            WBY = (H1 * Co + W1 * Si) + PP1(1)
             PIS.Add(New Double() {WBX, WBY})
         Next
 
