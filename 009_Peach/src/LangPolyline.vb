@@ -100,68 +100,68 @@ Public Class LangPolyline
                 wd.Geometry.Text(New Point3d(MX, MY, 0), New Vector3d(0, 0, 1), New Vector3d(VX, VY, 1), STX, False, tp)
             End If
 
-            Dim SumX As Double = (SP.X + EP.X) / 2, SumY As Double = (SP.Y + EP.Y) / 2
-            Dim OK As Double, OL As Double
+            Dim MidX As Double = (SP.X + EP.X) / 2, MidY As Double = (SP.Y + EP.Y) / 2
+            Dim CX As Double, CY As Double
 
             ' Centre and bottom labels are centred on the midpoint by shifting half the text
             ' length against the text direction.
             STX = V.ItemTC(i)
             If STX <> "" Then
-                OK = SumX - Sina * (W + 150) * IsReverse
-                OL = SumY + COSA * (W + 150) * IsReverse
+                CX = MidX - Sina * (W + 150) * IsReverse
+                CY = MidY + COSA * (W + 150) * IsReverse
 
                 Dim L = TextLen(tp, STX, wd) / 2
-                OK = OK - COSA * L * IsReverse
-                OL = OL - Sina * L * IsReverse
-                wd.Geometry.Text(New Point3d(OK, OL, 0), New Vector3d(0, 0, 1), New Vector3d(VX, VY, 1), STX, False, tp)
+                CX = CX - COSA * L * IsReverse
+                CY = CY - Sina * L * IsReverse
+                wd.Geometry.Text(New Point3d(CX, CY, 0), New Vector3d(0, 0, 1), New Vector3d(VX, VY, 1), STX, False, tp)
             End If
 
-            Dim PK As Double, PL As Double
+            Dim BotX As Double, BotY As Double
 
             STX = V.ItemTB(i)
             If STX <> "" Then
-                PK = SumX - Sina * (W + 500) * IsReverse
-                PL = SumY + COSA * (W + 500) * IsReverse
+                BotX = MidX - Sina * (W + 500) * IsReverse
+                BotY = MidY + COSA * (W + 500) * IsReverse
 
                 Dim L = TextLen(tp, STX, wd) / 2
-                PK = PK - COSA * L * IsReverse
-                PL = PL - Sina * L * IsReverse
-                wd.Geometry.Text(New Point3d(PK, PL, 0), New Vector3d(0, 0, 1), New Vector3d(VX, VY, 1), STX, False, tp)
+                BotX = BotX - COSA * L * IsReverse
+                BotY = BotY - Sina * L * IsReverse
+                wd.Geometry.Text(New Point3d(BotX, BotY, 0), New Vector3d(0, 0, 1), New Vector3d(VX, VY, 1), STX, False, tp)
             End If
 
-            Dim KES() As String = V.ItemB(i)
+            Dim ByanLines() As String = V.ItemB(i)
 
             ' Byan lines go on the other side of the segment. The first is W + 310 from the centre
             ' line, and each following line is 300 further out.
-            If KES IsNot Nothing Then
-                Dim MK As Double = SumX + Sina * (W + 310) * IsReverse
-                Dim ML As Double = SumY - COSA * (W + 310) * IsReverse
-                For Each KE As String In KES
+            If ByanLines IsNot Nothing Then
+                Dim ByanX As Double = MidX + Sina * (W + 310) * IsReverse
+                Dim ByanY As Double = MidY - COSA * (W + 310) * IsReverse
+                For Each ByanLine As String In ByanLines
 
-                    Dim L = TextLen(tp, KE, wd) / 2
-                    Dim QK As Double = MK - COSA * L * IsReverse
-                    Dim QL As Double = ML - Sina * L * IsReverse
+                    Dim L = TextLen(tp, ByanLine, wd) / 2
+                    Dim LineX As Double = ByanX - COSA * L * IsReverse
+                    Dim LineY As Double = ByanY - Sina * L * IsReverse
 
 
-                    wd.Geometry.Text(New Point3d(QK, QL, 0), New Vector3d(0, 0, 1), New Vector3d(VX, VY, 1), KE, False, tp)
+                    wd.Geometry.Text(New Point3d(LineX, LineY, 0), New Vector3d(0, 0, 1), New Vector3d(VX, VY, 1), ByanLine, False, tp)
 
-                    MK = MK + Sina * 300 * IsReverse
-                    ML = ML - COSA * 300 * IsReverse
+                    ByanX = ByanX + Sina * 300 * IsReverse
+                    ByanY = ByanY - COSA * 300 * IsReverse
                 Next
             End If
 
             ' Rebar marks below use size 150 instead of 300.
             tp.TextSize = 150 '字体大小
 
-            Dim KIU() As String = V.ItemK(i)
+            Dim Marks() As String = V.ItemK(i)
             ' Leaving here, before the colour change, means there is nothing to restore.
-            If KIU Is Nothing Then Exit Sub
+            If Marks Is Nothing Then Exit Sub
 
-            Dim CL As Integer = wd.SubEntityTraits.Color
+            Dim OldColor As Integer = wd.SubEntityTraits.Color
             wd.SubEntityTraits.Color = 1
-            For Each KS As String In KIU
+            For Each Mark As String In Marks
 
-                Dim DS() As String = Split(KS, ",")
+                Dim DS() As String = Split(Mark, ",")
                 If DS.Length < 2 Then Continue For
                 ' A mark line is "offset,width[,label]". Its centre point is the offset along the
                 ' segment from SP, times IsReverse.
@@ -264,7 +264,7 @@ Public Class LangPolyline
                 Next
             Next
 
-            wd.SubEntityTraits.Color = CL
+            wd.SubEntityTraits.Color = OldColor
         End Using
     End Sub
 
@@ -272,8 +272,8 @@ Public Class LangPolyline
     ''' Width of the string's extents box in style Type. It must be given the same style the text is
     ''' drawn with, or end alignment and centring shift.
     ''' </summary>
-    Private Shared Function TextLen(Type As Autodesk.AutoCAD.GraphicsInterface.TextStyle, txt As String, wd As WorldDraw) As Double
-        Dim BOX = Type.ExtentsBox(txt, False, False, wd)
+    Private Shared Function TextLen(Style As Autodesk.AutoCAD.GraphicsInterface.TextStyle, txt As String, wd As WorldDraw) As Double
+        Dim BOX = Style.ExtentsBox(txt, False, False, wd)
         Return BOX.MaxPoint.X - BOX.MinPoint.X
     End Function
 
@@ -611,7 +611,7 @@ Public Class LangPolyline
         Dim COSA = Math.Cos(ANG)
         Dim IsReverse As Double = If(ANG >= FlipAngleMin And ANG < FlipAngleMax, -1, 1)
 
-        Dim SumX As Double = (SP.X + EP.X) / 2, SumY As Double = (SP.Y + EP.Y) / 2
+        Dim MidX As Double = (SP.X + EP.X) / 2, MidY As Double = (SP.Y + EP.Y) / 2
         Dim X As Double, Y As Double
 
         If isL Then
@@ -633,29 +633,29 @@ Public Class LangPolyline
         End If
 
 
-        Dim OK As Double, OL As Double
+        Dim CX As Double, CY As Double
 
         If isL And isR Then
-            OK = SumX - Sina * (W + 300) * IsReverse
-            OL = SumY + COSA * (W + 300) * IsReverse
-            grips.Add(New LangGripA(New Point3d(OK, OL, 0), 3, inx, lk))
+            CX = MidX - Sina * (W + 300) * IsReverse
+            CY = MidY + COSA * (W + 300) * IsReverse
+            grips.Add(New LangGripA(New Point3d(CX, CY, 0), 3, inx, lk))
 
         End If
 
 
-        Dim PK As Double, PL As Double
+        Dim BotX As Double, BotY As Double
 
-        PK = SumX - Sina * (W + 650) * IsReverse
-        PL = SumY + COSA * (W + 650) * IsReverse
+        BotX = MidX - Sina * (W + 650) * IsReverse
+        BotY = MidY + COSA * (W + 650) * IsReverse
 
-        grips.Add(New LangGripA(New Point3d(PK, PL, 0), 4, inx, lk))
+        grips.Add(New LangGripA(New Point3d(BotX, BotY, 0), 4, inx, lk))
 
-        Dim QK As Double, QL As Double
+        Dim ByanX As Double, ByanY As Double
 
-        QK = SumX + Sina * (W + 50) * IsReverse
-        QL = SumY - COSA * (W + 50) * IsReverse
+        ByanX = MidX + Sina * (W + 50) * IsReverse
+        ByanY = MidY - COSA * (W + 50) * IsReverse
 
-        grips.Add(New LangGripA(New Point3d(QK, QL, 0), 5, inx, lk))
+        grips.Add(New LangGripA(New Point3d(ByanX, ByanY, 0), 5, inx, lk))
 
 
     End Sub
