@@ -22,20 +22,20 @@ Public Class LangPolyline
     Public Shared Function WorldDraw(drawable As Drawable, wd As WorldDraw) As Boolean
         On Error Resume Next
 
-        Dim Line As Autodesk.AutoCAD.DatabaseServices.Polyline = CType(drawable, Autodesk.AutoCAD.DatabaseServices.Polyline)
-        Dim n As Integer = Line.NumberOfVertices
+        Dim pline As Autodesk.AutoCAD.DatabaseServices.Polyline = CType(drawable, Autodesk.AutoCAD.DatabaseServices.Polyline)
+        Dim n As Integer = pline.NumberOfVertices
         If n < 3 Then Return True
 
-        Dim xdata As ResultBuffer = Line.GetXDataForApplication("fenvilix")
+        Dim xdata As ResultBuffer = pline.GetXDataForApplication("fenvilix")
         Dim data As LData = New LData(xdata)
         Dim fj As Integer = 0
 
         ' fj counts wide segments only, so it is the LData slot index, not the vertex index.
         For i As Integer = 0 To n - 2
-            Dim kW As Double = Line.GetEndWidthAt(i)
+            Dim kW As Double = pline.GetEndWidthAt(i)
             If kW = 0 Then Continue For
-            Dim SP As Point2d = Line.GetPoint2dAt(i)
-            Dim EP As Point2d = Line.GetPoint2dAt(i + 1)
+            Dim SP As Point2d = pline.GetPoint2dAt(i)
+            Dim EP As Point2d = pline.GetPoint2dAt(i + 1)
             TextInPoint(SP, EP, kW, data, fj, wd)
             fj += 1
         Next
@@ -309,9 +309,9 @@ Public Class LangPolyline
 
             AddGpoint(line.GetPoint2dAt(F), line.GetPoint2dAt(F + 1), grips, F, FJ, islJ, isrJ, kW)
 
-            Dim KiUS() As String = data.ItemK(FJ)
+            Dim Marks() As String = data.ItemK(FJ)
 
-            If KiUS IsNot Nothing Then
+            If Marks IsNot Nothing Then
 
                 Dim SP = line.GetPoint2dAt(F), EP = line.GetPoint2dAt(F + 1), W = kW / 2
 
@@ -321,8 +321,8 @@ Public Class LangPolyline
                 Dim IsReverse As Double = If(th >= FlipAngleMin And th < FlipAngleMax, -1, 1)
 
                 ' U counts every mark line, malformed ones included, matching j in ChangTextAt.
-                For U As Integer = 0 To KiUS.Length - 1
-                    Dim DS() As String = Split(KiUS(U), ",")
+                For U As Integer = 0 To Marks.Length - 1
+                    Dim DS() As String = Split(Marks(U), ",")
                     If DS.Length < 2 Then Continue For
                     Dim OD As Double = Val(DS(0))
                     Dim DX As Double = SP.X + COSA * OD * IsReverse '预定轴距点
@@ -356,7 +356,7 @@ Public Class LangPolyline
     ''' label with text found at the drop point, and kinds 6 and up rewrite a rebar mark label.
     ''' </summary>
     Public Shared Sub MoveGripPointsAt(line As Autodesk.AutoCAD.DatabaseServices.Polyline, GP As LangGripA, offset As Vector3d, Xdata As ResultBuffer)
-        Dim UplRt = GP.GripPoint + offset '转换到３D点
+        Dim DropPt = GP.GripPoint + offset '转换到３D点
 
         Dim V As Integer = line.NumberOfVertices '顶点个数
 
@@ -366,7 +366,7 @@ Public Class LangPolyline
         ' With fewer than 3 vertices there are no labels to keep in step, so the point simply
         ' moves.
         If V < 3 Then
-            line.SetPointAt(GP.Index, New Point2d(UplRt.X, UplRt.Y))
+            line.SetPointAt(GP.Index, New Point2d(DropPt.X, DropPt.Y))
             Exit Sub
         End If
 
@@ -377,7 +377,7 @@ Public Class LangPolyline
 
                 Dim SP As Point3d = line.GetPoint3dAt(1)
                 Dim POL As New XLine2D(SP, line.GetPoint3dAt(2))
-                Dim PP As Point2d = POL.Positive(New Point2d(UplRt.X, UplRt.Y))
+                Dim PP As Point2d = POL.Positive(New Point2d(DropPt.X, DropPt.Y))
                 If PP.X > SP.X Then Exit Sub
                 '开始端顶点
 
@@ -405,7 +405,7 @@ Public Class LangPolyline
 
                 ' R1 and R2 are the old and new distances from vertex 1. Mark offsets are measured
                 ' from the start vertex, so they shift by R2 - R1 to stay in place.
-                Dim R1 As Double = (New XLine2D(SP, GP.GripPoint)).Length, R2 As Double = (New XLine2D(SP, UplRt)).Length
+                Dim R1 As Double = (New XLine2D(SP, GP.GripPoint)).Length, R2 As Double = (New XLine2D(SP, DropPt)).Length
 
                 If W <> 0 Then DATA.MoveKouAllAt(0, R2 - R1, R2)
 
@@ -416,7 +416,7 @@ Public Class LangPolyline
                 '结束端顶点
                 Dim SP As Point3d = line.GetPoint3dAt(GP.Index - 1)
                 Dim POL As New XLine2D(SP, line.GetPoint3dAt(GP.Index - 2))
-                Dim PP As Point2d = POL.Positive(New Point2d(UplRt.X, UplRt.Y))
+                Dim PP As Point2d = POL.Positive(New Point2d(DropPt.X, DropPt.Y))
                 If PP.X > SP.X Then Exit Sub
                 Dim DATA As New LData(Xdata)
                 If SP.X - PP.X < 50 Then
@@ -433,7 +433,7 @@ Public Class LangPolyline
                 End If
 
 
-                Dim R1 As Double = (New XLine2D(SP, UplRt)).Length
+                Dim R1 As Double = (New XLine2D(SP, DropPt)).Length
                 ' Moving the end vertex keeps the offsets (mL = 0); only marks beyond the new
                 ' length less 100 are dropped.
                 If line.GetEndWidthAt(GP.Index - 1) <> 0 Then DATA.MoveKouAllAt(DATA.FujaS.Count - 1, 0, R1)
@@ -447,7 +447,7 @@ Public Class LangPolyline
                 Dim EP As Point3d = line.GetPoint3dAt(GP.Index + 1)
 
                 Dim POL As New XLine2D(SP, EP)
-                Dim PP As Point2d = POL.Positive(New Point2d(UplRt.X, UplRt.Y))
+                Dim PP As Point2d = POL.Positive(New Point2d(DropPt.X, DropPt.Y))
                 If PP.X < SP.X Then Exit Sub
 
                 ' Dropping a middle vertex within 50 of the previous one merges segments. At
@@ -523,7 +523,7 @@ Public Class LangPolyline
             End If
 
             ' Reached only when none of the checks above returned.
-            line.SetPointAt(GP.Index, New Point2d(UplRt.X, UplRt.Y))
+            line.SetPointAt(GP.Index, New Point2d(DropPt.X, DropPt.Y))
 
         ElseIf GP.ShapeKind < 6 Then
 
@@ -532,21 +532,21 @@ Public Class LangPolyline
             Select Case GP.ShapeKind
                 Case 1
                     ' GP.Flags is the slot index. An empty result from FindText clears the label.
-                    Dim STX = FindText(UplRt)
+                    Dim STX = FindText(DropPt)
                     DATA.ItemTL(GP.Flags) = STX
                 Case 2
-                    Dim STX = FindText(UplRt)
+                    Dim STX = FindText(DropPt)
                     DATA.ItemTR(GP.Flags) = STX
                 Case 3
-                    Dim STX = FindText(UplRt)
+                    Dim STX = FindText(DropPt)
                     DATA.ItemTC(GP.Flags) = STX
                 Case 4
-                    Dim STX = FindText(UplRt)
+                    Dim STX = FindText(DropPt)
                     DATA.ItemTB(GP.Flags) = STX
                 Case 5
                     ' Kind 5 gathers every text in a band from the old grip position to the drop
                     ' point, one per line, into the Byan slot.
-                    Dim STX = FindText(GP.GripPoint, UplRt)
+                    Dim STX = FindText(GP.GripPoint, DropPt)
                     DATA.ItemBS(GP.Flags) = STX
             End Select
 
@@ -554,7 +554,7 @@ Public Class LangPolyline
         Else
 
             Dim DATA As New LData(Xdata)
-            Dim STX As String = Symbol(FindText(UplRt))
+            Dim STX As String = Symbol(FindText(DropPt))
             Dim VW As New LGjing(STX, False)
             ' A zero count removes the mark label; otherwise the label is rebuilt from count, kind
             ' and value.
@@ -578,8 +578,8 @@ Public Class LangPolyline
     ''' Returns the slot of the first wide segment that starts or ends at vertex n. With no match
     ''' the result is the number of wide segments; with fewer than 3 vertices it is 0.
     ''' </summary>
-    Private Shared Function FindItem(Line As Autodesk.AutoCAD.DatabaseServices.Polyline, n As Integer) As Integer
-        Dim V As Integer = Line.NumberOfVertices '顶点个数
+    Private Shared Function FindItem(pline As Autodesk.AutoCAD.DatabaseServices.Polyline, n As Integer) As Integer
+        Dim V As Integer = pline.NumberOfVertices '顶点个数
 
         If V < 3 Then Return 0
 
@@ -587,7 +587,7 @@ Public Class LangPolyline
 
         For F As Integer = 0 To V - 2
 
-            Dim kW As Double = Line.GetEndWidthAt(F)
+            Dim kW As Double = pline.GetEndWidthAt(F)
             If kW = 0 Then Continue For
             If F = n OrElse n - 1 = F Then Return FJ
 
@@ -678,8 +678,8 @@ Public Class LangPolyline
         Using tr = 数据库.TransactionManager.StartTransaction()
             If Not IsDBNull(SS(0)) Then
 
-                Dim W = CType(tr.GetObject(SS(0).ObjectId, OpenMode.ForRead), DBText)
-                Return W.TextString
+                Dim Txt = CType(tr.GetObject(SS(0).ObjectId, OpenMode.ForRead), DBText)
+                Return Txt.TextString
 
             End If
         End Using
@@ -730,9 +730,9 @@ Public Class LangPolyline
             For Each Obj As SelectedObject In SS
                 If Not IsDBNull(Obj) Then
 
-                    Dim W = CType(tr.GetObject(Obj.ObjectId, OpenMode.ForRead), DBText)
+                    Dim Txt = CType(tr.GetObject(Obj.ObjectId, OpenMode.ForRead), DBText)
                     ' Texts are joined one per line in selection-set order.
-                    STS = STS & If(STS = "", "", vbCrLf) & W.TextString
+                    STS = STS & If(STS = "", "", vbCrLf) & Txt.TextString
 
                 End If
             Next
@@ -810,20 +810,20 @@ Public Class LangPolyline
             If ItemKS(i) = "" Then Exit Sub
 
             Dim STXT As String = ""
-            Dim KES() As String = ItemK(i)
-            If KES Is Nothing Then Exit Sub
-            For Each KE As String In KES
+            Dim Marks() As String = ItemK(i)
+            If Marks Is Nothing Then Exit Sub
+            For Each Mark As String In Marks
 
-                Dim DS() As String = Split(KE, ",")
+                Dim DS() As String = Split(Mark, ",")
                 If DS.Length < 2 Then Continue For
 
                 Dim DX = Val(DS(0)) + mL
                 If DX < 100 Then Continue For
                 If DX > Ln - 100 Then Continue For
                 DS(0) = DX
-                KE = Join(DS, ",")
+                Mark = Join(DS, ",")
 
-                STXT = STXT & If(STXT = "", "", vbCrLf) & KE
+                STXT = STXT & If(STXT = "", "", vbCrLf) & Mark
 
             Next
 
@@ -841,12 +841,12 @@ Public Class LangPolyline
             If ItemKS(i) = "" Then Exit Sub
 
             Dim STXT As String = ""
-            Dim KES() As String = ItemK(i)
-            If KES Is Nothing Then Exit Sub
-            For j As Integer = 0 To KES.Length - 1
+            Dim Marks() As String = ItemK(i)
+            If Marks Is Nothing Then Exit Sub
+            For j As Integer = 0 To Marks.Length - 1
 
-                Dim KE = KES(j)
-                Dim DS() As String = Split(KE, ",")
+                Dim Mark = Marks(j)
+                Dim DS() As String = Split(Mark, ",")
                 If DS.Length < 2 Then Continue For
 
                 If f = j Then
@@ -858,9 +858,9 @@ Public Class LangPolyline
                     End If
 
                 End If
-                KE = Join(DS, ",")
+                Mark = Join(DS, ",")
 
-                STXT = STXT & If(STXT = "", "", vbCrLf) & KE
+                STXT = STXT & If(STXT = "", "", vbCrLf) & Mark
 
             Next
             ItemKS(i) = STXT
@@ -1165,9 +1165,9 @@ Public Class LangPolyline
                 ' this segment's end to the closest point of the last vertex.
                 If F = V - 3 Then
 
-                    Dim V900 As Point2d = L.GetPoint2dAt(F + 2)
-                    V900 = PL.GetClosestPointTo(V900)
-                    Dim QL As New XLine2D(V2, V900)
+                    Dim VLast As Point2d = L.GetPoint2dAt(F + 2)
+                    VLast = PL.GetClosestPointTo(VLast)
+                    Dim QL As New XLine2D(V2, VLast)
                     Dim L0 As Long = Math.Round(QL.Length)
 
                     Lens.Add(L0)
@@ -1351,9 +1351,9 @@ Public Class LangPolyline
 
                 If Seg = V - 3 Then
 
-                    Dim V900 As Point2d = L.GetPoint2dAt(Seg + 2)
-                    V900 = PL.GetClosestPointTo(V900)
-                    Dim QL As New XLine2D(V2, V900)
+                    Dim VLast As Point2d = L.GetPoint2dAt(Seg + 2)
+                    VLast = PL.GetClosestPointTo(VLast)
+                    Dim QL As New XLine2D(V2, VLast)
                     Dim L0 As Long = Math.Round(QL.Length)
 
                     Lens.Add(L0)
