@@ -22,12 +22,11 @@ Public Class LangPolyline
     Public Shared Function WorldDraw(drawable As Drawable, wd As WorldDraw) As Boolean
         On Error Resume Next
 
-        Dim pline As Autodesk.AutoCAD.DatabaseServices.Polyline = CType(drawable, Autodesk.AutoCAD.DatabaseServices.Polyline)
+        Dim pline As Autodesk.AutoCAD.DatabaseServices.Polyline = drawable
         Dim n As Integer = pline.NumberOfVertices
         If n < 3 Then Return True
 
-        Dim xdata As ResultBuffer = pline.GetXDataForApplication("fenvilix")
-        Dim data As LData = New LData(xdata)
+        Dim data As LData = New LData(pline.GetXDataForApplication("fenvilix"))
         Dim fj As Integer = 0
 
         ' fj counts wide segments only, so it is the LData slot index, not the vertex index.
@@ -284,8 +283,7 @@ Public Class LangPolyline
     Public Shared Sub GetGripPoints(line As Autodesk.AutoCAD.DatabaseServices.Polyline, grips As GripDataCollection, curViewUnitSize As Double, _
                               gripSize As Integer, curViewDir As Vector3d, bitFlags As GetGripPointsFlags)
 
-        Dim xdata As ResultBuffer = line.GetXDataForApplication("fenvilix")
-        Dim data As LData = New LData(xdata)
+        Dim data As LData = New LData(line.GetXDataForApplication("fenvilix"))
 
         Dim V As Integer = line.NumberOfVertices '顶点个数
         Dim FJ As Integer = 0
@@ -293,8 +291,7 @@ Public Class LangPolyline
 
         For F As Integer = 0 To V - 1
 
-            Dim V1 As Point3d = line.GetPoint3dAt(F)
-            grips.Add(New LangGripA(V1, 0, F, 0))
+            grips.Add(New LangGripA(line.GetPoint3dAt(F), 0, F, 0))
 
             If F > V - 2 Then Continue For
 
@@ -461,8 +458,7 @@ Public Class LangPolyline
                             DATA.ItemTL(0) = ""
                             DATA.ItemTC(0) = ""
 
-                            Dim PP1 As Point2d = line.GetPoint2dAt(0)
-                            line.SetPointAt(1, PP1)
+                            line.SetPointAt(1, line.GetPoint2dAt(0))
                             line.RemoveVertexAt(0)
 
                         Else
@@ -497,8 +493,7 @@ Public Class LangPolyline
                             DATA.ItemTR(DATA.LastItem) = ""
                             DATA.ItemTC(DATA.LastItem) = ""
 
-                            Dim PP1 As Point2d = line.GetPoint2dAt(GP.Index + 1)
-                            line.SetPointAt(GP.Index, PP1)
+                            line.SetPointAt(GP.Index, line.GetPoint2dAt(GP.Index + 1))
                             line.RemoveVertexAt(GP.Index + 1)
 
                         Else
@@ -532,22 +527,17 @@ Public Class LangPolyline
             Select Case GP.ShapeKind
                 Case 1
                     ' GP.Flags is the slot index. An empty result from FindText clears the label.
-                    Dim STX = FindText(DropPt)
-                    DATA.ItemTL(GP.Flags) = STX
+                    DATA.ItemTL(GP.Flags) = FindText(DropPt)
                 Case 2
-                    Dim STX = FindText(DropPt)
-                    DATA.ItemTR(GP.Flags) = STX
+                    DATA.ItemTR(GP.Flags) = FindText(DropPt)
                 Case 3
-                    Dim STX = FindText(DropPt)
-                    DATA.ItemTC(GP.Flags) = STX
+                    DATA.ItemTC(GP.Flags) = FindText(DropPt)
                 Case 4
-                    Dim STX = FindText(DropPt)
-                    DATA.ItemTB(GP.Flags) = STX
+                    DATA.ItemTB(GP.Flags) = FindText(DropPt)
                 Case 5
                     ' Kind 5 gathers every text in a band from the old grip position to the drop
                     ' point, one per line, into the Byan slot.
-                    Dim STX = FindText(GP.GripPoint, DropPt)
-                    DATA.ItemBS(GP.Flags) = STX
+                    DATA.ItemBS(GP.Flags) = FindText(GP.GripPoint, DropPt)
             End Select
 
             line.XData = DATA.GetXData
@@ -1272,9 +1262,7 @@ Public Class LangPolyline
 
             ' Sort key with the category in the bits from 24 up and the number below. JL3 gives (3
             ' << 24) + 23 = 50331671. MM stays under 2^24 only for up to six digits after the L.
-            Dim JG = (BL << 24) + MM
-
-            Return JG
+            Return (BL << 24) + MM
 
         End Function
 
