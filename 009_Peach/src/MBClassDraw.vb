@@ -42,13 +42,13 @@ Public Class MBClassDraw
                     ' A record without entry 6 throws here and the catch leaves only the hatch.
                     Dim off As Point3d = buff(6).Value
                     '文字
-                    Dim newText As New TextStyle
-                    newText.TextSize = 200
-                    newText.Font = New FontDescriptor("宋体", False, False, 0, 0)
+                    Dim style As New TextStyle
+                    style.TextSize = 200
+                    style.Font = New FontDescriptor("宋体", False, False, 0, 0)
                     ' The label is centred on vertex 0 plus the offset: text 800 wide starts 400
                     ' left and 100 down.
-                    Dim max = newText.ExtentsBox(flr, False, False, wd)
-                    Dim middle = (max.MaxPoint.X - max.MinPoint.X) / 2
+                    Dim ext = style.ExtentsBox(flr, False, False, wd)
+                    Dim middle = (ext.MaxPoint.X - ext.MinPoint.X) / 2
                     textpoint = New Point3d(textpoint.X + off.X - middle, textpoint.Y + off.Y - 100, 0)
                     middle *= 2
                     '底色
@@ -63,8 +63,8 @@ Public Class MBClassDraw
                     ply.Dispose()
                     '恢复到pl的Color
                     wd.SubEntityTraits.Color = pl.ColorIndex
-                    wd.Geometry.Text(textpoint, New Vector3d(0, 0, 1), New Vector3d(1, 0, 0), flr, True, newText)
-                    newText.Dispose()
+                    wd.Geometry.Text(textpoint, New Vector3d(0, 0, 1), New Vector3d(1, 0, 0), flr, True, style)
+                    style.Dispose()
                 End If
             Catch
             End Try

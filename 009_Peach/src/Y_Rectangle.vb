@@ -96,14 +96,14 @@ Public Class Y_Rectangle
         If Me.Show = DrawType.Hit Then
             Return False
         Else
-            Dim IFS As Boolean = False
+            Dim picked As Boolean = False
             For Each l As X_LineF In Me.LineS
                 If l.isIntersect(rect) Then
-                    IFS = True
+                    picked = True
                     Exit For
                 End If
             Next
-            Return IFS
+            Return picked
         End If
     End Function
     ''' <summary>
