@@ -376,13 +376,12 @@ Public Class CtForm_Tool
                 End If
                 Dim ZXJXWS As New X_LineD(PP(0), PP(1))
 
-                ' The label box comes from world extents before any rotation. MinPoint is its
-                ' top-left corner.
+                ' The label box comes from world extents before any rotation.
                 Dim CTminx As Double = PP.Min(Function(P) P(0))
                 Dim CTMAX As Double = PP.Max(Function(P) P(0))
                 Dim CTMIN2 As Double = PP.Min(Function(P) P(1))
                 Dim CTMAX2 As Double = PP.Max(Function(P) P(1))
-                Dim MinPoint As Double() = {CTminx, CTMAX2}
+                Dim TopLeft As Double() = {CTminx, CTMAX2}
 
                 Dim Pwidth As Double = CTMAX - CTminx
                 Dim PH As Double = CTMAX2 - CTMIN2
@@ -621,7 +620,7 @@ Public Class CtForm_Tool
 
                 ' AddMText starts a transaction nested in tran1, so the label is kept only when
                 ' tran1 commits.
-                AddMText(BHao, MinPoint(0), MinPoint(1), Pwidth, PH, 200, WBS)
+                AddMText(BHao, TopLeft(0), TopLeft(1), Pwidth, PH, 200, WBS)
 
                 tran1.Commit()
 
