@@ -12,13 +12,13 @@ Public Class Expression
         ' empty value.
         Dim regexp As String = ("<" & nm & ">(?<A>.*?)</" & nm & ">")
         If Regex.IsMatch(txt, regexp) Then
-            Dim math As Match = Regex.Match(txt, regexp)
+            Dim found As Match = Regex.Match(txt, regexp)
             If isD Then
                 ' Only the first matching pair is removed. Later pairs with the same name stay in
                 ' the text.
                 txt = New Regex(regexp).Replace(txt, "", 1)
             End If
-            Return math.Groups("A").Value
+            Return found.Groups("A").Value
         End If
         Return ""
     End Function
@@ -29,7 +29,6 @@ Public Class Expression
     Public Shared Sub SetValue(ByRef txt As String, ByVal nm As String, ByVal V As String)
         Dim regexp As String = ("<" & nm & ">(?<A>.*?)</" & nm & ">")
         If Regex.IsMatch(txt, regexp) Then
-            Dim math As Match = Regex.Match(txt, regexp)
             ' Only the first pair is rewritten. With no pair, the tag is appended at the end of
             ' the text.
             txt = New Regex(regexp).Replace(txt, "<" & nm & ">" & V & "</" & nm & ">", 1)
@@ -46,9 +45,9 @@ Public Class Expression
         ' on either side stay apart.
         Dim regexp As String = ("\d+(\s*[+]\s*\d+)*[a-zA-Z]?")
         If Regex.IsMatch(txt, regexp) Then
-            Dim math As Match = Regex.Match(txt, regexp)
+            Dim found As Match = Regex.Match(txt, regexp)
             txt = New Regex(regexp, System.Text.RegularExpressions.RegexOptions.IgnoreCase).Replace(txt, " ", 1)
-            Dim CDStr As String = math.Value.Replace(" ", "")
+            Dim CDStr As String = found.Value.Replace(" ", "")
             CDStr = CDStr.Replace("+", ";")
             Return CDStr.ToUpper
         End If
@@ -66,25 +65,25 @@ Public Class Expression
         Dim reg2 As String = "(?<A>\d+)\+(?<B>\d+)(?<D>[sStTfF])?"
         Dim reg3 As String = "(?<A>\d+)(?<D>[sStTfF])?"
         If Regex.IsMatch(txt, reg) Then
-            Dim math As Match = Regex.Match(txt, reg)
+            Dim found As Match = Regex.Match(txt, reg)
             ' A digit run beyond Integer range raises OverflowException when assigned.
-            cd1 = Val(math.Groups("A").Value)
-            cd2 = Val(math.Groups("B").Value)
-            cd3 = Val(math.Groups("C").Value)
-            m = math.Groups("D").Value.ToUpper
+            cd1 = Val(found.Groups("A").Value)
+            cd2 = Val(found.Groups("B").Value)
+            cd3 = Val(found.Groups("C").Value)
+            m = found.Groups("D").Value.ToUpper
             txt = New Regex(reg, System.Text.RegularExpressions.RegexOptions.IgnoreCase).Replace(txt, " ", 1)
             Return 3
         ElseIf Regex.IsMatch(txt, reg2) Then
-            Dim math As Match = Regex.Match(txt, reg2)
-            cd1 = Val(math.Groups("A").Value)
-            cd2 = Val(math.Groups("B").Value)
-            m = math.Groups("D").Value.ToUpper
+            Dim found As Match = Regex.Match(txt, reg2)
+            cd1 = Val(found.Groups("A").Value)
+            cd2 = Val(found.Groups("B").Value)
+            m = found.Groups("D").Value.ToUpper
             txt = New Regex(reg2, System.Text.RegularExpressions.RegexOptions.IgnoreCase).Replace(txt, " ", 1)
             Return 2
         ElseIf Regex.IsMatch(txt, reg3) Then
-            Dim math As Match = Regex.Match(txt, reg3)
-            cd1 = Val(math.Groups("A").Value)
-            m = math.Groups("D").Value.ToUpper
+            Dim found As Match = Regex.Match(txt, reg3)
+            cd1 = Val(found.Groups("A").Value)
+            m = found.Groups("D").Value.ToUpper
             txt = New Regex(reg3, System.Text.RegularExpressions.RegexOptions.IgnoreCase).Replace(txt, " ", 1)
             Return 1
         End If
@@ -101,13 +100,13 @@ Public Class Expression
         ' is overwritten.
         Dim reg As String = "(?<A>\d+)(\+(?<B>\d+))?(\+(?<C>\d+))?([（(](?<E>\d+)(\+(?<F>\d+))?[)）])?(?<D>[sStTfF])?"
         If Regex.IsMatch(txt, reg) Then
-            Dim math As Match = Regex.Match(txt, reg)
-            cd1 = Val(math.Groups("A").Value)
-            cd2 = Val(math.Groups("B").Value)
-            cd3 = Val(math.Groups("C").Value)
-            cd4 = Val(math.Groups("E").Value)
-            cd5 = Val(math.Groups("F").Value)
-            m = math.Groups("D").Value.ToUpper
+            Dim found As Match = Regex.Match(txt, reg)
+            cd1 = Val(found.Groups("A").Value)
+            cd2 = Val(found.Groups("B").Value)
+            cd3 = Val(found.Groups("C").Value)
+            cd4 = Val(found.Groups("E").Value)
+            cd5 = Val(found.Groups("F").Value)
+            m = found.Groups("D").Value.ToUpper
             txt = New Regex(reg).Replace(txt, " ", 1)
             ' The count comes from the values, not from the groups. A text that matches with cd1 =
             ' 0 still has the match removed, yet returns 0.
@@ -160,11 +159,11 @@ Public Class Expression
         ' the first number is raised, and with no match the trimmed text comes back unchanged.
         Dim regexp As String = "(?<A>\d+)\s*[+](?<B>[?])?"
         If Regex.IsMatch(T, regexp) Then
-            Dim math As Match = Regex.Match(T, regexp)
-            Dim t1 As String = math.Groups("A").Value
+            Dim found As Match = Regex.Match(T, regexp)
+            Dim t1 As String = found.Groups("A").Value
             T = New Regex(regexp).Replace(T, t1, 1)
             Dim n As Integer = Val(t1) + 1
-            Txt = New Regex(regexp).Replace(Txt, n & "+" & math.Groups("B").Value, 1)
+            Txt = New Regex(regexp).Replace(Txt, n & "+" & found.Groups("B").Value, 1)
         End If
         Return Trim(T)
     End Function
@@ -178,8 +177,8 @@ Public Class Expression
         ' Txt is unchanged.
         Dim regexp As String = "(?<A>\d+)\s*[+]{2}"
         If Regex.IsMatch(T, regexp) Then
-            Dim math As Match = Regex.Match(T, regexp)
-            Dim t1 As String = math.Groups("A").Value
+            Dim found As Match = Regex.Match(T, regexp)
+            Dim t1 As String = found.Groups("A").Value
             T = New Regex(regexp).Replace(T, t1, 1)
             Dim n As Integer = Val(t1) + 1
             Txt = New Regex(regexp).Replace(Txt, n & "++", 1)
@@ -260,9 +259,9 @@ Public Class Expression
         ' for example "KL-2".
         Dim Reg As String = "([A-Za-z0-9\-])*[L]([A-Za-z0-9\-])*"
         If Regex.IsMatch(Txt, Reg) Then
-            Dim math As Match = Regex.Match(Txt, Reg)
+            Dim found As Match = Regex.Match(Txt, Reg)
             If isDl Then Txt = New Regex(Reg).Replace(Txt, " ", 1)
-            Return math.Value
+            Return found.Value
         End If
         Return ""
     End Function
@@ -271,20 +270,20 @@ Public Class Expression
     ''' 获取连接的节点数据
     ''' </summary>
     Public Shared Function LjData(ByRef Txt As String) As String
-        Dim math As Match
+        Dim found As Match
         Dim jm As Jiemian, jmidN As String = "", idxN As String = ""
         ' The node id and index are taken out of Txt before the parsers below read it. Val drops
         ' leading zeros, so "<007>" becomes "<7>".
         If Regex.IsMatch(Txt, "(?<A>\d+#)\s*(<(?<B>\d+)>)?") Then
-            math = Regex.Match(Txt, "(?<A>\d+#)\s*(<(?<B>\d+)>)?")
+            found = Regex.Match(Txt, "(?<A>\d+#)\s*(<(?<B>\d+)>)?")
             Txt = New Regex("(?<A>\d+#)\s*(<(?<B>\d+)>)?").Replace(Txt, " ", 1)
-            jmidN = math.Groups("A").Value
-            If math.Groups("B").Value <> "" Then idxN = "<" & Val(math.Groups("B").Value) & ">"
+            jmidN = found.Groups("A").Value
+            If found.Groups("B").Value <> "" Then idxN = "<" & Val(found.Groups("B").Value) & ">"
         End If
         ' An index without a node id is only taken at the start of a line.
         If idxN = "" AndAlso Regex.IsMatch(Txt, "(\n|\A)\s*<(?<A>\d+)>") Then
-            math = Regex.Match(Txt, "(\n|\A)\s*<(?<A>\d+)>")
-            idxN = "<" & Val(math.Groups("A").Value) & ">"
+            found = Regex.Match(Txt, "(\n|\A)\s*<(?<A>\d+)>")
+            idxN = "<" & Val(found.Groups("A").Value) & ">"
         End If
 
         Dim lnm As String = Lname(Txt)
