@@ -260,8 +260,8 @@ Public Structure MLine
 
                 If ji > 10 Then
                     If dt1.Height < dt2.Height Then
-                        ' FromHeight receives the overlap length, not a height, so Text2 subtracts
-                        ' that length times the lower height from the taller element.
+                        ' Text2 subtracts the overlap length times the lower height from the taller
+                        ' element.
                         dt2.HeightPairs.Add(New MBCEN(ji, dt1.Height))
                     ElseIf dt1.Height > dt2.Height Then
                         dt1.HeightPairs.Add(New MBCEN(ji, dt2.Height))
@@ -380,17 +380,17 @@ End Structure
 
 Public Structure MBCEN
 
-    Public FromHeight As Integer
+    Public OverlapLength As Integer
     Public ToHeight As Integer
 
     Public Sub New(na As Integer, nb As Integer)
-        FromHeight = na
+        OverlapLength = na
         ToHeight = nb
     End Sub
 
     Public ReadOnly Property A_String As String
         Get
-            Dim h As Double = FromHeight
+            Dim h As Double = OverlapLength
             h = Math.Round(h / 1000, 3)
             Return h.ToString
         End Get
@@ -449,14 +449,14 @@ Public Class MBLineJaoXianJig
 
         Dim ed = 文档.Editor
         Dim m = ed.CurrentUserCoordinateSystem
-        Dim pt = New JigPromptPointOptions(vbLf & "指定下一点 ")
-        pt.UserInputControls = UserInputControls.AcceptOtherInputString
+        Dim opt = New JigPromptPointOptions(vbLf & "指定下一点 ")
+        opt.UserInputControls = UserInputControls.AcceptOtherInputString
         ' UPT and outPt are held in UCS coordinates. The base point goes to world coordinates for
         ' the prompt, and the picked point comes back.
-        pt.BasePoint = UPT.TransformBy(m)
-        pt.UseBasePoint = True
-        pt.Cursor = CursorType.NoSpecialCursor
-        Dim kpt = prompts.AcquirePoint(pt)
+        opt.BasePoint = UPT.TransformBy(m)
+        opt.UseBasePoint = True
+        opt.Cursor = CursorType.NoSpecialCursor
+        Dim kpt = prompts.AcquirePoint(opt)
         Dim p = kpt.Value
         If kpt.Status = PromptStatus.Cancel Then
             Return SamplerStatus.Cancel
