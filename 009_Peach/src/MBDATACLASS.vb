@@ -120,11 +120,9 @@ Public Class MBDATACLASS
                         End If
                     ElseIf HeightS(3) = 1 Then
                         If System.Text.RegularExpressions.Regex.IsMatch(s1, "\d{2,3}") Then
-                            Dim M1 As String
                             Dim M2 = System.Text.RegularExpressions.Regex.Match(s1, "\d{2,3}")
-                            M1 = M2.Value
                             If NameS(4) IsNot Nothing Then
-                                NameS(4).Text = M1
+                                NameS(4).Text = M2.Value
                             End If
                         End If
                     ElseIf HeightS(3) = 2 Then
@@ -263,8 +261,7 @@ Finish:
             ' returns True and the loop continues.
             Return (False)
         End If
-        Dim pp = ResultCOM
-        Dim pt1 As New Point3d(pp(0), pp(1), 0)
+        Dim pt1 As New Point3d(ResultCOM(0), ResultCOM(1), 0)
         Dim J1 As New MBLineJaoXianJig(pt1)
         Dim tPointRE2 = 文档.Editor.Drag(J1)
         If tPointRE2.Status = PromptStatus.OK Then
@@ -422,20 +419,20 @@ Finish:
         Dim fs As FileStream = New FileStream(GetDLLPath() & "/embfile.mb", FileMode.Create)
         Try
             For I1 = 0 To List1.Count - 1
-                jjmm(fs, List1(I1).Name & ":" & List1(I1).Text1)
+                WriteRecord(fs, List1(I1).Name & ":" & List1(I1).Text1)
             Next
             For I1 = 0 To List3.Count - 1
-                jjmm(fs, List3(I1).Name & ":" & List3(I1).Text1)
+                WriteRecord(fs, List3(I1).Name & ":" & List3(I1).Text1)
             Next
             For I1 = 0 To List2.Count - 1
-                jjmm(fs, List2(I1).Name & ":" & List2(I1).Text1)
+                WriteRecord(fs, List2(I1).Name & ":" & List2(I1).Text1)
             Next
         Finally
             fs.Close()
         End Try
     End Sub
 
-    Private Sub jjmm(ByVal f As FileStream, ByRef txt As String)
+    Private Sub WriteRecord(ByVal f As FileStream, ByRef txt As String)
         ' Each record is UTF-16 bytes, each stored as 255 minus its value, after a 2-byte length.
         ' For "AB", bytes 41 00 42 00 are written as 04 00 BE FF BD FF, as BitConverter gives
         ' little-endian bytes on Windows.
@@ -451,7 +448,7 @@ Finish:
 
     <CommandMethod("MBTOOLWRALLGG")>
     Public Shared Sub ShowVolumeReport()
-        Dim qljtj As Double, lbjtj As Double, bjjtj As Double, s1 As String, ID1 As Integer = 0
+        Dim 墙柱体积 As Double, 板体积 As Double, 梁体积 As Double, s1 As String, ID1 As Integer = 0
         Using acTrans As Transaction = 数据库.TransactionManager.StartTransaction
             Dim filterlist(1) As TypedValue
             filterlist(0) = New TypedValue(DxfCode.Start, "LWPOLYLINE")
@@ -479,32 +476,32 @@ Finish:
                         ' ID 0 is reported as wall/column, ID 1 as slab and ID 2 as beam, matching
                         ' the labels in the message below.
                         If MD1.ID = 0 Then
-                            qljtj = qljtj + mj * gdgd
+                            墙柱体积 = 墙柱体积 + mj * gdgd
                         ElseIf MD1.ID = 1 Then
-                            lbjtj = lbjtj + mj * gdgd
+                            板体积 = 板体积 + mj * gdgd
                         ElseIf MD1.ID = 2 Then
-                            bjjtj = bjjtj + mj * gdgd
+                            梁体积 = 梁体积 + mj * gdgd
                         End If
                     End If
                 Next
             End If
         End Using
         ' No message is shown when nothing positive was summed.
-        If qljtj <= 0 AndAlso lbjtj <= 0 AndAlso bjjtj <= 0 Then Exit Sub
-        qljtj = Math.Round(qljtj, 3)
-        bjjtj = Math.Round(bjjtj, 3)
-        lbjtj = Math.Round(lbjtj, 3)
+        If 墙柱体积 <= 0 AndAlso 板体积 <= 0 AndAlso 梁体积 <= 0 Then Exit Sub
+        墙柱体积 = Math.Round(墙柱体积, 3)
+        梁体积 = Math.Round(梁体积, 3)
+        板体积 = Math.Round(板体积, 3)
         s1 = ID1 & "个构件体积(单位：立方米)" & vbCrLf
-        If qljtj > 0 Then
-            s1 = s1 & "墙柱：" & qljtj & vbCrLf
+        If 墙柱体积 > 0 Then
+            s1 = s1 & "墙柱：" & 墙柱体积 & vbCrLf
         End If
-        If bjjtj > 0 Then
-            s1 = s1 & "梁：" & bjjtj & vbCrLf
+        If 梁体积 > 0 Then
+            s1 = s1 & "梁：" & 梁体积 & vbCrLf
         End If
-        If lbjtj > 0 Then
-            s1 = s1 & "板：" & lbjtj & vbCrLf
+        If 板体积 > 0 Then
+            s1 = s1 & "板：" & 板体积 & vbCrLf
         End If
-        s1 = s1 & "总计：" & (lbjtj + bjjtj + qljtj) & vbCrLf
+        s1 = s1 & "总计：" & (板体积 + 梁体积 + 墙柱体积) & vbCrLf
         MsgBox(s1, MsgBoxStyle.OkOnly, "体积")
     End Sub
 
@@ -593,12 +590,12 @@ Finish:
                 Else
                     item2.UpgradeOpen()
                     If TypeOf item2 Is Polyline Then
-                        Dim pt1 As Polyline = item2
+                        Dim pl As Polyline = item2
                         ' Polylines also lose all segment widths, so they draw as thin lines
                         ' again.
-                        For J1 = 0 To pt1.NumberOfVertices - 1
-                            pt1.SetStartWidthAt(J1, 0)
-                            pt1.SetEndWidthAt(J1, 0)
+                        For J1 = 0 To pl.NumberOfVertices - 1
+                            pl.SetStartWidthAt(J1, 0)
+                            pl.SetEndWidthAt(J1, 0)
                         Next
                         ' Colour index 0 is ByBlock.
                         item2.ColorIndex = 0
