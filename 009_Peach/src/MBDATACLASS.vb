@@ -351,9 +351,9 @@ Finish:
 
     <CommandMethod("MBTOOLWRALLD")>
     Public Sub MBTOOLWRALLD()
-        Dim List1 As New List(Of MBDATA)
-        Dim List2 As New List(Of MBDATA)
-        Dim List3 As New List(Of MBDATA)
+        Dim 墙柱List As New List(Of MBDATA)
+        Dim 板List As New List(Of MBDATA)
+        Dim 梁List As New List(Of MBDATA)
         Using acTrans As Transaction = 数据库.TransactionManager.StartTransaction
             Dim filterlist(1) As TypedValue
             filterlist(0) = New TypedValue(DxfCode.Start, "LWPOLYLINE")
@@ -370,11 +370,11 @@ Finish:
                         Dim MD1 As New MBDATA(ent)
 
                         If MD1.ID = 0 Then
-                            List1.Add(MD1)
+                            墙柱List.Add(MD1)
                         ElseIf MD1.ID = 1 Then
-                            List2.Add(MD1)
+                            板List.Add(MD1)
                         ElseIf MD1.ID = 2 Then
-                            List3.Add(MD1)
+                            梁List.Add(MD1)
                         End If
                     End If
                 Next
@@ -384,33 +384,33 @@ Finish:
 
         ' Each wall/column pair is compared once. Beams are then compared with walls, slabs with
         ' walls, beam pairs with each other, and slabs with beams.
-        For I1 = 0 To List1.Count - 1
-            For J1 = I1 + 1 To List1.Count - 1
-                List1(I1).PickLine1(List1(J1))
+        For I1 = 0 To 墙柱List.Count - 1
+            For J1 = I1 + 1 To 墙柱List.Count - 1
+                墙柱List(I1).PickLine1(墙柱List(J1))
             Next
         Next
 
-        For I1 = 0 To List3.Count - 1
-            For J1 = 0 To List1.Count - 1
-                List3(I1).PickLine1(List1(J1))
+        For I1 = 0 To 梁List.Count - 1
+            For J1 = 0 To 墙柱List.Count - 1
+                梁List(I1).PickLine1(墙柱List(J1))
             Next
         Next
 
-        For I1 = 0 To List2.Count - 1
-            For J1 = 0 To List1.Count - 1
-                List2(I1).PickLine1(List1(J1))
+        For I1 = 0 To 板List.Count - 1
+            For J1 = 0 To 墙柱List.Count - 1
+                板List(I1).PickLine1(墙柱List(J1))
             Next
         Next
 
-        For I1 = 0 To List3.Count - 1
-            For J1 = I1 + 1 To List3.Count - 1
-                List3(I1).PickLine1(List3(J1))
+        For I1 = 0 To 梁List.Count - 1
+            For J1 = I1 + 1 To 梁List.Count - 1
+                梁List(I1).PickLine1(梁List(J1))
             Next
         Next
 
-        For I1 = 0 To List2.Count - 1
-            For J1 = 0 To List3.Count - 1
-                List2(I1).PickLine1(List3(J1))
+        For I1 = 0 To 板List.Count - 1
+            For J1 = 0 To 梁List.Count - 1
+                板List(I1).PickLine1(梁List(J1))
             Next
         Next
 
@@ -418,14 +418,14 @@ Finish:
         ' walls/columns, then beams, then slabs, each as "Name:Text1".
         Dim fs As FileStream = New FileStream(GetDLLPath() & "/embfile.mb", FileMode.Create)
         Try
-            For I1 = 0 To List1.Count - 1
-                WriteRecord(fs, List1(I1).Name & ":" & List1(I1).Text1)
+            For I1 = 0 To 墙柱List.Count - 1
+                WriteRecord(fs, 墙柱List(I1).Name & ":" & 墙柱List(I1).Text1)
             Next
-            For I1 = 0 To List3.Count - 1
-                WriteRecord(fs, List3(I1).Name & ":" & List3(I1).Text1)
+            For I1 = 0 To 梁List.Count - 1
+                WriteRecord(fs, 梁List(I1).Name & ":" & 梁List(I1).Text1)
             Next
-            For I1 = 0 To List2.Count - 1
-                WriteRecord(fs, List2(I1).Name & ":" & List2(I1).Text1)
+            For I1 = 0 To 板List.Count - 1
+                WriteRecord(fs, 板List(I1).Name & ":" & 板List(I1).Text1)
             Next
         Finally
             fs.Close()
