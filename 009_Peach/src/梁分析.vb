@@ -209,7 +209,7 @@ Partial Public Class 梁分析
                                 If L.Length > 2 Then
                                     G = New LGjing(Symbol(L(2)))
                                     If G.Count > 0 Then
-                                        l1 = CDbl(G.Value * 40 + 2.83 * Section.MaxHeight + Val(L(1)))
+                                        l1 = G.Value * 40 + 2.83 * Section.MaxHeight + Val(L(1))
                                         Add(G.Kind & G.Value, l1 * G.Count)
                                     End If
                                 End If
@@ -342,18 +342,15 @@ Partial Public Class 梁分析
         frm.ShowDialog()
     End Sub
     Public Shared Sub Add(ByVal T As String, ByVal L As Double, Optional ByVal isG As Boolean = False)
-        Dim sx As SortedList(Of String, Double)
         L /= 10000
         If ZligList.ContainsKey(T) Then
-            sx = ZligList
-            sx(T) = sx(T) + L
+            ZligList(T) = ZligList(T) + L
         Else
             ZligList.Add(T, L)
         End If
         If isG Then
             If GjinList.ContainsKey(T) Then
-                sx = GjinList
-                sx(T) = sx(T) + L
+                GjinList(T) = GjinList(T) + L
             Else
                 GjinList.Add(T, L)
             End If
