@@ -62,7 +62,7 @@ Partial Public Class 基础构件
         Dim bPt = PotS.Item(0)
         Dim ePt = PotS.Item(PotS.Count - 1)
         ' A closing point is added when the last point is more than 10 from the first in X or Y.
-        ' The edge loops below and IsVisible pair consecutive points, so they need a closed ring.
+        ' The edge loops below and IsInside pair consecutive points, so they need a closed ring.
         If Math.Abs(ePt(0) - PotS.Item(0)(0)) > 10 Or Math.Abs(ePt(1) - PotS.Item(0)(1)) > 10 Then
             PotS.Add(PotS.Item(0))
         End If '第一个点与最后一个点不重合时，添加一个与第一个点相重合的点--
@@ -157,13 +157,13 @@ Partial Public Class 基础构件
             ' After trimming, pieces whose midpoint lies outside the boundary are dropped.
             For st2 As Integer = xLineS.Count - 1 To 0 Step -1
                 xLin = xLineS(st2)
-                If IsVisible(xLin.Middle, PotS) = False Then
+                If IsInside(xLin.Middle, PotS) = False Then
                     xLineS.RemoveAt(st2)
                 End If
             Next
             For st2 As Integer = yLineS.Count - 1 To 0 Step -1
                 xLin = yLineS(st2)
-                If IsVisible(xLin.Middle, PotS) = False Then
+                If IsInside(xLin.Middle, PotS) = False Then
                     yLineS.RemoveAt(st2)
                 End If
             Next
@@ -186,7 +186,7 @@ Partial Public Class 基础构件
             AddNetwork(xLineS, yLineS)
         End If
     End Sub
-    Public Shared Function IsVisible(ByVal Pt As Double(), ByVal PotS As List(Of Double())) As Boolean
+    Public Shared Function IsInside(ByVal Pt As Double(), ByVal PotS As List(Of Double())) As Boolean
         Dim T1 As New X_LineD(Pt(0), Pt(1), Pt(0) + 100, Pt(1))
         Dim xline As X_LineD
         Dim TlList As New List(Of Double)
@@ -370,7 +370,7 @@ Partial Public Class 基础构件
             Dim Ey As Double = Math.Max(pStartp(1), ePt.Y)
             Dim oLineS As New List(Of Double())
             ' The rectangle is passed as a closed ring of five points with the first repeated
-            ' last, because OpenBox and IsVisible read consecutive pairs as edges.
+            ' last, because OpenBox and IsInside read consecutive pairs as edges.
             oLineS.Add({Sx, Sy})
             oLineS.Add({Sx, Ey})
             oLineS.Add({Ex, Ey})
@@ -430,13 +430,13 @@ Partial Public Class 基础构件
                     ' bar is left unchanged.
                     If PT.Count > 0 Then
                         If PT.Count = 1 Then
-                            If IsVisible(LX.SPoint, Pts) Then
+                            If IsInside(LX.SPoint, Pts) Then
                                 LS.Item(i).UpgradeOpen()
                                 Dim sa As Double = LS.Item(i).Angle
                                 LS.Item(i).StartPoint = New Point3d(PT(0)(0) - 缩进 * Math.Cos(sa), PT(0)(1) - 缩进 * Math.Sin(sa), 0)
                                 Dim X As ResultBuffer = LS.Item(i).GetXDataForApplication("fenvilix")
                                 LS.Item(i).XData = CalSteelLine.SetNewXData(X(1).Value, X(2).Value, X(4).Value, X(3).Value, 弯钩2, X(6).Value, GetDbLineLength(LS.Item(i)) / 2, X(7).Value)
-                            ElseIf IsVisible(LX.EPoint, Pts) Then
+                            ElseIf IsInside(LX.EPoint, Pts) Then
                                 LS.Item(i).UpgradeOpen()
                                 Dim sa As Double = LS.Item(i).Angle
                                 LS.Item(i).EndPoint = New Point3d(PT(0)(0) + 缩进 * Math.Cos(sa), PT(0)(1) + 缩进 * Math.Sin(sa), 0)
@@ -450,7 +450,7 @@ Partial Public Class 基础构件
                             For st1 = 0 To PT.Count - 2
                                 Dim LX2 = New X_LineD(PT(st1), PT(st1 + 1))
                                 If isLineUp(LX2.Middle, Pts) = False Then
-                                    If IsVisible(LX2.Middle, Pts) = True Then
+                                    If IsInside(LX2.Middle, Pts) = True Then
                                         ' LS(i) is a list item passed ByRef, so Visual Basic
                                         ' writes the new tail piece back into LS after the call.
                                         Interrupt2P(LS(i), PT(st1), PT(st1 + 1), acTrans, acBlkTblRec)
@@ -537,8 +537,7 @@ Partial Public Class 基础构件
             Else
                 Dim INT As Integer = L.isIntersect(xl)
                 If INT = 1 Or INT = 2 Then
-                    Dim PP() As Double = L.IntersectPt(xl)
-                    Pot.Add(PP)
+                    Pot.Add(L.IntersectPt(xl))
                 End If
             End If
         Next
@@ -711,10 +710,9 @@ Partial Public Class 基础构件
             Dim X As ResultBuffer = CalSteelLine.SetNewXData(11, JJ.Text, XV(4).Value, XV(3).Value, XV(5).Value, XV(6).Value, jds, XV(7).Value)
             ListRx.Add(X)
         End If
-        Dim p = JointFormula
         ' Example: "35*d" with a 20 bar gives a minimum spacing of 700. Joint types 1 to 3 then
         ' override it to 0.
-        minSpacer = Val(NumEval.Eval(p, New String() {"d", JJ.Value1}))
+        minSpacer = Val(NumEval.Eval(JointFormula, New String() {"d", JJ.Value1}))
         If JointType > 0 And JointType < 4 Then minSpacer = 0
 
         For i = 0 To ListRx.Count - 1
@@ -955,9 +953,9 @@ Partial Public Class 基础构件
     <CommandMethod("JiChuGangJingToolCoomF")> _
     Public Shared Sub subCuttingF()
         Dim YSd As New List(Of Double)
-        Dim PR = New PromptStringOptions(vbLf & "输入延伸长度: ")
-        PR.DefaultValue = YanShenData
-        Dim RS = 文档.Editor.GetString(PR)
+        Dim PSO = New PromptStringOptions(vbLf & "输入延伸长度: ")
+        PSO.DefaultValue = YanShenData
+        Dim RS = 文档.Editor.GetString(PSO)
         If RS.Status = PromptStatus.OK Then
             Dim DS = RS.StringResult
             Dim Ds2 As String = DS
