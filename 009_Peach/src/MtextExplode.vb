@@ -46,8 +46,7 @@ Public Class MtextExplode
             ' The returned header text sits above the first rule and pushes the rows down by
             ' 500*hb.
             If StrReturn <> "" Then
-                Dim strt As String = StrReturn
-                entitySet.Add(AddText(strt, New Autodesk.AutoCAD.Geometry.Point3d(x1, y1 - 450 * hb, 0), 400 * hb, 0, mt.Layer, mt.ColorIndex, 0))
+                entitySet.Add(AddText(StrReturn, New Autodesk.AutoCAD.Geometry.Point3d(x1, y1 - 450 * hb, 0), 400 * hb, 0, mt.Layer, mt.ColorIndex, 0))
                 y1 -= 500 * hb
             End If
 

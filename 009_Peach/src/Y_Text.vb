@@ -106,9 +106,8 @@ Public Class Y_Text
         g.RotateTransform(Angle)
         Select Case Show
             Case DrawType.Normal
-                Dim tt As String = _Text
                 ' Blank or whitespace-only text shows TipText in HotPink as a placeholder.
-                If Trim(tt) = "" Then
+                If Trim(_Text) = "" Then
                     If TipText <> "" Then
                         Using fnt As New Font(FontName, Height * z, FontStyle), br As New SolidBrush(Color.HotPink), sf As StringFormat = StringFormat
                             g.DrawString(TipText, fnt, br, 0, 0, sf)

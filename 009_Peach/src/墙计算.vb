@@ -22,8 +22,7 @@ Public Class 墙计算
             墙体计算面板.Dock = DockSides.None
             墙体计算面板.MinimumSize = New System.Drawing.Size(180, 450) '设置最小大小
             墙体计算面板.Size = New System.Drawing.Size(180, 450) '设置当前大小
-            Dim MyProp As New 墙计算面板
-            墙体计算面板.Add("墙计算面板", MyProp)
+            墙体计算面板.Add("墙计算面板", New 墙计算面板)
             墙体计算面板.Location = New System.Drawing.Point(50, 150) '设置位置
         Else
             墙体计算面板.Visible = True
@@ -100,16 +99,14 @@ Public Class 墙计算
         ' LE is the drawn bar length: the picked length minus cover BF at each end. Example: a
         ' 3000 line with BF = 25 gives LE = 2950.
         LE = NewModule.GetDbLineLength(thePline) - 设置.BF * 2
-        Dim WgArrry() As Boolean
         ' ZD = 0 turns off obstacle detection, so all four hooks keep their default inward
         ' direction.
         If 设置.ZD = 0 Then
-            WgArrry = {False, False, False, False}
+            Hook = {False, False, False, False}
         Else
-            WgArrry = WgPick(thepoint, ThenewPt, Cs, Sn, LE)
+            Hook = WgPick(thepoint, ThenewPt, Cs, Sn, LE)
         End If
 
-        Hook = WgArrry
         ' BW and Le_Y2 are the start offset by BF along the wall, relative to the block origin.
         BW = 设置.BF * Cs
         Le_Y2 = 设置.BF * Sn

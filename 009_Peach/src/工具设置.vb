@@ -21,8 +21,7 @@ Imports Autodesk.AutoCAD.Geometry
         Set(ByVal value As String)
             ' The setting keeps the Text2 form that OddsBet builds from the input, not the
             ' typed text.
-            Dim jb As New OddsBet(value, True)
-            Settings_Default("工具", "规格") = jb.Text2
+            Settings_Default("工具", "规格") = New OddsBet(value, True).Text2
         End Set
     End Property
 

@@ -55,10 +55,9 @@ Public Class 钢筋编辑
                 Dim PJD As New IntPair(TextBox2.Text)
                 Dim pt As New Point3d(Len, PJD.First, PJD.Second)
                 openLine.UpgradeOpen()
-                Dim resBuf As New ResultBuffer
                 ' Slots 5 to 7 are kept from the old data; slot 7 is the angle in radians used
                 ' below.
-                resBuf = Module1.EditXData(4, 1071, Val(TextBox4.Text), 1000, Data, 1010, pt, 1011, Xdat(5).Value, 1012, Xdat(6).Value, 1040, Xdat(7).Value)
+                Dim resBuf As ResultBuffer = Module1.EditXData(4, 1071, Val(TextBox4.Text), 1000, Data, 1010, pt, 1011, Xdat(5).Value, 1012, Xdat(6).Value, 1040, Xdat(7).Value)
                 openLine.XData = resBuf
                 Dim DUI As Integer = Val(TextBox4.Text)
                 Dim DD As Double = Xdat(7).Value
@@ -105,17 +104,15 @@ Public Class 钢筋编辑
 
                 TextBox4.Text = Xdat(2).Value
                 TextBox1.Text = New OddsBet(Data, False).Text
-                Dim PDSD As Object = Xdat(4).Value
                 ' Slot 4 must hold a Point3d or this conversion fails.
-                Dim st As Point3d = PDSD
+                Dim st As Point3d = Xdat(4).Value
                 Len = st.X
                 TextBox2.Text = st.Y & "," & st.Z
             ElseIf Xdat(1).Value = 5 Then
                 TextBox3.Enabled = False
                 TextBox4.Enabled = False
                 TextBox1.Text = New OddsBet(Data, False).Text2
-                Dim PDSD As Object = Xdat(4).Value
-                Dim st As Point3d = PDSD
+                Dim st As Point3d = Xdat(4).Value
                 Len = st.X
                 TextBox2.Text = st.Y & "," & st.Z
             ElseIf Xdat(1).Value = 6 Then
@@ -144,8 +141,7 @@ Public Class 钢筋编辑
                 TextBox5.Text = Expression.GetValue(Data, "号", False)
                 TextBox1.Text = New OddsBet(Data, False).Text
                 TextBox7.Text = Expression.GetValue(Data, "H", False)
-                Dim PDSD As Object = Xdat(4).Value
-                Dim st As Point3d = PDSD
+                Dim st As Point3d = Xdat(4).Value
                 Len = st.X
                 TextBox2.Text = st.Y & "," & st.Z
                 TextBox3.Enabled = True
