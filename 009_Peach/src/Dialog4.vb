@@ -40,9 +40,9 @@ Public Class Dialog4
         ' 此调用是设计器所必需的。
         InitializeComponent()
 
-        Dim obj = context.Instance, Txt = context.PropertyDescriptor.Name
+        Dim obj = context.Instance, PropName = context.PropertyDescriptor.Name
 
-        Select Case Txt
+        Select Case PropName
             Case Is = "保护层"
                 For i = 0 To obj.BaoList.Count - 1
                     Me.ListBox1.Items.Add(obj.BaoList(i))
