@@ -460,7 +460,7 @@ Public Class 墙计算
         Dim MyDatas As New List(Of 墙数据结构)
         Using trans As Transaction = 数据库.TransactionManager.StartTransaction()
             Dim SelectTypes(0) As TypedValue
-            SelectTypes(0) = New TypedValue(1001, "fenvilix")
+            SelectTypes(0) = New TypedValue(DxfCode.ExtendedDataRegAppName, "fenvilix")
             Dim SelectFilters As New SelectionFilter(SelectTypes)
             Dim promptResult As PromptSelectionResult = 文档.Editor.GetSelection(SelectFilters)
             If promptResult.Status = PromptStatus.OK Then

@@ -278,8 +278,8 @@ Partial Public Class 梁分析
         ErText = ""
         Using trans As Transaction = 数据库.TransactionManager.StartTransaction()
             Dim values(1) As TypedValue
-            values(0) = New TypedValue(0, "LWPOLYLINE")
-            values(1) = New TypedValue(1001, "fenvilix")
+            values(0) = New TypedValue(DxfCode.Start, "LWPOLYLINE")
+            values(1) = New TypedValue(DxfCode.ExtendedDataRegAppName, "fenvilix")
             Dim filter As New SelectionFilter(values)
             Dim dr As PromptSelectionResult = 文档.Editor.GetSelection(filter)
             If dr.Status = PromptStatus.OK Then
