@@ -30,6 +30,8 @@ namespace DataTables.Tests
         public void UndoGoesBackOneSnapshotAndRedoForward()
         {
             var g = NewGrid();
+            // The grid's constructor starts a worker that saves once; a late one would add a snapshot of its own.
+            System.Threading.Thread.Sleep(300);
             g.Rows.Add("梁", "1");
             g.SaveTemp();
             g.Rows.Add("板", "2");
