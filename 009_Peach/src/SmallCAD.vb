@@ -33,10 +33,7 @@ Public Class SmallCAD
     Private Sub SmallCAD_Load(sender As Object, e As EventArgs) Handles MyBase.Load
         ' The buffer must exist before the first DrawShap, which draws into it without
         ' checking.
-        If _bufferedGraphics IsNot Nothing Then _bufferedGraphics.Dispose()
-        If _targetGraphics IsNot Nothing Then _targetGraphics.Dispose()
-        _targetGraphics = CreateGraphics()
-        _bufferedGraphics = BufferedGraphicsManager.Current.Allocate(_targetGraphics, ClientRectangle)
+        AllocateBuffer()
         ' Background erasing is suppressed because DrawShap clears and fills the whole buffer
         ' itself.
         SetStyle(ControlStyles.Opaque Or ControlStyles.AllPaintingInWmPaint, True)
@@ -45,11 +42,16 @@ Public Class SmallCAD
         MyBase.OnSizeChanged(e)
         ' A zero-size client area has nothing to allocate, so the previous buffer is kept.
         If ClientRectangle.Width > 0 And ClientRectangle.Height > 0 Then
-            If _bufferedGraphics IsNot Nothing Then _bufferedGraphics.Dispose()
-            If _targetGraphics IsNot Nothing Then _targetGraphics.Dispose()
-            _targetGraphics = CreateGraphics()
-            _bufferedGraphics = BufferedGraphicsManager.Current.Allocate(_targetGraphics, ClientRectangle)
+            AllocateBuffer()
         End If
+    End Sub
+
+    ''' <summary>Frees the old buffer and its graphics, if any, and allocates both for the client area.</summary>
+    Private Sub AllocateBuffer()
+        If _bufferedGraphics IsNot Nothing Then _bufferedGraphics.Dispose()
+        If _targetGraphics IsNot Nothing Then _targetGraphics.Dispose()
+        _targetGraphics = CreateGraphics()
+        _bufferedGraphics = BufferedGraphicsManager.Current.Allocate(_targetGraphics, ClientRectangle)
     End Sub
 
     Public Event onToolChange(ByVal TL As TOOL)
