@@ -76,26 +76,26 @@ Public Class BarTests
         Assert.Equal({"12C10", "12C10", "12C10", "12C10"}, Bars().Select(Function(x) CStr(XD(x)(2).Value)))
     End Sub
 
-    <Fact>
-    Public Sub SpecialShapeBarsSpanBetweenSlantedEdges()
+    ''' <summary>Special-shape bars between a straight pair of edges and a slanted pair, laid from y 100 to the given y.</summary>
+    Shared Function SpecialShapeBars(y As Integer) As Polyline
         Start()
         Tools()
         L(-200, 0, -200, 3000) : L(0, 0, 0, 3000) : L(4000, 0, 5000, 3000) : L(4200, 0, 5200, 3000)
-        Script("pick -200,1500", "pick 0,1500", "pick 4500,1500", "pick 4700,1500", "point 1000,100", "point 1000,2900", "cancel")
+        Script("pick -200,1500", "pick 0,1500", "pick 4500,1500", "pick 4700,1500", "point 1000,100", "point 1000," & y, "cancel")
         Host.Run("GangJingToolYixing")
-        Dim pl = All(Of Polyline)().Single(Function(p) XD(p) IsNot Nothing)
+        Return All(Of Polyline)().Single(Function(p) XD(p) IsNot Nothing)
+    End Function
+
+    <Fact>
+    Public Sub SpecialShapeBarsSpanBetweenSlantedEdges()
+        Dim pl = SpecialShapeBars(2900)
         Assert.True(pl.NumberOfVertices >= 4)
         Assert.StartsWith(CStr(pl.NumberOfVertices \ 2), CStr(XD(pl)(2).Value))
     End Sub
 
     <Fact>
     Public Sub SpecialShapeBarsOfAnOddCountLabelTheMiddleBar()
-        Start()
-        Tools()
-        L(-200, 0, -200, 3000) : L(0, 0, 0, 3000) : L(4000, 0, 5000, 3000) : L(4200, 0, 5200, 3000)
-        Script("pick -200,1500", "pick 0,1500", "pick 4500,1500", "pick 4700,1500", "point 1000,100", "point 1000,2700", "cancel")
-        Host.Run("GangJingToolYixing")
-        Dim pl = All(Of Polyline)().Single(Function(p) XD(p) IsNot Nothing)
+        Dim pl = SpecialShapeBars(2700)
         Assert.Equal(26, pl.NumberOfVertices)
         Assert.Equal(7.0, CType(XD(pl)(13).Value, Point3d).Z)
         Assert.Contains("draw polyline (0,1200) (0,1350) ", Host.Dump())

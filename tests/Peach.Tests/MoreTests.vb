@@ -9,14 +9,19 @@ Public Class MoreTests
         Return All(Of Line)().Where(Function(x) XD(x) IsNot Nothing).ToList
     End Function
 
-    <Fact>
-    Public Sub SlabBottomBarsFromTheSupportGrid()
+    ''' <summary>The bar tools open with the slab spec set, over a grid of 200 wide supports whose right one starts at x.</summary>
+    Shared Sub SlabOnSupports(x0 As Integer)
         Start("window -500,-500 7000,5000", "cancel")
         Host.Run("AddGangJingTooLForm")
         平板计算.板属性.规格间距 = "C8@200 C10@150"
         平板计算.板属性.底筋锚入 = "W/2"
-        For Each x In {0, 200, 6000, 6200} : L(x, -200, x, 4400) : Next
+        For Each x In {0, 200, x0, x0 + 200} : L(x, -200, x, 4400) : Next
         For Each y In {0, 200, 4000, 4200} : L(-200, y, 6400, y) : Next
+    End Sub
+
+    <Fact>
+    Public Sub SlabBottomBarsFromTheSupportGrid()
+        SlabOnSupports(6000)
         Dim tabs = CType(Application.OpenForms.Cast(Of Form).First(Function(f) f.Text.StartsWith("钢筋计算工具")).Controls(0), TabControl)
         tabs.SelectedIndex = 2
         Dim slab = tabs.TabPages(2).Controls(0)
@@ -38,13 +43,8 @@ Public Class MoreTests
 
     <Fact>
     Public Sub SlabBottomBarLengthRoundsAHalfStepUp()
-        Start("window -500,-500 7000,5000", "cancel")
-        Host.Run("AddGangJingTooLForm")
-        平板计算.板属性.规格间距 = "C8@200 C10@150"
-        平板计算.板属性.底筋锚入 = "W/2"
+        SlabOnSupports(6040)
         平板计算.板属性.底筋取整 = 100
-        For Each x In {0, 200, 6040, 6240} : L(x, -200, x, 4400) : Next
-        For Each y In {0, 200, 4000, 4200} : L(-200, y, 6400, y) : Next
         Try
             Host.Run("GangJingToolPinBanBuJingA")
         Finally
