@@ -279,9 +279,9 @@ Partial Public Class CAD_Text
         Dim s As String
         Dim strP As String = "'(" & Me.ConvertD(Me.StartLocation.X, nx) & " " & Me.ConvertD(Me.StartLocation.Y, ny) & ")"
         Dim colors As String = ""
-        ' Only these exact ARGB integers map to 1 and 4. 255 is &H000000FF and 16711680 is
-        ' &H00FF0000, both with zero alpha, so the same RGB with a non-zero alpha becomes 3.
-        Select Case Me.color.ToArgb
+        ' The OLE colour number keeps red in the low byte and drops alpha: red (255) maps to 1
+        ' and blue (16711680) to 4, any other colour to 3.
+        Select Case ColorTranslator.ToOle(Me.color)
             Case 255
                 colors = "1"
             Case 16711680

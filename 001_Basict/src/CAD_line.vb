@@ -241,7 +241,7 @@ Partial Public Class J_Line
         str1 = "(" & Me.ConvertD(Me.SPoint.X, nx) & " " & Me.ConvertD(Me.SPoint.Y, ny) & ")"
         str2 = "(" & Me.ConvertD(Me.EPoint.X, nx) & " " & Me.ConvertD(Me.EPoint.Y, ny) & ")"
         Dim colors As String = ""
-        Select Case Me.color.ToArgb
+        Select Case ColorTranslator.ToOle(Me.color)
             Case 255
                 colors = "1"
             Case 16711680

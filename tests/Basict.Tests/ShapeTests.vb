@@ -74,7 +74,7 @@ Public Class ShapeTests
     <Fact>
     Public Sub LispCommands()
         Dim line As New Basict.J_Line(1.5F, 2, 3, 4)
-        line.color = Color.FromArgb(255)
+        line.color = Color.Red
         Assert.Equal("(command ""pline"" (11.5 22) (13 24) """")" & vbCrLf &
                      "(if (/= 1 (getvar ""cecolor""))" & vbCrLf &
                      "(command ""chprop"" """" ""C"" ""1"" """")" & vbCrLf & ")" & vbCrLf &
@@ -86,6 +86,8 @@ Public Class ShapeTests
         Dim text As New Basict.CAD_Text("a""b\c", 10, 0, "DejaVu Sans", 0, "w5")
         text.StartLocation = New PointF(7, 8)
         Assert.StartsWith("(command ""mtext"" ""a\""b\\c"" w5 '(7 8))" & vbCrLf & "(if (/= 3 ", text.Lisp(0, 0))
+        text.color = Color.FromArgb(0, 0, 255)
+        Assert.Contains("(if (/= 4 ", text.Lisp(0, 0))
     End Sub
 
     <Fact>
