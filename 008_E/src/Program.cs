@@ -115,9 +115,8 @@ namespace E筋模板
                 // row above; row 0 is never checked here and gets its header after this loop.
                 InsertRowAt(rows, CreateNewRow(result), n);
                 SetRowValue(GetRowAt(rows, n), CryptoHelper.DecodeString(2564), group);
-                // Skips the header just inserted at n, so the next step compares the row now at
-                // n-1 with the one before it instead of re-reading the new header.
-                n--;
+                // The header lands at n, above the rows already visited, so the loop's own step
+                // goes on to compare row n-1 with the one before it.
             }
 
             // Only a non-empty table gets a leading header, and it copies its value from row 1,

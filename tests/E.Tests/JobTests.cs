@@ -44,11 +44,12 @@ namespace E.Tests
                 Row(t, "1724=x", "1824=1", "1936=k", "1964=k", "2000=k", "2036=1.2", "2536=柱", "1426=Z1", "1448=1.2");
                 Row(t, "1724=x", "1824=2", "1950=k", "1982=k", "2014=k", "2050=0.8", "2536=柱", "1426=Z1", "1448=0.8");
                 Row(t, "1824=3", "1950=m", "2536=梁", "1426=L1", "1448=3");
+                Row(t, "1824=4", "1950=n", "2536=板", "1426=B1", "1448=2");
                 w.Form.SetData(t);
                 // Z1's two rows merged into one (area 1.2 and 0.8 joined by the hidden separator),
-                // a group header before each group: 柱 header, Z1, 梁 header, L1.
-                Assert.Equal(new[] { "", "Z1", "", "L1" }, Enumerable.Range(0, 4).Select(r => w.Cell(1414, r)));
-                Assert.Equal(5, w.Grid.RowCount);
+                // a group header before each group: 柱 header, Z1, 梁 header, L1, 板 header, B1.
+                Assert.Equal(new[] { "", "Z1", "", "L1", "", "B1" }, Enumerable.Range(0, 6).Select(r => w.Cell(1414, r)));
+                Assert.Equal(7, w.Grid.RowCount);
                 Assert.Empty(w.Shown);
                 Assert.False(w.Get<ToolStripButton>("SaveButton").Enabled);
             }
