@@ -480,7 +480,7 @@ Partial Public Class J_LineS
             Strr += "(" & Me.ConvertD(Me.X1(i), nx) & " " & Me.ConvertD(Me.Y1(i), ny) & ") "
         Next
         Dim colors As String = ""
-        Select Case Me.color.ToArgb
+        Select Case ColorTranslator.ToOle(Me.color)
             Case 255
                 colors = "1"
             Case 16711680

@@ -83,6 +83,8 @@ Public Class ShapeTests
         Dim poly As New Basict.J_LineS()
         poly.Add(0, 0) : poly.Add(2, 0)
         Assert.StartsWith("(command ""pline"" (1 1) (3 1)  """")", poly.Lisp(1, 1))
+        poly.color = Color.Blue
+        Assert.Contains("(if (/= 4 ", poly.Lisp(1, 1))
         Dim text As New Basict.CAD_Text("a""b\c", 10, 0, "DejaVu Sans", 0, "w5")
         text.StartLocation = New PointF(7, 8)
         Assert.StartsWith("(command ""mtext"" ""a\""b\\c"" w5 '(7 8))" & vbCrLf & "(if (/= 3 ", text.Lisp(0, 0))
