@@ -174,7 +174,7 @@ Partial Public Class 梁分析
                     If LeftSupport Is Nothing Or RightSupport Is Nothing Then
                         ND += 15 * G.Value
                     Else
-                        ND += LeftSupport.RightAnchorLength(G.Value, Z) + RightSupport.RightAnchorLength(G.Value, Z)
+                        ND += LeftSupport.RightAnchorLength(G.Value, False, Z) + RightSupport.LeftAnchorLength(G.Value, False, Z)
                     End If
                     Add(G.Kind & G.Value, ND * G.Count)
                 Next
@@ -188,7 +188,7 @@ Partial Public Class 梁分析
                 If LeftSupport Is Nothing Or RightSupport Is Nothing Then
                     ND += Z * WaistBar.Value
                 Else
-                    ND += LeftSupport.RightAnchorLength(WaistBar.Value, Z) + RightSupport.RightAnchorLength(WaistBar.Value, Z)
+                    ND += LeftSupport.RightAnchorLength(WaistBar.Value, False, Z) + RightSupport.LeftAnchorLength(WaistBar.Value, False, Z)
                 End If
                 Add(WaistBar.Kind & WaistBar.Value, ND * WaistBar.Count)
             End If

@@ -147,6 +147,21 @@ Public Class MoreTests
     End Sub
 
     <Fact>
+    Public Sub BeamReportAnchorsBottomAndWaistBarsByTheirOwnMultiplierAtEachEnd()
+        Start("window -100,-500 7000,500")
+        Dim d As New LangPolyline.LData(1)
+        d.JiZong = "L1(1) 300x600" & Microsoft.VisualBasic.vbCrLf & "C8@100/200(2)" & Microsoft.VisualBasic.vbCrLf & "G4C12" & Microsoft.VisualBasic.vbCrLf & "2C20;3C25"
+        Beam(1, d)
+        Dim report As String = Nothing
+        OnDialog = Sub(f) report = f.Controls.Cast(Of Control).Select(Function(c) c.Text).FirstOrDefault(Function(t) t.Contains("Kg"))
+        Host.Run("LangFengXIToolSelOut")
+        ' An L beam anchors its bottom bars 12d (300), a G waist 15d (180); both less than the 400 end supports,
+        ' so each end bends: 400+15d. Bottom 3(6000+2·775) = 22650 → 88 kg; waist 4(6000+2·580) = 28640 → 26 kg.
+        Assert.Contains("C25:88 Kg", report)
+        Assert.Contains("C12:26 Kg", report)
+    End Sub
+
+    <Fact>
     Public Sub PeditOfABeamWritesItsEditedLabel()
         Start("pick 3000,0")
         Dim d As New LangPolyline.LData(1)
