@@ -237,7 +237,7 @@ Partial Public Class 梁分析
             End If
             i = GetData_D()
             If Stirrup.Spacing2 = 0 OrElse 3 * Section.MaxHeight + 350 > Length Then
-                i = (Length - 100) / Stirrup.Spacing + 1
+                i += (Length - 100) / Stirrup.Spacing + 1
             Else
                 Dim a As Long = 1.5 * Section.MaxHeight, b As Long = Length - a * 2
                 i += ((a - 50) / Stirrup.Spacing + 1) * 2

@@ -162,6 +162,20 @@ Public Class MoreTests
     End Sub
 
     <Fact>
+    Public Sub BeamReportAddsTheHangerStirrupsToASingleSpacing()
+        Start("window -100,-500 7000,500")
+        Dim d As New LangPolyline.LData(1)
+        d.JiZong = "KL1(1) 300x600" & Microsoft.VisualBasic.vbCrLf & "A8@100(2)" & Microsoft.VisualBasic.vbCrLf & "2C25;3C25"
+        d.FujaS(0) = "3000,200,4C20"
+        Beam(1, d)
+        Dim report As String = Nothing
+        OnDialog = Sub(f) report = f.Controls.Cast(Of Control).Select(Function(c) c.Text).FirstOrDefault(Function(t) t.Contains("Kg"))
+        Host.Run("LangFengXIToolSelOut")
+        ' 5900/100+1 = 60 stirrups and 3 at the hanger, each (300+600-80)·2+18·8 = 1784: 112.4 m of A8 → 45 kg.
+        Assert.Contains("A8:45 Kg", report)
+    End Sub
+
+    <Fact>
     Public Sub PeditOfABeamWritesItsEditedLabel()
         Start("pick 3000,0")
         Dim d As New LangPolyline.LData(1)
