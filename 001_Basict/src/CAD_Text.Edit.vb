@@ -12,7 +12,9 @@ Partial Public Class CAD_Text
     ''' </summary>
     Private Sub KillText3(ByVal txt As String, ByVal offsetMatrix As Matrix, ByVal pt As PointF, ByVal font As Font, ByVal br As Brush)
         _graphics.MultiplyTransform(offsetMatrix)
-        _graphics.DrawString(txt, font, br, 0, 0, Me.StringFormat)
+        Using format As StringFormat = Me.StringFormat
+            _graphics.DrawString(txt, font, br, 0, 0, format)
+        End Using
     End Sub
 
     ''' <summary>

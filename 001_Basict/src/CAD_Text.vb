@@ -116,24 +116,26 @@ Partial Public Class CAD_Text
     ''' adding them gives 3, the same as Or.
     ''' </summary>
     Public Sub SetAreaPath()
-        Dim Temps As New Bitmap(20, 20)
-        Dim DGraphic As Graphics = Graphics.FromImage(Temps)
-        Me.Area = New GraphicsPath
-        Dim fotmat As Drawing.Text.TextRenderingHint = DGraphic.TextRenderingHint
-        If Me.FontBold Then
-            If Me.FontItalic Then
-                Me.Area.AddString(Me.Text, New FontFamily(Me.FontName), CType(FontStyle.Bold + FontStyle.Italic, Integer), Me.FontSize, Me.StartLocation, Me.StringFormat)
-            Else
-                Me.Area.AddString(Me.Text, New FontFamily(Me.FontName), CType(FontStyle.Bold, Integer), Me.FontSize, Me.StartLocation, Me.StringFormat)
-            End If
+        Using Temps As New Bitmap(20, 20), DGraphic As Graphics = Graphics.FromImage(Temps)
+            Me.Area = New GraphicsPath
+            Dim fotmat As Drawing.Text.TextRenderingHint = DGraphic.TextRenderingHint
+        End Using
+        Using family As New FontFamily(Me.FontName), format As StringFormat = Me.StringFormat
+            If Me.FontBold Then
+                If Me.FontItalic Then
+                    Me.Area.AddString(Me.Text, family, CType(FontStyle.Bold + FontStyle.Italic, Integer), Me.FontSize, Me.StartLocation, format)
+                Else
+                    Me.Area.AddString(Me.Text, family, CType(FontStyle.Bold, Integer), Me.FontSize, Me.StartLocation, format)
+                End If
 
-        Else
-            If Me.FontItalic Then
-                Me.Area.AddString(Me.Text, New FontFamily(Me.FontName), CType(FontStyle.Italic, Integer), Me.FontSize, Me.StartLocation, Me.StringFormat)
             Else
-                Me.Area.AddString(Me.Text, New FontFamily(Me.FontName), CType(FontStyle.Regular, Integer), Me.FontSize, Me.StartLocation, Me.StringFormat)
+                If Me.FontItalic Then
+                    Me.Area.AddString(Me.Text, family, CType(FontStyle.Italic, Integer), Me.FontSize, Me.StartLocation, format)
+                Else
+                    Me.Area.AddString(Me.Text, family, CType(FontStyle.Regular, Integer), Me.FontSize, Me.StartLocation, format)
+                End If
             End If
-        End If
+        End Using
         ' FO is the identity matrix, so the transform leaves Area unchanged and its OffsetY
         ' stores 0 into txtlength.
         Dim FO As Drawing2D.Matrix
@@ -142,6 +144,7 @@ Partial Public Class CAD_Text
         If Me.txtlength = 0 Then
             txtlength = FO.OffsetY
         End If
+        FO.Dispose()
     End Sub
     Public Event FistDrawText As EndDrawText
     Public Overrides Sub Draw(ByVal g As Graphics, ByVal zoom As Single, Optional ByVal Black As Boolean = False)
@@ -232,6 +235,9 @@ Partial Public Class CAD_Text
                 RaiseEvent FistDrawText(Text, offsetMatrix, Me.StartLocation, New Font(Me.FontName, Me.FontSize, FontStyle.Regular, GraphicsUnit.Point), br)
             End If
         End If
+        br.Dispose()
+        offsetMatrix.Dispose()
+        FO.Dispose()
         ' AntiAlias is set on exit whatever mode was used for this text.
         g.SmoothingMode = Drawing2D.SmoothingMode.AntiAlias
 
