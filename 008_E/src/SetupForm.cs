@@ -310,19 +310,18 @@ namespace E筋模板
 		}
 
 		/// <summary>
-		/// Runs on every close, however the form is closed, so on-screen values always overwrite
-		/// the stored ones.
+		/// Runs on every close, however the form is closed, so on-screen values overwrite
+		/// the stored ones (a margin only when its box holds an integer).
 		/// </summary>
 		private void SetupForm_FormClosing(object sender, FormClosingEventArgs e)
 		{
 			m_setup.Lb_bt = titleTextBox.Text;
 			m_setup.Lb_yj = footerTextBox.Text;
-			// int.Parse throws on empty or non-integer text, which stops the handler before the
-			// file is written.
-			m_setup.Lb_ymsbj = int.Parse(marginTopTextBox.Text);
-			m_setup.Lb_ymxbj = int.Parse(marginBottomTextBox.Text);
-			m_setup.Lb_ymzbj = int.Parse(marginLeftTextBox.Text);
-			m_setup.Lb_ymybj = int.Parse(marginRightTextBox.Text);
+			// A margin box left empty or holding no integer keeps the margin it had.
+			m_setup.Lb_ymsbj = int.TryParse(marginTopTextBox.Text, out int top) ? top : m_setup.Lb_ymsbj;
+			m_setup.Lb_ymxbj = int.TryParse(marginBottomTextBox.Text, out int bottom) ? bottom : m_setup.Lb_ymxbj;
+			m_setup.Lb_ymzbj = int.TryParse(marginLeftTextBox.Text, out int left) ? left : m_setup.Lb_ymzbj;
+			m_setup.Lb_ymybj = int.TryParse(marginRightTextBox.Text, out int right) ? right : m_setup.Lb_ymybj;
 			m_setup.Spjz = spjzCheckBox.Checked;
 			m_setup.Hxdy = hxdyCheckBox.Checked;
 			m_setup.Myybt = myybtCheckBox.Checked;

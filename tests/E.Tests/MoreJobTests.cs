@@ -113,8 +113,12 @@ namespace E.Tests
                 w.Click("settingsMenuItem");
                 SetupForm setup = w.Open<SetupForm>();
                 ((TextBox)Window.Field(setup, "titleTextBox")).Text = "工程";
+                // An emptied margin box keeps the margin it had; the rest is still saved.
+                ((TextBox)Window.Field(setup, "marginTopTextBox")).Text = "";
                 setup.Close();
-                Assert.Equal("工程", new MB_Setup().XmlDeserialize(Application.StartupPath + "618").Lb_bt);
+                MB_Setup saved = new MB_Setup().XmlDeserialize(Application.StartupPath + "618");
+                Assert.Equal("工程", saved.Lb_bt);
+                Assert.Equal(10, saved.Lb_ymsbj);
             }
         }
 
