@@ -38,10 +38,6 @@ namespace Publics
 				{
 					wz1 -= Math.PI;
 				}
-				if (wz1 > Math.PI / 2)
-				{
-					wz1 -= Math.PI / 2;
-				}
 				string pxff = "Asc";
 				if (wz1 > Math.PI / 2)
 				{

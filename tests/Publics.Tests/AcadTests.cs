@@ -116,6 +116,16 @@ namespace Publics.Tests
         }
 
         [Fact]
+        public void NumbersArcsFromTheRightWhenTheFirstChordRunsUpLeft()
+        {
+            Acad acad = Start("select 1 2\n",
+                "ARC\tid=1\tcenter=0,0\tradius=1000\tstart_angle=0\tend_angle=1.5707963267948966\n"
+                + "ARC\tid=2\tcenter=5000,0\tradius=2000\tstart_angle=0\tend_angle=1.5707963267948966\n");
+            // The first arc's chord runs up and left, so the numbers follow the centres from the right.
+            Assert.Equal(new[] { 3150, 1580 }, acad.PickArcLength(0, 0, 1, 100, "R", 1).ToArray());
+        }
+
+        [Fact]
         public void PicksPolylineAreaAndMeasures()
         {
             Acad acad = Start("select 1\nint 2\npoint 0,0\npoint 300,400\ncancel\n",
