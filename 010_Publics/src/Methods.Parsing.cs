@@ -84,7 +84,7 @@ namespace Publics
             string jj_czj = "(?<=[A-B01-Z]+\\d+-\\d+\\D+).*";
             Match m;
             float dj;
-            m = Regex.Match(pj, jj_czj); dj = float.Parse(m.Groups[2].ToString());
+            m = Regex.Match(pj, jj_czj); dj = float.Parse(m.Groups[0].ToString());
             return dj;          
         }
 

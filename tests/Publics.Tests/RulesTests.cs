@@ -48,6 +48,8 @@ namespace Publics.Tests
             Assert.Equal(0, met.IsNumeric("1a"));
             Assert.Equal("b", met.TextSplit("a;b", ",;", 1));
             Assert.Equal("", met.TextSplit("a", ",", 1));
+            // The number after a code such as "KZ1-2 ".
+            Assert.Equal(1.5f, met.ParseFloatValue("KZ1-2 1.5"));
         }
 
         [Fact]
