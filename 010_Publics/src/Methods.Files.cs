@@ -267,7 +267,7 @@ namespace Publics
             {
                 GlobalSetup.jiantu1 = (DataTable)BinaryDeserialize(EssInfo.szPath + "\\Part.txt");
             }
-            if (!Directory.Exists(EssInfo.userPath + "\\Path.txt"))
+            if (!File.Exists(EssInfo.userPath + "\\Path.txt"))
             {
                 Console.WriteLine(EssInfo.userPath + "\\xiaotu.png");
                 return;
@@ -278,7 +278,7 @@ namespace Publics
             for (; k < strarr.Length; k++)
             {
                 string s = strarr[k];
-                if (s.EndsWith("\\A_A.dat")) //筛选出路径中的序列文件
+                if (s.EndsWith("A_A.dat")) //筛选出路径中的序列文件
                 {
                     int n = s.LastIndexOf("\\");
                     string filenamed = s.Substring(n + 1, s.Length - n - 4); //获取图层名字

@@ -68,6 +68,35 @@ namespace Publics.Tests
         }
 
         [Fact]
+        public void LoadsTheNumberedLayersTheUserFolderLists()
+        {
+            string dir = TempDir(), user = EssInfo.userPath, configure = Application.StartupPath + "\\Configure.dat";
+            var table = new System.Data.DataTable("jiantu");
+            table.Columns.Add("jiantu");
+            var layer = table.Clone();
+            layer.Rows.Add("");
+            var formatter = new System.Runtime.Serialization.Formatters.Binary.BinaryFormatter();
+            using (var fs = File.Create(configure))
+                formatter.Serialize(fs, table);
+            using (var fs = File.Create(dir + "\\90001A_A.dat"))
+                formatter.Serialize(fs, layer);
+            File.WriteAllText(dir + "\\Path.txt", "");
+            File.WriteAllLines(dir + "\\imgList.txt", new[] { dir + "\\90001A_A.dat", dir + "\\80001A_A.dat" });
+            try
+            {
+                EssInfo.userPath = dir;
+                new Methods().LoadMapData();
+                // Only the layer numbered from 90000 is loaded.
+                Assert.Equal(1, GlobalSetup.jiantu0.Rows.Count);
+            }
+            finally
+            {
+                EssInfo.userPath = user;
+                File.Delete(configure);
+            }
+        }
+
+        [Fact]
         public void InputBoxReturnsTheTypedTextOrEmptyOnCancel()
         {
             Assert.Equal("C25", Answer(box => box.Controls.OfType<Button>().Single(b => b.TabIndex == 3).PerformClick(), "C25"));
