@@ -281,7 +281,7 @@ namespace Publics
                 if (s.EndsWith("A_A.dat")) //筛选出路径中的序列文件
                 {
                     int n = s.LastIndexOf("\\");
-                    string filenamed = s.Substring(n + 1, s.Length - n - 4); //获取图层名字
+                    string filenamed = s.Substring(n + 1, s.Length - n - 5); //获取图层名字
                     int number = TextToInt(filenamed);
                     //只加载编号在90000到99999之间的图层
                     if (number >= 90000 && number < 100000)

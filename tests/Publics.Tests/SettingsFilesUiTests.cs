@@ -86,8 +86,8 @@ namespace Publics.Tests
             {
                 EssInfo.userPath = dir;
                 new Methods().LoadMapData();
-                // Only the layer numbered from 90000 is loaded.
-                Assert.Equal(1, GlobalSetup.jiantu0.Rows.Count);
+                // Only the layer numbered from 90000 is loaded, named after its file.
+                Assert.Equal(new object[] { "90001A_A" }, GlobalSetup.jiantu0.Rows.Cast<System.Data.DataRow>().Select(r => r["jiantu"]).ToArray());
             }
             finally
             {
