@@ -155,6 +155,7 @@ namespace DataTables
             try
             {
                 BinaryFormatter cud = new BinaryFormatter();
+                cud.Binder = new AdmittedTypesBinder(GridFileTypes);
                 fs = new FileStream(fileName, FileMode.Open);
                 obj = cud.Deserialize(fs);
             }
@@ -168,6 +169,44 @@ namespace DataTables
                     fs.Close();
             }
             return obj;
+        }
+
+        /// <summary>
+        /// What BinarySerialize writes for this grid and its hosts: a table (with its version), two
+        /// tables in a list (Saveas), a text array (SimpleCompute) and the quantity window's settings
+        /// with their column widths.
+        /// </summary>
+        static readonly string[] GridFileTypes =
+        {
+            AdmittedTypesBinder.NameOf(typeof(System.Data.DataTable)), AdmittedTypesBinder.NameOf(typeof(Version)),
+            AdmittedTypesBinder.NameOf(typeof(System.Collections.ArrayList)), AdmittedTypesBinder.NameOf(typeof(string[])),
+            AdmittedTypesBinder.NameOf(typeof(List<int>)), "LANMEREX.LANMEREXSetup, LANMEREX"
+        };
+
+        /// <summary>
+        /// Binds only the named types ("full name, assembly name"); any other type in the stream is
+        /// refused before it is loaded or made.
+        /// </summary>
+        internal sealed class AdmittedTypesBinder : SerializationBinder
+        {
+            readonly string[] admitted;
+
+            public AdmittedTypesBinder(params string[] admitted)
+            {
+                this.admitted = admitted;
+            }
+
+            public static string NameOf(Type type)
+            {
+                return type.FullName + ", " + type.Assembly.GetName().Name;
+            }
+
+            public override Type BindToType(string assemblyName, string typeName)
+            {
+                if (Array.IndexOf(admitted, typeName + ", " + new System.Reflection.AssemblyName(assemblyName).Name) < 0)
+                    throw new SerializationException(typeName);
+                return Type.GetType(typeName + ", " + assemblyName, true);
+            }
         }
 
         /// <summary>

@@ -152,7 +152,7 @@ namespace DataTables
         static object BytesToObject(byte[] bytes)
         {
             using (MemoryStream ms = new MemoryStream(bytes))
-                return new System.Runtime.Serialization.Formatters.Binary.BinaryFormatter().Deserialize(ms);
+                return new System.Runtime.Serialization.Formatters.Binary.BinaryFormatter { Binder = new AdmittedTypesBinder(AdmittedTypesBinder.NameOf(typeof(string[]))) }.Deserialize(ms);
         }
 
         static byte[] ImageToBytes(Image image)

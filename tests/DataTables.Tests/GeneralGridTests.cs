@@ -64,5 +64,17 @@ namespace DataTables.Tests
             Assert.Equal("1", back[1, 0].Value);
             Assert.Equal(System.DBNull.Value, back[1, 1].Value);
         }
+
+        [Fact]
+        public void BinaryFileHoldingAnotherTypeIsRefused()
+        {
+            var g = NewGrid();
+            string file = Path.GetTempFileName();
+            g.BinarySerialize(file, new System.Drawing.Point(3, 4));   // no grid file holds a point
+            object back = "";
+            var messages = Dialogs.Answer(() => back = g.BinaryDeserialize(file));
+            Assert.Null(back);
+            Assert.Single(messages);
+        }
     }
 }
