@@ -31,11 +31,11 @@ namespace DataTables
 
             string propXml = string.Concat(this[Str(73258), rowIndex].Value);
             // rowProp is a shared field. It is only replaced when the stored text is longer than
-            // 10 characters; otherwise it keeps its earlier value.
+            // 10 characters; a shorter text marks an unmerged row, whatever rowProp still holds.
             if (propXml.Length > 10)
                 rowProp = (RowProp)RowProp.XmlDeserializeRowProp(propXml);
 
-            if (null == rowProp || !rowProp.Merge)
+            if (propXml.Length <= 10 || null == rowProp || !rowProp.Merge)
                 return;
 
             dataGridView_CellPainting_r(e, rowIndex, colIndex, content);

@@ -48,6 +48,27 @@ namespace DataTables.Tests
         }
 
         [Fact]
+        public void RowWithoutPropertiesPaintsUnmergedAfterAMergedRow()
+        {
+            // 73234 and 73258 are the hidden names of the text and row-property columns
+            var mb = NewTemplate("73234", "73258");
+            mb.Rows.Add("标题", RowProp.Write_RowProp(new RowProp { Merge = true }, Key.String_82010));
+            mb.Rows.Add("正文", "");
+            TableSetup.PWidth = 200;
+            bool merged = false;
+            mb.CellPainting += (s, e) => merged |= e.RowIndex == 1 && e.Handled;
+            using (var form = new System.Windows.Forms.Form { Width = 400, Height = 200 })
+            using (var bmp = new System.Drawing.Bitmap(400, 200))
+            {
+                form.Controls.Add(mb);
+                form.Show();
+                mb.DrawToBitmap(bmp, new System.Drawing.Rectangle(0, 0, 400, 200));
+            }
+            TableSetup.PWidth = 0;
+            Assert.False(merged);
+        }
+
+        [Fact]
         public void SetupRoundTripsThroughXml()
         {
             string path = Path.GetTempFileName();
