@@ -168,7 +168,7 @@ namespace Template
         {
             Directory.CreateDirectory(localPath);
             if (!File.Exists(Application.StartupPath + "/ICSharpCode.SharpZipLib.dll"))
-                DownLoadFile("http://www.vendorix.example/files/ICSharpCode.SharpZipLib.txt", Application.StartupPath, "/ICSharpCode.SharpZipLib.dll");
+                DownLoadFile("https://www.vendorix.example/files/ICSharpCode.SharpZipLib.txt", Application.StartupPath, "/ICSharpCode.SharpZipLib.dll");
             if (DownLoadFile("https://www.vendorix.example/files/%E5%B0%8FE.zip", localPath, fileName))
             {
                 if (unZipFile(localPath + fileName, localPath))
