@@ -102,11 +102,14 @@ namespace Template
             if (InsertLs.Count == 0 && DelLs.Count == 0)
                 return null;
             // Snapshots of both networks. The steps below add, split and remove lines in place,
-            // and these copies are restored when the outlines turn out not to overlap.
+            // and these copies, with each point's links, are restored when the outlines turn out
+            // not to overlap.
             List<NLine> NLthis = new List<NLine>(Lines);
             List<NLine> NLcol = new List<NLine>(col.Lines);
             List<NPoint> Nthis = new List<NPoint>(Points);
             List<NPoint> Ncol = new List<NPoint>(col.Points);
+            List<List<Node>> Lthis = Nthis.Select(F => new List<Node>(F.Lower)).ToList();
+            List<List<Node>> Lcol = Ncol.Select(F => new List<Node>(F.Lower)).ToList();
             // Each outline gets the other's crossing lines, so that both are split at their mutual
             // intersection points before tagging.
             InsertLs.ForEach(F => AddLine(F.SP.Point, F.EP.Point));
@@ -127,6 +130,8 @@ namespace Template
                 col.Lines = NLcol;
                 Points = Nthis;
                 col.Points = Ncol;
+                for (int k = 0; k < Nthis.Count; k++) Nthis[k].Lower = Lthis[k];
+                for (int k = 0; k < Ncol.Count; k++) Ncol[k].Lower = Lcol[k];
                 return null;
             }
             List<NLine> Nls = new List<NLine>();

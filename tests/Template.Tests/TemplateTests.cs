@@ -306,6 +306,18 @@ namespace Template.Tests
         }
 
         [Fact]
+        public void ColumnsOneUnitApart_AreNotMerged_AndKeepTheirLinks()
+        {
+            Func<double, double, double, double, List<Point2d>> rect = (x0, y0, x1, y1) => new List<Point2d> { new Point2d(x0, y0), new Point2d(x1, y0), new Point2d(x1, y1), new Point2d(x0, y1) };
+            Func<Column, string[]> links = c => c.Points.Select(p => p.Point + ":" + string.Join(" ", p.Lower.Select(n => n.Point.Point).OrderBy(q => q.X).ThenBy(q => q.Y))).ToArray();
+            Column left = new Column(rect(0, 0, 1000, 1000), true), right = new Column(rect(1001, 500, 2000, 1100), true);
+            string[] before = links(left), before2 = links(right);
+            Assert.Null(left.MergeNew(right));
+            Assert.Equal(before, links(left));
+            Assert.Equal(before2, links(right));
+        }
+
+        [Fact]
         public void Slabs_OneKeyWithHelperLineAndLabel_ThenByPoint()
         {
             using (Tried t = new Tried())
