@@ -180,13 +180,13 @@ namespace DataTables
                 {
                     string s = this[SelectedCol, i].Value.ToString();
                     bool show;
-                    if (text == nqpOtXOo470rCyblmb.qAu11ncqB4T8O9KPkm.Y1F3i8yoos(8736) && s != "")
+                    if (text == nqpOtXOo470rCyblmb.qAu11ncqB4T8O9KPkm.Y1F3i8yoos(8736))
                     {
-                        show = false;
+                        show = s == "";
                     }
-                    else if (text == nqpOtXOo470rCyblmb.qAu11ncqB4T8O9KPkm.Y1F3i8yoos(8748) && s == "")
+                    else if (text == nqpOtXOo470rCyblmb.qAu11ncqB4T8O9KPkm.Y1F3i8yoos(8748))
                     {
-                        show = false;
+                        show = s != "";
                     }
                     else if (text == nqpOtXOo470rCyblmb.qAu11ncqB4T8O9KPkm.Y1F3i8yoos(8762) || text == nqpOtXOo470rCyblmb.qAu11ncqB4T8O9KPkm.Y1F3i8yoos(8774))
                     {

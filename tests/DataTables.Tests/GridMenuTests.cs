@@ -1,3 +1,4 @@
+using System.Linq;
 using System.Windows.Forms;
 using DataTables;
 using Xunit;
@@ -92,6 +93,26 @@ namespace DataTables.Tests
             g.ClickAt(1, -1);
             Assert.True(g.Filter.Visible);
             Assert.True(g.Filter.Items.Contains("板"));
+            g.FindForm().Dispose();
+        }
+
+        [Fact]
+        public void BlankAndNonBlankFiltersKeepTheirRows()
+        {
+            var g = Filled();
+            g[1, 1].Value = "";
+            g.FindForm().Show();
+            g.CurrentCell = null;
+            g.ClickAt(1, -1);                           // the click also sorts the column
+            string Shown() => string.Join(",", g.Rows.Cast<DataGridViewRow>().Where(r => !r.IsNewRow && r.Visible).Select(r => r.Cells[0].Value).OrderBy(v => v));
+            // the two options' labels as the stand-in reads them
+            g.Filter.Items.Add("8736");
+            g.Filter.SelectedItem = "8736";            // blank cells only
+            Assert.Equal("2", Shown());
+            foreach (DataGridViewRow r in g.Rows) r.Visible = true;
+            g.Filter.Items.Add("8748");
+            g.Filter.SelectedItem = "8748";            // non-blank cells only
+            Assert.Equal("1,3", Shown());
             g.FindForm().Dispose();
         }
 
