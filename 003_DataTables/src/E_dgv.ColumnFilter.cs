@@ -43,9 +43,9 @@ namespace DataTables
             {
                 // Only cells that are still visible are offered, so each new filter narrows the
                 // rows left by earlier ones.
-                if (this[SelectedCol, i].Visible && this[SelectedCol, i].Value.ToString() != "")
+                if (this[SelectedCol, i].Visible && Convert.ToString(this[SelectedCol, i].Value) != "")
                 {
-                    hs.Add(this[SelectedCol, i].Value.ToString());
+                    hs.Add(Convert.ToString(this[SelectedCol, i].Value));
                 }
             }
             string[] c = new string[hs.Count];
@@ -131,7 +131,7 @@ namespace DataTables
                         }
                         for (int i = 0; i < RowCount - 1; i++)
                         {
-                            string s = this[SelectedCol, i].Value.ToString();
+                            string s = Convert.ToString(this[SelectedCol, i].Value);
                             if (s == Address1[n])
                             {
                                 // Setting Visible to false can throw for the grid's current row;
@@ -150,7 +150,7 @@ namespace DataTables
                     string[] Address1 = text.Split(',');
                     for (int i = 0; i < RowCount - 1; i++)
                     {
-                        string s = this[SelectedCol, i].Value.ToString();
+                        string s = Convert.ToString(this[SelectedCol, i].Value);
                         bool found = false;
                         for (int n = 0; n < Address1.Length; n++)
                         {
@@ -178,7 +178,7 @@ namespace DataTables
                 // Filters only ever hide rows; only the checkbox shows them again.
                 for (int i = 0; i < RowCount - 1; i++)
                 {
-                    string s = this[SelectedCol, i].Value.ToString();
+                    string s = Convert.ToString(this[SelectedCol, i].Value);
                     bool show;
                     if (text == nqpOtXOo470rCyblmb.qAu11ncqB4T8O9KPkm.Y1F3i8yoos(8736))
                     {

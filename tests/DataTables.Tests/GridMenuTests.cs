@@ -117,6 +117,20 @@ namespace DataTables.Tests
         }
 
         [Fact]
+        public void AColumnWithADeletedCellStillFilters()
+        {
+            var g = Filled();
+            g.FindForm().Show();
+            g.ClickAt(1, 1);
+            g.Menu("删除所选单元格");                    // the cell's value becomes null
+            g.ClickAt(1, -1);
+            Assert.True(g.Filter.Visible);
+            g.Filter.SelectedItem = "梁";
+            Assert.Equal(new[] { "1" }, g.Rows.Cast<DataGridViewRow>().Where(r => !r.IsNewRow && r.Visible).Select(r => r.Cells[0].Value));
+            g.FindForm().Dispose();
+        }
+
+        [Fact]
         public void GridRoundTripsThroughJson()
         {
             var g = Filled();
