@@ -134,6 +134,8 @@ namespace DataTables
             if (ItemText != "画产能图" || this.Columns[curCol].Name != "进度条") return;
 
             val = (string)(InputBox.ShowInputBox("请输入查询的值", "查询", ""));
+            // Cancel and Escape give an empty string, which leaves the cells as they are.
+            if (val == "") return;
 
             for (int ii = 0; ii < this.SelectedCells.Count; ii++)
             {

@@ -19,6 +19,18 @@ namespace DataTables.Tests
             return List_diagram.ExWrite(shape);
         }
 
+        // The grid's menu command as clicked on cell (row, col); col -1 is the row header.
+        static void Menu(JiaGongDan g, string command, int row, int col)
+        {
+            typeof(E_dgv).GetField("curRow", System.Reflection.BindingFlags.Instance | System.Reflection.BindingFlags.NonPublic).SetValue(g, row);
+            typeof(E_dgv).GetField("curCol", System.Reflection.BindingFlags.Instance | System.Reflection.BindingFlags.NonPublic).SetValue(g, col);
+            var strip = Field<ContextMenuStrip>(g, "contextMenuStrip1");
+            var item = new ToolStripMenuItem(command);
+            strip.Items.Add(item);
+            typeof(ToolStrip).GetMethod("OnItemClicked", System.Reflection.BindingFlags.Instance | System.Reflection.BindingFlags.NonPublic)
+                .Invoke(strip, new object[] { new ToolStripItemClickedEventArgs(item) });
+        }
+
         [Fact]
         public void MenuMarksTheSelectedRowsFinishedAndClearsThem()
         {
@@ -28,21 +40,26 @@ namespace DataTables.Tests
             g.Rows.Add("2", null);
             new Form().Controls.Add(g);
             TableSetup.Lb_bjys = "MistyRose";
-            void Menu(string command)
-            {
-                g.Rows[1].Selected = true;
-                typeof(E_dgv).GetField("curRow", System.Reflection.BindingFlags.Instance | System.Reflection.BindingFlags.NonPublic).SetValue(g, 1);
-                typeof(E_dgv).GetField("curCol", System.Reflection.BindingFlags.Instance | System.Reflection.BindingFlags.NonPublic).SetValue(g, -1);
-                var strip = Field<ContextMenuStrip>(g, "contextMenuStrip1");
-                var item = new ToolStripMenuItem(command);
-                strip.Items.Add(item);
-                typeof(ToolStrip).GetMethod("OnItemClicked", System.Reflection.BindingFlags.Instance | System.Reflection.BindingFlags.NonPublic)
-                    .Invoke(strip, new object[] { new ToolStripItemClickedEventArgs(item) });
-            }
-            Menu("添加完成行");
+            g.Rows[1].Selected = true;
+            Menu(g, "添加完成行", 1, -1);
             Assert.Equal(Color.MistyRose, g.Rows[1].DefaultCellStyle.BackColor);
-            Menu("清空完成行");
+            g.Rows[1].Selected = true;
+            Menu(g, "清空完成行", 1, -1);
             Assert.Equal(Color.White, g.Rows[1].DefaultCellStyle.BackColor);
+        }
+
+        [Fact]
+        public void CancellingTheChartInputKeepsTheCells()
+        {
+            var g = new JiaGongDan();
+            // the weight step after each cell reads columns whose names were hollowed to ""
+            g.NewTable(new[] { "a", "进度条", "" }, new[] { "编号", "进度", "" }, new[] { 60, 200, 60 });
+            g.Rows.Add("1", "A*B");
+            new Form().Controls.Add(g);
+            g.ClearSelection();
+            g[1, 0].Selected = true;
+            Answer(() => Menu(g, "画产能图", 0, 1));     // the input box is cancelled
+            Assert.Equal("A*B", g[1, 0].Value);
         }
 
         [Fact]
