@@ -198,8 +198,9 @@ namespace DataTables
                     // Rows with six or more parts never merge.
                     if (parts.Length > 5)
                         continue;
-                    if ((StringsDiffer(parts[1], prevParts[1]) && StringsDiffer(parts[last - 1], prevParts[last - 1]))
-                        || (StringsDiffer(parts[1], prevParts[last - 1]) && StringsDiffer(parts[last - 1], prevParts[1])))
+                    // The inner parts must match as the end parts do, in the same order or reversed.
+                    if ((StringsDiffer(parts[1], prevParts[1]) || StringsDiffer(parts[last - 1], prevParts[last - 1]))
+                        && (StringsDiffer(parts[1], prevParts[last - 1]) || StringsDiffer(parts[last - 1], prevParts[1])))
                         continue;
                 }
 

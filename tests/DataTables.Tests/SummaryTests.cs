@@ -45,6 +45,32 @@ namespace DataTables.Tests
         }
 
         [Fact]
+        public void ConsolidationMergesRowsWhoseInnerPartsMatch()
+        {
+            // the hidden column names Gene6 reads and writes
+            string[] columns = ("25244 25294 25318 25348 25384 25416 25448 25478 25508 25544 25568 25598 25626 25650 25674"
+                + " 25706 25738 25770 25802 25940 25972 26004 26034 26064 26082 26114 26146 26164 26194 26400"
+                + " 26432 26450 26478 26510 26538 26570 26588 26606 26624 26642 26660 26678 26696 26714 26732"
+                + " 26750 26780 26810 26842 26872 26902 27018 27050 27080 27110 27140 27176 27218").Split(' ');
+            var dt = new DataTable();
+            foreach (var c in columns) dt.Columns.Add(c);
+            for (int r = 0; r < 2; r++)
+            {
+                var row = dt.Rows.Add(columns.Select(c => (object)"").ToArray());
+                row["25568"] = "x"; row["25598"] = "K12";           // kept, code K12
+                row["26400"] = row["26432"] = "abcd";               // a text of four characters
+                row["26750"] = row["26780"] = "A-B-C-D";            // four parts, the inner two in the same order
+                row["27080"] = "2"; row["27110"] = "3";             // the amounts added on a merge
+            }
+            var grid = new DataGridView();
+            foreach (var c in columns) grid.Columns.Add(c, c);
+            typeof(MingXiBiao).GetMethod("Gene6", System.Reflection.BindingFlags.Instance | System.Reflection.BindingFlags.NonPublic)
+                .Invoke(new MingXiBiao(), new object[] { dt, grid, "" });
+            Assert.Equal(1, grid.RowCount - 1);
+            Assert.Equal("5", grid["27050", 0].Value + "");
+        }
+
+        [Fact]
         public void CoverTablePricesEachItemAndPrintsOnOnePage()
         {
             var dt = new DataTable();
