@@ -29,44 +29,47 @@ namespace DataTables
             string strBarCode = null;
 
             //可编码的字符
+            // Each entry holds a character's nine bars and spaces ('1' wide, '0' narrow) and then
+            // the narrow gap before the next character. The entries after 'Z' are never reached,
+            // since the text is uppercased below.
             string _SourceCode = "0123456789*ABCDEFGHIJKLMNOPQRSTUVWXYZabcdefg";
-            string[] _TargetCode = { "000011",
-                                        "001001",
-                                        "001011",
-                                        "010011",
-                                        "101001",
-                                        "101011",
-                                        "110011",
-                                        "100101",
-                                        "100111",
-                                        "111011",
-                                        "111001",
-                                        "121121",
-                                        "122111",
-                                        "112211",
-                                        "122211",
-                                        "121221",
-                                        "112221",
-                                        "212121",
-                                        "221211",
-                                        "211221",
-                                        "212211",
-                                        "212121",
-                                        "221211",
-                                        "211221",
-                                        "212211",
-                                        "221121",
-                                        "222111",
-                                        "112122",
-                                        "112221",
-                                        "122121",
-                                        "123121",
-                                        "123211",
-                                        "121132",
-                                        "131131",
-                                        "131132",
-                                        "211131",
-                                        "271211",
+            string[] _TargetCode = { "0001101000",
+                                        "1001000010",
+                                        "0011000010",
+                                        "1011000000",
+                                        "0001100010",
+                                        "1001100000",
+                                        "0011100000",
+                                        "0001001010",
+                                        "1001001000",
+                                        "0011001000",
+                                        "0100101000",
+                                        "1000010010",
+                                        "0010010010",
+                                        "1010010000",
+                                        "0000110010",
+                                        "1000110000",
+                                        "0010110000",
+                                        "0000011010",
+                                        "1000011000",
+                                        "0010011000",
+                                        "0000111000",
+                                        "1000000110",
+                                        "0010000110",
+                                        "1010000100",
+                                        "0000100110",
+                                        "1000100100",
+                                        "0010100100",
+                                        "0000001110",
+                                        "1000001100",
+                                        "0010001100",
+                                        "0000101100",
+                                        "1100000010",
+                                        "0110000010",
+                                        "1110000000",
+                                        "0100100010",
+                                        "1100100000",
+                                        "0110100000",
                                         "311131",
                                         "332221",
                                         "312211",
@@ -93,9 +96,9 @@ namespace DataTables
                 //将索引到的代表当前字符的条形信息字符串追加到串尾
                 strBarCode = string.Format("{0}{1}", strBarCode, _TargetCode[_SourceCode.IndexOf(strSource[i])]);
             }
-            // When the source is empty this turns the null result into "", so the drawing loop
-            // runs zero times.
-            strBarCode = string.Format("{0}", strBarCode);
+            // The '*' start and stop characters enclose the code; an empty source draws them
+            // alone.
+            strBarCode = string.Format("{0}{1}{0}", _TargetCode[_SourceCode.IndexOf('*')], strBarCode);
 
             //以下for循环将条绘制在输出对象上，黑白交替
             for (int i = 0; i < strBarCode.Length; i++)

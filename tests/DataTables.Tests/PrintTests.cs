@@ -89,6 +89,20 @@ namespace DataTables.Tests
             }
         }
 
+        [Fact]
+        public void Code39BarsScanBackAsTheirText()
+        {
+            const string text = "0123456789ABCDEFGHIJKLMNOPQRSTUVWXYZ";
+            using (var bmp = new Bitmap(600, 80))
+            using (var g = Graphics.FromImage(bmp))
+            {
+                g.Clear(Color.White);
+                new MingXiBiao().DrawCode39(g, text, 20, 10, 30);
+                var reader = new ZXing.BarcodeReader { Options = { PossibleFormats = new[] { ZXing.BarcodeFormat.CODE_39 } } };
+                Assert.Equal(text, reader.Decode(bmp)?.Text);
+            }
+        }
+
         // Print_Table on a detail table of `rows` rows, margins 20 mm, each row `height` high.
         static Print_Table DetailPrint(int rows, int height)
         {
