@@ -178,7 +178,8 @@ namespace DataTables
 					{
 						table_x[1] = ConvertCode(table_x[1]);
 					}
-					if (table_x[1].Substring(0, 1) == "codeHead" && table_x[1].Length == 5)
+					// The head is the first character of the five-character codes tested inside.
+					if (table_x[1].Substring(0, 1) == "c" && table_x[1].Length == 5)
 					{
 						if (table_x[1] == "codeA" && table_x[2].Contains("markA"))
 						{
