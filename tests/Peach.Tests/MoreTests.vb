@@ -78,18 +78,9 @@ Public Class MoreTests
         Host.Run("GangJingToolZhiYuBuJing")
         Host.Run("GangJingTooLFormToolB")
         Assert.Equal({"B1|1|C10|30101|150;6000;150|@200|6"}, IO.File.ReadAllLines(ScheduleFile))
-        Dim beam As New Polyline
-        beam.AddVertexAt(0, New Point2d(0, 0), 0, 0, 0)
-        beam.AddVertexAt(1, New Point2d(400, 0), 0, 300, 300)
-        beam.AddVertexAt(2, New Point2d(6400, 0), 0, 0, 0)
-        beam.AddVertexAt(3, New Point2d(6800, 0), 0, 0, 0)
         Dim d As New LangPolyline.LData(1)
         d.JiZong = "KL1(1) 300x600" & Microsoft.VisualBasic.vbCrLf & "A8@100/200(2)" & Microsoft.VisualBasic.vbCrLf & "2C25;4C25"
-        beam.XData = d.GetXData
-        Db.ModelSpace.AppendEntity(beam)
-        Dim report As String = Nothing
-        OnDialog = Sub(f) report = f.Controls.Cast(Of Control).Select(Function(c) c.Text).FirstOrDefault(Function(t) t.Contains("Kg"))
-        Host.Run("LangFengXIToolSelOut")
+        Dim report As String = BeamReport(1, d)
         Assert.Contains("本次计算1条梁", report)
         Assert.Contains("C25:", report)
         Assert.Contains("A8:", report)
@@ -131,16 +122,22 @@ Public Class MoreTests
         Return pl
     End Function
 
+    ''' <summary>The beam steel report (LangFengXIToolSelOut) of Beam(spans, d): the text that holds its weights.</summary>
+    Shared Function BeamReport(ByVal spans As Integer, ByVal d As LangPolyline.LData) As String
+        Beam(spans, d)
+        Dim report As String = Nothing
+        OnDialog = Sub(f) report = f.Controls.Cast(Of Control).Select(Function(c) c.Text).FirstOrDefault(Function(t) t.Contains("Kg"))
+        Host.Run("LangFengXIToolSelOut")
+        Return report
+    End Function
+
     <Fact>
     Public Sub BeamReportAnchorsBarsAndTakesEachTopBarOverTheMiddleSupport()
         Start("window -100,-500 14000,500")
         Dim d As New LangPolyline.LData(2)
         d.JiZong = "KL1(2) 300x600" & Microsoft.VisualBasic.vbCrLf & "C8@100/200(2)" & Microsoft.VisualBasic.vbCrLf & "2C25;3C25"
         d.TopRightTexts(0) = "4C25" : d.TopLeftTexts(1) = "4C25"
-        Beam(2, d)
-        Dim report As String = Nothing
-        OnDialog = Sub(f) report = f.Controls.Cast(Of Control).Select(Function(c) c.Text).FirstOrDefault(Function(t) t.Contains("Kg"))
-        Host.Run("LangFengXIToolSelOut")
+        Dim report As String = BeamReport(2, d)
         ' Anchorage 35d = 875, a third of a span 2000. Top: 2(875+2000) + 2000·2 + 4(2·2000+400) + 2(2000+875)
         ' = 37100; bottom: 2 spans of 3(6000+875+875) = 46500; 83.6 m of C25 at 25²·0.0062 kg = 324 kg.
         Assert.Contains("C25:324 Kg", report)
@@ -151,10 +148,7 @@ Public Class MoreTests
         Start("window -100,-500 7000,500")
         Dim d As New LangPolyline.LData(1)
         d.JiZong = "L1(1) 300x600" & Microsoft.VisualBasic.vbCrLf & "C8@100/200(2)" & Microsoft.VisualBasic.vbCrLf & "G4C12" & Microsoft.VisualBasic.vbCrLf & "2C20;3C25"
-        Beam(1, d)
-        Dim report As String = Nothing
-        OnDialog = Sub(f) report = f.Controls.Cast(Of Control).Select(Function(c) c.Text).FirstOrDefault(Function(t) t.Contains("Kg"))
-        Host.Run("LangFengXIToolSelOut")
+        Dim report As String = BeamReport(1, d)
         ' An L beam anchors its bottom bars 12d (300), a G waist 15d (180); both less than the 400 end supports,
         ' so each end bends: 400+15d. Bottom 3(6000+2·775) = 22650 → 88 kg; waist 4(6000+2·580) = 28640 → 26 kg.
         Assert.Contains("C25:88 Kg", report)
@@ -167,10 +161,7 @@ Public Class MoreTests
         Dim d As New LangPolyline.LData(1)
         d.JiZong = "KL1(1) 300x600" & Microsoft.VisualBasic.vbCrLf & "A8@100(2)" & Microsoft.VisualBasic.vbCrLf & "2C25;3C25"
         d.FujaS(0) = "3000,200,4C20"
-        Beam(1, d)
-        Dim report As String = Nothing
-        OnDialog = Sub(f) report = f.Controls.Cast(Of Control).Select(Function(c) c.Text).FirstOrDefault(Function(t) t.Contains("Kg"))
-        Host.Run("LangFengXIToolSelOut")
+        Dim report As String = BeamReport(1, d)
         ' 5900/100+1 = 60 stirrups and 3 at the hanger, each (300+600-80)·2+18·8 = 1784: 112.4 m of A8 → 45 kg.
         Assert.Contains("A8:45 Kg", report)
     End Sub
