@@ -96,6 +96,10 @@ namespace DataTables.Tests
             g.FindForm().Dispose();
         }
 
+        // The first cells of the rows left visible, sorted and joined by commas.
+        static string Shown(DataGridView g) =>
+            string.Join(",", g.Rows.Cast<DataGridViewRow>().Where(r => !r.IsNewRow && r.Visible).Select(r => r.Cells[0].Value).OrderBy(v => v));
+
         [Fact]
         public void BlankAndNonBlankFiltersKeepTheirRows()
         {
@@ -104,15 +108,14 @@ namespace DataTables.Tests
             g.FindForm().Show();
             g.CurrentCell = null;
             g.ClickAt(1, -1);                           // the click also sorts the column
-            string Shown() => string.Join(",", g.Rows.Cast<DataGridViewRow>().Where(r => !r.IsNewRow && r.Visible).Select(r => r.Cells[0].Value).OrderBy(v => v));
             // the two options' labels as the stand-in reads them
             g.Filter.Items.Add("8736");
             g.Filter.SelectedItem = "8736";            // blank cells only
-            Assert.Equal("2", Shown());
+            Assert.Equal("2", Shown(g));
             foreach (DataGridViewRow r in g.Rows) r.Visible = true;
             g.Filter.Items.Add("8748");
             g.Filter.SelectedItem = "8748";            // non-blank cells only
-            Assert.Equal("1,3", Shown());
+            Assert.Equal("1,3", Shown(g));
             g.FindForm().Dispose();
         }
 
@@ -126,7 +129,7 @@ namespace DataTables.Tests
             g.ClickAt(1, -1);
             Assert.True(g.Filter.Visible);
             g.Filter.SelectedItem = "梁";
-            Assert.Equal(new[] { "1" }, g.Rows.Cast<DataGridViewRow>().Where(r => !r.IsNewRow && r.Visible).Select(r => r.Cells[0].Value));
+            Assert.Equal("1", Shown(g));
             g.FindForm().Dispose();
         }
 
