@@ -297,7 +297,7 @@ namespace Publics
                 // nearby lines collapse to the first of them.
                 zbs.Sort();
                 int i1 = 0;
-                for (int i = 0; i < zbs.Count - 2; i++)
+                while (i1 < zbs.Count - 1)
                 {
                     if (zbs[i1 + 1] < zbs[i1] + gldyxt)
                     {

@@ -126,6 +126,19 @@ namespace Publics.Tests
         }
 
         [Fact]
+        public void OneWayLinesDropEveryNearDuplicate()
+        {
+            // Vertical lines give X values after the axis index 0; each value closer than 10 to the last kept one goes.
+            Acad acad = Start("select 1 2\nselect 1 2 3 4\n",
+                "LINE\tid=1\tlayer=Pile\tstart=0,0\tend=0,100\n"
+                + "LINE\tid=2\tlayer=Pile\tstart=5,0\tend=5,100\n"
+                + "LINE\tid=3\tlayer=Pile\tstart=8,0\tend=8,100\n"
+                + "LINE\tid=4\tlayer=Pile\tstart=100,0\tend=100,100\n");
+            Assert.Equal(new double[] { 0, 0 }, acad.DragSelectLine_OneWay("Pile", 10).ToArray());
+            Assert.Equal(new double[] { 0, 0, 100 }, acad.DragSelectLine_OneWay("Pile", 10).ToArray());
+        }
+
+        [Fact]
         public void PicksPolylineAreaAndMeasures()
         {
             Acad acad = Start("select 1\nint 2\npoint 0,0\npoint 300,400\ncancel\n",
