@@ -144,7 +144,7 @@ namespace Publics
         /// 进行版本的大小简单比较 范例 jianchagengxin("2018.10.25.18.09")
         /// </summary>
         /// <param name="Eversion">已知最新的版本号</param>
-        /// <returns>返回比较结果</returns>
+        /// <returns>已知版本较新时返回该版本号，否则返回空串</returns>
         public string jianchagengxin(string Eversion)
         {
             string result;
@@ -157,9 +157,9 @@ namespace Publics
                 Eversionarr[Ecs] = Eversionarr[Ecs].PadLeft(2, '0');
             }
             bool xg1 = Convert.ToInt64(string.Join("", newversionarr)) < Convert.ToInt64(string.Join("", Eversionarr));
-            if (!xg1)
+            if (xg1)
             {
-                xg = "";
+                xg = Eversion;
             }
             result = xg;
             return result;

@@ -1,4 +1,5 @@
 using System.Collections.Generic;
+using System.Linq;
 using Publics;
 using Xunit;
 
@@ -20,6 +21,15 @@ namespace Publics.Tests
             Assert.Equal(0, met.ComputeStatusCode());
             // The licence service's URL setting points at this machine, where nothing answers.
             Assert.ThrowsAny<System.Net.WebException>(() => EssInfo.ser.jmsxf("0123456789abcdef"));
+        }
+
+        [Fact]
+        public void UpdateCheckNamesANewerVersion()
+        {
+            string now = met.GetProductVersion();
+            string later = string.Join(".", now.Split('.').Select(p => "98"));
+            Assert.Equal("", met.jianchagengxin(now));
+            Assert.Equal(later, met.jianchagengxin(later));
         }
 
         [Fact]
