@@ -41,11 +41,11 @@ namespace Publics
                 {
                     // Decimal text is rounded up, not truncated. "1.2" gives 2 and "-1.5" gives
                     // -1.
-                    result = (int)Math.Ceiling(float.Parse(str));
+                    result = (int)Math.Ceiling(float.TryParse(str, out float f) ? f : 0);
                 }
                 else
                 {
-                    result = int.Parse(str);
+                    int.TryParse(str, out result);
                 }
             }
             return result;

@@ -56,6 +56,10 @@ namespace Publics.Tests
             Assert.Equal(0f, met.TextToNum(""));
             Assert.Equal(2, met.IsNumeric("1.2"));
             Assert.Equal(0, met.IsNumeric("1a"));
+            Assert.Equal(0, met.IsNumeric("1.2.3"));
+            Assert.Equal(0, met.IsNumeric("-"));
+            Assert.Equal(0, met.IsNumeric("--1"));
+            Assert.Equal(0, met.IsNumeric("-."));
             Assert.Equal("b", met.TextSplit("a;b", ",;", 1));
             Assert.Equal("", met.TextSplit("a", ",", 1));
             // The number after a code such as "KZ1-2 ".
