@@ -406,7 +406,7 @@ namespace Publics
             if (Regex.IsMatch(pj, pattern))
             {
                 Match match1 = Regex.Match(pj, pattern);
-                result = match1.Groups[1].ToString();
+                result = match1.Groups[0].ToString();
             }
             else
             {

@@ -62,6 +62,8 @@ namespace Publics.Tests
             Assert.Equal(0, met.IsNumeric("-."));
             Assert.Equal("b", met.TextSplit("a;b", ",;", 1));
             Assert.Equal("", met.TextSplit("a", ",", 1));
+            Assert.Equal("a12_x", met.ExtractSecondMatch("a12_x"));
+            Assert.Equal("", met.ExtractSecondMatch("A12_x"));
             // The number after a code such as "KZ1-2 ".
             Assert.Equal(1.5f, met.ParseFloatValue("KZ1-2 1.5"));
         }
