@@ -204,7 +204,7 @@ namespace Publics
         {
             // The match must follow a comma or whitespace and be followed by a non-digit, so a
             // number pair at the very end of the string is not matched.
-            String jj_lmc = @"(?<=,|\s)\d+-\d+(?=\D)";
+            String jj_lmc = @"(?<=,|\s)(?<kuan>\d+)-(?<gao>\d+)(?=\D)";
             Match m;
             
             m =Regex.Match(jiemian, jj_lmc); 
