@@ -175,7 +175,7 @@ namespace Publics
             Match m;
             int n;            
 
-            m = Regex.Match(pj, jj_zsdd); n= ParseInt2(m.Groups[2].ToString());
+            m = Regex.Match(pj, jj_zsdd); n= ParseInt2(m.Groups[0].ToString());
             return n;
         }
 

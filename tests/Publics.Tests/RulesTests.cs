@@ -66,6 +66,7 @@ namespace Publics.Tests
             Assert.Equal("", met.ExtractSecondMatch("A12_x"));
             // The number after a code such as "KZ1-2 ".
             Assert.Equal(1.5f, met.ParseFloatValue("KZ1-2 1.5"));
+            Assert.Equal(120, met.ParseIntValue("1,120T=2"));
             // A beam section after the name: width, then height.
             int kuan = 0, gao = 0;
             met.liangjiemian("KL1 300-600 C8", ref kuan, ref gao);
