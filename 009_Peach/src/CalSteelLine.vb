@@ -256,14 +256,17 @@ Partial Public Class CalSteelLine
         Dim PX As Point3d
         Dim V As Double
         Dim Ls As Double
+        Dim Dx As Double = 0
         For i As Integer = 9 To ax.Length - 1
             If ax(i).TypeCode = 1010 Then
                 PX = CType(ax(i).Value, Point3d)
+                PX = New Point3d(PX.X + Dx, PX.Y, PX.Z)
                 V = PX.Z / 2
                 ' Drops a joint whose half length overlaps the half length of the last kept joint.
-                ' Its offset is not added to Sg, so the next offset is summed from the last kept
-                ' joint.
+                ' Its offset is carried in Dx to the next joint, which keeps its place on the bar.
+                Dx = PX.X
                 If PX.X - V - Se < 0 Then Continue For
+                Dx = 0
                 Ls = PX.X - V - Se
                 Sg = Sg + PX.X
                 ' Drops a joint whose lap would run past the bar end. E.g. Length 9000 with joints

@@ -176,6 +176,22 @@ Public Class BarTests
     End Sub
 
     <Fact>
+    Public Sub JointLengthenedOverItsPredecessorIsDroppedAndTheNextKeepsItsPlace()
+        Start()
+        Dim b = L(0, 0, 12000, 0)
+        Dim x = CalSteelLine.SetNewXData(11, "C25", "1", "", New Point3d, New Point3d, 6000, New Point3d(250, 250, 250))
+        For i = 1 To 3 : x.Add(New TypedValue(1010, New Point3d(3000, 0, 800))) : Next
+        b.XData = x
+        Dim page As New EditSteelLine
+        page.LeftLength.Text = "6000"
+        page.Apply()
+        Script("pick 6000,0", "cancel")
+        Host.Run("SteelLineToolCoomC")
+        ' The joint at 6000 now overlaps the one at 3000 and goes; the one at 9000 stays at 9000.
+        Assert.Equal({New Point3d(3000, 0, 800), New Point3d(6000, 0, 800)}, XD(b).Skip(9).Select(Function(v) CType(v.Value, Point3d)))
+    End Sub
+
+    <Fact>
     Public Sub ExplodedBarsWithTheLengthLabelOffGetNoLengthText()
         Start()
         Tools()
