@@ -12,8 +12,8 @@ Partial Public Class CalSteelLine
     ''' </summary>
     Public Shared EndPotText As String = "" '钢筋端部
     ''' <summary>
-    ''' Selects the XData text field that 修改参数 and 编号 overwrite. 修改参数 accepts only 2 to 4. On
-    ''' polylines 4 is written at index 3, and 修改参数 skips 3.
+    ''' Selects the XData text field that 修改参数 and 编号 overwrite. 修改参数 and 修改编号 accept only 2
+    ''' to 4. On polylines 4 is written at index 3, and 修改参数 skips 3.
     ''' </summary>
     Public Shared FieldIndex As Short = 0
     Public Shared RebarText As String = "" '钢筋编号
@@ -633,6 +633,7 @@ Partial Public Class CalSteelLine
     ''' </summary>
     <CommandMethod("SteelLineToolCoomBA")>
     Public Shared Sub 修改编号()
+        If FieldIndex < 2 Or FieldIndex > 4 Then Exit Sub
         Dim NumList As New List(Of List(Of 编号数据))
         Dim RaiseBH As String = Expression.RaiseNO2(RebarText)
 

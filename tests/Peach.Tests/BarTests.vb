@@ -175,13 +175,31 @@ Public Class BarTests
         Assert.Contains(All(Of DBText), Function(t) t.TextString = "6%%13210@200")
     End Sub
 
-    <Fact>
-    Public Sub JointLengthenedOverItsPredecessorIsDroppedAndTheNextKeepsItsPlace()
+    ''' <summary>A C25 bar from 0 to 12000 numbered 1, with joints 800 long at 3000, 6000 and 9000.</summary>
+    Shared Function JointedBar() As Line
         Start()
         Dim b = L(0, 0, 12000, 0)
         Dim x = CalSteelLine.SetNewXData(11, "C25", "1", "", New Point3d, New Point3d, 6000, New Point3d(250, 250, 250))
         For i = 1 To 3 : x.Add(New TypedValue(1010, New Point3d(3000, 0, 800))) : Next
         b.XData = x
+        Return b
+    End Function
+
+    <Fact>
+    Public Sub RenumberBeforeAFieldIsChosenLeavesTheBarAsItIs()
+        Dim b = JointedBar()
+        Dim before = XD(b)
+        CalSteelLine.FieldIndex = 0
+        CalSteelLine.RebarText = "5"
+        Script("select " & b.Handle.Value)
+        Host.Run("SteelLineToolCoomBA")
+        Assert.Equal(before, XD(b))
+        Assert.DoesNotContain(Host.Messages, Function(m) m.StartsWith("error"))
+    End Sub
+
+    <Fact>
+    Public Sub JointLengthenedOverItsPredecessorIsDroppedAndTheNextKeepsItsPlace()
+        Dim b = JointedBar()
         Dim page As New EditSteelLine
         page.LeftLength.Text = "6000"
         page.Apply()
