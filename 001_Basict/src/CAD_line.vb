@@ -271,12 +271,12 @@ End Class
 Partial Public Class J_LineS
     Inherits BaseShape
     ''' <summary>
-    ''' Only the X_Line children are written inside &lt;Lines&gt;. The vertex lists X1 and Y1
-    ''' are not part of this XML.
+    ''' The vertex lists X1 and Y1 go into the X and Y attributes, space-separated, and the
+    ''' X_Line children are written inside &lt;Lines&gt;.
     ''' </summary>
     Public ReadOnly Property XMLstring As String
         Get
-            Dim RRR As String = "<Lines>" + vbCrLf
+            Dim RRR As String = "<Lines X=""" & String.Join(" ", Me.X1) & """ Y=""" & String.Join(" ", Me.Y1) & """>" + vbCrLf
             For i As Integer = 0 To Me.LineS.Count - 1
                 RRR += Me.LineS(i).XMLstring + vbCrLf
             Next
@@ -287,12 +287,20 @@ Partial Public Class J_LineS
     End Property
     ''' <summary>
     ''' Every child must load as an X_Line, otherwise the cast throws InvalidCastException. The
-    ''' vertex lists start empty after loading.
+    ''' vertex lists are read from the X and Y attributes; a node without them loads none.
     ''' </summary>
     Sub New(ByVal xml As XmlNode)
         MyBase.New(xml)
         Me.X1 = New List(Of Single)
         Me.Y1 = New List(Of Single)
+        If xml.Attributes("X") IsNot Nothing AndAlso xml.Attributes("Y") IsNot Nothing Then
+            For Each v As String In xml.Attributes("X").Value.Split(New Char() {" "c}, StringSplitOptions.RemoveEmptyEntries)
+                Me.X1.Add(CSng(v))
+            Next
+            For Each v As String In xml.Attributes("Y").Value.Split(New Char() {" "c}, StringSplitOptions.RemoveEmptyEntries)
+                Me.Y1.Add(CSng(v))
+            Next
+        End If
         _lines = New List(Of X_Line)
         For i As Integer = 0 To xml.ChildNodes.Count - 1
             _lines.Add(CType(BaseShape.newFromXML(xml.ChildNodes.Item(i)), X_Line))

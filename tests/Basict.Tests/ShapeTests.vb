@@ -111,6 +111,10 @@ Public Class ShapeTests
         Dim poly As New Basict.J_LineS(Node("<Lines><XLine StartX=""1"" StartY=""2"" EndX=""3"" EndY=""4"" /></Lines>"))
         Dim p2 = CType(BaseShape.newFromXML(Node(poly.XMLstring)), Basict.J_LineS)
         Assert.Equal(New PointF(3, 4), Assert.Single(p2.LineS).EPoint)
+        Dim drawn As New Basict.J_LineS()
+        drawn.Add(1.5F, 2) : drawn.Add(3, 4) : drawn.Add(5, 6)
+        Dim d2 = CType(BaseShape.newFromXML(Node(drawn.XMLstring)), Basict.J_LineS)
+        Assert.Equal(drawn.PointArray(), d2.PointArray())
     End Sub
 
     <Fact>
