@@ -33,8 +33,8 @@ namespace DataTables
 				string[] pair = match.Value.Split(new char[] { '=' });
 				if (pair.Length > 1)
 				{
-					// Hashtable.Add throws if the pasted text holds the same key twice.
-					table.Add(pair[0], pair[1]);
+					// A key pasted twice keeps its last value.
+					table[pair[0]] = pair[1];
 				}
 			}
 		}
