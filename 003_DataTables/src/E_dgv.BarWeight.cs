@@ -201,7 +201,11 @@ namespace DataTables
                     // leaveOpen is true, so the outer using still owns and closes the FileStream.
                     using (GZipStream gZipStream = new GZipStream(fs, CompressionMode.Decompress, true))
                     {
-                        gZipStream.Read(data, 0, fileLength);
+                        // One Read may return fewer bytes than asked, so it is repeated until the
+                        // buffer is full or the data ends.
+                        int read = 0, n;
+                        while (read < fileLength && (n = gZipStream.Read(data, read, fileLength - read)) > 0)
+                            read += n;
                         XmlDocument doc = new XmlDocument();
                         // With no resolver, external DTDs and entities are never fetched while
                         // loading.
