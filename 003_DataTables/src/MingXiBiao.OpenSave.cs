@@ -71,9 +71,9 @@ namespace DataTables
                 if (TableSetup.wtlb.Length != 10)
                 {
                     FileInfo fi = new FileInfo(path + "//" + Data.BinAnFenXi);
-                    // The warning appears only when the analysis file is larger than 2000 bytes. A
-                    // wtlb of exactly 10 characters suppresses it.
-                    if (fi.Length > 2000)
+                    // The warning appears only when the analysis file exists and is larger than
+                    // 2000 bytes. A wtlb of exactly 10 characters suppresses it.
+                    if (fi.Exists && fi.Length > 2000)
                         MessageBox.Show("没有明细表!", "提示", MessageBoxButtons.OK, MessageBoxIcon.Warning);
                 }
                 // wtlb is reset after every open that yields no table.

@@ -49,6 +49,13 @@ namespace DataTables.Tests
             Assert.Equal("Φ12", back[4, 0].Value);
             Assert.Equal(new[] { "3000", "250" }, List_diagram.GetAllCdu(back[1, 0].Value));
             Assert.Equal(40, RowProp.Read_RowProp((byte[])back[11, 0].Value).RowH);
+
+            // a title that is no place is refused, in a folder with no analysis file beside it
+            d.SaveTableData(null, d, "梁", "L-2", folder, "");
+            E_Table refused = saved;
+            var messages = Dialogs.Answer(() => refused = back.OpenTable(back, folder, ""));
+            Assert.Null(refused);
+            Assert.Single(messages);
         }
 
         [Fact]
