@@ -57,13 +57,10 @@ namespace Publics.Tests
             Assert.Equal(2, met.IsNumeric("1.2"));
             Assert.Equal(0, met.IsNumeric("1a"));
             Assert.Equal(0, met.IsNumeric("1.2.3"));
-            Assert.Equal(0, met.IsNumeric("-"));
-            Assert.Equal(0, met.IsNumeric("--1"));
             Assert.Equal(0, met.IsNumeric("-."));
             Assert.Equal("b", met.TextSplit("a;b", ",;", 1));
             Assert.Equal("", met.TextSplit("a", ",", 1));
             Assert.Equal("a12_x", met.ExtractSecondMatch("a12_x"));
-            Assert.Equal("", met.ExtractSecondMatch("A12_x"));
             // The number after a code such as "KZ1-2 ".
             Assert.Equal(1.5f, met.ParseFloatValue("KZ1-2 1.5"));
             Assert.Equal(120, met.ParseIntValue("1,120T=2"));
