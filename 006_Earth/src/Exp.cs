@@ -275,7 +275,7 @@ namespace Earth {
             while (k < txt.Length) {
                 var c = txt[k++];
 
-                if (c == ',') {
+                if (c == ',' && braces == 0) {
                     if (sb.Length == 0) {
                         err = "-err";
                         return null;

@@ -21,6 +21,15 @@ namespace Earth.Tests
         }
 
         [Fact]
+        public void EvalKeepsCommasOfANestedCallInsideIt()
+        {
+            string err = "";
+            Assert.Equal(3, Exp.Eval("Max(1, Min(4, 3))", ref err, false));
+            Assert.Equal(5, Exp.Eval("Max(Min(2, 7), 5)", ref err, false));
+            Assert.Equal("", err);
+        }
+
+        [Fact]
         public void SettingsReopenWithTypedValues()
         {
             string path = Path.GetTempFileName();
