@@ -437,7 +437,9 @@ namespace Earth {
                     k++;
 
                     // Two-character ">=" and "<=" become 'A' and 'B'. Everything before a
-                    // comparison is reduced first, so comparisons bind loosest.
+                    // comparison is reduced first, so comparisons bind loosest. The right side
+                    // starts from 0 and '+' like the whole expression, so a sign there folds into
+                    // that '+'. Example: "3>-1" gives 3 > 0-1 = 1.
                     if (c == '>' && txt[k] == '=') {
                         c = 'A';
                         k++;
@@ -449,6 +451,8 @@ namespace Earth {
                     }
                     Eval_2(val, oper);
                     oper.Add(c);
+                    val.Add(0);
+                    oper.Add('+');
                     ch = false;
                 } else if (c == ' ') {
                     k++;

@@ -21,6 +21,18 @@ namespace Earth.Tests
         }
 
         [Fact]
+        public void EvalTakesASignRightAfterAComparisonAsTheNextValuesSign()
+        {
+            string err = "";
+            Assert.Equal(1, Exp.Eval("3>-1", ref err, false));
+            Assert.Equal(0, Exp.Eval("0<-1", ref err, false));
+            Assert.Equal(1, Exp.Eval("-2=-2", ref err, false));
+            Assert.Equal(1, Exp.Eval("3>2*-1", ref err, false));
+            Assert.Equal(1, Exp.Eval("1>=--1", ref err, false));
+            Assert.Equal("", err);
+        }
+
+        [Fact]
         public void EvalKeepsCommasOfANestedCallInsideIt()
         {
             string err = "";
