@@ -128,14 +128,19 @@ namespace Earth
             StringBuilder r = new StringBuilder(5);
             // Skips the opening quote; the result holds no quotes.
             n.ReadChar();
-            // For \" the backslash has already been appended, so it is overwritten by the quote
-            // and the string goes on.
+            // The backslashes right before a quote have already been appended; they are halved.
+            // An odd one left over escapes the quote and the string goes on, else the quote ends it.
+            // Older files escaped a quote with one backslash only, which still reads the same.
             for (; n.GetChar() > '\0'; )
                 if (n.GetChar() == '"')
-                    if (n.GetChar(-1) != '\\')
+                {
+                    var m = 0;
+                    while (m < r.Length && r[r.Length - 1 - m] == '\\') m++;
+                    r.Length -= (m + 1) / 2;
+                    if (m % 2 == 0)
                         break;
-                    else
-                        r[r.Length - 1] = n.ReadChar();
+                    r.Append(n.ReadChar());
+                }
                 else r.Append(n.ReadChar());
             // Reaching the end without a closing quote throws.
             if (n.GetChar() != '"') throw new ArithmeticException("错误的语法：\r\n字符串并没有结束。" + n.Ptr);

@@ -33,17 +33,22 @@ namespace Earth {
             } else if ((t == (int)TypeCode.String)) {
                 bf.Append('\"');
                 var a = v.ToString();
+                // m counts the backslashes just written. Before a quote, inner or closing, they are
+                // doubled and an inner quote gets one more, so the reader can tell the two apart.
+                var m = 0;
 
                 if (a != "") {
                     for (var i = 0; i < a.Length; i++) {
                         if (a[i] == '\"') {
-                            bf.Append('\\');
+                            bf.Append('\\', m + 1);
                         }
 
+                        m = a[i] == '\\' ? m + 1 : 0;
                         bf.Append(a[i]);
                     }
                 }
 
+                bf.Append('\\', m);
                 bf.Append('\"');
             }
         }

@@ -63,5 +63,30 @@ namespace Earth.Tests
             Assert.Equal(new[] { 1, 2 }, q.GetValue<int[]>("a"));
             File.Delete(path);
         }
+
+        [Fact]
+        public void SettingsKeepBackslashesBeforeQuotesAndOldFilesReadTheSame()
+        {
+            string path = Path.GetTempFileName();
+            File.Delete(path);
+            var p = new PropertyValue(path);
+            p.SetValue("dir", @"C:\work\");
+            p.SetValue("s", @"a\""b");
+            p.SetValue("arr", new[] { @"x\", "y" });
+            p.SetValue("n", 7);
+            p.Save(1);
+
+            var q = new PropertyValue(path);
+            Assert.Equal(@"C:\work\", q.GetValue<string>("dir"));
+            Assert.Equal(@"a\""b", q.GetValue<string>("s"));
+            Assert.Equal(new[] { @"x\", "y" }, q.GetValue<string[]>("arr"));
+            Assert.Equal(7, q.GetValue<int>("n"));
+
+            File.WriteAllText(path, @"(""version"" 1)(""u"" 18 ""\\srv\a"")(""q"" 18 ""say \""hi\"""")", System.Text.Encoding.Unicode);
+            var o = new PropertyValue(path);
+            Assert.Equal(@"\\srv\a", o.GetValue<string>("u"));
+            Assert.Equal("say \"hi\"", o.GetValue<string>("q"));
+            File.Delete(path);
+        }
     }
 }
