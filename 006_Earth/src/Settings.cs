@@ -96,7 +96,7 @@ namespace Earth {
 
         /// <summary>
         /// Returns true when the type matches and the value equals the stored one, with lists
-        /// compared element by element. Scalar and string comparisons assume Value is not null.
+        /// compared element by element. A null Value, left by setting the key to null, equals nothing.
         /// </summary>
         public bool Alike(Type tp, object v) {
             if (tp != PType) {
@@ -106,7 +106,7 @@ namespace Earth {
             var code = (int)Type.GetTypeCode(PType);
 
             if ((code >= (int)TypeCode.Boolean && code <= (int)TypeCode.Double) || code==(int)TypeCode.String) {
-                return Value.Equals(v);
+                return Equals(Value, v);
             }
 
             if (code == (int)TypeCode.Object && Value is IList) {

@@ -65,6 +65,17 @@ namespace Earth.Tests
         }
 
         [Fact]
+        public void SettingsTakeAValueAgainAfterItWasSetToNull()
+        {
+            var p = new PropertyValue(Path.Combine(Path.GetTempPath(), "none", "x.cfg"));
+            p.SetValue("s", "a");
+            p.SetValue<string>("s", null);
+            Assert.Null(p.GetValue<string>("s"));
+            p.SetValue("s", "b");
+            Assert.Equal("b", p.GetValue<string>("s"));
+        }
+
+        [Fact]
         public void SettingsKeepBackslashesBeforeQuotesAndOldFilesReadTheSame()
         {
             string path = Path.GetTempFileName();
