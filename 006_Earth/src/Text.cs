@@ -42,7 +42,6 @@ namespace Earth
             for (; i < txt.Length; i++)
             {
                 var c = txt[i];
-                if (c == '0' && w < 0) return null;
                 if (c >= '0' && c <= '9')
                 {
                     var v = c - '0';

@@ -115,6 +115,16 @@ namespace Earth.Tests
         }
 
         [Fact]
+        public void ReadIntReadsZeroAndLeadingZeros()
+        {
+            int i = 0;
+            Assert.Equal(0, Text.ReadInt("0", ref i));
+            i = 0;
+            Assert.Equal(-7, Text.ReadInt("-07", ref i));
+            Assert.Equal("90__100", SteelHook.Creator("90__100~0").GetText());
+        }
+
+        [Fact]
         public void BarDrawsGripsEditsAndReadsBack()
         {
             using (var d = new Canvas())
