@@ -447,6 +447,28 @@ namespace Snow.Tests
             }
         }
 
+        class Mark : Entity { }
+
+        [Fact]
+        public void ReadingAnUnknownEntityTypeFailsInsteadOfMisreadingTheRest()
+        {
+            using (var d = new SnowDraw())
+            {
+                d.AddEntity(new Mark());
+                d.AddEntity(new DbLine(new Point3d(1, 2, 0), new Point3d(3, 4, 0)));
+                var f = new SnowFile();
+                d.WriteFile(f);
+                using (var e = new SnowDraw())
+                    Assert.Throws<TypeLoadException>(() => e.ReadFile(new SnowFile(f.ToArray())));
+                using (var e = new SnowDraw())
+                {
+                    e.RegisterType(typeof(Mark));
+                    e.ReadFile(new SnowFile(f.ToArray()));
+                    Assert.Equal(new[] { typeof(Mark), typeof(DbLine) }, e.ToList().Select(x => x.GetType()));
+                }
+            }
+        }
+
         [Fact]
         public void PrintingDrawsTheEntitiesOnABitmap()
         {

@@ -972,6 +972,10 @@ namespace Snow
                             break;
                         }
                     }
+                // Entities are stored back to back with no length, so an unknown one cannot be
+                // skipped: every later entity would be read from the wrong place.
+                if (ty == null)
+                    throw new TypeLoadException(s);
                 if (ty != null && !typeof(Entity).IsAssignableFrom(ty))
                     throw new InvalidCastException();
                 if (ty != null)
