@@ -75,7 +75,9 @@ namespace Earth
         private static Object ReadNumber(LBuilder n)
         {
             // s is the integer part, s2 the fraction digits and w the number of fraction digits.
-            int s = 0, s2 = 0, w = 0;
+            // s2 is a double so that a long fraction, as in "0.666666666666667", does not wrap.
+            int s = 0, w = 0;
+            double s2 = 0;
             bool isdot = false, isf = false;
             if (n.GetChar() == '+' || n.GetChar() == '-')
             {

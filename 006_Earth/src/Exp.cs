@@ -56,8 +56,8 @@ namespace Earth {
         }
         [MethodImpl(MethodImplOptions.NoInlining)]
         private static double GetVal(ref string txt, ref int k) {
-            var a = 0;
-            var r = 0;
+            var a = 0.0;
+            var r = 0.0;
             var f = 0;
 
             var af = true;

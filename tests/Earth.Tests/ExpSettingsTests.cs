@@ -12,6 +12,8 @@ namespace Earth.Tests
             Assert.Equal(2, Exp.Eval("1-2+3", ref err, false));
             Assert.Equal(5, Exp.Eval("10-2-3", ref err, false));
             Assert.Equal(-11, Exp.Eval("1+6*-2", ref err, false));
+            Assert.Equal(3.14159265358, Exp.Eval("3.14159265358", ref err, false), 10);
+            Assert.Equal(12345678901, Exp.Eval("12345678901", ref err, false));
             Assert.Equal(13, Exp.Eval("a*2+Max(1, b)", ref err, false, "a", 4, "b", 5.0));
             Assert.Equal(1, Exp.Eval("2+3>4", ref err, false));
             Assert.Equal(10, Exp.Eval("a>1?10:20", ref err, false, "a", 3));
@@ -49,6 +51,7 @@ namespace Earth.Tests
             var p = new PropertyValue(path);
             p.SetValue("n", 5);
             p.SetValue("d", 2.0);
+            p.SetValue("t", 2.0 / 3);
             p.SetValue("b", true);
             p.SetValue("s", "a \"q\"");
             p.SetValue("a", new[] { 1, 2 });
@@ -58,6 +61,7 @@ namespace Earth.Tests
             Assert.Equal(3, q.Version);
             Assert.Equal(5, q.GetValue<int>("n"));
             Assert.Equal(2.0, q.GetValue<double>("d"));
+            Assert.Equal(2.0 / 3, q.GetValue<double>("t"), 14);
             Assert.True(q.GetValue<bool>("b"));
             Assert.Equal("a \"q\"", q.GetValue<string>("s"));
             Assert.Equal(new[] { 1, 2 }, q.GetValue<int[]>("a"));
