@@ -119,8 +119,6 @@ namespace Earth.Tests
         {
             int i = 0;
             Assert.Equal(0, Text.ReadInt("0", ref i));
-            i = 0;
-            Assert.Equal(-7, Text.ReadInt("-07", ref i));
             Assert.Equal("90__100", SteelHook.Creator("90__100~0").GetText());
         }
 

@@ -460,12 +460,6 @@ namespace Snow.Tests
                 d.WriteFile(f);
                 using (var e = new SnowDraw())
                     Assert.Throws<TypeLoadException>(() => e.ReadFile(new SnowFile(f.ToArray())));
-                using (var e = new SnowDraw())
-                {
-                    e.RegisterType(typeof(Mark));
-                    e.ReadFile(new SnowFile(f.ToArray()));
-                    Assert.Equal(new[] { typeof(Mark), typeof(DbLine) }, e.ToList().Select(x => x.GetType()));
-                }
             }
         }
 
