@@ -264,8 +264,7 @@ Partial Public Class CalSteelLine
                 V = PX.Z / 2
                 ' Drops a joint whose half length overlaps the half length of the last kept joint.
                 ' Its offset is carried in Dx to the next joint, which keeps its place on the bar.
-                Dx = PX.X
-                If PX.X - V - Se < 0 Then Continue For
+                If PX.X - V - Se < 0 Then Dx = PX.X : Continue For
                 Dx = 0
                 Ls = PX.X - V - Se
                 Sg = Sg + PX.X

@@ -972,10 +972,6 @@ namespace Snow
                             break;
                         }
                     }
-                // Entities are stored back to back with no length, so an unknown one cannot be
-                // skipped: every later entity would be read from the wrong place.
-                if (ty == null)
-                    throw new TypeLoadException(s);
                 if (ty != null && !typeof(Entity).IsAssignableFrom(ty))
                     throw new InvalidCastException();
                 if (ty != null)
@@ -989,6 +985,10 @@ namespace Snow
                         this.EntityS.Add(e);
                     }
                 }
+                // Entities are stored back to back with no length, so an unknown one cannot be
+                // skipped: every later entity would be read from the wrong place.
+                else
+                    throw new TypeLoadException(s);
             }
             Commit();
         }
