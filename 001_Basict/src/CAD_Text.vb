@@ -295,7 +295,8 @@ Partial Public Class CAD_Text
             Case Else
                 colors = "3"
         End Select
-        Dim layer As String = ""
+        ' Without a layer the Lisp test below compares "" with "" and leaves the layer as it is.
+        Dim layer As String = """"""
         If Lay = "" Then
         Else
             layer = """" & Lay & """"

@@ -249,7 +249,8 @@ Partial Public Class J_Line
             Case Else
                 colors = "3"
         End Select
-        Dim layer As String = ""
+        ' Without a layer the Lisp test below compares "" with "" and leaves the layer as it is.
+        Dim layer As String = """"""
         If Lay = "" Then
         Else
             layer = """" & Lay & """"
@@ -496,7 +497,8 @@ Partial Public Class J_LineS
             Case Else
                 colors = "3"
         End Select
-        Dim layer As String = ""
+        ' Without a layer the Lisp test below compares "" with "" and leaves the layer as it is.
+        Dim layer As String = """"""
         If Lay = "" Then
         Else
             layer = """" & Lay & """"

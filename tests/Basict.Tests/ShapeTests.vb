@@ -90,6 +90,9 @@ Public Class ShapeTests
         Assert.StartsWith("(command ""mtext"" ""a\""b\\c"" w5 '(7 8))" & vbCrLf & "(if (/= 3 ", text.Lisp(0, 0))
         text.color = Color.FromArgb(0, 0, 255)
         Assert.Contains("(if (/= 4 ", text.Lisp(0, 0))
+        ' Without a layer the test compares "" with "", so chprop gets no empty layer name.
+        Assert.Contains("(if (/= """" """")", text.Lisp(0, 0))
+        Assert.Contains("(if (/= """" """")", line.Lisp(10, 20))
     End Sub
 
     <Fact>
