@@ -436,6 +436,7 @@ namespace DataTables
 
                 t.Bianhao = textBox_ldbh.Text;
                 t.Xiangtong = textBox_xtcs.Text;
+                t.BQH = textBox_bqh.Text;
                 t.Shouhang = dgv.FirstDisplayedScrollingRowIndex;
                 t.Rq = DateTime.Now.ToString(Str(74018));
                 t.BH = Str(74034);

@@ -30,6 +30,7 @@ namespace DataTables.Tests
             mb.Rows.Add("1", "梁", "2.5", "");
             mb.Rows.Add("2", "板", "", "");
             mb.textBox_ldbh.Text = "T-01";
+            mb.textBox_bqh.Text = "L-3";
             TableSetup.bool_save = true;
 
             mb.SaveTable(mb, "lib\\t1", "bak");
@@ -39,6 +40,7 @@ namespace DataTables.Tests
             Assert.False(TableSetup.bool_save);
             Table t = new Table().XmlDeserializeTable(saved);
             Assert.Equal("T-01", t.Bianhao);
+            Assert.Equal("L-3", t.BQH);
             var back = NewTemplate("a", "b", "c", "rp");
             back.JsonToDataGridView_mb(back, t.Biao);
             Assert.Equal(2, back.RowCount - 1);
