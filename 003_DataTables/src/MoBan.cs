@@ -469,6 +469,9 @@ namespace DataTables
                     }
                     File.Move(new_path + Str(74128), new_path + Str(74142));
                 }
+                // A failed write has shown its error and leaves the dirty flag set.
+                else
+                    return;
 
                 TableSetup.bool_save = false;
             }

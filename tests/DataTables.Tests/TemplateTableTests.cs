@@ -47,6 +47,12 @@ namespace DataTables.Tests
             Assert.Equal("梁", back[1, 0].Value);
             Assert.Equal("2.5", back[2, 0].Value);
             Assert.Null(back[2, 1].Value);
+
+            // a plain save whose write fails (the folder checked, 73908, exists; the one written, 73894, not)
+            Directory.CreateDirectory(user + "73908lib");
+            TableSetup.bool_save = true;
+            Dialogs.Answer(() => mb.SaveTable(mb, "lib\\t1", ""));
+            Assert.True(TableSetup.bool_save);
         }
 
         [Fact]
