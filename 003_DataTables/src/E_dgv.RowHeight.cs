@@ -109,7 +109,9 @@ namespace DataTables
                 }
                 String xuanxiang = (String)this.Rows[row].Cells[Columns.Count-1].Value;
                 rowProp = RowProp.XmlDeserializeRowProp(xuanxiang); 
-                if (rowProp.Color != null)
+                // A colour of "" or one character is skipped, so a cleared colour leaves the current
+                // BackColor as it is.
+                if (rowProp.Color != null && rowProp.Color.Length > 1)
                 this.Rows[row].DefaultCellStyle.BackColor = Color.FromArgb(Convert.ToInt32(rowProp.Color)); 
                 // Height is restored only for rows whose text length is over 20 and whose stored
                 // height is over 29.

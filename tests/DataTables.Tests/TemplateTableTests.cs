@@ -27,7 +27,7 @@ namespace DataTables.Tests
             string user = Path.Combine(Path.GetTempPath(), "dt_tpl_" + Path.GetRandomFileName()) + "/";
             Publics.EssInfo.userPath = user;
             var mb = NewTemplate("a", "b", "c", "rp");   // a template keeps row properties in its last column
-            mb.Rows.Add("1", "梁", "2.5", "");
+            mb.Rows.Add("1", "梁", "2.5", RowProp.Write_RowProp(new RowProp(), Key.String_82010));   // no colour
             mb.Rows.Add("2", "板", "", "");
             mb.textBox_ldbh.Text = "T-01";
             mb.textBox_bqh.Text = "L-3";
