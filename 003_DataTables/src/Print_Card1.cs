@@ -47,12 +47,12 @@ namespace DataTables
 
             xm_lc_gj = ls[1] + "个人" + ls[2];
 
-            // Titles of at most 18 characters stay on one line, and xm_lc and gjmc keep their
-            // previous values. A longer title needs ls[2] to contain '_', which splits it into two
-            // lines.
+            // Titles of at most 18 characters, and longer ones whose ls[2] has no '_', stay on one
+            // line, and xm_lc and gjmc keep their previous values. Otherwise the first '_' in ls[2]
+            // splits the title into two lines.
             bool   jjoj = xm_lc_gj.Length <= 18;
 
-            if (jjoj)
+            if (jjoj || ls[2].IndexOf('_') < 0)
 
                 return;
 

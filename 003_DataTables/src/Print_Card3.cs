@@ -55,16 +55,16 @@ namespace DataTables
             lc_gj = biao[2];
             liaopaibiaoti();
             // Wide templates (W of 80 or more) allow 18 characters before the label is split into
-            // two lines, and narrow ones allow 12.
-            if (taotaozhuceBox.W >= 80 && xm_lc_gj.Length > 18)
+            // two lines, and narrow ones allow 12. A label whose biao[2] has no '_' stays on one
+            // line.
+            if (taotaozhuceBox.W >= 80 && xm_lc_gj.Length > 18 && biao[2].IndexOf('_') >= 0)
             {
-                // biao[2] must contain '_' here, because an IndexOf result of -1 makes Substring
-                // throw. The part after the first '_' becomes the second line.
+                // The part after the first '_' becomes the second line.
                 int index = biao[2].IndexOf('_');
                 xm_lc = biao[1] + nqpOtXOo470rCyblmb.qAu11ncqB4T8O9KPkm.Y1F3i8yoos(56292) + biao[2].Substring(0, index);
                 gjmc = biao[2].Substring(index + 1);
             }
-            else if (taotaozhuceBox.W < 80 && xm_lc_gj.Length > 12)
+            else if (taotaozhuceBox.W < 80 && xm_lc_gj.Length > 12 && biao[2].IndexOf('_') >= 0)
             {
                 int index = biao[2].IndexOf('_');
                 xm_lc = biao[1] + nqpOtXOo470rCyblmb.qAu11ncqB4T8O9KPkm.Y1F3i8yoos(56298) + biao[2].Substring(0, index);

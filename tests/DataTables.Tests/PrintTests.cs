@@ -151,6 +151,13 @@ namespace DataTables.Tests
             print.HeadTextSplit();
             // a narrow card splits a label longer than 12 characters at the member's '_'
             Assert.Equal("KL1", print.gjmc);
+            // a long label with no '_' stays on one line, here and on the plain card (Print_Card1)
+            var plain = new Print_Card3 { dgvPrint = print.dgvPrint, HeadText = "B1;项目一层;梁KL1" };
+            plain.HeadTextSplit();
+            Assert.Equal("", plain.gjmc);
+            var card1 = new Print_Card1 { dgvPrint = print.dgvPrint, HeadText = "B1;一号楼一层二层三层四层五层;梁KL1" };
+            card1.HeadTextSplit();
+            Assert.Equal("", card1.gjmc);
         }
     }
 }
