@@ -117,6 +117,7 @@ namespace DataTables
                         posX = TableSetup.PWidth - img.Width + (offset != "" ? TextToInt(offset) : -20);
 
                     bg.Graphics.DrawImage(img, e.CellBounds.X + posX, e.CellBounds.Y + 1, img.Width, img.Height);
+                    img.Dispose();
 
                     if (!rowProp.Merge)
                     {
