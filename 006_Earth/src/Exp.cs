@@ -366,7 +366,7 @@ namespace Earth {
                         return 0;
                     }
                     k++;
-                    var rd = Eval(ref txt, ref k, true, ref err, variable, Ignore, t);
+                    var rd = Eval(ref txt, ref k, true, ref err, variable, Ignore);
                     if (err != "") {
                         return 0;
                     }

@@ -17,6 +17,7 @@ namespace Earth.Tests
             Assert.Equal(13, Exp.Eval("a*2+Max(1, b)", ref err, false, "a", 4, "b", 5.0));
             Assert.Equal(1, Exp.Eval("2+3>4", ref err, false));
             Assert.Equal(10, Exp.Eval("a>1?10:20", ref err, false, "a", 3));
+            Assert.Equal(5, Exp.Eval("1>0?(2+3):4", ref err, false));
             Assert.Equal("", err);
             Exp.Eval("2+#", ref err, false);
             Assert.NotEqual("", err);
