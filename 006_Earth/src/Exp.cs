@@ -170,21 +170,17 @@ namespace Earth {
                     }
                     sb.Append(c);
                 } else if (c == '.') {
-                    if (typ == null) {
-                        name = sb.ToString();
-                        var typx = Find(name, variable, Ignore);
+                    name = sb.ToString();
+                    var typx = typ == null ? Find(name, variable, Ignore) : Find(name, typ);
 
-                        // IsNumericType is given the '.' character here, which is never numeric,
-                        // so only a missing variable stops the chain.
-                        if (typx == null || IsNumericType(c)) {
-                            err = $"从「变量」中查找「{name}」失败，没有找到";
-                            return 0;
-                        }
-
-                        typ = typx;
+                    // IsNumericType is given the '.' character here, which is never numeric,
+                    // so only a missing variable or member stops the chain.
+                    if (typx == null || IsNumericType(c)) {
+                        err = $"从「变量」中查找「{name}」失败，没有找到";
+                        return 0;
                     }
 
-                    return GetName(ref txt, ref k, ref err, variable, typ, Ignore);
+                    return GetName(ref txt, ref k, ref err, variable, typx, Ignore);
                 } else if (c == ' ') {
                     tof = true;
                 } else {

@@ -18,6 +18,7 @@ namespace Earth.Tests
             Assert.Equal(1, Exp.Eval("2+3>4", ref err, false));
             Assert.Equal(10, Exp.Eval("a>1?10:20", ref err, false, "a", 3));
             Assert.Equal(5, Exp.Eval("1>0?(2+3):4", ref err, false));
+            Assert.Equal(7, Exp.Eval("a.b.c", ref err, false, "a", new { b = new { c = 7 }, c = 1 }));
             Assert.Equal("", err);
             Exp.Eval("2+#", ref err, false);
             Assert.NotEqual("", err);
