@@ -1042,12 +1042,13 @@ Partial Public Class CalSteelLine
                 Dim Data As New Data(Lx)
                 Dim D1 As Double = Lx.StartPoint.DistanceTo(P)
                 Dim D2 As Double = Lx.EndPoint.DistanceTo(P)
-                ' Joint offsets are stored from the start point, so they travel with it. Only the
-                ' end branch rechecks the joints.
+                ' Joint offsets are stored from the start point, so they travel with it. Both
+                ' branches recheck the joints.
                 If D1 < D2 Then
                     Dim SX As Double = Data.SP.X - Data.CosAngle * ExtendLength
                     Dim Sy As Double = Data.SP.Y - Data.SinAngle * ExtendLength
                     Lx.StartPoint = New Point3d(SX, Sy, 0)
+                    Lx.XData = (CheckJetou(NV, GetDbLineLength(Lx)))
                 Else
                     Dim SX As Double = Data.EP.X + Data.CosAngle * ExtendLength
                     Dim Sy As Double = Data.EP.Y + Data.SinAngle * ExtendLength

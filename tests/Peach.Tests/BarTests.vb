@@ -210,6 +210,15 @@ Public Class BarTests
     End Sub
 
     <Fact>
+    Public Sub ShorteningAJointedBarAtItsStartDropsTheLapPastItsNewEnd()
+        Dim b = JointedBar()
+        Script("int -3000", "pick 100,0", "cancel")
+        Host.Run("SteelLineToolCoomF")
+        ' 9000 long now: the third joint, 9000 from the new start, has no room for its lap.
+        Assert.Equal({New Point3d(3000, 0, 800), New Point3d(3000, 0, 800)}, XD(b).Skip(9).Select(Function(v) CType(v.Value, Point3d)))
+    End Sub
+
+    <Fact>
     Public Sub ExplodedBarsWithTheLengthLabelOffGetNoLengthText()
         Start()
         Tools()
