@@ -1669,10 +1669,10 @@ Partial Public Class CalSteelLine
                                                Else
                                                    S1 -= L3
                                                End If
-                                               ' Stops when an offset would be shorter than one
-                                               ' lap, or when the offset plus a lap reaches the bar
-                                               ' length.
-                                               If S1 < L3 OrElse S1 + L3 >= LN Then
+                                               ' Stops when an offset makes no progress or would be
+                                               ' shorter than one lap, or when the offset plus a lap
+                                               ' reaches the bar length.
+                                               If S1 <= 0 OrElse S1 < L3 OrElse S1 + L3 >= LN Then
                                                    Exit Do
                                                End If
                                                L4 += S1

@@ -219,6 +219,16 @@ Public Class BarTests
     End Sub
 
     <Fact>
+    Public Sub RecutWithoutALapStopsAtAZeroStockLength()
+        Dim b = JointedBar()
+        CalSteelLine.RecalcJointType = 1
+        Script("string 9000,0", "pick 6000,0", "cancel")
+        ' Run apart, so that a loop that makes no progress fails the test instead of hanging it.
+        Assert.True(Threading.Tasks.Task.Run(Sub() Host.Run("SteelLineToolCoomI")).Wait(10000))
+        Assert.Equal({New Point3d(9000, 1, 0)}, XD(b).Skip(9).Select(Function(v) CType(v.Value, Point3d)))
+    End Sub
+
+    <Fact>
     Public Sub ExplodedBarsWithTheLengthLabelOffGetNoLengthText()
         Start()
         Tools()
