@@ -40,7 +40,7 @@ Partial Public Class 梁分析
                 If isT Then
                     If L_Ty = "WKL" OrElse L_Ty = "KZL" Then Return Me.Length + 1.7 * K
                 End If
-                If K < Me.Length Then Return Me.Length + 15 * Z Else Return K
+                If K > Me.Length Then Return Me.Length + 15 * Z Else Return K
             Else
                 Return K
             End If
@@ -51,7 +51,7 @@ Partial Public Class 梁分析
                 If isT Then
                     If L_Ty = "WKL" OrElse L_Ty = "KZL" Then Return Me.Length + 1.7 * K
                 End If
-                If K < Me.Length Then Return Me.Length + 15 * Z Else Return K
+                If K > Me.Length Then Return Me.Length + 15 * Z Else Return K
             Else
                 Return K
             End If

@@ -138,9 +138,10 @@ Public Class MoreTests
         d.JiZong = "KL1(2) 300x600" & Microsoft.VisualBasic.vbCrLf & "C8@100/200(2)" & Microsoft.VisualBasic.vbCrLf & "2C25;3C25"
         d.TopRightTexts(0) = "4C25" : d.TopLeftTexts(1) = "4C25"
         Dim report As String = BeamReport(2, d)
-        ' Anchorage 35d = 875, a third of a span 2000. Top: 2(875+2000) + 2000·2 + 4(2·2000+400) + 2(2000+875)
-        ' = 37100; bottom: 2 spans of 3(6000+875+875) = 46500; 83.6 m of C25 at 25²·0.0062 kg = 324 kg.
-        Assert.Contains("C25:324 Kg", report)
+        ' Anchorage 35d = 875, over the 400 end supports, so a bar ends there in 400+15d = 775; a third of a span 2000.
+        ' Top: 2(775+2000) + 2·2000·2 + 4(2·2000+400) + 2(2000+775) = 36700; bottom: 2 spans of 3(6000+775+875)
+        ' = 45900; 82.6 m of C25 at 25²·0.0062 kg = 320 kg.
+        Assert.Contains("C25:320 Kg", report)
     End Sub
 
     <Fact>
@@ -149,10 +150,10 @@ Public Class MoreTests
         Dim d As New LangPolyline.LData(1)
         d.JiZong = "L1(1) 300x600" & Microsoft.VisualBasic.vbCrLf & "C8@100/200(2)" & Microsoft.VisualBasic.vbCrLf & "G4C12" & Microsoft.VisualBasic.vbCrLf & "2C20;3C25"
         Dim report As String = BeamReport(1, d)
-        ' An L beam anchors its bottom bars 12d (300), a G waist 15d (180); both less than the 400 end supports,
-        ' so each end bends: 400+15d. Bottom 3(6000+2·775) = 22650 → 88 kg; waist 4(6000+2·580) = 28640 → 26 kg.
-        Assert.Contains("C25:88 Kg", report)
-        Assert.Contains("C12:26 Kg", report)
+        ' An L beam anchors its bottom bars 12d (300), a G waist 15d (180); both fit in the 400 end supports,
+        ' so each end is straight. Bottom 3(6000+2·300) = 19800 → 77 kg; waist 4(6000+2·180) = 25440 → 23 kg.
+        Assert.Contains("C25:77 Kg", report)
+        Assert.Contains("C12:23 Kg", report)
     End Sub
 
     <Fact>
