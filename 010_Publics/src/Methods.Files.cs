@@ -22,7 +22,8 @@ namespace Publics
                 //判断目标文件夹是否存在，存在则按时间标记创建，不存在则创建
                 if (Directory.Exists(desdir))
                 {
-                    Console.WriteLine(Directory.CreateDirectory(desdir + Time));
+                    desdir += Time;
+                    Console.WriteLine(Directory.CreateDirectory(desdir));
                 }
                 else
                 {

@@ -68,6 +68,19 @@ namespace Publics.Tests
         }
 
         [Fact]
+        public void CopiesIntoATimeMarkedFolderWhenTheTargetExists()
+        {
+            string dir = TempDir();
+            Directory.CreateDirectory(Path.Combine(dir, "src"));
+            Directory.CreateDirectory(Path.Combine(dir, "des"));
+            File.WriteAllText(Path.Combine(dir, "src", "a.txt"), "new");
+            Assert.True(new Methods().CopyDirectory(dir + "\\src\\", dir + "\\des", "_1"));
+            // The existing folder is left as it was; the copy goes to the time-marked one.
+            Assert.Equal("new", File.ReadAllText(Path.Combine(dir, "des_1", "a.txt")));
+            Assert.False(File.Exists(Path.Combine(dir, "des", "a.txt")));
+        }
+
+        [Fact]
         public void LoadsTheNumberedLayersTheUserFolderLists()
         {
             string dir = TempDir(), user = EssInfo.userPath, configure = Application.StartupPath + "\\Configure.dat";
