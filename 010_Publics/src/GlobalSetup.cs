@@ -325,8 +325,7 @@ namespace Publics
             JavaScriptSerializer js = new JavaScriptSerializer();
             js.MaxJsonLength = int.MaxValue;
             // The lists are stored as JSON text inside an element. On load the list is replaced
-            // only when the text is longer than the threshold, so shorter content keeps the
-            // current list.
+            // whenever the element holds text, so only an empty element keeps the current list.
             list.Add("<料号名品显示列表>" + js.Serialize(Lb_lmpl) + "</料号名品显示列表>");
             list.Add(StringTable.StringLookup.pIFxCpRCA9(2234) + js.Serialize(Lb_lk) + StringTable.StringLookup.pIFxCpRCA9(2252));
             list.Add(StringTable.StringLookup.pIFxCpRCA9(2272));
@@ -467,9 +466,9 @@ namespace Publics
                         CadInfo = text;
                     else if (name == "基础形象占位符字母")
                         jichu_xx = text;
-                    else if (name == "料号名品显示列表" && text.Length > 100)
+                    else if (name == "料号名品显示列表" && text.Length > 0)
                         Lb_lmpl = js.Deserialize<List<string>>(text);
-                    else if (name == StringTable.StringLookup.pIFxCpRCA9(2964) && text.Length > 40)
+                    else if (name == StringTable.StringLookup.pIFxCpRCA9(2964) && text.Length > 0)
                         Lb_lk = js.Deserialize<int[]>(text);
                 }
             }
